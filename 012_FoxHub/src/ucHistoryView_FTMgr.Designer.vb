@@ -1,0 +1,104 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class ucHistoryView_FTMgr
+    Inherits System.Windows.Forms.UserControl
+
+    'UserControl overrides dispose to clean up the component list.
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        ' Cleanup objects
+        On Error GoTo ErrorHandler
+
+        If Me.mobjBrush IsNot Nothing Then
+            Me.mobjBrush.Dispose()
+            Me.mobjBrush = Nothing
+        End If
+
+        Me.mrectClearButtonHotspot = Nothing
+
+        Me.mobjMainImageList = Nothing
+        Me.mobjTheme = Nothing
+        Me.mobjDataProjectHistory = Nothing
+
+        If Me.mobjStringFormat_HeaderText IsNot Nothing Then
+            Me.mobjStringFormat_HeaderText.Dispose()
+            Me.mobjStringFormat_HeaderText = Nothing
+        End If
+
+        Me.mobjDiag = Nothing
+
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+
+        On Error Resume Next
+        Exit Sub
+
+ErrorHandler:
+        Dim intErrNumber As Integer = Err.Number
+        Dim strErrDescription As String = Err.Description
+        modDiag.MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, intErrNumber, strErrDescription)
+        Resume Next
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.ucGrid1 = New ValleMex.ucGrid()
+        Me.SuspendLayout()
+        '
+        'ucGrid1
+        '
+        Me.ucGrid1.ActiveRow = 0
+        Me.ucGrid1.AllowNaturalSort = False
+        Me.ucGrid1.BackColor = System.Drawing.Color.LightGray
+        Me.ucGrid1.BlackedOut = False
+        Me.ucGrid1.BorderThickness = 1
+        Me.ucGrid1.CheckboxesDefaultToFalse = False
+        Me.ucGrid1.ColumnCount = 0
+        Me.ucGrid1.FontFamily = "Segoe UI"
+        Me.ucGrid1.FontSize = 9
+        Me.ucGrid1.FontStyle = System.Drawing.FontStyle.Regular
+        Me.ucGrid1.FontVerticalOffset = 0
+        Me.ucGrid1.GridMode = ValleMex.ucGrid.menmGridMode.Normal
+        Me.ucGrid1.HeaderHeight = 29
+        Me.ucGrid1.HorizontalLargeChange = 100
+        Me.ucGrid1.IsComboboxGrid = False
+        Me.ucGrid1.LanguageEngine = Nothing
+        Me.ucGrid1.Location = New System.Drawing.Point(14, 12)
+        Me.ucGrid1.MainImageList = Nothing
+        Me.ucGrid1.MaxNoteLines = 3
+        Me.ucGrid1.MultiSelect = False
+        Me.ucGrid1.Name = "ucGrid1"
+        Me.ucGrid1.NoRowsToDisplayText = "No items."
+        Me.ucGrid1.Redraw = True
+        Me.ucGrid1.RowCount = 0
+        Me.ucGrid1.RowPadding = 8
+        Me.ucGrid1.ShowCheckboxes = False
+        Me.ucGrid1.ShowGridlines = True
+        Me.ucGrid1.ShowHeaders = True
+        Me.ucGrid1.ShowNotes = False
+        Me.ucGrid1.Size = New System.Drawing.Size(119, 119)
+        Me.ucGrid1.SortedColumnIndex = 0
+        Me.ucGrid1.SortOrder = FOXEnum.genmSortOrder.DESC
+        Me.ucGrid1.TabIndex = 0
+        Me.ucGrid1.Theme = Nothing
+        Me.ucGrid1.VerticalLargeChange = 100
+        Me.ucGrid1.VerticalScrollbarOrientation = ValleMex.ccScrollbar.menmScrollbarMode.Top
+        '
+        'ucHistoryView_FTMgr
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.Controls.Add(Me.ucGrid1)
+        Me.Name = "ucHistoryView_FTMgr"
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents ucGrid1 As ValleMex.ucGrid
+
+End Class
