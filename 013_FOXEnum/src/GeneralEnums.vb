@@ -2833,6 +2833,7 @@ Public Enum genmOpenListSaveTo
 
 Public Enum genmOperatingSystemBitness
     genmOperatingSystemBitness_64Bit = 0
+    genmOperatingSystemBitness_32Bit = 1
  End Enum
 
 Public Enum genmOpMode
