@@ -6,10 +6,6 @@ Public Class CScreenInfo
     Public ReadOnly Property WorkAreaWidth As Integer
     Public ReadOnly Property WorkAreaHeight As Integer
 
-    Public Sub New()
-        SetupScreenInfo(IntPtr.Zero)
-    End Sub
-
     ''' <summary>Reads the working area of the screen that holds the window (the primary screen for no window).</summary>
     Public Sub SetupScreenInfo(ByVal hWnd As IntPtr)
         Dim objScreen As Screen = If(hWnd = IntPtr.Zero, Screen.PrimaryScreen, Screen.FromHandle(hWnd))

@@ -110,7 +110,7 @@ Partial Public Class CWin32Helper
     Public Function GetKnownFolder(ByVal enmFolder As genmKnownFolder, ByRef strPath As String) As Boolean
         Dim strHome As String = Environment.GetFolderPath(Environment.SpecialFolder.UserProfile)
         Dim strPublic As String = Environment.GetEnvironmentVariable("PUBLIC")
-        If String.IsNullOrEmpty(strPublic) Then strPublic = Path.Combine(Path.GetDirectoryName(strHome.TrimEnd(Path.DirectorySeparatorChar)), "Public")
+        If String.IsNullOrEmpty(strPublic) Then strPublic = Path.Combine(strHome, "Public")
         Select Case enmFolder
             Case genmKnownFolder.KF_Contacts : strPath = Path.Combine(strHome, "Contacts")
             Case genmKnownFolder.KF_Desktop : strPath = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)
