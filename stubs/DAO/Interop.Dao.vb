@@ -1,7 +1,8 @@
 ' Stand-in for DAO (Microsoft.Office.Interop.Access.Dao), written from its callers in this suite.
 ' Each database file is an SQLite file at the path the code gives (Mono.Data.Sqlite); a dBASE or Text
 ' ISAM folder is read into memory and each table written back to its own .dbf or text file.
-' The types of namespace DAO (DAO.vb) derive from these; every object handed out is of the DAO type.
+' The files also write these types as DAO.X: a project that does so imports
+' "DAO = Microsoft.Office.Interop.Access.Dao" (a namespace DAO would clash with the files' own alias).
 Imports System.IO
 Imports System.Text
 Imports System.Text.RegularExpressions
@@ -73,7 +74,7 @@ Namespace Microsoft.Office.Interop.Access.Dao
 
   Public Class DBEngine
     Public Function CreateWorkspace(ByVal Name As String, ByVal UserName As String, ByVal Password As String, Optional ByVal UseType As Object = Nothing) As Workspace
-      Dim objWorkspace As New Global.DAO.Workspace
+      Dim objWorkspace As New Workspace
       objWorkspace.mstrName = Name
       Return objWorkspace
     End Function
@@ -93,7 +94,7 @@ Namespace Microsoft.Office.Interop.Access.Dao
     End Property
 
     Public Function OpenDatabase(ByVal Name As String, Optional ByVal Options As Object = Nothing, Optional ByVal [ReadOnly] As Object = Nothing, Optional ByVal Connect As Object = Nothing) As Database
-      Dim objDatabase As New Global.DAO.Database
+      Dim objDatabase As New Database
       objDatabase.Open(Name, ArgText(Connect))
       Return objDatabase
     End Function
@@ -218,21 +219,21 @@ Namespace Microsoft.Office.Interop.Access.Dao
 
     Public ReadOnly Property TableDefs As TableDefs
       Get
-        Dim objTableDefs As New Global.DAO.TableDefs
+        Dim objTableDefs As New TableDefs
         objTableDefs.mobjDatabase = Me
         Return objTableDefs
       End Get
     End Property
 
     Public Function CreateTableDef(Optional ByVal Name As Object = Nothing, Optional ByVal Attributes As Object = Nothing, Optional ByVal SourceTableName As Object = Nothing, Optional ByVal Connect As Object = Nothing) As TableDef
-      Dim objTableDef As New Global.DAO.TableDef
+      Dim objTableDef As New TableDef
       objTableDef.mstrName = Workspace.ArgText(Name)
       objTableDef.Attributes = Workspace.ArgInt(Attributes)
       Return objTableDef
     End Function
 
     Public Function OpenRecordset(ByVal Name As String, Optional ByVal Type As Object = Nothing, Optional ByVal Options As Object = Nothing, Optional ByVal LockEdit As Object = Nothing) As Recordset
-      Dim objRecordset As New Global.DAO.Recordset
+      Dim objRecordset As New Recordset
       objRecordset.Open(Me, Name, CShort(Workspace.ArgInt(Type)))
       Return objRecordset
     End Function
@@ -604,7 +605,7 @@ Namespace Microsoft.Office.Interop.Access.Dao
     End Property
 
     Private Function MakeTableDef(ByVal strTable As String) As TableDef
-      Dim objTableDef As New Global.DAO.TableDef
+      Dim objTableDef As New TableDef
       objTableDef.mstrName = strTable
       objTableDef.mobjDatabase = mobjDatabase
       Return objTableDef
@@ -667,7 +668,7 @@ Namespace Microsoft.Office.Interop.Access.Dao
 
     Public ReadOnly Property Fields As Fields
       Get
-        Dim objFields As New Global.DAO.Fields
+        Dim objFields As New Fields
         If mobjDatabase Is Nothing Then
           objFields.mlstFields = mlstFields
         Else
@@ -681,7 +682,7 @@ Namespace Microsoft.Office.Interop.Access.Dao
     End Property
 
     Public Function CreateField(Optional ByVal Name As Object = Nothing, Optional ByVal Type As Object = Nothing, Optional ByVal Size As Object = Nothing) As Field
-      Dim objField As New Global.DAO.Field
+      Dim objField As New Field
       objField.Name = Workspace.ArgText(Name)
       objField.Type = CShort(Workspace.ArgInt(Type))
       If Workspace.ArgInt(Size) > 0 Then objField.Size = Workspace.ArgInt(Size)
@@ -749,7 +750,7 @@ Namespace Microsoft.Office.Interop.Access.Dao
     Private mobjValue As Object = DBNull.Value
 
     Friend Shared Function Make(ByVal objColumn As CColumn) As Field
-      Dim objField As New Global.DAO.Field
+      Dim objField As New Field
       objField.mstrName = objColumn.Name
       objField.mshtType = objColumn.Type
       objField.mintSize = objColumn.Size
@@ -909,7 +910,7 @@ Namespace Microsoft.Office.Interop.Access.Dao
       For Each objColumn As CColumn In mlstColumns
         If objColumn.Type = 0 Then objColumn.Type = DataTypeEnum.dbText : objColumn.Size = 255
       Next
-      mobjFields = New Global.DAO.Fields
+      mobjFields = New Fields
       For intIndex As Integer = 0 To mlstColumns.Count - 1
         Dim objField As Field = Field.Make(mlstColumns(intIndex))
         objField.mobjRecordset = Me
@@ -1062,7 +1063,7 @@ Namespace Microsoft.Office.Interop.Access.Dao
           For intIndex As Integer = 0 To mlstColumns.Count - 1
             objCommand.Parameters(intIndex).Value = Database.StoreValue(mlstRows(intRow)(intIndex))
           Next
-          Dim objHit As Object
+          Dim objHit As Object = Nothing
           Try
             objHit = objCommand.ExecuteScalar()
           Catch ex As SqliteException
