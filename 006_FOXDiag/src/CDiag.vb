@@ -223,11 +223,11 @@ Public Class CDiag : Implements IDisposable, Runtime.Serialization.ISerializable
             DiagToolsMode = Me.mvenmDiagToolsMode
         End Get
         Set(ByVal value As genmDiagToolsMode)
-            ' Only a real change does anything or raises the event. Going to None while tracing
+            ' Only a real change does anything or raises the event. Going to Off while tracing
             ' stops the trace with StopTrace's defaults, so the log is offered and the items are
             ' cleared before the new mode is stored.
             If Me.mvenmDiagToolsMode <> value Then
-                If value = genmDiagToolsMode.None Then
+                If value = genmDiagToolsMode.Off Then
                     If Me.mblnTraceOn Then
                         ' Force the log to be displayed
                         Me.mblnTraceOn = False
@@ -586,6 +586,8 @@ EndSub:
 
         mobjHelper = New CHelper()
         mobjTraceItems = New CDiagTraceItems()
+        mobjLockObject = New Object
+        mobjAESEncryption = New FOXEncryption.CAESEncryption()
         mstrLogPath = mobjHelper.GetLocalExePath
         mblnTraceOn = blnTraceOn
         mblnVirtual = False
@@ -827,6 +829,10 @@ EndSub:
 
     End Sub
 
+    Public Sub AddTraceEnter(ByVal ptmobjMethod As System.Reflection.MethodBase, ByVal ptintTraceLevel As Integer, ByVal ptenmColor As genmTraceLineColor)
+        Me.AddTraceEnter(ptmobjMethod, ptintTraceLevel, ptenmColor, -1)
+    End Sub
+
     Public Sub AddTraceEnter_Legacy(ByVal strModuleName As String, ByVal strProcedureName As String, Optional ByVal intIndentLev As Integer = 0, Optional ByVal venmColor As FOXEnum.genmTraceLineColor = genmTraceLineColor.none)
 
         On Error GoTo EndSub
@@ -844,11 +850,13 @@ EndSub:
 
     End Sub
 
-    Public Sub AddTraceErr(ByVal objMethodBase As System.Reflection.MethodBase, ByVal intErrNo As Integer, ByVal strErrDescription As String, Optional ByVal intIndentLev As Integer = 0, Optional ByVal venmColor As genmTraceLineColor = genmTraceLineColor.red, Optional ByVal intThreadID As Integer = -1)
+    Public Sub AddTraceErr(ByVal objMethodBase As System.Reflection.MethodBase, ByVal intErrNo As Integer, ByVal strErrDescription As String, Optional ByVal intIndentLev As Integer = 0, Optional ByVal venmColor As genmTraceLineColor = genmTraceLineColor.red, Optional ByVal intThreadID As Integer = -1, Optional ByVal teclColor As genmTraceLineColor = genmTraceLineColor.none)
 
         Dim strMessage As String
 
         On Error GoTo EndSub
+
+        If teclColor <> genmTraceLineColor.none Then venmColor = teclColor
 
         SyncLock Me.mobjLockObject
 
@@ -866,6 +874,10 @@ EndSub:
         Call modDiag.MyPrintErr(Reflection.MethodBase.GetCurrentMethod, Err.Number, Err.Description)
         Resume Next
 
+    End Sub
+
+    Public Sub AddTraceErr(ByVal ptmobjMethod As System.Reflection.MethodBase, ByVal ptintErrNumber As Integer, ByVal ptstrErrDesc As String, ByVal ptintTraceLevel As Integer, ByVal ptenmColor As genmTraceLineColor)
+        Me.AddTraceErr(ptmobjMethod, ptintErrNumber, ptstrErrDesc, ptintTraceLevel, ptenmColor, -1)
     End Sub
 
     Public Sub AddTraceErr_Legacy(ByVal strModuleName As String, ByVal strProcedureName As String, ByVal intErrNo As Integer, ByVal strErrDescription As String, Optional ByVal intIndentLev As Integer = 0, Optional ByVal venmColor As FOXEnum.genmTraceLineColor = genmTraceLineColor.red)
@@ -970,7 +982,7 @@ EndSub:
 
     End Sub
 
-    Public Sub AddTraceItem(ByVal objMethodBase As System.Reflection.MethodBase, ByVal strDetail As String, Optional ByVal intIndentLev As Integer = 0, Optional ByVal hwndTargetWindow As Integer = 0, Optional ByVal blnIsError As Boolean = False, Optional ByVal venmColor As FOXEnum.genmTraceLineColor = genmTraceLineColor.none, Optional ByVal blnSplitInto254CharLines As Boolean = True, Optional ByVal blnLimitTo254Chars As Boolean = False, Optional ByVal intThreadID As Integer = -1)
+    Public Sub AddTraceItem(ByVal objMethodBase As System.Reflection.MethodBase, ByVal strDetail As String, Optional ByVal intIndentLev As Integer = 0, Optional ByVal hwndTargetWindow As Integer = 0, Optional ByVal blnIsError As Boolean = False, Optional ByVal venmColor As FOXEnum.genmTraceLineColor = genmTraceLineColor.none, Optional ByVal blnSplitInto254CharLines As Boolean = True, Optional ByVal blnLimitTo254Chars As Boolean = False, Optional ByVal intThreadID As Integer = -1, Optional ByVal index As Integer = -1, Optional ByVal level As Integer = -1, Optional ByVal popup As Boolean = False, Optional ByVal blnForceShow As Boolean = False, Optional ByVal blnFoxOnly As Boolean = False, Optional ByVal blnTraceAlert As Boolean = False, Optional ByVal teclColor As FOXEnum.genmTraceLineColor = genmTraceLineColor.none, Optional ByVal objLineColor As FOXEnum.genmTraceLineColor = genmTraceLineColor.none, Optional ByVal blnIsProcessedItem As Boolean = False, Optional ByVal intTraceLevelTypeCode As Integer = 0)
 
         Dim objTraceItem As CDiagTraceItem = Nothing
         Dim strTraceItem As String = String.Empty
@@ -992,6 +1004,17 @@ EndSub:
                 ' Exit Sub inside SyncLock and Try still releases the lock and runs Finally.
                 If Not mblnTraceOn Then Exit Sub
                 If mobjTraceItems Is Nothing Then Exit Sub
+
+                ' The callers' other spellings: level is the indent, index the thread id, teclColor
+                ' and objLineColor the color, and blnTraceAlert marks an error. blnFoxOnly lines are
+                ' kept only in FT diag mode; popup and blnForceShow send the line to the live view
+                ' even when it is off. blnIsProcessedItem and intTraceLevelTypeCode change nothing.
+                If blnFoxOnly AndAlso Not mblnFTDiagMode Then Exit Sub
+                If level >= 0 Then intIndentLev = level
+                If intThreadID = -1 Then intThreadID = index
+                If teclColor <> genmTraceLineColor.none Then venmColor = teclColor
+                If objLineColor <> genmTraceLineColor.none Then venmColor = objLineColor
+                If blnTraceAlert Then blnIsError = True
 
                 ' If color not specified set it to red if report line is error
                 If venmColor = genmTraceLineColor.none Then
@@ -1107,7 +1130,7 @@ EndSub:
                     End If
 
                     ' Add the line to live view, if enabled
-                    If Me.mblnShowDetailsInLiveView Then
+                    If Me.mblnShowDetailsInLiveView OrElse popup OrElse blnForceShow Then
 
                         ' Live view text is neither encrypted nor indented. The event is raised
                         ' while the lock is held, so a handler that waits on another thread which
@@ -1150,6 +1173,17 @@ EndSub:
 
         End Try
 
+    End Sub
+
+    ''' <summary>
+    ''' The spelling FOXCore's database engine uses; a warning line is red.
+    ''' </summary>
+    Public Sub AddTraceItem(ByVal ptmobjMethod As System.Reflection.MethodBase, ByVal ptstrTrace As String, ByVal ptintTraceLevel As Integer)
+        Me.AddTraceItem(ptmobjMethod, ptstrTrace, ptintTraceLevel, , False)
+    End Sub
+
+    Public Sub AddTraceItem(ByVal ptmobjMethod As System.Reflection.MethodBase, ByVal ptstrTrace As String, ByVal ptintTraceLevel As Integer, ByVal ptblnIsWarning As Boolean)
+        Me.AddTraceItem(ptmobjMethod, ptstrTrace, ptintTraceLevel, , False, If(ptblnIsWarning, genmTraceLineColor.red, genmTraceLineColor.none))
     End Sub
 
     Public Sub AddTraceItem_Legacy(ByVal strModuleName As String, ByVal strProcedureName As String, ByVal strDetail As String, Optional ByVal intIndentLev As Integer = 0, Optional ByVal blnIsError As Boolean = False, Optional ByVal venmColor As FOXEnum.genmTraceLineColor = genmTraceLineColor.none, Optional ByVal blnLimitTo254Chars As Boolean = True)
@@ -1379,6 +1413,7 @@ EndSub:
                         & strIndent _
                         & objTraceItem.Detail _
                         & "]"
+                Debug.Print(strTraceItem)
 
             Next
 
