@@ -850,7 +850,7 @@ EndSub:
 
     End Sub
 
-    Public Sub AddTraceErr(ByVal objMethodBase As System.Reflection.MethodBase, ByVal intErrNo As Integer, ByVal strErrDescription As String, Optional ByVal intIndentLev As Integer = 0, Optional ByVal venmColor As genmTraceLineColor = genmTraceLineColor.red, Optional ByVal intThreadID As Integer = -1, Optional ByVal teclColor As genmTraceLineColor = genmTraceLineColor.none)
+    Public Sub AddTraceErr(ByVal objMethodBase As System.Reflection.MethodBase, Optional ByVal intErrNo As Integer = 0, Optional ByVal strErrDescription As String = "", Optional ByVal intIndentLev As Integer = 0, Optional ByVal venmColor As genmTraceLineColor = genmTraceLineColor.red, Optional ByVal intThreadID As Integer = -1, Optional ByVal teclColor As genmTraceLineColor = genmTraceLineColor.none)
 
         Dim strMessage As String
 
