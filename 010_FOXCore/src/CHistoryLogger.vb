@@ -1,4 +1,4 @@
-Imports DAO
+Imports Microsoft.Office.Interop.Access.Dao
 Imports System.Runtime.InteropServices
 Imports System.Reflection
 Imports FOXEnum

@@ -2,11 +2,11 @@ Option Strict On
 Option Explicit On
 
 Imports FOXCollection
-Imports FOXCore.FOXEnum.genmVariableDataType
-Imports FOXCore.FOXEnum.genmTraceLineColor
-Imports FOXCore.FOXEnum.genmCollectionKeyType
-Imports FOXCore.FOXEnum.genmLanguage
-Imports FOXCore.FOXDiag.modDiag
+Imports FOXEnum.genmVariableDataType
+Imports FOXEnum.genmTraceLineColor
+Imports FOXEnum.genmCollectionKeyType
+Imports FOXEnum.genmLanguage
+Imports FOXDiag.modDiag
 Public Class CVariables
     Inherits CGeneric_Collection
 
