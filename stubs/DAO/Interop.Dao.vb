@@ -153,7 +153,7 @@ Namespace Microsoft.Office.Interop.Access.Dao
         mstrIsam = "DBF"
       ElseIf strKind = "TEXT" Then
         mstrIsam = "TEXT"
-      ElseIf strKind <> "" Then
+      ElseIf strKind <> "" AndAlso strKind <> "MS ACCESS" Then
         Err.Raise(3170, "DAO.Workspace", "Could not find installable ISAM.")
       End If
 
