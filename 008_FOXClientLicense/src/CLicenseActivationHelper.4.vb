@@ -16,19 +16,6 @@ Partial Public Class CLicenseActivationHelper
     '==================================
     ' M E M B E R   V A R I A B L E S 
     '==================================
-    Private mobjDiag As CDiag
-    ''' <summary>
-    ''' UpdateLastContactDate uses this without a Nothing check, so it must be set before that call.
-    ''' </summary>
-    Private mobjLicenseActivation As CLicense
-
-
-#If TARGET_OS_WINDOWS Then
-    ''' <summary>
-    ''' Handed on to CProtPlusLicenseHelper when the licence file is updated.
-    ''' </summary>
-    Private mobjFTWin32Helper As CWin32Helper
-#End If
 
 
     ''' <summary>
@@ -161,7 +148,7 @@ Partial Public Class CLicenseActivationHelper
             ' split the local date into the three integers that the file update takes.
             dtmLocalDate = Now
             lngMonth = Month(dtmLocalDate)
-            lngDay = Day(dtmLocalDate)
+            lngDay = DateAndTime.Day(dtmLocalDate)
             lngYear = Year(dtmLocalDate)
 
             '-----------

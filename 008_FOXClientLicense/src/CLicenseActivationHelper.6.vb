@@ -361,7 +361,7 @@ End Sub
 
         If mobjFTWin32Helper.IsLocalPath(strLicensePath, blnIsLocalPath, blnIsMappedDrive, blnIsUNCPath) Then
             mstrMachineName = mobjFTWin32Helper.GetComputerName
-            mstrDomainName = GetDomainName(True)
+            mstrDomainName = GetDomainName(True, "")
 
             If (Not mobjDiag Is Nothing) Then
                 If (mobjDiag.IsTraceOn) Then
@@ -453,6 +453,9 @@ End Sub
 
 PROC_EXIT:
         On Error Resume Next
+        ' A path that names no machine (empty, or a UNC path written with slashes) counts as this
+        ' computer, so VerifyLicense never sees an empty machine name.
+        If Trim(mstrMachineName) = "" Then mstrMachineName = If(Environment.MachineName <> "", Environment.MachineName, "localhost")
 
         Exit Sub
 

@@ -7,7 +7,6 @@ Imports FOXEnum.modEnum
 ''' Exposed to COM through the ComClass attribute, which builds the interface from the public
 ''' members, so renaming or removing a public member changes what COM callers see.
 ''' </summary>
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)>
 <Microsoft.VisualBasic.ComClass()> Public Class CProductKeyInfo
     Implements IDisposable
 
