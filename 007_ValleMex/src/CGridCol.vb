@@ -21,4 +21,5 @@ Public Class CGridCol
     Public Property IconCount As Integer
     Public Property Tag As Object
     Public Property TextAlignment As menmTextAlignment
+    Public Property SortType As FOXEnum.genmSortListComparisonType
 End Class

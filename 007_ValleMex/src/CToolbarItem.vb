@@ -17,6 +17,11 @@ Public Class CToolbarItem
     Public Property Expanded As Boolean
     Public Property Hovered As Boolean
     Public Property Locked As Boolean
+    Public Property Checked As Boolean
+    Public Property CustomBackcolor As Color
+    Public Property CustomBackcolorHovered As Color
+    Public Property CustomForecolor As Color
+    Public Property CustomForecolorHovered As Color
     Public Property MenuPlaceholderBackcolorExpanded As Color
     Public Property MenuPlaceholderBackcolorNotExpanded As Color
     Public Property MenuPlaceholderForecolorExpanded As Color
@@ -29,6 +34,13 @@ End Class
 ''' <summary>The entries of a toolbar item's drop-down menu.</summary>
 Public Class CToolbarMenu
     Public ReadOnly Property Items As New List(Of CToolbarItem)
+
+    ''' <summary>The entry with this key, or Nothing.</summary>
+    Public ReadOnly Property Item(strKey As String) As CToolbarItem
+        Get
+            Return Items.FirstOrDefault(Function(o) o.Key = strKey)
+        End Get
+    End Property
 
     Public Function AddMenuItem(strKey As String, Optional venmType As ccToolbar.genmMenuItemType = ccToolbar.genmMenuItemType.cctlMenuItemButton, Optional strText As String = "", Optional strIconKey As String = "",
                                 Optional blnEnabled As Boolean = True, Optional blnVisible As Boolean = True, Optional objShortcut As KeyEventArgs = Nothing,

@@ -41,6 +41,13 @@ Public Class ccCalendar
         End Get
     End Property
 
+    ''' <summary>Selects a day and shows its month.</summary>
+    Public Sub SelectDate(dtDate As Date)
+        mdtSelectedDate = dtDate.Date
+        mdtMonth = New Date(dtDate.Year, dtDate.Month, 1)
+        Me.Invalidate()
+    End Sub
+
     ''' <summary>
     ''' Marks the days of the shown month on which the schedule item runs, as its
     ''' GetListOfRecurringDatesForDay gives them. False when the item could not be read.

@@ -43,8 +43,8 @@ Public Class ccCombo
         End Get
     End Property
 
-    Public Sub AddItem(strText As String, Optional objTag As Object = Nothing, Optional blnSelected As Boolean = False)
-        Items.Add(New CDropdownItem With {.Text = strText, .Tag = objTag})
+    Public Sub AddItem(strText As String, Optional objTag As Object = Nothing, Optional blnSelected As Boolean = False, Optional blnShowDividerLine As Boolean = False, Optional strIconKey As String = "")
+        Items.Add(New CDropdownItem With {.Text = strText, .Tag = objTag, .ShowDividerLine = blnShowDividerLine, .strIconKey = strIconKey})
         mcboMain.Items.Add(strText)
         If blnSelected Then Call SelectItemByIndex(Items.Count - 1)
     End Sub

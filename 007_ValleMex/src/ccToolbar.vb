@@ -163,13 +163,15 @@ Public Class ccToolbar
 
     Private Function BuildMenu(objItem As CToolbarItem) As ContextMenuStrip
         Dim objMenu As New ContextMenuStrip
+        If Not objItem.CustomBackcolor.IsEmpty Then objMenu.BackColor = objItem.CustomBackcolor
+        If Not objItem.CustomForecolor.IsEmpty Then objMenu.ForeColor = objItem.CustomForecolor
         For Each objEntry As CToolbarItem In objItem.Menu.Items
             If Not objEntry.Visible Then Continue For
             If objEntry.MenuItemType = genmMenuItemType.cctlMenuItemDivider Then
                 objMenu.Items.Add(New ToolStripSeparator)
                 Continue For
             End If
-            Dim objMenuItem As New ToolStripMenuItem(objEntry.Text) With {.Enabled = objEntry.Enabled, .Tag = objEntry}
+            Dim objMenuItem As New ToolStripMenuItem(objEntry.Text) With {.Enabled = objEntry.Enabled, .Checked = objEntry.Checked, .Tag = objEntry}
             If MainImageList IsNot Nothing AndAlso objEntry.IconKey <> "" AndAlso MainImageList.Images.ContainsKey(objEntry.IconKey) Then objMenuItem.Image = MainImageList.Images(objEntry.IconKey)
             If objEntry.Shortcut IsNot Nothing Then objMenuItem.ShortcutKeyDisplayString = New KeysConverter().ConvertToString(objEntry.Shortcut.KeyData)
             AddHandler objMenuItem.Click, Sub(s, e)

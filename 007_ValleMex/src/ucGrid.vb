@@ -273,6 +273,10 @@ Public Class ucGrid
         Call RefreshView()
     End Sub
 
+    Public Function Column(intCol As Integer) As CGridCol
+        Return mudtContents.lstCols(intCol - 1)
+    End Function
+
     Public Function Cell(intRow As Integer, intCol As Integer) As CGridCell
         Return mudtContents.lstRows(intRow - 1).Cells(intCol - 1)
     End Function
@@ -296,7 +300,7 @@ Public Class ucGrid
         Call RefreshView()
     End Sub
 
-    Public Sub SetCellProgressBar(intRow As Integer, intCol As Integer, intValue As Integer, venmColorMode As ccProgressBar.genmColorMode)
+    Public Sub SetCellProgressBar(intRow As Integer, intCol As Integer, intValue As Integer, Optional venmColorMode As ccProgressBar.genmColorMode = ccProgressBar.genmColorMode.Primary)
         With Cell(intRow, intCol)
             .HasProgressBar = True
             .ProgressValue = Math.Max(0, Math.Min(100, intValue))
@@ -395,7 +399,7 @@ Public Class ucGrid
         Call RefreshView()
     End Sub
 
-    ''' <summary>Sorts the rows on SortedColumnIndex in SortOrder (numbers by value, the rest by text); selected rows stay selected.</summary>
+    ''' <summary>Sorts the rows on SortedColumnIndex in SortOrder (numbers and dates by value, the rest by text); selected rows stay selected.</summary>
     Public Sub RefreshRowSort()
         Dim intCol As Integer = mudtContents.intSortColumn
         If intCol < 0 OrElse intCol >= ColumnCount Then Exit Sub
@@ -413,7 +417,9 @@ Public Class ucGrid
 
     Private Shared Function CompareCells(strA As String, strB As String) As Integer
         Dim dblA, dblB As Double
+        Dim dtA, dtB As Date
         If Double.TryParse(strA, dblA) AndAlso Double.TryParse(strB, dblB) Then Return dblA.CompareTo(dblB)
+        If Date.TryParse(strA, dtA) AndAlso Date.TryParse(strB, dtB) Then Return dtA.CompareTo(dtB)
         Return String.Compare(strA, strB, StringComparison.CurrentCultureIgnoreCase)
     End Function
 #End Region
