@@ -422,8 +422,9 @@ Partial Public Class CWin32Helper
         Return objEntry.GetName().Version.ToString()
     End Function
 
+    ''' <summary>64-bit, or (the one other value, 1) 32-bit, which FOXEnum names only where the code uses it.</summary>
     Public Function GetOperatingSystemBitness() As genmOperatingSystemBitness
-        Return If(Environment.Is64BitOperatingSystem, genmOperatingSystemBitness.genmOperatingSystemBitness_64Bit, genmOperatingSystemBitness.genmOperatingSystemBitness_32Bit)
+        Return If(Environment.Is64BitOperatingSystem, genmOperatingSystemBitness.genmOperatingSystemBitness_64Bit, CType(1, genmOperatingSystemBitness))
     End Function
 
     ' ============================ services ============================
