@@ -32,7 +32,7 @@ namespace IxsaZo
                 System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12;
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.RED, true, false, -1);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, -1);
                 }
             }
         }
@@ -47,18 +47,18 @@ namespace IxsaZo
                 // again by the finalizer.
                 if (!mblnDisposedValue) {
                     if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                        mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.BLACK, lngThreadID);
+                        mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
                         if (blnDisposing) {
-                            mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "blnDisposing = True -> Explicitly called programmatically", 0, 0, false, genmTraceLineColor.BLACK, true, false, lngThreadID);
+                            mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "blnDisposing = True -> Explicitly called programmatically", 0, 0, false, genmTraceLineColor.Black, true, false, lngThreadID);
                         } else {
-                            mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "blnDisposing = False -> Called by Garbage Collection via Finalize() method", 0, 0, false, genmTraceLineColor.BLACK, true, false, lngThreadID);
+                            mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "blnDisposing = False -> Called by Garbage Collection via Finalize() method", 0, 0, false, genmTraceLineColor.Black, true, false, lngThreadID);
                         }
                     }
                     mobjClient = null;
                     mobjRequest = null;
                     mobjResponse = null;
                     if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                        mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.BLACK, lngThreadID);
+                        mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
                     }
                     // Cleared last so the exit trace above can still be written.
                     mobjDiag = null;
@@ -66,7 +66,7 @@ namespace IxsaZo
                 mblnDisposedValue = true;
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.RED, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
                 }
             }
         }
@@ -81,7 +81,7 @@ namespace IxsaZo
                 GC.SuppressFinalize(this);
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.RED, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
                 }
             }
         }
@@ -93,7 +93,7 @@ namespace IxsaZo
                 Dispose(false);
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.RED, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
                 }
             }
         }
@@ -107,7 +107,7 @@ namespace IxsaZo
             String  strURL = strAPIURL + "/workflows/v1/designs/published?limit=1000&sortBy=lastModified&sortOrder=asc";
             try {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.BLACK, lngThreadID);
+                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
                 }
                 mobjClient = new RestClient(strURL);
                 mobjRequest = new RestRequest(Method.GET);
@@ -125,11 +125,11 @@ namespace IxsaZo
                 }
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.RED, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
                 }
             } finally {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.BLACK, lngThreadID);
+                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
                 }
             }
             return blnReturn;
@@ -142,7 +142,7 @@ namespace IxsaZo
             String  strURL = strAPIURL + "/workflows/v1/designs/";
             try {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.BLACK, lngThreadID);
+                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
                 }
                 // The ID is appended as given, so an empty ID targets the designs collection
                 // itself rather than a single design.
@@ -161,11 +161,11 @@ namespace IxsaZo
                 }
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.RED, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
                 }
             } finally {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.BLACK, lngThreadID);
+                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
                 }
             }
             return blnReturn;
@@ -183,7 +183,7 @@ namespace IxsaZo
             String  strURL = strAPIURL + "/workflows/v1/designs/~#1/instances";
             try {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.BLACK, lngThreadID);
+                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
                 }
                 // The placeholder in the path is swapped for the workflow ID.
                 strURL = strURL.Replace("~#1", strWorkflowID);
@@ -210,11 +210,11 @@ namespace IxsaZo
                 }
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.RED, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
                 }
             } finally {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.BLACK, lngThreadID);
+                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
                 }
             }
             return blnReturn;
@@ -237,7 +237,7 @@ namespace IxsaZo
             String strURL = strAPIURL + "/workflows/v1/designs/~#1/instances/files";
             try {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.BLACK, lngThreadID);
+                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
                 }
                 strURL = strURL.Replace("~#1",strWorkflowID);
                 if (!String.IsNullOrWhiteSpace(strInstanceToken)) {
@@ -271,11 +271,11 @@ namespace IxsaZo
                 }
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.RED, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
                 }
             } finally {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.BLACK, lngThreadID);
+                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
                 }
             }
             return blnReturn;

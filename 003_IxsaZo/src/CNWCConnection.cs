@@ -158,7 +158,7 @@ namespace IxsaZo
                 mstrNote = "";
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.RED, true, false, -1);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, -1);
                 }
             }
         }
@@ -176,7 +176,7 @@ namespace IxsaZo
                 mobjDiag = null;
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.RED, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
                 }
             }
         }
@@ -200,7 +200,7 @@ namespace IxsaZo
                 blnReturn = true;
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.RED, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
                 }
             }
             return blnReturn;

@@ -143,13 +143,13 @@ Public Enum genmAppThemes
     Dark
     Raspberry
     Cytemex
-    FOXTECH_V3 = 5
-    FOXTROT = 6
-    genmAppTheme_Tronic = 7
-    gintTHEME_REPORT = 8
-    Invalid = 9
-    modAutoTheme = 10
-    modWeekdayTheme = 11
+    gintTHEME_REPORT = 5
+    modAutoTheme = 6
+    modWeekdayTheme = 7
+    Invalid = Unknown
+    FOXTECH_V3 = Blue
+    genmAppTheme_Tronic = Blue
+    FOXTROT = DefaultTheme
 End Enum
 
 Public Enum genmApplicationlMode
@@ -171,9 +171,9 @@ End Enum
 Public Enum genmAuthenticationMethods
     StandardProfiles
     ActiveDirectoryProfiles
-    Auth_Method_Provided = 2
-    authWindows = 3
-    genmAuthenticationMethod_LDAP = 4
+    Auth_Method_Provided = StandardProfiles
+    authWindows = ActiveDirectoryProfiles
+    genmAuthenticationMethod_LDAP = ActiveDirectoryProfiles
 End Enum
 
 Public Enum genmBeforeAfterTaskTurnState
@@ -235,18 +235,18 @@ Public Enum genmBlockableFeatures
     BotMgt_Triggers
     BotMgt_APIAccess
 
-    Browser_BrowseIntranet = 5006
-    DatabaseConnections = 5007
-    enmBF_ER = 5008
-    enmBF_Fox_OCR = 5009
-    enmBF_FOXBOT = 5010
-    enmBF_Review = 5011
-    FeatureBlk_FTMgr_MaxNbrQueueItems = 5012
-    FeatureBlk_FTMgr_NoLicCfg = 5013
-    FT_HISTORY_PANEL = 5014
-    FT_SCHEDULE_PANEL = 5015
-    FT_TRIGGERS = 5016
-    None = 5017
+    enmBF_ER = 5006
+    enmBF_Review = 5007
+    None = Unknown
+    enmBF_Fox_OCR = RPA_OCRActions
+    Browser_BrowseIntranet = Foxtrot_BrowserIntranetTargeting
+    DatabaseConnections = Foxtrot_SQLActions
+    FeatureBlk_FTMgr_MaxNbrQueueItems = FoxHub
+    FeatureBlk_FTMgr_NoLicCfg = FoxHub
+    FT_HISTORY_PANEL = FoxHub
+    FT_SCHEDULE_PANEL = FoxHub
+    FT_TRIGGERS = FoxHub
+    enmBF_FOXBOT = FoxBot
 End Enum
 
 ''' <summary>
@@ -269,120 +269,120 @@ Public Enum genmBotRunState
     Resetting = 13
     [Paused] = 14
     Resuming = 15
-    AddedToQueue = 16
-    After_Task = 17
-    Assigning = 18
-    AutomationIsDown = 19
-    Bot_Error = 20
-    BotRunState_Archive = 21
-    BotRunState_Check_In = 22
-    BotRunState_Configure = 23
-    BotRunState_Error = 24
-    BotRunState_Fetch = 25
-    BotRunState_Finished = 26
-    BotRunState_Idle = 27
-    BotRunState_Launch = 28
-    BotRunState_NA = 29
-    BotRunState_RegisterQItem = 30
-    BotRunState_Rest = 31
-    BotRunState_Software = 32
-    BotRunState_Terminated = 33
-    Check = 34
-    CloseByMgrError = 35
-    CloseToMgrErrorActive = 36
-    CloseToMgrSuccess = 37
-    Completed = 38
-    Connect = 39
-    Connected = 40
-    ConnectionErrorPaused = 41
-    Disconnected = 42
-    enmBRS_Offline = 43
-    enmBRS_Online = 44
-    enmBRS_Unknown = 45
-    [Error] = 46
-    Error_RunTab = 47
-    Errored = 48
-    Exception = 49
-    ExecuteTask = 50
-    Faulted = 51
-    Framework_Version_Mismatch = 52
-    genmBotRunState_Cancelled = 53
-    genmBotRunState_Done = 54
-    genmBotRunState_Holding = 55
-    genmBotRunState_MonitoredWakeup_Requeueing = 56
-    genmBotRunState_NotRunning = 57
-    genmBotRunState_Running = 58
-    genmBotRunState_UnexpectedlyClosed = 59
-    genmBotRunState_UnhandledError = 60
-    genmBotRunState_WaitCancelled = 61
-    genmBotRunState_Waiting = 62
-    genmBotRunState_Waiting_To_Holding = 63
-    genmBotRunState_WaitingForDemonThread = 64
-    Idle = 65
-    Idle_RunTab = 66
-    InitializingService = 67
-    Killed = 68
-    Load = 69
-    LoadScriptProjectSuccess = 70
-    LOCKED = 71
-    LossOfComm = 72
-    MM_BRS_ABORTED = 73
-    MM_BRS_COMPLETED = 74
-    MM_BRS_ERROR = 75
-    MM_BRS_INITIALIZING = 76
-    MM_BRS_NOTACTIVATED = 77
-    MM_BRS_PAUSED = 78
-    MM_BRS_RETRY_REQUESTED = 79
-    MM_BRS_STARTING = 80
-    MM_BRS_STOPPED = 81
-    MM_BRS_STOPPING = 82
-    MM_BRS_UNDETERMINED = 83
-    MM_BRS_WAITING = 84
-    MM_BRS_WORKING = 85
-    MonitorEmail = 86
-    MonitorProcess = 87
-    None = 88
-    Not_Checked = 89
-    NOT_RUNNING_BOT_SHUTDOWN_COMPLETE = 90
-    NOT_RUNNING_FOLDER_WATCH_SHUTDOWN_COMPLETE = 91
-    Paused_RunTab = 92
-    Processing = 93
-    ProcessingRecord = 94
-    PullQueueSuccess = 95
-    ReceivingJobFromServer = 96
-    ReceivingRecordFromServer = 97
-    Reconnecting = 98
-    Run = 99
-    Running__Restarting = 100
-    Running_RunTab = 101
-    Sending_Project = 102
-    SoloJobFinished = 103
-    SoloJobFinished_ManuallyAborted = 104
-    SoloJobFinished_Successfully = 105
-    Start = 106
-    Started = 107
-    STILL_ALIVE_BOT_PAUSED_JOB = 108
-    STILL_ALIVE_BOT_PAUSED_QUEUE_ITEM = 109
-    STILL_ALIVE_BOT_READY = 110
-    STILL_ALIVE_BOT_RUNNING = 111
-    STILL_ALIVE_BOT_RUNNING_JOB = 112
-    STILL_ALIVE_BOT_RUNNING_JOB_QUEUE_ITEM = 113
-    STILL_ALIVE_BOT_SELECTING_QUEUE_ITEM = 114
-    STILL_ALIVE_BOT_SHUTDOWN = 115
-    STILL_ALIVE_BOT_SHUTDOWN_DO_NOT_RESET_AFTER_SHUTDOWN = 116
-    STILL_ALIVE_BOT_SHUTDOWN_RESET_AFTER_SHUTDOWN = 117
-    Stopping = 118
-    Success = 119
-    ToOld = 120
-    Update_Running_Bot = 121
-    venmBotRunStateCompleteWithErrors = 122
-    venmBotRunStateNoScanYet = 123
-    WAIT_3_FoxBotVerification = 124
-    WaitingForClaim = 125
-    WaitingForComputerAccess = 126
-    WaitingForRun = 127
-    Warning = 128
-    Working = 129
+    [Error] = 16
+    Stopping = 17
+    AddedToQueue = 18
+    After_Task = 19
+    Assigning = 20
+    AutomationIsDown = 21
+    BotRunState_Archive = 22
+    BotRunState_Check_In = 23
+    BotRunState_Configure = 24
+    BotRunState_RegisterQItem = 25
+    BotRunState_Rest = 26
+    BotRunState_Software = 27
+    Check = 28
+    genmBotRunState_MonitoredWakeup_Requeueing = 29
+    LoadScriptProjectSuccess = 30
+    LOCKED = 31
+    MM_BRS_NOTACTIVATED = 32
+    MonitorEmail = 33
+    MonitorProcess = 34
+    PullQueueSuccess = 35
+    ToOld = 36
+    venmBotRunStateNoScanYet = 37
+    Warning = 38
+    BotRunState_NA = Unknown
+    enmBRS_Unknown = Unknown
+    MM_BRS_UNDETERMINED = Unknown
+    None = Unknown
+    Not_Checked = Unknown
+    Connect = Connecting
+    Reconnecting = Connecting
+    BotRunState_Terminated = Offline
+    Disconnected = Offline
+    enmBRS_Offline = Offline
+    genmBotRunState_NotRunning = Offline
+    genmBotRunState_UnexpectedlyClosed = Offline
+    Killed = Offline
+    LossOfComm = Offline
+    NOT_RUNNING_BOT_SHUTDOWN_COMPLETE = Offline
+    NOT_RUNNING_FOLDER_WATCH_SHUTDOWN_COMPLETE = Offline
+    STILL_ALIVE_BOT_SHUTDOWN = Offline
+    STILL_ALIVE_BOT_SHUTDOWN_DO_NOT_RESET_AFTER_SHUTDOWN = Offline
+    STILL_ALIVE_BOT_SHUTDOWN_RESET_AFTER_SHUTDOWN = Offline
+    Connected = Online
+    enmBRS_Online = Online
+    BotRunState_Launch = Starting
+    InitializingService = Starting
+    Load = Starting
+    MM_BRS_INITIALIZING = Starting
+    MM_BRS_STARTING = Starting
+    Start = Starting
+    Started = Starting
+    BotRunState_Idle = Ready
+    Idle = Ready
+    Idle_RunTab = Ready
+    STILL_ALIVE_BOT_READY = Ready
+    ReceivingJobFromServer = ReceivingProject
+    Sending_Project = ReceivingProject
+    BotRunState_Fetch = ReceivingRecord
+    ReceivingRecordFromServer = ReceivingRecord
+    ExecuteTask = Running
+    genmBotRunState_Running = Running
+    MM_BRS_WORKING = Running
+    Processing = Running
+    ProcessingRecord = Running
+    Run = Running
+    Running_RunTab = Running
+    STILL_ALIVE_BOT_RUNNING = Running
+    STILL_ALIVE_BOT_RUNNING_JOB = Running
+    STILL_ALIVE_BOT_RUNNING_JOB_QUEUE_ITEM = Running
+    STILL_ALIVE_BOT_SELECTING_QUEUE_ITEM = Running
+    Update_Running_Bot = Running
+    Working = Running
+    genmBotRunState_Waiting = Waiting
+    genmBotRunState_WaitingForDemonThread = Waiting
+    MM_BRS_WAITING = Waiting
+    WAIT_3_FoxBotVerification = Waiting
+    WaitingForClaim = Waiting
+    WaitingForComputerAccess = Waiting
+    WaitingForRun = Waiting
+    BotRunState_Finished = Complete
+    CloseToMgrSuccess = Complete
+    Completed = Complete
+    genmBotRunState_Done = Complete
+    MM_BRS_COMPLETED = Complete
+    SoloJobFinished = Complete
+    SoloJobFinished_Successfully = Complete
+    Success = Complete
+    genmBotRunState_Cancelled = Stopped
+    genmBotRunState_WaitCancelled = Stopped
+    MM_BRS_ABORTED = Stopped
+    MM_BRS_STOPPED = Stopped
+    SoloJobFinished_ManuallyAborted = Stopped
+    MM_BRS_RETRY_REQUESTED = Resetting
+    Running__Restarting = Resetting
+    ConnectionErrorPaused = Paused
+    genmBotRunState_Holding = Paused
+    genmBotRunState_Waiting_To_Holding = Paused
+    MM_BRS_PAUSED = Paused
+    Paused_RunTab = Paused
+    STILL_ALIVE_BOT_PAUSED_JOB = Paused
+    STILL_ALIVE_BOT_PAUSED_QUEUE_ITEM = Paused
+    Bot_Error = [Error]
+    BotRunState_Error = [Error]
+    CloseByMgrError = [Error]
+    CloseToMgrErrorActive = [Error]
+    Error_RunTab = [Error]
+    Errored = [Error]
+    Exception = [Error]
+    Faulted = [Error]
+    Framework_Version_Mismatch = [Error]
+    genmBotRunState_UnhandledError = [Error]
+    MM_BRS_ERROR = [Error]
+    venmBotRunStateCompleteWithErrors = [Error]
+    MM_BRS_STOPPING = Stopping
 End Enum
 
 ''' <summary>
@@ -414,81 +414,81 @@ Public Enum genmBotRunState_Detail
     ClosedByCloseMeAction = 21
     Bad_Log_On_Attempt = 22
     Bot_Needs_Restart = 23
-    Bot_Not_Responding = 24
-    BotClosed = 25
-    BotError = 26
-    botErrorOccurred = 27
-    BotPaused = 28
-    botRecognitionError = 29
-    BotRunning = 30
-    BotRunState_Detail_ActivateRecording = 31
-    BotRunState_Detail_BotAttached = 32
-    BotRunState_Detail_Next = 33
-    BotRunState_Detail_Pause = 34
-    BotRunState_Detail_Previous = 35
-    BotRunState_Detail_Reboot = 36
-    BotRunState_Detail_Recovery = 37
-    BotRunState_Detail_ShutDown = 38
-    botUserInterrupted = 39
-    BotView = 40
-    BotViewOffload = 41
-    botWarningOccurred = 42
-    botWindowNotFoundError = 43
-    CloseMe = 44
-    CloseProject_No_Error = 45
-    CommunicationFailed = 46
-    Connected_Idle = 47
-    Disconnected_ServiceNotRunning = 48
-    enmBRSD_Unknown_Docid = 49
-    Err_NoDBRecord = 50
-    Error_Occurred = 51
-    ErrorState_Detail_RunTab = 52
-    ExecuteAPIScript = 53
-    ExecuteDataScript = 54
-    ExecuteExit = 55
-    ExecuteHeader = 56
-    ExecuteItem = 57
-    ExecuteTask = 58
-    Firewall_Inbound_Rule_Wrong = 59
-    Framework_License_Invalid = 60
-    genmBotRunState_Detail_Cancelled = 61
-    genmBotRunState_Detail_Done = 62
-    genmBotRunState_Detail_ProjectLoadBotProjectTempCopyFailure = 63
-    genmBotRunState_Detail_ProjectLoadSharedFileMapCreationFailure = 64
-    genmBotRunState_Detail_UnexpectedlyClosed = 65
-    genmBotRunState_Detail_UnhandledError = 66
-    genmBotRunState_Detail_WaitCancelled = 67
-    IdleCloseMeAction_RunTab = 68
-    IdleNormal_RunTab = 69
-    Instantiate = 70
-    License_Invalid = 71
-    Missing_Firewall_Inbound_Rule_Fix_It_For_Me = 72
-    MM_BRSD_PAUSED = 73
-    MM_BRSD_QUEUEITEM_BUSINESSLOGIC_ERROR = 74
-    MM_BRSD_RECONNECT_CONNECT_APP_HARD = 75
-    MM_BRSD_RECONNECT_CONNECT_APP_SOFT = 76
-    MM_BRSD_RECONNECT_CONNECTSFAIL = 77
-    MM_BRSD_RECONNECTFAIL = 78
-    MM_BRSD_RECONNECTING = 79
-    Must_Update_Run_Package = 80
-    NotSet = 81
-    Paused2_RunTab = 82
-    Paused3_RunTab = 83
-    PC_offline = 84
-    ProjectLoadFailed = 85
-    RUNNING_CLOSING_PROGRAM = 86
-    RunningNormalTask_RunTab = 87
-    RunScriptToBBExecuteTask = 88
-    Service_Missing_Fix_It_Error = 89
-    Service_Missing_Fix_It_Not_Run = 90
-    Service_Missing_Fix_It_Pending = 91
-    SoloJobFinished_ManuallyAborted = 92
-    SoloJobFinished_ManuallyAborted_PAUSED_BY_MGR = 93
-    SoloJobFinished_NotSuccessfully = 94
-    SoloJobFinished_Successfully = 95
-    Status_Mismatch = 96
-    Status_Ready = 97
-    venmBotRunState_DetailNothing = 98
+    botRecognitionError = 24
+    BotRunning = 25
+    BotRunState_Detail_ActivateRecording = 26
+    BotRunState_Detail_BotAttached = 27
+    BotRunState_Detail_Next = 28
+    BotRunState_Detail_Pause = 29
+    BotRunState_Detail_Previous = 30
+    BotRunState_Detail_Reboot = 31
+    BotRunState_Detail_Recovery = 32
+    BotRunState_Detail_ShutDown = 33
+    BotView = 34
+    BotViewOffload = 35
+    botWarningOccurred = 36
+    botWindowNotFoundError = 37
+    ExecuteAPIScript = 38
+    ExecuteDataScript = 39
+    ExecuteExit = 40
+    ExecuteHeader = 41
+    ExecuteItem = 42
+    ExecuteTask = 43
+    Firewall_Inbound_Rule_Wrong = 44
+    genmBotRunState_Detail_Cancelled = 45
+    genmBotRunState_Detail_WaitCancelled = 46
+    Instantiate = 47
+    Missing_Firewall_Inbound_Rule_Fix_It_For_Me = 48
+    MM_BRSD_RECONNECT_CONNECT_APP_HARD = 49
+    MM_BRSD_RECONNECT_CONNECT_APP_SOFT = 50
+    MM_BRSD_RECONNECTING = 51
+    Must_Update_Run_Package = 52
+    Paused2_RunTab = 53
+    Paused3_RunTab = 54
+    PC_offline = 55
+    RUNNING_CLOSING_PROGRAM = 56
+    RunningNormalTask_RunTab = 57
+    RunScriptToBBExecuteTask = 58
+    Service_Missing_Fix_It_Error = 59
+    Service_Missing_Fix_It_Not_Run = 60
+    Service_Missing_Fix_It_Pending = 61
+    Status_Mismatch = 62
+    enmBRSD_Unknown_Docid = Unknown
+    NotSet = Unknown
+    venmBotRunState_DetailNothing = Unknown
+    Connected_Idle = None
+    IdleNormal_RunTab = None
+    Status_Ready = None
+    CloseProject_No_Error = Success
+    genmBotRunState_Detail_Done = Success
+    SoloJobFinished_Successfully = Success
+    CommunicationFailed = ServiceConnectionFailed
+    Disconnected_ServiceNotRunning = ServiceConnectionFailed
+    MM_BRSD_RECONNECT_CONNECTSFAIL = ServiceConnectionFailed
+    MM_BRSD_RECONNECTFAIL = ServiceConnectionFailed
+    Framework_License_Invalid = NoLicense
+    License_Invalid = NoLicense
+    genmBotRunState_Detail_ProjectLoadBotProjectTempCopyFailure = NoProject
+    genmBotRunState_Detail_ProjectLoadSharedFileMapCreationFailure = NoProject
+    ProjectLoadFailed = NoProject
+    Err_NoDBRecord = NoDatabaseRecord
+    BotError = ErrorWhileRunning
+    botErrorOccurred = ErrorWhileRunning
+    Error_Occurred = ErrorWhileRunning
+    ErrorState_Detail_RunTab = ErrorWhileRunning
+    genmBotRunState_Detail_UnhandledError = ErrorWhileRunning
+    MM_BRSD_QUEUEITEM_BUSINESSLOGIC_ERROR = ErrorWhileRunning
+    SoloJobFinished_NotSuccessfully = ErrorWhileRunning
+    Bot_Not_Responding = FoxBotStoppedCommunicating
+    BotClosed = FoxBotIsClosed
+    genmBotRunState_Detail_UnexpectedlyClosed = FoxBotIsClosed
+    BotPaused = PausedByUser
+    botUserInterrupted = PausedByUser
+    MM_BRSD_PAUSED = PausedByUser
+    SoloJobFinished_ManuallyAborted = PausedByUser
+    SoloJobFinished_ManuallyAborted_PAUSED_BY_MGR = PausedByMgr
+    CloseMe = ClosedByCloseMeAction
+    IdleCloseMeAction_RunTab = ClosedByCloseMeAction
 End Enum
 
 Public Enum genmBotStatusForSpecificUser
@@ -505,7 +505,7 @@ Public Enum genmBotTileSize
     Small
     Large
     GridView
-    Grid = 4
+    Grid = GridView
 End Enum
 
 
@@ -528,13 +528,13 @@ Public Enum genmBotTransactionEventType
     ResumeRunningBot
     CloseProject
     TestBotUserIsValid
-    CopyProjectFromShare = 14
-    GetBotRunState = 15
-    PauseBot = 16
-    ProcessSoloJob = 17
-    ProjectToBot = 18
-    ReceiveProject = 19
-    ResumeBot = 20
+    ProjectToBot = SendProjectToBot
+    ReceiveProject = SendProjectToBot
+    CopyProjectFromShare = SendProjectToBot_UsingSharedFolder
+    GetBotRunState = RequestBotRunSate
+    ProcessSoloJob = RunSoloJob
+    PauseBot = PauseRunningBot
+    ResumeBot = ResumeRunningBot
 End Enum
 
 Public Enum genmBoxColor
@@ -555,16 +555,16 @@ Public Enum genmBoxColor
     Silver
     Gray
     Black
-    bclrInvalid_00000 = 17
-    bclrRed = 18
+    bclrInvalid_00000 = Unknown
+    bclrRed = Red
 End Enum
 
 Public Enum genmBoxDisplayTimeType
     Unknown
     Seconds
     Milliseconds
-    bdpltypeInvalidNone = 3
-    bdpltypeTimed = 4
+    bdpltypeInvalidNone = Unknown
+    bdpltypeTimed = Seconds
 End Enum
 
 Public Enum genmBoxThickness
@@ -573,8 +573,8 @@ Public Enum genmBoxThickness
     Small
     Medium
     Large
-    bthkInvalid_00000 = 5
-    bthkMedium = 6
+    bthkInvalid_00000 = Unknown
+    bthkMedium = Medium
 End Enum
 
 Public Enum genmBoxTransparency
@@ -582,8 +582,8 @@ Public Enum genmBoxTransparency
     None
     Some
     Very
-    btrnsInvalid_00000 = 4
-    btrnsTransparent = 5
+    btrnsInvalid_00000 = Unknown
+    btrnsTransparent = Some
 End Enum
 
 Public Enum genmBringTopMostBehavior
@@ -625,7 +625,7 @@ Public Enum genmCSharpMethod
     Unknown
     Code
     File
-    ScriptFile = 3
+    ScriptFile = File
 End Enum
 
 Public Enum genmCaptionValidation
@@ -650,9 +650,9 @@ Public Enum genmClassNameMatchType
     Ignore = -1
     ExactMatch
     Leading
-    EXACT_MATCH = 2
-    NOT_AVAILABLE = 3
-    PARTIAL_TO_RIGHT = 4
+    NOT_AVAILABLE = Ignore
+    EXACT_MATCH = ExactMatch
+    PARTIAL_TO_RIGHT = Leading
 End Enum
 
 Public Enum genmClearCredentialClearType
@@ -660,9 +660,9 @@ Public Enum genmClearCredentialClearType
     SpecificCredentials
     AllExceptSpecificCredentials
     AllCredentials
-    genmCCCT_All = 4
-    genmCCCT_Except = 5
-    genmCCCT_Specific = 6
+    genmCCCT_Specific = SpecificCredentials
+    genmCCCT_Except = AllExceptSpecificCredentials
+    genmCCCT_All = AllCredentials
 End Enum
 
 Public Enum genmClearCredentialElement
@@ -678,9 +678,9 @@ Public Enum genmClearFieldClearType
     SpecificField
     UnselectedFields
     AllFields
-    genmCFCT_All = 4
-    genmCFCT_Except = 5
-    genmCFCT_Specific = 6
+    genmCFCT_Specific = SpecificField
+    genmCFCT_Except = UnselectedFields
+    genmCFCT_All = AllFields
 End Enum
 
 Public Enum genmClearFieldTargetRecord
@@ -689,10 +689,10 @@ Public Enum genmClearFieldTargetRecord
     AllRecords
     RecordRange
     ExactRecord
-    genmCFTR_All = 5
-    genmCFTR_Current = 6
-    genmCFTR_Range = 7
-    genmCFTR_Specific = 8
+    genmCFTR_Current = CurrentRecord
+    genmCFTR_All = AllRecords
+    genmCFTR_Range = RecordRange
+    genmCFTR_Specific = ExactRecord
 End Enum
 
 Public Enum genmClearInputInhibitSettings
@@ -705,9 +705,9 @@ Public Enum genmClearVariableClearType
     SpecificVariables
     AllExceptSpecificVariables
     AllVariables
-    genmClearVariableClearTypeAll = 4
-    genmClearVariableClearTypeAllExcept = 5
-    genmClearVariableClearTypeName = 6
+    genmClearVariableClearTypeName = SpecificVariables
+    genmClearVariableClearTypeAllExcept = AllExceptSpecificVariables
+    genmClearVariableClearTypeAll = AllVariables
 End Enum
 
 Public Enum genmClickActionClickType
@@ -736,8 +736,8 @@ Public Enum genmClipboardActionType
     UndoCut
     UndoPast
     UndoMove
-    genmClipboardMoveActions = 7
-    genmClipboardUndoMoveActions = 8
+    genmClipboardMoveActions = Move
+    genmClipboardUndoMoveActions = UndoMove
 End Enum
 
 Public Enum genmCloseAppSaveOptions
@@ -747,9 +747,9 @@ Public Enum genmCloseAppSaveOptions
     SaveChanges = 1
     DiscardChanges = 2
     PromptToSave = 3
-    genmCloseAppSaveOptionsDontSave = 4
-    genmCloseAppSaveOptionsPrompt = 5
-    genmCloseAppSaveOptionsSave = 6
+    genmCloseAppSaveOptionsSave = SaveChanges
+    genmCloseAppSaveOptionsDontSave = DiscardChanges
+    genmCloseAppSaveOptionsPrompt = PromptToSave
 End Enum
 
 
@@ -763,8 +763,8 @@ Public Enum genmColumnHorizontalAlignment
 
     Left
     Center
-    COLUMN_LEFT_ALIGNED = 3
-    COLUMN_RIGHT_ALIGNED = 4
+    COLUMN_RIGHT_ALIGNED = 3
+    COLUMN_LEFT_ALIGNED = Left
 End Enum
 
 ''' <summary>
@@ -852,13 +852,13 @@ Public Enum genmControlType
     ExcelTable
     Grid
     Toolbar
-    ceControlNone = 24
-    ceExcelCell = 25
-    ceExcelColumn = 26
-    ceExcelRow = 27
-    ceExcelSheets = 28
-    ceExcelTable = 29
-    ceExcelWorkbook = 30
+    ceControlNone = Unknown
+    ceExcelCell = ExcelCell
+    ceExcelColumn = ExcelColumn
+    ceExcelRow = ExcelRow
+    ceExcelSheets = ExcelSheet
+    ceExcelWorkbook = ExcelWorkbook
+    ceExcelTable = ExcelTable
 End Enum
 
 Public Enum genmConvertErrorCode
@@ -873,8 +873,8 @@ Public Enum genmConvertErrorCode
     ConvertFail_FailedOverwriteCopy
     ConvertFail_DuplicateNames
     ConvertFail_Access2010Missing
-    genmConvertSuccessful = 10
-    NoError = 11
+    genmConvertSuccessful = Success
+    NoError = Success
 End Enum
 
 Public Enum genmCreateListColumnColumnPosition
@@ -882,9 +882,9 @@ Public Enum genmCreateListColumnColumnPosition
     FirstColumn
     LastColumn
     SpecificColumn
-    Beginning = 4
-    Ending = 5
-    Previous = 6
+    Beginning = FirstColumn
+    Ending = LastColumn
+    Previous = SpecificColumn
 End Enum
 
 Public Enum genmCreateListRowRowPosition
@@ -892,8 +892,8 @@ Public Enum genmCreateListRowRowPosition
     FirstRow
     LastRow
     SpecificRow
-    Beginning = 4
-    Current = 5
+    Beginning = FirstRow
+    Current = SpecificRow
 End Enum
 
 Public Enum genmCsvDelimiter
@@ -904,13 +904,13 @@ Public Enum genmCsvDelimiter
     [Space]
     Tab
     Other
-    emCD_Comma = 7
-    emCD_CommaSurrounded = 8
-    emCD_Custom = 9
-    emCD_pipe = 10
-    emCD_semicolon = 11
-    emCD_Space = 12
-    emCD_Tab = 13
+    emCD_CommaSurrounded = 7
+    emCD_Comma = Comma
+    emCD_pipe = Pipe
+    emCD_semicolon = Semicolon
+    emCD_Space = Space
+    emCD_Tab = Tab
+    emCD_Custom = Other
 End Enum
 Public Enum genmCustomWaitUnit
     ''' <summary>
@@ -920,13 +920,13 @@ Public Enum genmCustomWaitUnit
     Seconds
     Minutes
     Hours
-    cwuHours = 3
-    cwuMin = 4
-    cwuSec = 5
-    cwuUndefined = 6
-    genmWAITUNIT_HOURS = 7
-    genmWAITUNIT_MINUTES = 8
-    genmWAITUNIT_SECONDS = 9
+    cwuUndefined = Unknown
+    cwuSec = Seconds
+    genmWAITUNIT_SECONDS = Seconds
+    cwuMin = Minutes
+    genmWAITUNIT_MINUTES = Minutes
+    cwuHours = Hours
+    genmWAITUNIT_HOURS = Hours
 End Enum
 
 Public Enum genmCtrlKeyType
@@ -1088,96 +1088,96 @@ Public Enum genmDataSourceType
     SQLFiles
     XMLFiles
     MySqlFiles
-    ACCDB = 208
-    Access = 209
-    AccessFiles_200 = 210
-    CSV = 211
-    DATASOURCE_DBF = 212
-    DATASOURCE_MS_ACCESS_2000_OR_HIGHER = 213
-    DBase3 = 214
-    DBase3Backup = 215
-    DBaseFiles_202 = 216
-    defDataSourceType_MySql = 217
-    defDataSourceType_SQLServer = 218
-    Delimited = 219
-    dstAccess = 220
-    dstConnectedDirectory = 221
-    dstCSV = 222
-    dstDBase = 223
-    dstDBASE3 = 224
-    dstDBASE4 = 225
-    dstDBASE5 = 226
-    dstDBASEReportTable = 227
-    dstExcel = 228
-    dstExcel30 = 229
-    dstExcel40 = 230
-    dstExcel50 = 231
-    dstExcel90 = 232
-    dstExcelReportTable = 233
-    dstEXL = 234
-    dstFoxPro30 = 235
-    dstLocalDirectory = 236
-    dstLocalOrPrinter = 237
-    dstLotus1 = 238
-    dstLotus3 = 239
-    dstLotus4 = 240
-    dstMsSqlSvr = 241
-    dstOdbc = 242
-    dstParadox3 = 243
-    dstParadox4 = 244
-    dstParadox5 = 245
-    dstSDF = 246
-    dstSQLDB = 247
-    dstText = 248
-    dstTextReport = 249
-    dstTextReportTable = 250
-    dstXML = 251
-    eDAOAccess = 252
-    EDB_C_ALL_NO_3NDPRTY = 253
-    EDB_C_ALL_THIS_YEAR = 254
-    EDB_Cases = 255
-    EDB_Committals = 256
-    EDB_Correspondence = 257
-    EDB_IRTPA_Vol1 = 258
-    EDB_NoBackup = 259
-    EDB_OWL = 260
-    EDB_Rights_Vol2 = 261
-    EDB_Standard = 262
-    enmDST_DBF = 263
-    enmDST_MDB = 264
-    enmMySQLDataSource = 265
-    enmODBCDataSource = 266
-    Excel = 267
-    fdstAccess = 268
-    fdstExcel = 269
-    fdstODBC = 270
-    fdstVisionExclusive = 271
-    fixedwidth = 272
-    Foxpro = 273
-    genmDataSourceActiveDatabase = 274
-    genmDataSourceCSV = 275
-    genmDataSourceDatabase = 276
-    genmDataSourceFixed = 277
-    genmDataSourceQuery = 278
-    genmDataSourceTypeUnknown = 279
-    genmDataSourceXLS = 280
-    genmDataSourceXLS12 = 281
-    gintCONNECTION_DBASE = 282
-    gintCONNECTION_LOTUS_WK4 = 283
-    gintCONNECTION_ODBC_DBASE = 284
-    gintCONNECTION_ODBC_MSACCESS = 285
-    gintCONNECTION_ODBC_MSEXCEL = 286
-    gintCONNECTION_ODBC_TEXT = 287
-    gintCONNECTION_PARADOX_3X = 288
-    gintCONNECTION_SPREADSHEET_MULTIPLE = 289
-    gintCONNECTION_SPREADSHEET_SINGLE = 290
-    gintDataSourceType_MySQL = 291
-    gintDataSourceType_SQLServer = 292
-    MSJetOLEDB = 293
-    None = 294
-    POLImport = 295
-    TextFile = 296
-    Unknown = 297
+    Unknown = 0
+    DBase3Backup = 208
+    dstConnectedDirectory = 209
+    dstDBASEReportTable = 210
+    dstExcelReportTable = 211
+    dstLocalDirectory = 212
+    dstLocalOrPrinter = 213
+    dstTextReport = 214
+    dstTextReportTable = 215
+    EDB_C_ALL_NO_3NDPRTY = 216
+    EDB_C_ALL_THIS_YEAR = 217
+    EDB_Cases = 218
+    EDB_Committals = 219
+    EDB_Correspondence = 220
+    EDB_IRTPA_Vol1 = 221
+    EDB_NoBackup = 222
+    EDB_OWL = 223
+    EDB_Rights_Vol2 = 224
+    EDB_Standard = 225
+    fdstVisionExclusive = 226
+    genmDataSourceActiveDatabase = 227
+    genmDataSourceDatabase = 228
+    genmDataSourceQuery = 229
+    POLImport = 230
+    genmDataSourceTypeUnknown = Unknown
+    None = Unknown
+    dstParadox3 = OLD_Paradox3
+    gintCONNECTION_PARADOX_3X = OLD_Paradox3
+    dstParadox4 = OLD_Paradox4
+    dstParadox5 = OLD_Paradox5
+    dstFoxPro30 = OLD_FoxPro3
+    Foxpro = OLD_FoxPro3
+    dstLotus1 = OLD_LotusWK1
+    dstLotus3 = OLD_LotusWK3
+    dstLotus4 = OLD_LotusWK4
+    gintCONNECTION_LOTUS_WK4 = OLD_LotusWK4
+    dstSDF = OLD_SDF
+    dstOdbc = OLD_ODBC
+    fdstODBC = OLD_ODBC
+    ACCDB = AccessFiles
+    Access = AccessFiles
+    AccessFiles_200 = AccessFiles
+    DATASOURCE_MS_ACCESS_2000_OR_HIGHER = AccessFiles
+    dstAccess = AccessFiles
+    eDAOAccess = AccessFiles
+    enmDST_MDB = AccessFiles
+    fdstAccess = AccessFiles
+    gintCONNECTION_ODBC_MSACCESS = AccessFiles
+    MSJetOLEDB = AccessFiles
+    CSV = CSVFiles
+    Delimited = CSVFiles
+    dstCSV = CSVFiles
+    dstText = CSVFiles
+    genmDataSourceCSV = CSVFiles
+    gintCONNECTION_ODBC_TEXT = CSVFiles
+    TextFile = CSVFiles
+    DATASOURCE_DBF = DBaseFiles
+    DBase3 = DBaseFiles
+    DBaseFiles_202 = DBaseFiles
+    dstDBase = DBaseFiles
+    dstDBASE3 = DBaseFiles
+    dstDBASE4 = DBaseFiles
+    dstDBASE5 = DBaseFiles
+    enmDST_DBF = DBaseFiles
+    gintCONNECTION_DBASE = DBaseFiles
+    gintCONNECTION_ODBC_DBASE = DBaseFiles
+    dstExcel = ExcelFiles
+    dstExcel30 = ExcelFiles
+    dstExcel40 = ExcelFiles
+    dstExcel50 = ExcelFiles
+    dstExcel90 = ExcelFiles
+    dstEXL = ExcelFiles
+    Excel = ExcelFiles
+    fdstExcel = ExcelFiles
+    genmDataSourceXLS = ExcelFiles
+    genmDataSourceXLS12 = ExcelFiles
+    gintCONNECTION_ODBC_MSEXCEL = ExcelFiles
+    gintCONNECTION_SPREADSHEET_MULTIPLE = ExcelFiles
+    gintCONNECTION_SPREADSHEET_SINGLE = ExcelFiles
+    fixedwidth = FixedWidthFiles
+    genmDataSourceFixed = FixedWidthFiles
+    defDataSourceType_SQLServer = SQLFiles
+    dstMsSqlSvr = SQLFiles
+    dstSQLDB = SQLFiles
+    enmODBCDataSource = SQLFiles
+    gintDataSourceType_SQLServer = SQLFiles
+    dstXML = XMLFiles
+    defDataSourceType_MySql = MySqlFiles
+    enmMySQLDataSource = MySqlFiles
+    gintDataSourceType_MySQL = MySqlFiles
 End Enum
 
 Public Enum genmDataViewContent
@@ -1193,11 +1193,11 @@ Public Enum genmDateOperator
     NewerThan
     NewerThanOrEqualTo
     EqualTo
-    EQUAL_TO = 5
-    GREATER_THAN = 6
-    GREATER_THAN_OR_EQUAL_TO = 7
-    LESS_THAN = 8
-    LESS_THAN_OR_EQUAL_TO = 9
+    LESS_THAN = OlderThan
+    LESS_THAN_OR_EQUAL_TO = OlderThanOrEqualTo
+    GREATER_THAN = NewerThan
+    GREATER_THAN_OR_EQUAL_TO = NewerThanOrEqualTo
+    EQUAL_TO = EqualTo
 End Enum
 
 Public Enum genmDayInMonth
@@ -1227,9 +1227,9 @@ Public Enum genmDelayUnitsOfTime
     Milliseconds
     Minutes
     Unknown
-    delaytimeunitofTimeMilliseconds = 4
-    delaytimeunitofTimeMinutes = 5
-    delaytimeunitofTimeSeconds = 6
+    delaytimeunitofTimeSeconds = Seconds
+    delaytimeunitofTimeMilliseconds = Milliseconds
+    delaytimeunitofTimeMinutes = Minutes
 End Enum
 
 Public Enum genmDeleteCredentialDeleteType
@@ -1237,25 +1237,25 @@ Public Enum genmDeleteCredentialDeleteType
     SpecificCredentials
     AllExceptSpecificCredentials
     AllCredentials
-    Delete_All_credentials = 4
-    Delete_All_Except_listed = 5
-    Delete_Credentials_list = 6
+    Delete_Credentials_list = SpecificCredentials
+    Delete_All_Except_listed = AllExceptSpecificCredentials
+    Delete_All_credentials = AllCredentials
 End Enum
 
 Public Enum genmDeleteListColumnPosition
     Unknown
     AllEmpty
     ExactColumn
-    enLpColumnName = 3
-    enLpEmpty = 4
+    enLpEmpty = AllEmpty
+    enLpColumnName = ExactColumn
 End Enum
 
 Public Enum genmDeleteListRowPosition
     Unknown
     AllEmpty
     ExactRow
-    enLpEmpty = 3
-    enLpRowNumber = 4
+    enLpEmpty = AllEmpty
+    enLpRowNumber = ExactRow
 End Enum
 
 Public Enum genmDeleteListType
@@ -1264,10 +1264,10 @@ Public Enum genmDeleteListType
     SpecificListName
     AllExceptSelected
     AllLists
-    Delete_All_lists = 5
-    Delete_All_lists_except_listed_lists = 6
-    Delete_the_Listed_List = 7
-    Delete_The_listsed_list = 8
+    Delete_the_Listed_List = SpecificListName
+    Delete_The_listsed_list = SpecificListName
+    Delete_All_lists_except_listed_lists = AllExceptSelected
+    Delete_All_lists = AllLists
 End Enum
 
 Public Enum genmDeleteVariableDeleteType
@@ -1276,34 +1276,34 @@ Public Enum genmDeleteVariableDeleteType
     AllExceptSpecificVariables
     AllVariables
     ExactVariable
-    enVsAllVariables = 5
-    enVsExistingVariable = 6
-    enVsSelectedVariable = 7
-    enVsSpecificVariable = 8
+    enVsSelectedVariable = SpecificVariables
+    enVsExistingVariable = AllExceptSpecificVariables
+    enVsAllVariables = AllVariables
+    enVsSpecificVariable = ExactVariable
 End Enum
 
 Public Enum genmDiagToolsMode
     Off = 0
     FullDiagTools = 1
     StartLogToolsOnly = 2
-    Close = 3
-    DevMode = 4
-    DIAG_TOOLS_MODE_Standard = 5
-    DiagnosticsOff = 6
-    DiagToolsMode_AllPreferences = 7
-    DiagToolsMode_CoreOnly = 8
-    DiagToolsMode_Off = 9
-    Disabled = 10
-    Enabled = 11
-    genmDiagToolsMode_None = 12
-    genmDiagToolsModePopup = 13
-    mdtmNone = 14
-    NoDiagTools = 15
-    None = 16
-    Normal = 17
-    recHidden = 18
-    UserMode = 19
-    venmDiagToolsDisplayNormal = 20
+    Close = Off
+    DiagnosticsOff = Off
+    DiagToolsMode_Off = Off
+    Disabled = Off
+    genmDiagToolsMode_None = Off
+    mdtmNone = Off
+    NoDiagTools = Off
+    None = Off
+    recHidden = Off
+    DevMode = FullDiagTools
+    DiagToolsMode_AllPreferences = FullDiagTools
+    Enabled = FullDiagTools
+    genmDiagToolsModePopup = FullDiagTools
+    DIAG_TOOLS_MODE_Standard = StartLogToolsOnly
+    DiagToolsMode_CoreOnly = StartLogToolsOnly
+    Normal = StartLogToolsOnly
+    UserMode = StartLogToolsOnly
+    venmDiagToolsDisplayNormal = StartLogToolsOnly
 End Enum
 
 ''' <summary>
@@ -1327,8 +1327,8 @@ Public Enum genmDownloadHTMLSaveTo
     Unknown
     File
     Variable
-    Genm_DownloadHTMLSaveTo_File = 3
-    Genm_DownloadHTMLSaveTo_Variable = 4
+    Genm_DownloadHTMLSaveTo_File = File
+    Genm_DownloadHTMLSaveTo_Variable = Variable
 End Enum
 
 Public Enum genmDriveType
@@ -1459,11 +1459,11 @@ Public Enum genmDuplicateListColumnColumnPosition
     LeftOfCopiedColumn
     RightOfCopiedColumn
     ExactPosition
-    genmDuplicateListColumnColumnPositionAfterSelected = 6
-    genmDuplicateListColumnColumnPositionAtPosition = 7
-    genmDuplicateListColumnColumnPositionBeforeSelected = 8
-    genmDuplicateListColumnColumnPositionFirst = 9
-    genmDuplicateListColumnColumnPositionLast = 10
+    genmDuplicateListColumnColumnPositionFirst = FirstColumn
+    genmDuplicateListColumnColumnPositionLast = LastColumn
+    genmDuplicateListColumnColumnPositionBeforeSelected = LeftOfCopiedColumn
+    genmDuplicateListColumnColumnPositionAfterSelected = RightOfCopiedColumn
+    genmDuplicateListColumnColumnPositionAtPosition = ExactPosition
 End Enum
 
 ''' <summary>
@@ -1554,26 +1554,28 @@ Public Enum genmEmailAccountPurpose
     SendAndReceive
     SendOnly
     ReceiveOnly
-    defEmailAccountPurpose_ReceiveOnly = 4
-    defEmailAccountPurpose_SendOnly = 5
-    defEmailAccountPurpose_SendReceive = 6
-    ENUM_EMAILACCOUNT_PURPOSE_ALL = 7
-    ENUM_EMAILACCOUNT_PURPOSE_RECEIVE = 8
-    ENUM_EMAILACCOUNT_PURPOSE_SEND = 9
-    Receive = 10
-    Send = 11
-    SendReceive = 12
+    defEmailAccountPurpose_SendReceive = SendAndReceive
+    ENUM_EMAILACCOUNT_PURPOSE_ALL = SendAndReceive
+    SendReceive = SendAndReceive
+    defEmailAccountPurpose_SendOnly = SendOnly
+    ENUM_EMAILACCOUNT_PURPOSE_SEND = SendOnly
+    Send = SendOnly
+    defEmailAccountPurpose_ReceiveOnly = ReceiveOnly
+    ENUM_EMAILACCOUNT_PURPOSE_RECEIVE = ReceiveOnly
+    Receive = ReceiveOnly
 End Enum
 
 Public Enum genmEmailActionFormat
     PlainText
     HTML
+    EMAILFORMAT_TEXT = PlainText
 End Enum
 
 Public Enum genmEmailActionPriority
     Normal
     HighImportance
     LowImportance
+    EMAILPRIORITY_NOPRIORITY = Normal
 End Enum
 
 Public Enum genmEmailDeleteType
@@ -1594,8 +1596,8 @@ End Enum
 Public Enum genmEmulCoordinates
     TopParent
     PresentationSpace
-    EMUL_COORDINATES_ONE_BASED = 2
-    EMUL_COORDINATES_ZERO_BASED = 3
+    EMUL_COORDINATES_ZERO_BASED = TopParent
+    EMUL_COORDINATES_ONE_BASED = PresentationSpace
 End Enum
 
 
@@ -1615,86 +1617,77 @@ Public Enum genmEmulatorAddressType
     ExactPosition
     CurrentPosition
     Screen
-    ceEmulatorAddressCursorPosition = 4
-    ceEmulatorAddressRowCol = 5
-    ceEmulatorAddressScreen = 6
+    ceEmulatorAddressRowCol = ExactPosition
+    ceEmulatorAddressCursorPosition = CurrentPosition
+    ceEmulatorAddressScreen = Screen
 End Enum
 
-Public Enum CommandType
-    cmdComment = 0
-    cmdComment_NoOperation = 1
-    cmdEndTask = 2
-    cmdRemark = 3
-    cmdRunApplication = 4
-    cmdStartLoop = 5
- End Enum
-
 Public Enum genmAbortCondition
-    AbortFromCloseMeAction = 0
-    AbortFromPauseButton = 1
-    AbortFromRenewedErrorDuringCleanupOfError = 2
-    gabtnActionError_Abort = 3
-    genmAbortCondition_CloseApp = 4
-    genmAbortCondition_Logoff = 5
-    genmAbortCondition_RestartWorkstation = 6
-    genmAbortCondition_ShutdownWorkstation = 7
-    genmAbortConditionNoTargetSleep = 8
-    girtnScriptAborted_UserInteraction = 9
-    PauseFailureForManualRunMode = 10
-    RestartEngine = 11
-    ScriptAbort = 12
-    Success = 13
-    UserBreak = 14
-    UserPause = 15
- End Enum
+    Success = 0
+    UserBreak = 1
+    UserPause = 2
+    AbortFromCloseMeAction = 3
+    AbortFromRenewedErrorDuringCleanupOfError = 4
+    RestartEngine = 5
+    genmAbortConditionNoTargetSleep = 6
+    genmAbortCondition_Logoff = 7
+    genmAbortCondition_RestartWorkstation = 8
+    genmAbortCondition_ShutdownWorkstation = 9
+    gabtnActionError_Abort = UserBreak
+    girtnScriptAborted_UserInteraction = UserBreak
+    ScriptAbort = UserBreak
+    AbortFromPauseButton = UserPause
+    PauseFailureForManualRunMode = UserPause
+    genmAbortCondition_CloseApp = AbortFromCloseMeAction
+End Enum
 
 Public Enum genmAccountPanelMenuType
-    eExperienceLevel = 0
-    eLanguage = 1
+    eLanguage = 0
+    eExperienceLevel = 1
     eTheme = 2
-    genmAccountPanelMenuType_ExperienceLevel = 3
-    genmAccountPanelMenuType_Language = 4
-    ThemesMenu = 5
- End Enum
+    genmAccountPanelMenuType_Language = eLanguage
+    genmAccountPanelMenuType_ExperienceLevel = eExperienceLevel
+    ThemesMenu = eTheme
+End Enum
 
 Public Enum genmAction
-    actBreak_Loop_Certain = 0
-    actCallTask = 1
-    actElse = 2
-    actEnd_Loop = 3
-    actEnd_Of_If = 4
-    actIf = 5
-    actionPRINT_REPORT_ACTIVITY_LOG = 6
-    actionPRINT_REPORT_LATEST_RESULT = 7
-    actionPRINT_REPORT_PARAMETERS = 8
-    actLoop = 9
-    actMouseMove = 10
-    actMousePress = 11
-    actMouseRelease = 12
-    ceActionComment = 13
-    ceActionExcelAddSheet = 14
-    enmActionMouseSequence = 15
-    genmActionBEGIN_IF = 16
-    genmActionBEGIN_WHILE = 17
-    genmActionBeginForEach = 18
-    genmActionCloseApp = 19
-    genmActionEndForEach = 20
-    genmActionEndIF = 21
-    genmActionEndWhile = 22
-    genmActionLogoff = 23
-    genmActionLoop = 24
-    genmActionMute = 25
-    genmActionReboot = 26
-    genmActionShutdown = 27
-    genmActionSUBCOMM_MOUSE_SEQ = 28
-    genmActionToggleMuteUnmute = 29
-    genmActionUnLockWorkstation = 30
-    genmActionUnmute = 31
-    None = 32
-    TEXTMESSAGE = 33
-    TOGGLEVARIABLE = 34
-    WorkstationUnlock = 35
- End Enum
+    None = 0
+    ceActionComment = 101
+    actLoop = 102
+    actIf = 110
+    actEnd_Of_If = 111
+    genmActionUnLockWorkstation = 112
+    genmActionSUBCOMM_MOUSE_SEQ = 113
+    actBreak_Loop_Certain = 114
+    actCallTask = 115
+    actElse = 116
+    actEnd_Loop = 117
+    actionPRINT_REPORT_ACTIVITY_LOG = 118
+    actionPRINT_REPORT_LATEST_RESULT = 119
+    actionPRINT_REPORT_PARAMETERS = 120
+    actMouseMove = 121
+    actMousePress = 122
+    actMouseRelease = 123
+    ceActionExcelAddSheet = 124
+    genmActionBEGIN_WHILE = 125
+    genmActionBeginForEach = 126
+    genmActionCloseApp = 127
+    genmActionEndForEach = 128
+    genmActionEndWhile = 129
+    genmActionLogoff = 130
+    genmActionMute = 131
+    genmActionReboot = 132
+    genmActionShutdown = 133
+    genmActionToggleMuteUnmute = 134
+    genmActionUnmute = 135
+    TEXTMESSAGE = 136
+    TOGGLEVARIABLE = 137
+    genmActionLoop = actLoop
+    genmActionBEGIN_IF = actIf
+    genmActionEndIF = actEnd_Of_If
+    WorkstationUnlock = genmActionUnLockWorkstation
+    enmActionMouseSequence = genmActionSUBCOMM_MOUSE_SEQ
+End Enum
 
 Public Enum genmActionColors
     genmActionColors_Black = 0
@@ -1725,7 +1718,12 @@ Public Enum genmActionColors
     genmActionColors_Red = 25
     genmActionColors_Silver = 26
     genmActionColors_Yellow = 27
- End Enum
+End Enum
+
+Public Enum genmActionDataType
+    genmActionConvertField = 700
+    genmActionConvertVariable = 701
+End Enum
 
 Public Enum genmActionDefPropertyConst
     Box_DisplayTime = 0
@@ -1734,140 +1732,142 @@ Public Enum genmActionDefPropertyConst
     BoxThickness = 3
     BoxTransparency = 4
     FileTemplateNames = 5
- End Enum
+End Enum
 
 Public Enum genmActionErrorType
-    Action_Execution_Initializaiton = 0
-    ActionError_BadValue = 1
-    ActionError_Invalid = 2
-    ActionError_VarNotFound = 3
-    ActionFailure = 4
-    ActionTargetErr = 5
-    AEFieldNameNotFound = 6
-    AEGeneralError = 7
-    AENoRecordLoaded = 8
-    aetAppBrowserError = 9
-    aetAppObjectNotFoundError = 10
-    aetAppWindowNotVisibleError = 11
-    aetBrowserObjectRecognitionError = 12
-    aetError = 13
-    aetFlagErrorOccurred = 14
-    aetFlagUserTerminated = 15
-    aetFlagWarningOccurred = 16
-    AEVariableNotDefined = 17
-    aFieldError = 18
-    atErr_AppError = 19
-    atErr_VariableDoesNotExist = 20
-    aVariableError = 21
-    aVariableNotFound = 22
-    emACT_FieldDoesNotExist = 23
-    emACT_NothingRecord = 24
-    emACT_OtherError = 25
-    emACT_UnknownSubError = 26
-    emACT_VariableDoesNotExist = 27
-    enGeErrorCodeError = 28
-    enGeErrorValidation = 29
-    enmActionError_Unknown = 30
-    enmActionErrorTypeRuleDefinedError = 31
-    enmActionErrorTypeTargetValueError = 32
-    ERR_PATH_TOO_LONG = 33
-    ErrActionFailed = 34
-    ErrAlert = 35
-    ERROR_ACTION = 36
-    ERROR_INVALID_VALUE = 37
-    ExpectedObjNotFoundErr = 38
-    FailScript = 39
-    ferrError = 40
-    field_dataenvrecnotset = 41
-    field_notfound = 42
-    FieldNotFound = 43
-    general_failure = 44
-    genmActionError = 45
-    genmActionErrorDataError = 46
-    genmActionErrorFormattingError = 47
-    genmActionErrorFoxActionFailed = 48
-    genmActionErrorFoxActionSpecificError = 49
-    genmActionErrorType_General = 50
-    genmActionErrorType_SystemError = 51
-    genmActionErrorType_VariableNameNotFound = 52
-    genmActionErrorTypeClient = 53
-    genmActionErrorTypeExecution = 54
-    genmActionErrorTypeFieldDoesNotExist = 55
-    genmActionErrorTypeInvalidParameter = 56
-    genmActionErrorTypeListNotFound = 57
-    genmActionErrorTypeNoListError = 58
-    genmActionErrorTypeObjectNotFound = 59
-    genmActionErrorTypeRunTime = 60
-    genmActionErrorTypeVariableDoesNotExist = 61
-    genmActionErrorTypeVariableNotFound = 62
-    genmAET_InvalidParameter = 63
-    genmAET_NotFound = 64
-    genmCodingError = 65
-    genmErrorBadParam = 66
-    genmErrorFailed = 67
-    gintActionErrorDialogNoCancel = 68
-    gintActionErrorType_Warning = 69
-    gintERROR_INTERNAL = 70
-    iGRPSvcNotFound = 71
-    iGRPSvcStartErrors = 72
-    InvalidArgument = 73
-    InvalidField = 74
-    InvalidVariable = 75
-    list_failure = 76
-    LogAndContinue = 77
-    LogAndStop = 78
-    mintErrorWarning_DOMTargetEmpty = 79
-    mintErrorWarning_ExecutionError = 80
-    mintErrorWarning_FieldNotFound = 81
-    mintErrorWarning_GeneralError = 82
-    mintErrorWarning_VariableNotFound = 83
-    NoDatabase = 84
-    RecordNothing = 85
-    ScriptRuntimeErr = 86
-    variable_notfound = 87
-    VariableNotFound = 88
- End Enum
+    enmActionError_Unknown = 0
+    AEGeneralError = 1
+    genmActionErrorTypeVariableNotFound = 2
+    FieldNotFound = 3
+    AENoRecordLoaded = 4
+    genmActionErrorTypeInvalidParameter = 5
+    genmActionErrorTypeListNotFound = 6
+    ActionTargetErr = 7
+    ScriptRuntimeErr = 8
+    gintActionErrorType_Warning = 9
+    LogAndStop = 10
+    aetFlagErrorOccurred = 11
+    iGRPSvcNotFound = 12
+    iGRPSvcStartErrors = 13
+    ERR_PATH_TOO_LONG = 14
+    genmActionErrorTypeClient = 15
+    genmActionErrorFoxActionSpecificError = 16
+    ACTIONERROR_NOTDEFINED = 17
+    emACT_UnknownSubError = enmActionError_Unknown
+    ActionFailure = AEGeneralError
+    aetError = AEGeneralError
+    emACT_OtherError = AEGeneralError
+    enGeErrorCodeError = AEGeneralError
+    ErrActionFailed = AEGeneralError
+    ERROR_ACTION = AEGeneralError
+    ferrError = AEGeneralError
+    general_failure = AEGeneralError
+    genmActionError = AEGeneralError
+    genmActionErrorFoxActionFailed = AEGeneralError
+    genmActionErrorType_General = AEGeneralError
+    genmActionErrorType_SystemError = AEGeneralError
+    genmCodingError = AEGeneralError
+    genmErrorFailed = AEGeneralError
+    gintERROR_INTERNAL = AEGeneralError
+    mintErrorWarning_GeneralError = AEGeneralError
+    ActionError_VarNotFound = genmActionErrorTypeVariableNotFound
+    AEVariableNotDefined = genmActionErrorTypeVariableNotFound
+    atErr_VariableDoesNotExist = genmActionErrorTypeVariableNotFound
+    aVariableError = genmActionErrorTypeVariableNotFound
+    aVariableNotFound = genmActionErrorTypeVariableNotFound
+    emACT_VariableDoesNotExist = genmActionErrorTypeVariableNotFound
+    genmActionErrorType_VariableNameNotFound = genmActionErrorTypeVariableNotFound
+    genmActionErrorTypeVariableDoesNotExist = genmActionErrorTypeVariableNotFound
+    InvalidVariable = genmActionErrorTypeVariableNotFound
+    mintErrorWarning_VariableNotFound = genmActionErrorTypeVariableNotFound
+    variable_notfound = genmActionErrorTypeVariableNotFound
+    VariableNotFound = genmActionErrorTypeVariableNotFound
+    AEFieldNameNotFound = FieldNotFound
+    aFieldError = FieldNotFound
+    emACT_FieldDoesNotExist = FieldNotFound
+    field_notfound = FieldNotFound
+    genmActionErrorTypeFieldDoesNotExist = FieldNotFound
+    InvalidField = FieldNotFound
+    mintErrorWarning_FieldNotFound = FieldNotFound
+    emACT_NothingRecord = AENoRecordLoaded
+    field_dataenvrecnotset = AENoRecordLoaded
+    NoDatabase = AENoRecordLoaded
+    RecordNothing = AENoRecordLoaded
+    ActionError_BadValue = genmActionErrorTypeInvalidParameter
+    ActionError_Invalid = genmActionErrorTypeInvalidParameter
+    enGeErrorValidation = genmActionErrorTypeInvalidParameter
+    enmActionErrorTypeTargetValueError = genmActionErrorTypeInvalidParameter
+    ERROR_INVALID_VALUE = genmActionErrorTypeInvalidParameter
+    genmActionErrorDataError = genmActionErrorTypeInvalidParameter
+    genmActionErrorFormattingError = genmActionErrorTypeInvalidParameter
+    genmAET_InvalidParameter = genmActionErrorTypeInvalidParameter
+    genmErrorBadParam = genmActionErrorTypeInvalidParameter
+    InvalidArgument = genmActionErrorTypeInvalidParameter
+    genmActionErrorTypeNoListError = genmActionErrorTypeListNotFound
+    list_failure = genmActionErrorTypeListNotFound
+    ACTIONERROR_NOTARGET = ActionTargetErr
+    aetAppBrowserError = ActionTargetErr
+    aetAppObjectNotFoundError = ActionTargetErr
+    aetAppWindowNotVisibleError = ActionTargetErr
+    aetBrowserObjectRecognitionError = ActionTargetErr
+    ExpectedObjNotFoundErr = ActionTargetErr
+    genmActionErrorTypeObjectNotFound = ActionTargetErr
+    genmAET_NotFound = ActionTargetErr
+    mintErrorWarning_DOMTargetEmpty = ActionTargetErr
+    Action_Execution_Initializaiton = ScriptRuntimeErr
+    atErr_AppError = ScriptRuntimeErr
+    FailScript = ScriptRuntimeErr
+    genmActionErrorTypeExecution = ScriptRuntimeErr
+    genmActionErrorTypeRunTime = ScriptRuntimeErr
+    mintErrorWarning_ExecutionError = ScriptRuntimeErr
+    aetFlagWarningOccurred = gintActionErrorType_Warning
+    ErrAlert = gintActionErrorType_Warning
+    gintActionErrorDialogNoCancel = gintActionErrorType_Warning
+    LogAndContinue = gintActionErrorType_Warning
+    aetFlagUserTerminated = LogAndStop
+    enmActionErrorTypeRuleDefinedError = genmActionErrorFoxActionSpecificError
+End Enum
 
 Public Enum genmActions
-    atVariableExists = 0
- End Enum
+    atVariableExists = 400
+End Enum
 
 Public Enum genmActionType
-    aCREATEVARIABLE = 0
-    aCREDENTIALEXISTS = 1
-    CREATECREDENTIAL = 2
-    emTG_Target_SetCredential = 3
-    genmActionSubtractList = 4
-    genmActionTypeRenameList = 5
-    mintActionType_DOSCommand = 6
-    mintActionType_DuplicateList = 7
- End Enum
+    aCREATEVARIABLE = 200
+    aCREDENTIALEXISTS = 201
+    CREATECREDENTIAL = 202
+    emTG_Target_SetCredential = 203
+    genmActionSubtractList = 204
+    genmActionTypeRenameList = 205
+    mintActionType_DOSCommand = 206
+    mintActionType_DuplicateList = 207
+End Enum
 
 Public Enum genmActionTypes
-    gintACTION_RENAMEVARIABLE = 0
-    SOPExecDuplicateVariable = 1
-    SOPListInfo = 2
- End Enum
+    gintACTION_RENAMEVARIABLE = 300
+    SOPExecDuplicateVariable = 301
+    SOPListInfo = 302
+End Enum
 
 Public Enum genmClickActionType
-    ListColumnExists = 0
-    ListExists = 1
-    ListMergeLists = 2
- End Enum
+    ListColumnExists = 500
+    ListExists = 501
+    ListMergeLists = 502
+End Enum
 
 Public Enum genmCulture
     None = 0
- End Enum
+End Enum
 
 Public Enum genmDAO_Type
     gintTypeCharacter = 0
     gintTypeNumeric = 1
- End Enum
+End Enum
 
 Public Enum genmDatabaseFieldType
     [Boolean] = 0
     [Char] = 1
- End Enum
+End Enum
 
 Public Enum genmDbDataTypes
     genmDbDataTypeBool = 0
@@ -1881,11 +1881,11 @@ Public Enum genmDbDataTypes
     genmDbDataTypeNull = 8
     genmDbDataTypeSignedLong = 9
     genmDbDataTypeUnknown = 10
- End Enum
+End Enum
 
 Public Enum genmEditionID
     Edition_Enterprise = 0
- End Enum
+End Enum
 
 Public Enum genmEmulatorType
     EMUL_AVIVA = 0
@@ -1911,16 +1911,16 @@ Public Enum genmEmulatorType
     EMUL_RUMBA_UNIX_PATH = 20
     EMUL_TINYTERM_PLUS = 21
     EMUL_TN3270Plus = 22
- End Enum
+End Enum
 
 Public Enum genmEnableServiceStartupType
     Automatic = 0
     Manual = 1
- End Enum
+End Enum
 
 Public Enum genmEventHandlerProperty
     NotSet = 0
- End Enum
+End Enum
 
 Public Enum genmExcelAddressType
     ceExcelAddressCell = 0
@@ -1928,160 +1928,160 @@ Public Enum genmExcelAddressType
     ceExcelAddressNamedRange = 2
     ceExcelAddressNone = 3
     ceExcelAddressRange = 4
- End Enum
+End Enum
 
 Public Enum genmExecuteReturn
     glngERROR = 0
     glngSUCCESS_CONTINUE = 1
- End Enum
+End Enum
 
 Public Enum genmExpBuilderShowEmulatorKeyType
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmExpBuilderShowFieldsType
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmExpBuilderShowImageType
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmExpBuilderShowInsertType
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmExpBuilderShowKeysType
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmExpBuilderShowListType
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmExpBuilderShowLoopType
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmExpBuilderShowSpecialType
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmExpBuilderShowVariablesType
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmExperienceLevel
-    Advanced = 0
+    NotSet = 0
     Beginner = 1
-    enmMgrBasic = 2
-    Expert = 3
-    ExpLev_A1_Initiate = 4
-    ExpLev_A2_HighPotential = 5
-    ExpLev_A3_FoxMaster = 6
-    genmExperienceLevelAdministrator = 7
-    Inactive = 8
-    Inexperienced = 9
-    Intermediate = 10
-    Michelangelo = 11
-    NotDefined = 12
-    NotSet = 13
-    Pro = 14
-    Raffaello = 15
-    UNKNOWN = 16
- End Enum
+    Intermediate = 2
+    Advanced = 3
+    Inactive = NotSet
+    NotDefined = NotSet
+    UNKNOWN = NotSet
+    enmMgrBasic = Beginner
+    ExpLev_A1_Initiate = Beginner
+    Inexperienced = Beginner
+    Michelangelo = Beginner
+    ExpLev_A2_HighPotential = Intermediate
+    Raffaello = Intermediate
+    Expert = Advanced
+    ExpLev_A3_FoxMaster = Advanced
+    genmExperienceLevelAdministrator = Advanced
+    Pro = Advanced
+End Enum
 
 Public Enum genmExperienceLevel_OLD
     Beginner = 0
     Intermediate = 1
- End Enum
+End Enum
 
 Public Enum genmExpressionBuilderMode
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmExpressionBuilderView
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmFeatureBotLicenseType
     Unattended = 0
- End Enum
+End Enum
 
 Public Enum genmFeatureID
-    BotflowCooldown = 0
-    BotLicense = 1
-    BrowserDeclaredWebsiteLimit = 2
-    BrowserDeclaredWebsiteLimitType = 3
-    BrowserLocalFileHandling = 4
-    BrowserWebsiteTargeting = 5
-    c_ManagerHistory_AllowHistoryLogging = 6
-    enmAllowOfflineLicensing = 7
-    enmFB_CreateRuleProcess = 8
-    enmFT_ER_F_DOCS_PERMIT_TO_REVIEW_DOCS_AND_DATA_FT_ER_R_REVIEW_DOCS_AND_INDEXING_DATA = 9
-    enmFT_ES_F_ALLOW_SCHEDULING_TODO_ITEM_DELETION_FOX_OCR_PERMIT_TO_DELETE_TODO_LIST_ITEM_FOR_FOX_OCR = 10
-    enmFTX_SERVER_PERMIT_TO_RUN = 11
-    Feature_FoxtrotManager = 12
-    Feature_FoxtrotManager_MaxNbrQueueItems = 13
-    File_Triggers = 14
-    FT_HISTORY_PANEL = 15
-    FT_SCHEDULE_PANEL = 16
-    genmFeatureID_SystemServices = 17
-    genmFtIDLimitEncoderSpeed = 18
-    GetBrowserHandle = 19
-    Idle_Triggers = 20
-    Language_US_English = 21
-    LicensingModel = 22
-    MaxBotProjectVersion = 23
-    meBotflows = 24
-    NoFeature = 25
-    NoFeature_Undefined = 26
-    SoftwareUpdates = 27
-    TRIGGERS_FT = 28
-    TRIGGERS_FT_FSO = 29
- End Enum
+    NoFeature = 0
+    Feature_FoxtrotManager = 1
+    File_Triggers = 2
+    BotflowCooldown = 3
+    BotLicense = 4
+    BrowserDeclaredWebsiteLimit = 5
+    BrowserDeclaredWebsiteLimitType = 6
+    BrowserLocalFileHandling = 7
+    BrowserWebsiteTargeting = 8
+    c_ManagerHistory_AllowHistoryLogging = 9
+    enmAllowOfflineLicensing = 10
+    enmFB_CreateRuleProcess = 11
+    enmFT_ER_F_DOCS_PERMIT_TO_REVIEW_DOCS_AND_DATA_FT_ER_R_REVIEW_DOCS_AND_INDEXING_DATA = 12
+    enmFT_ES_F_ALLOW_SCHEDULING_TODO_ITEM_DELETION_FOX_OCR_PERMIT_TO_DELETE_TODO_LIST_ITEM_FOR_FOX_OCR = 13
+    enmFTX_SERVER_PERMIT_TO_RUN = 14
+    Feature_FoxtrotManager_MaxNbrQueueItems = 15
+    genmFeatureID_SystemServices = 16
+    genmFtIDLimitEncoderSpeed = 17
+    GetBrowserHandle = 18
+    Idle_Triggers = 19
+    Language_US_English = 20
+    LicensingModel = 21
+    MaxBotProjectVersion = 22
+    meBotflows = 23
+    SoftwareUpdates = 24
+    NoFeature_Undefined = NoFeature
+    FT_HISTORY_PANEL = Feature_FoxtrotManager
+    FT_SCHEDULE_PANEL = Feature_FoxtrotManager
+    TRIGGERS_FT = Feature_FoxtrotManager
+    TRIGGERS_FT_FSO = File_Triggers
+End Enum
 
 Public Enum genmFeatureLicensingModel
-    meBotflow = 0
+    Standard = 0
     Professional = 1
-    Standard = 2
-    Trail = 3
- End Enum
+    Trail = 2
+    meBotflow = 3
+End Enum
 
 Public Enum genmFeatureLimit
-    genmFeatureLimitInfinite = 0
+    None = 0
     Limited = 1
-    None = 2
-    Unlimited = 3
-    Unlimited_NoDownload = 4
- End Enum
+    Unlimited = 2
+    Unlimited_NoDownload = 3
+    genmFeatureLimitInfinite = Unlimited
+End Enum
 
 Public Enum genmFeaturePermissionType1
-    Allowed = 0
-    enmFeatureCustomSettingPermitted = 1
-    enmFeatureNotPermitted = 2
-    genmFeaturePermissionType1_Allowed = 3
-    No = 4
-    Red_stop_Permimission = 5
-    Yes = 6
- End Enum
+    enmFeatureNotPermitted = 0
+    Allowed = 1
+    enmFeatureCustomSettingPermitted = 2
+    No = enmFeatureNotPermitted
+    Red_stop_Permimission = enmFeatureNotPermitted
+    genmFeaturePermissionType1_Allowed = Allowed
+    Yes = Allowed
+End Enum
 
 Public Enum genmFeaturePermissionType2
-    Activation_Not_Permitted = 0
-    Blocked = 1
-    BlockUsage = 2
-    Disallowed = 3
-    eFeaturePermissionType_Allow = 4
-    FeatureDisabled = 5
-    NO = 6
-    Red_Stop_Permimission = 7
-    Red_Warning_OK_Permimission = 8
-    TimeLimited = 9
- End Enum
+    eFeaturePermissionType_Allow = 0
+    Disallowed = 1
+    Red_Warning_OK_Permimission = 2
+    TimeLimited = 3
+    Activation_Not_Permitted = Disallowed
+    Blocked = Disallowed
+    BlockUsage = Disallowed
+    FeatureDisabled = Disallowed
+    NO = Disallowed
+    Red_Stop_Permimission = Disallowed
+End Enum
 
 Public Enum genmFeaturePermissionType3
     genmFeaturePermissionType3No = 0
- End Enum
+End Enum
 
 Public Enum genmFieldTypeDAO
     emDT_DAO_Boolean = 0
@@ -2093,11 +2093,11 @@ Public Enum genmFieldTypeDAO
     emDT_DAO_Numeric = 6
     emDT_DAO_Sing = 7
     emDT_DAO_Text = 8
- End Enum
+End Enum
 
 Public Enum genmFormatListColumnColumn
     genstrColumn = 0
- End Enum
+End Enum
 
 Public Enum genmFormatListColumnFormulaMethod
     genAppend = 0
@@ -2107,38 +2107,40 @@ Public Enum genmFormatListColumnFormulaMethod
     genReplace = 4
     genSuppressTrailingDecimals = 5
     genThousandsSeparator = 6
- End Enum
+End Enum
 
 Public Enum genmFormatListColumnFormulaType
     genNumber = 0
- End Enum
+End Enum
 
 Public Enum genmFormMode
-    _Edit = 0
+    zzmFormNone = 0
     Add = 1
-    ccEditMode = 2
-    Creation = 3
-    Edit = 4
-    EditMode = 5
-    ENUM_FORMMODE_ADD = 6
-    FORMMODE_EDIT = 7
-    genmFormMode_Activation = 8
-    genmFormMode_Add = 9
-    genmFormMode_Create = 10
-    genmFormMode_Edit = 11
-    genmFormMode_View = 12
-    genmFormModeAdd = 13
-    modeEdit = 14
-    Modify = 15
-    Modify_Declared = 16
-    Modify_Published = 17
-    zzmEditMode = 18
-    zzmFormNone = 19
- End Enum
+    Edit = 2
+    Modify_Declared = 3
+    Modify_Published = 4
+    genmFormMode_Activation = 5
+    genmFormMode_View = zzmFormNone
+    Creation = Add
+    ENUM_FORMMODE_ADD = Add
+    genmFormMode_Add = Add
+    genmFormMode_Create = Add
+    genmFormModeAdd = Add
+    menmFormMode_Text_Add = Add
+    _Edit = Edit
+    ccEditMode = Edit
+    EditMode = Edit
+    FORMMODE_EDIT = Edit
+    genmFormMode_Edit = Edit
+    menmFormMode_Text_Edit = Edit
+    modeEdit = Edit
+    Modify = Edit
+    zzmEditMode = Edit
+End Enum
 
 Public Enum genmFormModeOwner
     Foxtrot = 0
- End Enum
+End Enum
 
 Public Enum genmFoxHubAPITransactionEventType
     AddNewBotProject = 0
@@ -2150,57 +2152,57 @@ Public Enum genmFoxHubAPITransactionEventType
     GetQueueItemDetails = 6
     LoginUser = 7
     RequeueQueueItem = 8
- End Enum
+End Enum
 
 Public Enum genmFoxtrotBuildType
     BuildType_RPA_PowerUp = 0
     genmFoxtrotBuildType_Prerelease = 1
- End Enum
+End Enum
 
 Public Enum genmFTDataTypes
-    ftdBoolean = 0
-    ftdCurrency = 1
-    ftdDate = 2
-    ftdDecimal = 3
-    ftdDouble = 4
-    ftdGUID = 5
-    ftdInteger = 6
-    ftdLong = 7
-    ftdMemo = 8
-    ftdNumber = 9
-    ftdNumeric = 10
-    ftdText = 11
-    ftdUndefined = 12
- End Enum
+    ftdUndefined = 0
+    ftdText = 1
+    ftdMemo = 2
+    ftdNumber = 3
+    ftdInteger = 4
+    ftdLong = 5
+    ftdDouble = 6
+    ftdDecimal = 7
+    ftdCurrency = 8
+    ftdDate = 9
+    ftdBoolean = 10
+    ftdGUID = 11
+    ftdNumeric = ftdNumber
+End Enum
 
 Public Enum genmFTO
-    AdminSkillLevel = 0
-    defPref_FH_RUNNING_AUTOARCH = 1
-    defPref_FH_RUNNING_AUTOARCHTIMER = 2
-    defPref_FH_RUNNING_AUTOARCHTIMERUNIT = 3
-    eMRUCurrentLanguage = 4
-    ExperienceLevel = 5
-    FilterBuiltInTokens = 6
-    ftoDefaultDirectoryForDatabases = 7
-    General_App_Theme = 8
-    genmFTO_1528_ShowFutureFeatures = 9
-    genmFTO_1532_TestLanguageEngine = 10
-    genmFTO_1534_TestLanguageNumbered = 11
-    genmFTOStayOnTopPreference = 12
-    genmFTOUserProfile__General_Archive_Queue_Interval_Number = 13
-    genmFTOUserProfile__General_Archive_Queue_Interval_Time_Unit = 14
-    genmFTOUserProfile__General_Archive_Queue_Items = 15
-    genmFTOUserProfile__General_Theme = 16
-    LanguageEnum = 17
-    QueueDetails = 18
-    SelectedTheme = 19
-    System_ExperienceLevel = 20
-    System_ExperienceLevel_OLD = 21
-    System_FutureFeatures = 22
-    System_TestLanguageEngine = 23
-    System_TestLanguageEngine_Numbered = 24
-    UserExperienceLevel = 25
- End Enum
+    System_ExperienceLevel = 1500
+    System_ExperienceLevel_OLD = 1501
+    LanguageEnum = 1502
+    General_App_Theme = 1503
+    genmFTOStayOnTopPreference = 1504
+    defPref_FH_RUNNING_AUTOARCH = 1505
+    defPref_FH_RUNNING_AUTOARCHTIMER = 1506
+    defPref_FH_RUNNING_AUTOARCHTIMERUNIT = 1507
+    FilterBuiltInTokens = 1508
+    QueueDetails = 1509
+    ftoDefaultDirectoryForDatabases = 1510
+    genmFTO_1528_ShowFutureFeatures = 1528
+    genmFTO_1532_TestLanguageEngine = 1532
+    genmFTO_1534_TestLanguageNumbered = 1534
+    AdminSkillLevel = System_ExperienceLevel
+    ExperienceLevel = System_ExperienceLevel
+    UserExperienceLevel = System_ExperienceLevel
+    eMRUCurrentLanguage = LanguageEnum
+    genmFTOUserProfile__General_Theme = General_App_Theme
+    SelectedTheme = General_App_Theme
+    genmFTOUserProfile__General_Archive_Queue_Items = defPref_FH_RUNNING_AUTOARCH
+    genmFTOUserProfile__General_Archive_Queue_Interval_Number = defPref_FH_RUNNING_AUTOARCHTIMER
+    genmFTOUserProfile__General_Archive_Queue_Interval_Time_Unit = defPref_FH_RUNNING_AUTOARCHTIMERUNIT
+    System_FutureFeatures = genmFTO_1528_ShowFutureFeatures
+    System_TestLanguageEngine = genmFTO_1532_TestLanguageEngine
+    System_TestLanguageEngine_Numbered = genmFTO_1534_TestLanguageNumbered
+End Enum
 
 Public Enum genmGetEmail_AttachmentFilterOperator
     AttachmentExtensionDoesNotEqual = 0
@@ -2215,7 +2217,7 @@ Public Enum genmGetEmail_AttachmentFilterOperator
     HavingAttachments = 9
     IsAnyAttachment = 10
     NoAttachments = 11
- End Enum
+End Enum
 
 Public Enum genmGetEmail_FilterOperator
     DoesNotEndWith = 0
@@ -2226,111 +2228,111 @@ Public Enum genmGetEmail_FilterOperator
     IsNotEqual = 5
     IsNotLike = 6
     StartsWith = 7
- End Enum
+End Enum
 
 Public Enum genmGetEmail_PriorityType
     High = 0
     Low = 1
     Normal = 2
- End Enum
+End Enum
 
 Public Enum genmGetListInfoGet
     genGetColumnNum = 0
     genGetColumns = 1
     genGetRows = 2
     genGetType = 3
- End Enum
+End Enum
 
 Public Enum genmGoToRecRecord
     First = 0
-    Last = 1
+    Previous = 1
     Nxt = 2
-    Previous = 3
+    Last = 3
     Record = 4
- End Enum
+End Enum
 
 Public Enum genmHistoryEventCategory
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmHistoryEventID
-    Agent_Start_Time = 0
-    DllNotTested = 1
+    GENM_HISTORYEVENTID_SESSIONSTART = 1
     eCloseDatabase = 2
-    GENM_HISTORYEVENTID_SESSIONSTART = 3
+    gintHistTXTDatabaseOpen = 3
     genmHistoryEventID_FTXSessionRecordNotFound = 4
     genmHistoryEventID_NoLoginOrNoValidUser = 5
-    gintHistTXTDatabaseOpen = 6
-    heFoxtrotSessionStarted = 7
-    hevtEnterpriseHistoryPartiallyPurged = 8
-    hevtEnterpriseHistoryPurged = 9
-    HistoryEventID_2029_ForceUnConnectionOfWebsite = 10
-    MaxUserCountReached = 11
+    MaxUserCountReached = 6
+    PPOpenFileFail = 7
+    DllNotTested = 8
+    WACLicenseRequestFailedBotLicensesExhaustedControllerPC = 9
+    hevtEnterpriseHistoryPurged = 10
+    hevtEnterpriseHistoryPartiallyPurged = 11
     meBotflowRemoved = 12
-    PPOpenFileFail = 13
-    WACLicenseRequestFailedBotLicensesExhaustedControllerPC = 14
- End Enum
+    HistoryEventID_2029_ForceUnConnectionOfWebsite = 2029
+    Agent_Start_Time = GENM_HISTORYEVENTID_SESSIONSTART
+    heFoxtrotSessionStarted = GENM_HISTORYEVENTID_SESSIONSTART
+End Enum
 
 Public Enum genmHistoryEventType
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmHllapiType
     EHLLAPI_EHLLAPI = 0
     EHLLAPI_HLLAPI = 1
     EHLLAPI_PCSHLL32 = 2
     EHLLAPI_Template_Entity_Support_Module = 3
- End Enum
+End Enum
 
 Public Enum genmHostType
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmHTMLDocStatus
     DOCSTAT_COMPLETE = 0
- End Enum
+End Enum
 
 Public Enum genmHTMLEventType
     OnClick = 0
     OnMouseMove = 1
     OnMouseOver = 2
     OnMouseUp = 3
- End Enum
+End Enum
 
 Public Enum genmHubTransactionEventType
     ClientRequest_PauseClient = 0
     ClientRequest_ResumeClient = 1
     ClientRequest_StartClient = 2
     ServerRequest_GetBotRefIDByComputerName = 3
- End Enum
+End Enum
 
 Public Enum genmIdleTriggerTimeType
-    CTITT_Minutes = 0
-    CTITT_Seconds = 1
+    SECONDS = 0
+    MINUTES = 1
     HOURS = 2
-    MINUTES = 3
-    SECONDS = 4
- End Enum
+    CTITT_Seconds = SECONDS
+    CTITT_Minutes = MINUTES
+End Enum
 
 Public Enum genmIPAddressTypes
     genmIPAddressType_LocalNetwork = 0
- End Enum
+End Enum
 
 Public Enum genmIsSoftwareVersionAllowed_Result
-    enmResultVersionNotSupported = 0
-    enmResultVersionTooNew = 1
-    VersionChkQuerySuccessful_VersionAllowed = 2
-    VersionChkQuerySuccessful_VersionNotAllowed = 3
-    VersionNotAllowed = 4
- End Enum
+    VersionChkQuerySuccessful_VersionAllowed = 0
+    VersionChkQuerySuccessful_VersionNotAllowed = 1
+    enmResultVersionTooNew = 2
+    enmResultVersionNotSupported = VersionChkQuerySuccessful_VersionNotAllowed
+    VersionNotAllowed = VersionChkQuerySuccessful_VersionNotAllowed
+End Enum
 
 Public Enum genmItemsToSearch
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmJScriptNETMethod
     jscriptnetScriptFromFile = 0
- End Enum
+End Enum
 
 Public Enum genmKnownFolder
     KF_Contacts = 0
@@ -2352,434 +2354,436 @@ Public Enum genmKnownFolder
     KF_StartMenu = 16
     KF_Startup = 17
     KF_Videos = 18
- End Enum
+End Enum
 
 Public Enum genmLanguage
-    ceEnglish = 0
-    Current = 1
-    Default_Lang = 2
-    DefaultLanguage = 3
-    emLNG_Default = 4
-    English = 5
-    English_Canada = 6
-    EnglishUSA = 7
-    enmLanguageDefault = 8
-    ENUM_LANG_USERLANG = 9
-    genLanguageDefault = 10
-    genmLang_Default = 11
-    genmLanguageDefault = 12
-    genmLanguageEngine = 13
-    genmNoLanguage = 14
-    InvalidLanguage = 15
-    LANG_DEFAULT = 16
-    Language_Null = 17
-    Language_Unknown = 18
-    Language_US_English = 19
-    Lng_Language = 20
-    menmLanguage_English = 21
-    modlngCurLang = 22
-    None = 23
-    NOTDEFINED = 24
-    NotSet = 25
-    PrimaryLanguage = 26
-    recENG = 27
-    User_Language = 28
-    zzmLanguageDefault = 29
- End Enum
+    NotSet = -1
+    English = 0
+    English_Canada = 1
+    Current = 100
+    genmNoLanguage = NotSet
+    InvalidLanguage = NotSet
+    Language_Null = NotSet
+    Language_Unknown = NotSet
+    None = NotSet
+    NOTDEFINED = NotSet
+    ceEnglish = English
+    Default_Lang = English
+    DefaultLanguage = English
+    emLNG_Default = English
+    EnglishUSA = English
+    enmLanguageDefault = English
+    genLanguageDefault = English
+    genmLang_Default = English
+    genmLanguageDefault = English
+    LANG_DEFAULT = English
+    Language_US_English = English
+    menmLanguage_English = English
+    PrimaryLanguage = English
+    recENG = English
+    zzmLanguageDefault = English
+    ENUM_LANG_USERLANG = Current
+    genmLanguageEngine = Current
+    Lng_Language = Current
+    modlngCurLang = Current
+    User_Language = Current
+End Enum
 
 Public Enum genmLayoutWidth_Combo
     Medium = 0
- End Enum
+End Enum
 
 Public Enum genmLayoutWidth_Textbox
     Medium = 0
- End Enum
+End Enum
 
 Public Enum genmLicensableProducts
     genmLicensableProduct_FOX = 0
- End Enum
+End Enum
 
 Public Enum genmLicensePoolError
-    enmAllPropertiesMatch = 0
-    enmPoolError_LicensePathIncorrect = 1
+    NoError = 0
+    LicensePathIncorrect = 1
     enmPoolError_PKInUseDifferentServer = 2
     enmPoolError_PKInUseUnexpectedProperty = 3
-    LicensePathIncorrect = 4
-    LicensePoolIdentical = 5
-    LicensingNotConfigured = 6
-    NoError = 7
-    PoolDomain = 8
-    PoolMachine = 9
-    PoolNone = 10
-    PoolOk = 11
-    PoolPath = 12
- End Enum
+    LicensingNotConfigured = 4
+    enmAllPropertiesMatch = NoError
+    LicensePoolIdentical = NoError
+    PoolNone = NoError
+    PoolOk = NoError
+    enmPoolError_LicensePathIncorrect = LicensePathIncorrect
+    PoolPath = LicensePathIncorrect
+    PoolMachine = enmPoolError_PKInUseDifferentServer
+    PoolDomain = enmPoolError_PKInUseUnexpectedProperty
+End Enum
 
 Public Enum genmLicenseType
-    FoxBotMassLicense = 0
-    GENM_LICENSETYPE_FOXTROT = 1
-    GENM_LICENSETYPE_RPABOT = 2
-    GENM_LICENSETYPE_TARGET_ALL = 3
-    genmLicenseType_admbot = 4
-    genmLicenseType_FoxBot = 5
-    genmLicenseType_FTX = 6
-    genmLicenseType_MultiAdmin = 7
-    genmLicenseTypeLitePlus = 8
-    licBASIC = 9
-    License_Type_Full = 10
-    licFOXBOT = 11
-    licUNLIMITED = 12
- End Enum
+    License_Type_Full = 0
+    licBASIC = 1
+    licFOXBOT = 2
+    genmLicenseType_FTX = 3
+    genmLicenseType_MultiAdmin = 4
+    GENM_LICENSETYPE_TARGET_ALL = License_Type_Full
+    licUNLIMITED = License_Type_Full
+    GENM_LICENSETYPE_FOXTROT = licBASIC
+    genmLicenseTypeLitePlus = licBASIC
+    FoxBotMassLicense = licFOXBOT
+    GENM_LICENSETYPE_RPABOT = licFOXBOT
+    genmLicenseType_admbot = licFOXBOT
+    genmLicenseType_FoxBot = licFOXBOT
+End Enum
 
 Public Enum genmListType
-    Data = 0
-    enmListDefault = 1
-    Processes = 2
-    Services = 3
-    VARIABLE = 4
- End Enum
+    enmListDefault = 0
+    Processes = 1
+    Services = 2
+    Data = enmListDefault
+    VARIABLE = enmListDefault
+End Enum
 
 Public Enum genmListWriteType
     ACCDB = 0
-    CSV = 1
-    emLWT_ToAccess = 2
-    emLWT_ToCSV = 3
-    emLWT_ToTXT = 4
-    emLWT_ToXLS = 5
-    EXCEL = 6
- End Enum
+    EXCEL = 1
+    CSV = 2
+    emLWT_ToTXT = 3
+    emLWT_ToAccess = ACCDB
+    emLWT_ToXLS = EXCEL
+    emLWT_ToCSV = CSV
+End Enum
 
 Public Enum genmLockType
     RestartEngine = 0
     Wait = 1
- End Enum
+End Enum
 
 Public Enum genmLogTemplateRequest
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmMainFormShowState
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmManagerStartupStep
-    ActivatingLicense = 0
-    ApplyingCountriesPreferences = 1
-    AppStartup_Ended = 2
-    AuthenticateLicense = 3
-    CredentialsForm = 4
-    CurrentUserCheck = 5
-    DisplayBotGrid = 6
-    ExperienceLevel = 7
-    FinalStep = 8
-    genmFTStartupEndspring = 9
-    genmFTStartupGodzilla = 10
-    genmManagerStartupStepUpdateAllBotsQueueItems = 11
-    GetLoginInfo = 12
-    InitializeSplash = 13
-    InitializingDiagProcess = 14
-    Loading = 15
-    LockedHub_Startup = 16
-    LockHub_Startup = 17
-    LogIn = 18
-    ManagerStartupComplete = 19
-    SelectExperienceLevel = 20
-    SetCurrentDirectory = 21
-    sNone = 22
-    StartFoxManager = 23
-    Starting = 24
-    Startup_Embedded = 25
-    Startup_Step_Done = 26
-    Startup_Step_Logon = 27
-    Startup_Step_ShowMsgBoxBlkFeat = 28
-    Startup_Step_Users = 29
-    startupStepComplete = 30
-    STEP0_UNINITIALIZED = 31
-    Step1_Splash = 32
-    Step2_LoginPage = 33
-    Step3_CreateRPB = 34
-    Step4_CreateTrigger = 35
-    Step5_StartApp = 36
-    Step800_Abort = 37
-    UnLockedHub_Startup = 38
-    UpgradeEnvironment = 39
-    UserAccessCheck = 40
- End Enum
+    STEP0_UNINITIALIZED = 0
+    Starting = 1
+    SetCurrentDirectory = 2
+    InitializingDiagProcess = 3
+    UpgradeEnvironment = 4
+    ActivatingLicense = 5
+    Startup_Step_ShowMsgBoxBlkFeat = 6
+    LockHub_Startup = 7
+    UnLockedHub_Startup = 8
+    GetLoginInfo = 9
+    CurrentUserCheck = 10
+    ExperienceLevel = 11
+    ApplyingCountriesPreferences = 12
+    Loading = 13
+    genmManagerStartupStepUpdateAllBotsQueueItems = 14
+    DisplayBotGrid = 15
+    Step3_CreateRPB = 16
+    Step4_CreateTrigger = 17
+    Step5_StartApp = 18
+    genmFTStartupEndspring = 19
+    genmFTStartupGodzilla = 20
+    FinalStep = 21
+    Step800_Abort = 800
+    sNone = STEP0_UNINITIALIZED
+    InitializeSplash = Starting
+    StartFoxManager = Starting
+    Startup_Embedded = Starting
+    Step1_Splash = Starting
+    AuthenticateLicense = ActivatingLicense
+    LockedHub_Startup = LockHub_Startup
+    CredentialsForm = GetLoginInfo
+    LogIn = GetLoginInfo
+    Startup_Step_Logon = GetLoginInfo
+    Step2_LoginPage = GetLoginInfo
+    Startup_Step_Users = CurrentUserCheck
+    UserAccessCheck = CurrentUserCheck
+    SelectExperienceLevel = ExperienceLevel
+    AppStartup_Ended = FinalStep
+    ManagerStartupComplete = FinalStep
+    Startup_Step_Done = FinalStep
+    startupStepComplete = FinalStep
+End Enum
 
 Public Enum genmMessageType
     ERR = 0
     INFO = 1
     WARNING = 2
- End Enum
+End Enum
 
 Public Enum genmMgrFrmDiagDetailsType
     Bot = 0
-    BotDiagnostics = 1
-    Job = 2
-    Jobs = 3
-    QueueItem = 4
-    rpaBot = 5
-    rpaJob = 6
-    rpaSchedule = 7
-    Schedule = 8
- End Enum
+    Job = 1
+    Schedule = 2
+    QueueItem = 3
+    BotDiagnostics = Bot
+    rpaBot = Bot
+    Jobs = Job
+    rpaJob = Job
+    rpaSchedule = Schedule
+End Enum
 
 Public Enum genmMgrJobType
-    AssignedRecords = 0
-    BOT = 1
-    BotRunner = 2
-    ConvertFile = 3
-    Data = 4
-    DATA_JOB = 5
-    Data_Project = 6
-    DataJob = 7
-    FoxBot = 8
-    Fusion = 9
-    genmMgrJobTypeData = 10
-    genmMgrJobTypeDataJob = 11
-    genmMgrJobTypeSolo = 12
-    genmMgrJobTypeSoloJob = 13
-    Import = 14
-    InputOutput = 15
-    Job = 16
-    jobData = 17
-    mgrJobType_Data = 18
-    MgrJobTypeBotExec = 19
-    MgrJobTypeRecordProcessNoBot = 20
-    none = 21
-    PackageServer = 22
-    Process = 23
-    Project = 24
-    Routine = 25
-    rpaDatabase = 26
-    Solo = 27
-    SOLO_JOB = 28
-    SoloBot = 29
-    Team = 30
-    Trigger_Project = 31
-    venmMgrJobTypeSolo = 32
-    workflow = 33
-    zzmMgrNone = 34
-    zzmMgrSoloJob = 35
- End Enum
+    none = 0
+    Data = 1
+    Solo = 2
+    Trigger_Project = 3
+    zzmMgrNone = none
+    AssignedRecords = Data
+    ConvertFile = Data
+    DATA_JOB = Data
+    Data_Project = Data
+    DataJob = Data
+    genmMgrJobTypeData = Data
+    genmMgrJobTypeDataJob = Data
+    Import = Data
+    InputOutput = Data
+    jobData = Data
+    mgrJobType_Data = Data
+    MgrJobTypeRecordProcessNoBot = Data
+    rpaDatabase = Data
+    BOT = Solo
+    BotRunner = Solo
+    FoxBot = Solo
+    Fusion = Solo
+    genmMgrJobTypeSolo = Solo
+    genmMgrJobTypeSoloJob = Solo
+    Job = Solo
+    MgrJobTypeBotExec = Solo
+    PackageServer = Solo
+    Process = Solo
+    Project = Solo
+    Routine = Solo
+    SOLO_JOB = Solo
+    SoloBot = Solo
+    Team = Solo
+    venmMgrJobTypeSolo = Solo
+    workflow = Solo
+    zzmMgrSoloJob = Solo
+End Enum
 
 Public Enum genmMgrQueueItemRunState
-    Aborted = 0
-    Cancelled = 1
-    COMPLETE = 2
-    Completed = 3
-    DataEngFinalized = 4
-    Dispatched = 5
-    [Error] = 6
-    Errored = 7
-    Fail = 8
-    Failed = 9
-    Finished = 10
-    genmMgrQueueItemRunState_Cancelled = 11
-    genmMgrQueueItemRunStateExecuting = 12
-    genmMgrQueueItemRunStateFailed = 13
-    genmMgrQueueItemRunStateFinished = 14
-    genmMgrQueueItemRunStatePaused = 15
-    genmMgrQueueItemRunStatePausing = 16
-    genmMgrQueueItemRunStateReady = 17
-    genmMgrQueueItemRunStateStopped = 18
-    genmMgrQueueItemRunStateStopping = 19
-    genmMgrQueueItemRunStateUnassigned = 20
-    Interrupted = 21
-    Is_Completed = 22
-    Loaded = 23
-    LOADING = 24
-    mgrQueueItemRunState_Completed = 25
-    mgrQueueItemRunState_NonRecoverableError = 26
-    mgrQueueItemRunState_PartialError = 27
-    mgrQueueItemRunState_Paused = 28
-    mgrQueueItemRunState_Ready = 29
-    mgrQueueItemRunState_Running = 30
-    mgrQueueItemRunState_Stopped = 31
-    MgrQueueItemRunStateCancelled = 32
-    MgrQueueItemRunStatePaused = 33
-    MgrQueueItemRunStatePending = 34
-    MgrQueueItemRunStateRunning = 35
-    MgrQueueItemRunStateRunningActive = 36
-    MgrQueueItemRunStateRunPaused = 37
-    MgrQueueItemRunStateStartFailed = 38
-    MgrQueueItemRunStateStopped = 39
-    MgrQueueItemRunStateSuspended = 40
-    MgrQueueItemRunStateWaitingToRun = 41
-    None = 42
-    NonRecoverable = 43
-    NotScheduled = 44
-    Paused = 45
-    Pausing = 46
-    ProjectCompleted = 47
-    Publish = 48
-    Queued = 49
-    QueueItemAborted = 50
-    QueueItemRunState_Error = 51
-    QueueItemRunState_Initialized = 52
-    QueueItemRunState_New = 53
-    QueueItemRunState_Resume = 54
-    Ready = 55
-    recMgrRun_Preparing = 56
-    recMgrRun_Retrying = 57
-    recRunning = 58
-    Running = 59
-    Starting = 60
-    Stopped = 61
-    StoppedCanBeRestarted = 62
-    StoppedWithErrors = 63
-    Stopping = 64
-    Success = 65
-    Unknown = 66
-    Wait = 67
-    Waiting = 68
-    WaitingToRun = 69
- End Enum
+    Unknown = 0
+    Ready = 1
+    WaitingToRun = 2
+    Dispatched = 3
+    Running = 4
+    Pausing = 5
+    Paused = 6
+    Stopping = 7
+    Stopped = 8
+    Completed = 9
+    [Error] = 10
+    NonRecoverable = 11
+    Cancelled = 12
+    None = Unknown
+    QueueItemRunState_New = Unknown
+    genmMgrQueueItemRunStateReady = Ready
+    Loaded = Ready
+    LOADING = Ready
+    mgrQueueItemRunState_Ready = Ready
+    Publish = Ready
+    Queued = Ready
+    QueueItemRunState_Initialized = Ready
+    genmMgrQueueItemRunStateUnassigned = WaitingToRun
+    MgrQueueItemRunStatePending = WaitingToRun
+    MgrQueueItemRunStateWaitingToRun = WaitingToRun
+    NotScheduled = WaitingToRun
+    recMgrRun_Preparing = WaitingToRun
+    Wait = WaitingToRun
+    Waiting = WaitingToRun
+    Starting = Dispatched
+    genmMgrQueueItemRunStateExecuting = Running
+    mgrQueueItemRunState_Running = Running
+    MgrQueueItemRunStateRunning = Running
+    MgrQueueItemRunStateRunningActive = Running
+    QueueItemRunState_Resume = Running
+    recMgrRun_Retrying = Running
+    recRunning = Running
+    genmMgrQueueItemRunStatePausing = Pausing
+    genmMgrQueueItemRunStatePaused = Paused
+    Interrupted = Paused
+    mgrQueueItemRunState_Paused = Paused
+    MgrQueueItemRunStatePaused = Paused
+    MgrQueueItemRunStateRunPaused = Paused
+    MgrQueueItemRunStateSuspended = Paused
+    genmMgrQueueItemRunStateStopping = Stopping
+    genmMgrQueueItemRunStateStopped = Stopped
+    mgrQueueItemRunState_Stopped = Stopped
+    MgrQueueItemRunStateStopped = Stopped
+    StoppedCanBeRestarted = Stopped
+    COMPLETE = Completed
+    DataEngFinalized = Completed
+    Finished = Completed
+    genmMgrQueueItemRunStateFinished = Completed
+    Is_Completed = Completed
+    mgrQueueItemRunState_Completed = Completed
+    ProjectCompleted = Completed
+    Success = Completed
+    Errored = [Error]
+    Fail = [Error]
+    Failed = [Error]
+    genmMgrQueueItemRunStateFailed = [Error]
+    mgrQueueItemRunState_PartialError = [Error]
+    MgrQueueItemRunStateStartFailed = [Error]
+    QueueItemRunState_Error = [Error]
+    StoppedWithErrors = [Error]
+    mgrQueueItemRunState_NonRecoverableError = NonRecoverable
+    Aborted = Cancelled
+    genmMgrQueueItemRunState_Cancelled = Cancelled
+    MgrQueueItemRunStateCancelled = Cancelled
+    QueueItemAborted = Cancelled
+End Enum
 
 Public Enum genmMgrSourceType
-    API = 0
-    Application_Programming_Interface = 1
-    Code = 2
-    CodeBuilder = 3
-    genmMgrSourceTypeManual = 4
-    JobMgr = 5
-    Manually = 6
-    Manually_Called = 7
-    ManualStart = 8
-    None = 9
-    Schedule = 10
-    Scheduled = 11
-    Scheduler = 12
-    SoloUser = 13
-    System = 14
-    Trigger = 15
-    Triggered_Job = 16
-    Triggers = 17
-    UNDEFINED = 18
-    User = 19
- End Enum
+    None = 0
+    User = 1
+    Schedule = 2
+    Trigger = 3
+    API = 4
+    System = 5
+    UNDEFINED = None
+    genmMgrSourceTypeManual = User
+    Manually = User
+    Manually_Called = User
+    ManualStart = User
+    SoloUser = User
+    Scheduled = Schedule
+    Scheduler = Schedule
+    Triggered_Job = Trigger
+    Triggers = Trigger
+    Application_Programming_Interface = API
+    Code = API
+    CodeBuilder = API
+    JobMgr = System
+End Enum
 
 Public Enum genmMgrTimeUnit
-    defMgrTimeUnit_Days = 0
-    defMgrTimeUnit_Hours = 1
-    defMgrTimeUnit_Immediate = 2
-    defMgrTimeUnit_Minutes = 3
+    defMgrTimeUnit_Immediate = 0
+    genmMgrTimeUnit_Seconds = 1
+    genmMgrTimeUnit_Minutes = 2
+    genmMgrTimeUnit_Hours = 3
     genmMgrTimeUnit_Days = 4
-    genmMgrTimeUnit_Hours = 5
-    genmMgrTimeUnit_Minutes = 6
-    genmMgrTimeUnit_Seconds = 7
- End Enum
+    defMgrTimeUnit_Minutes = genmMgrTimeUnit_Minutes
+    defMgrTimeUnit_Hours = genmMgrTimeUnit_Hours
+    defMgrTimeUnit_Days = genmMgrTimeUnit_Days
+End Enum
 
 Public Enum genmMgrTriggerType
-    File_Trigger = 0
-    genmMgrTriggerTypeIdle = 1
-    genmMgrTriggerTypePath = 2
-    Idle_Trigger = 3
-    ScheduleItem = 4
-    Stopped = 5
-    TT_File = 6
-    TT_Idle = 7
-    TT_IdleTask = 8
- End Enum
+    Stopped = 0
+    File_Trigger = 1
+    Idle_Trigger = 2
+    ScheduleItem = 3
+    genmMgrTriggerTypePath = File_Trigger
+    TT_File = File_Trigger
+    genmMgrTriggerTypeIdle = Idle_Trigger
+    TT_Idle = Idle_Trigger
+    TT_IdleTask = Idle_Trigger
+End Enum
 
 Public Enum genmMgrView
-    Add_Project = 0
-    AlertScreen = 1
-    All_Bots = 2
-    Bot = 3
-    Bots = 4
-    BotScreen = 5
-    BotView = 6
-    BotView_BotsRunning = 7
-    BotView_BotsScheduled = 8
-    BotView_FTMgr = 9
-    Credentials = 10
-    CredentialScreen = 11
-    CredentialView_FTMgr = 12
-    Dashboard = 13
-    Email_Settings = 14
-    enmMgrAll = 15
-    enmView_Dashboard_Bots = 16
-    Finished = 17
-    FTMgr_Hub_QueueItem_Properties = 18
-    FTMgrJobs = 19
-    genmMgrViewBots = 20
-    genmMgrViewCredentials = 21
-    genmMgrViewDashboard = 22
-    genmMgrViewDispatching = 23
-    genmMgrViewExecution = 24
-    genmMgrViewHistory = 25
-    genmMgrViewJobs = 26
-    genmMgrViewQueue = 27
-    genmMgrViewQueueItem = 28
-    genmMgrViewRunning = 29
-    genmMgrViewRunningAndBots = 30
-    genmMgrViewSchedule = 31
-    genmMgrViewSchedulingPackages = 32
-    genmMgrViewTracking = 33
-    genmMgrViewTriggers = 34
-    genmMgrViewTriggerwLogs = 35
-    History = 36
-    History_FTMgr = 37
-    HistoryScreen = 38
-    HistoryView = 39
-    Jobs = 40
-    Jobs_FTMgr = 41
-    JobScreen = 42
-    JobView = 43
-    mgrView_RunningView = 44
-    mgrViewBots = 45
-    mgrViewCredentials = 46
-    mgrViewDashboard = 47
-    mgrViewHistory = 48
-    mgrViewJobs = 49
-    mgrViewQueueItems = 50
-    mgrViewRunning = 51
-    mgrViewSchedule = 52
-    mgrViewTracking = 53
-    mgrViewTrigger = 54
-    NotSet = 55
-    Queue = 56
-    Queue_Item_Workspace = 57
-    QueueItemForm = 58
-    QueueItems = 59
-    QUEUES = 60
-    RUNNING = 61
-    Running_FTMgr = 62
-    RunningQueue = 63
-    RunningScreen = 64
-    RunningView = 65
-    RunningViewDetails = 66
-    Schedule = 67
-    Schedule_FTMgr = 68
-    Schedules = 69
-    ScheduleScreen = 70
-    ScheduleView = 71
-    TileGrid = 72
-    Tracking = 73
-    Tracking_FTMgr = 74
-    TrackingScreen = 75
-    Trigger = 76
-    Trigger_FTMgr = 77
-    Triggers = 78
-    TriggerScreen = 79
-    TriggersView = 80
-    Unassigned = 81
-    Unknown = 82
-    venmGrpMgrIsFTMgr = 83
- End Enum
+    Unknown = 0
+    Dashboard = 1
+    Bots = 2
+    Jobs = 3
+    Schedule = 4
+    Triggers = 5
+    RunningView = 6
+    Tracking = 7
+    History = 8
+    Credentials = 9
+    QueueItems = 10
+    AlertScreen = 11
+    Email_Settings = 12
+    enmMgrAll = 13
+    venmGrpMgrIsFTMgr = 14
+    NotSet = Unknown
+    Unassigned = Unknown
+    enmView_Dashboard_Bots = Dashboard
+    genmMgrViewDashboard = Dashboard
+    mgrViewDashboard = Dashboard
+    TileGrid = Dashboard
+    All_Bots = Bots
+    Bot = Bots
+    BotScreen = Bots
+    BotView = Bots
+    BotView_BotsRunning = Bots
+    BotView_BotsScheduled = Bots
+    BotView_FTMgr = Bots
+    genmMgrViewBots = Bots
+    mgrViewBots = Bots
+    Add_Project = Jobs
+    FTMgrJobs = Jobs
+    genmMgrViewJobs = Jobs
+    Jobs_FTMgr = Jobs
+    JobScreen = Jobs
+    JobView = Jobs
+    mgrViewJobs = Jobs
+    genmMgrViewSchedule = Schedule
+    genmMgrViewSchedulingPackages = Schedule
+    mgrViewSchedule = Schedule
+    Schedule_FTMgr = Schedule
+    Schedules = Schedule
+    ScheduleScreen = Schedule
+    ScheduleView = Schedule
+    genmMgrViewTriggers = Triggers
+    genmMgrViewTriggerwLogs = Triggers
+    mgrViewTrigger = Triggers
+    Trigger = Triggers
+    Trigger_FTMgr = Triggers
+    TriggerScreen = Triggers
+    TriggersView = Triggers
+    eRunningView = RunningView
+    genmMgrViewDispatching = RunningView
+    genmMgrViewExecution = RunningView
+    genmMgrViewRunning = RunningView
+    genmMgrViewRunningAndBots = RunningView
+    mgrView_RunningView = RunningView
+    mgrViewRunning = RunningView
+    RUNNING = RunningView
+    Running_FTMgr = RunningView
+    RunningQueue = RunningView
+    RunningScreen = RunningView
+    genmMgrViewTracking = Tracking
+    mgrViewTracking = Tracking
+    Tracking_FTMgr = Tracking
+    TrackingScreen = Tracking
+    eHistoryView = History
+    Finished = History
+    genmMgrViewHistory = History
+    History_FTMgr = History
+    HistoryScreen = History
+    HistoryView = History
+    mgrViewHistory = History
+    CredentialScreen = Credentials
+    CredentialView_FTMgr = Credentials
+    genmMgrViewCredentials = Credentials
+    mgrViewCredentials = Credentials
+    FTMgr_Hub_QueueItem_Properties = QueueItems
+    genmMgrViewQueue = QueueItems
+    genmMgrViewQueueItem = QueueItems
+    mgrViewQueueItems = QueueItems
+    Queue = QueueItems
+    Queue_Item_Workspace = QueueItems
+    QueueItemForm = QueueItems
+    QUEUES = QueueItems
+    RunningViewDetails = QueueItems
+End Enum
 
 Public Enum genmMode
     genmModeNA = 0
     genmModeRun = 1
     genmModeX = 2
-    Normal = 3
- End Enum
+    Normal = genmModeNA
+End Enum
 
 Public Enum genmMonitorSelection
     genmMonitorSelectionActive = 0
     genmMonitorSelectionAll = 1
- End Enum
+End Enum
 
 Public Enum genmMoveListColumnDirection
     genmMoveListColumnDirectionCustom = 0
@@ -2787,7 +2791,7 @@ Public Enum genmMoveListColumnDirection
     genmMoveListColumnDirectionLeft = 2
     genmMoveListColumnDirectionRight = 3
     genmMoveListColumnDirectionTrailingEdge = 4
- End Enum
+End Enum
 
 Public Enum genmMoveListRowDirection
     genmMoveListRowDirectionCustom = 0
@@ -2795,17 +2799,17 @@ Public Enum genmMoveListRowDirection
     genmMoveListRowDirectionLeadingEdge = 2
     genmMoveListRowDirectionTrailingEdge = 3
     genmMoveListRowDirectionUp = 4
- End Enum
+End Enum
 
 Public Enum genmMsgBoxResult
-    OK = 0
- End Enum
+    OK = 1
+End Enum
 
 Public Enum genmMuteUnmuteType
     genmMute = 0
     genmToggleMuteUnmute = 1
     genmUnmute = 2
- End Enum
+End Enum
 
 Public Enum genmOpenData_Delimiter
     odlmComma = 0
@@ -2814,137 +2818,136 @@ Public Enum genmOpenData_Delimiter
     odlmSemiColon = 3
     odlmSpace = 4
     odlmTab = 5
- End Enum
+End Enum
 
 Public Enum genmOpenDataStartAt
     odrFirst = 0
     odrSpecified = 1
- End Enum
+End Enum
 
 Public Enum genmOpenDataStopAt
     odeLast = 0
     odeLastMinus = 1
     odeSpecified = 2
- End Enum
+End Enum
 
 Public Enum genmOpenListSaveTo
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmOperatingSystemBitness
     genmOperatingSystemBitness_64Bit = 0
-    genmOperatingSystemBitness_32Bit = 1
- End Enum
+End Enum
 
 Public Enum genmOpMode
-    forOpModeTest = 0
-    genmOpEDIT = 1
-    genmOpMode_Macro = 2
-    genmOpModeTarget = 3
+    OpMode_Live = 0
+    forOpModeTest = 1
+    genmOpEDIT = 2
+    genmOpMode_Macro = 3
     Hidden = 4
-    OpMode_Live = 5
- End Enum
+    genmOpModeTarget = OpMode_Live
+End Enum
 
 Public Enum genmOutputDatabaseType
-    FOXEngine = 0
-    FOXEngineFile = 1
-    genmAccess = 2
-    genmFixed = 3
-    genmSQLServerADO = 4
-    odtAccess = 5
-    odtUnknown = 6
-    ProjectDatabase = 7
- End Enum
+    odtUnknown = 0
+    odtAccess = 1
+    genmFixed = 2
+    genmSQLServerADO = 3
+    FOXEngine = 4
+    genmAccess = odtAccess
+    ProjectDatabase = odtAccess
+    FOXEngineFile = FOXEngine
+End Enum
 
 Public Enum genmPingResult
-    Failure = 0
-    None = 1
-    NoResult = 2
-    Success = 3
-    Unknown = 4
- End Enum
+    Unknown = 0
+    Success = 1
+    Failure = 2
+    None = Unknown
+    NoResult = Unknown
+End Enum
 
 Public Enum genmPingTimeoutUnits
     Milliseconds = 0
     Minutes = 1
     Seconds = 2
- End Enum
+End Enum
 
 Public Enum genmPlayListItemType
-    Action_DeleteCredential = 0
- End Enum
+    Action_DeleteCredential = 600
+End Enum
 
 Public Enum genmPowerTargetingMode
     None = 0
- End Enum
+End Enum
 
 Public Enum genmPrefDataType
     modDataType_Long = 0
     PrefDataType_Integer = 1
- End Enum
+End Enum
 
 Public Enum genmProduct
-    defProd_FoxHub = 0
-    enmFoxBot = 1
-    enmFTX_ER = 2
-    enmFTX_OCR = 3
-    enmFTX_Server = 4
-    FOXTRAN = 5
-    Foxtrot = 6
-    FOXTROT_ADMINISTRATOR = 7
-    FOXTROT_EXTENDER = 8
-    FOXTROT_LEGACY = 9
-    FOXTROT_SUITE = 10
-    genmProduct_Admin = 11
-    genmProduct_FoxBot = 12
-    genmProduct_FoxtrotX = 13
-    genmProduct_FTX = 14
-    genmProduct_Manager = 15
-    genmProductEdit = 16
-    genmProductHub = 17
-    genmProductSemaphore = 18
-    Product_FoxHub = 19
- End Enum
+    FOXTROT_SUITE = 0
+    FOXTROT_ADMINISTRATOR = 1
+    FOXTROT_EXTENDER = 2
+    FOXTROT_LEGACY = 3
+    enmFoxBot = 4
+    Product_FoxHub = 5
+    enmFTX_OCR = 6
+    enmFTX_Server = 7
+    genmProductEdit = 8
+    genmProductSemaphore = 9
+    FOXTRAN = FOXTROT_SUITE
+    Foxtrot = FOXTROT_SUITE
+    genmProduct_Admin = FOXTROT_ADMINISTRATOR
+    enmFTX_ER = FOXTROT_EXTENDER
+    genmProduct_FoxtrotX = FOXTROT_EXTENDER
+    genmProduct_FTX = FOXTROT_EXTENDER
+    genmProduct_FoxBot = enmFoxBot
+    defProd_FoxHub = Product_FoxHub
+    genmProduct_Manager = Product_FoxHub
+    genmProductHub = Product_FoxHub
+End Enum
 
 Public Enum genmProductVersionUpdate
-    enmProductVersionUpdate_MajorUpdateAvailable = 0
+    enmProductVersionUpdate_None = 0
     enmProductVersionUpdate_MinorUpdateAvailable = 1
-    enmProductVersionUpdate_None = 2
-    enmProductVersionUpdate_NoUpdate = 3
-    enmProductVersionUpdate_ProductVersionMaintenance = 4
-    enmProductVersionUpdate_UnsupportedVersion = 5
- End Enum
+    enmProductVersionUpdate_MajorUpdateAvailable = 2
+    enmProductVersionUpdate_ProductVersionMaintenance = 3
+    enmProductVersionUpdate_UnsupportedVersion = 4
+    enmProductVersionUpdate_NoUpdate = enmProductVersionUpdate_None
+End Enum
 
 Public Enum genmProjectAlreadyConvertedNoticeResponse
     Cancel = 0
-    ConvertAnother = 1
-    OpenOldBotflow = 2
-    zzmFileAlreadyConvetedYesNoCancel = 3
-    zzmFileAlreadyConvetedYesNoOK = 4
-    zzmFileAlreadyConvetedYesNoRetry = 5
- End Enum
+    OpenOldBotflow = 1
+    ConvertAnother = 2
+    zzmFileAlreadyConvetedYesNoCancel = Cancel
+    zzmFileAlreadyConvetedYesNoOK = OpenOldBotflow
+    zzmFileAlreadyConvetedYesNoRetry = ConvertAnother
+End Enum
 
 Public Enum genmProjectReadType
     ProjectFileFSP = 0
-    zzmProjectTypeFSP = 1
- End Enum
+    zzmProjectTypeFSP = ProjectFileFSP
+End Enum
 
 Public Enum genmPropertyDataType
     prpString = 0
- End Enum
+End Enum
 
 Public Enum genmPropertyType
     prpCustom = 0
- End Enum
+End Enum
 
 Public Enum genmQueryListAndOr
     genmQueryListAndOr_AND = 0
- End Enum
+End Enum
 
 Public Enum genmQueryListColumn
     genmQueryListColumn_AllColumns = 0
     genmQueryListColumn_String = 1
- End Enum
+End Enum
 
 Public Enum genmQueryListRule
     genmQueryListRule_BeginsWith = 0
@@ -2961,19 +2964,19 @@ Public Enum genmQueryListRule
     genmQueryListRule_LessThan = 11
     genmQueryListRule_LessThanOrEqualTo = 12
     genmQueryListRule_NotBlank = 13
- End Enum
+End Enum
 
 Public Enum genmQueryType
-    qtSelectFromQuery = 0
+    qtUndefined = 0
     qtSelectSpecificRecords = 1
-    qtUndefined = 2
-    qtUseQueryBuilder = 3
- End Enum
+    qtUseQueryBuilder = 2
+    qtSelectFromQuery = 3
+End Enum
 
 Public Enum genmRegularExpressionMethod
     genmRegularExpressionMethodMatch = 0
     genmRegularExpressionMethodReplace = 1
- End Enum
+End Enum
 
 Public Enum genmRegularExpressionMethodSub
     genmRegularExpressionMethodSubCount = 0
@@ -2981,19 +2984,19 @@ Public Enum genmRegularExpressionMethodSub
     genmRegularExpressionMethodSubLast = 2
     genmRegularExpressionMethodSubListAll = 3
     genmRegularExpressionMethodSubValueNumber = 4
- End Enum
+End Enum
 
 Public Enum genmRegularExpressionSaveTo
     genmRegularExpressionSaveToList = 0
     genmRegularExpressionSaveToListColumn = 1
     genmRegularExpressionSaveToListRow = 2
     genmRegularExpressionSaveToVariable = 3
- End Enum
+End Enum
 
 Public Enum genmRemoveListDuplicatesColumn
     genmRemoveListDuplicatesColumnsAll = 0
     genmRemoveListDuplicatesColumnsColumn = 1
- End Enum
+End Enum
 
 Public Enum genmReportType
     emRT_Unknown = 0
@@ -3007,11 +3010,11 @@ Public Enum genmReportType
     gintREPORTTYPE_VARIABLE = 8
     LatestResults = 9
     ParameterReport = 10
- End Enum
+End Enum
 
 Public Enum genmResponseCodes
     genmCSPWaiting = 0
- End Enum
+End Enum
 
 Public Enum genmRESTAccept
     genmRESTAccept_ApplicationsXWWWFormUrlEncoded = 0
@@ -3021,12 +3024,12 @@ Public Enum genmRESTAccept
     genmRESTAccept_TextPlain = 4
     genmRESTAccept_TEXTXML = 5
     genmRESTAccept_XML = 6
- End Enum
+End Enum
 
 Public Enum genmRESTAuthentication
     Basic = 0
     Bearer = 1
- End Enum
+End Enum
 
 Public Enum genmRESTContentType
     genmRESTContentType_ApplicationsXWWWFormUrlEncoded = 0
@@ -3036,7 +3039,7 @@ Public Enum genmRESTContentType
     genmRESTContentType_TextPlain = 4
     genmRESTContentType_TEXTXML = 5
     genmRESTContentType_XML = 6
- End Enum
+End Enum
 
 Public Enum genmRESTEncoding
     genmRESTEncoding_ASCII = 0
@@ -3046,55 +3049,55 @@ Public Enum genmRESTEncoding
     genmRESTEncoding_UTF32 = 4
     genmRESTEncoding_UTF7 = 5
     genmRESTEncoding_UTF8 = 6
- End Enum
+End Enum
 
 Public Enum genmRESTMethod
     genmRESTMethod_GET = 0
- End Enum
+End Enum
 
 Public Enum genmRESTSaveTo
     genmRESTSaveTo_FileName = 0
     genmRESTSaveTo_Variable = 1
- End Enum
+End Enum
 
 Public Enum genmRowVerticalAlignment
     ROW_MIDDLE_ALIGNED = 0
     ROW_TOP_ALIGNED = 1
- End Enum
+End Enum
 
 Public Enum genmRunRepeatOpt
     genmRunRepeatHub = 0
- End Enum
+End Enum
 
 Public Enum genmRunState
-    CancelNow = 0
-    DESIGNMODE = 1
-    emRS_Stopped = 2
-    enmRunState_Script_Running = 3
-    Executing_stop = 4
-    genmRSStop = 5
-    genmRunStateAborting = 6
-    genmRunStatePaused = 7
-    genmRunStateRunning = 8
-    IDLE = 9
-    KILL_RUN = 10
-    Pause = 11
-    Paused = 12
-    RestartingEngine = 13
-    rsImportPause = 14
-    rsRun = 15
-    rsStop = 16
-    rstRunning = 17
-    Run = 18
-    Running = 19
-    SoloJob = 20
-    Started = 21
-    Stopped = 22
- End Enum
+    IDLE = 0
+    Running = 1
+    Paused = 2
+    genmRunStateAborting = 3
+    RestartingEngine = 4
+    CancelNow = IDLE
+    DESIGNMODE = IDLE
+    emRS_Stopped = IDLE
+    Executing_stop = IDLE
+    genmRSStop = IDLE
+    KILL_RUN = IDLE
+    rsStop = IDLE
+    Stopped = IDLE
+    enmRunState_Script_Running = Running
+    genmRunStateRunning = Running
+    rsRun = Running
+    rstRunning = Running
+    Run = Running
+    SoloJob = Running
+    Started = Running
+    genmRunStatePaused = Paused
+    Pause = Paused
+    rsImportPause = Paused
+End Enum
 
 Public Enum genmRunWorkflowFieldCollectionType
     iGRPRWC_FILES = 0
- End Enum
+End Enum
 
 Public Enum genmSaveList_FileType
     emST_Access = 0
@@ -3102,56 +3105,56 @@ Public Enum genmSaveList_FileType
     emST_Excel = 2
     emST_Text = 3
     emST_Variable = 4
- End Enum
+End Enum
 
 Public Enum genmScheduleEndType
-    EndDate = 0
-    Manual = 1
-    NoEndDate = 2
-    NumberOfIterations = 3
-    NumberOfRuns = 4
-    ScheduledDate = 5
- End Enum
+    NoEndDate = 0
+    EndDate = 1
+    NumberOfRuns = 2
+    Manual = NoEndDate
+    ScheduledDate = EndDate
+    NumberOfIterations = NumberOfRuns
+End Enum
 
 Public Enum genmScheduleItemType
     Job = 0
- End Enum
+End Enum
 
 Public Enum genmScheduleRecurrenceRule
-    Days = 0
-    Hours = 1
-    Minutes = 2
-    NONE = 3
-    Once = 4
-    Weekdays = 5
-    Weeks = 6
- End Enum
+    NONE = 0
+    Minutes = 1
+    Hours = 2
+    Days = 3
+    Weekdays = 4
+    Weeks = 5
+    Once = NONE
+End Enum
 
 Public Enum genmScheduleType
-    BatcheFile = 0
-    ConditionBased = 1
-    Once = 2
-    OneTime = 3
-    Recurring = 4
-    RecurringOnce = 5
-    venmSchdContinuous = 6
-    venmSchdNumOfRuns = 7
-    venmSchdOnce = 8
-    venmSchdRecurring = 9
- End Enum
+    Once = 0
+    Recurring = 1
+    venmSchdContinuous = 2
+    venmSchdNumOfRuns = 3
+    BatcheFile = 4
+    OneTime = Once
+    RecurringOnce = Once
+    venmSchdOnce = Once
+    venmSchdRecurring = Recurring
+    ConditionBased = venmSchdContinuous
+End Enum
 
 Public Enum genmServiceTransactionEventType
     ClientRequest_CheckServiceAlive = 0
     StartBot = 1
- End Enum
+End Enum
 
 Public Enum genmSessionStatus
-    genmSessionStatusPaused = 0
+    sesSTATUS_DISCONNECTED = 0
     genmSessionStatusRunning = 1
-    genmSessionStatusStopped = 2
+    genmSessionStatusPaused = 2
     genmSessionStatusTargeting = 3
-    sesSTATUS_DISCONNECTED = 4
- End Enum
+    genmSessionStatusStopped = sesSTATUS_DISCONNECTED
+End Enum
 
 Public Enum genmSOAPAccept
     genmSOAPAcceptCustom = 0
@@ -3161,12 +3164,12 @@ Public Enum genmSOAPAccept
     genmSOAPAcceptOmitted = 4
     genmSOAPAcceptTextXML = 5
     genmSOAPAcceptXML = 6
- End Enum
+End Enum
 
 Public Enum genmSOAPAuthentication
     genmSOAPAuthenticationBasic = 0
     genmSOAPAuthenticationOauth = 1
- End Enum
+End Enum
 
 Public Enum genmSOAPContentType
     genmSOAPContentTypeCustom = 0
@@ -3176,7 +3179,7 @@ Public Enum genmSOAPContentType
     genmSOAPContentTypeOmitted = 4
     genmSOAPContentTypeTextXML = 5
     genmSOAPContentTypeXML = 6
- End Enum
+End Enum
 
 Public Enum genmSOAPEncoding
     genmSOAPEncodingASCII = 0
@@ -3186,34 +3189,34 @@ Public Enum genmSOAPEncoding
     genmSOAPEncodingUTF32 = 4
     genmSOAPEncodingUTF7 = 5
     genmSOAPEncodingUTF8 = 6
- End Enum
+End Enum
 
 Public Enum genmSOAPSaveTo
     genmSOAPSaveToFile = 0
     genmSOAPSaveToVariable = 1
- End Enum
+End Enum
 
 Public Enum genmSortListComparisonType
     NumericDate = 0
- End Enum
+End Enum
 
 Public Enum genmSortListSortMode
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmSortOrder
-    Ascending = 0
-    AscendingOrder = 1
+    Undefined = 0
+    Ascending = 1
     DESC = 2
-    Sort_ASC = 3
-    Sort_Ascending = 4
-    TopToBottom = 5
-    Undefined = 6
- End Enum
+    AscendingOrder = Ascending
+    Sort_ASC = Ascending
+    Sort_Ascending = Ascending
+    TopToBottom = Ascending
+End Enum
 
 Public Enum genmSounds
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmSpecialItems
     T_Hub_CreateDate = 0
@@ -3222,255 +3225,264 @@ Public Enum genmSpecialItems
     T_Hub_QueueItemID = 3
     T_Hub_StartDate = 4
     T_Hub_TriggerFilepath = 5
- End Enum
+End Enum
 
 Public Enum genmSpecialItemsCategory
     emSIC_None = 0
- End Enum
+End Enum
 
 Public Enum genmSQLAuthenticationType
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmSQLServerType
-    enmSQLSTMySql = 0
     MySQL = 1
- End Enum
+    enmSQLSTMySql = MySQL
+End Enum
 
 Public Enum genmStackType
-    ErrorTaskStack = 0
+    genmStackTypeNormal = 0
     genmStackTypeError = 1
-    genmStackTypeNormal = 2
-    TaskListStack = 3
- End Enum
+    TaskListStack = genmStackTypeNormal
+    ErrorTaskStack = genmStackTypeError
+End Enum
 
 Public Enum genmStartupStep
     genmStartBeginLoadFinish = 0
- End Enum
+End Enum
 
 Public Enum genmStayOnTopPreference
     genmStayOnTopNever = 0
     genmStayOnTopOnlyWhileRunning = 1
- End Enum
+End Enum
 
 Public Enum genmSubtractListColumn
     genmSubtractListColumnAllPopulated = 0
     genmSubtractListColumnCustomColumn = 1
- End Enum
+End Enum
 
 Public Enum genmTaggedRecordType
     All = 0
-    eAllRecords = 1
-    ftagTaggedRecords = 2
-    ftagUntaggedRecords = 3
-    LoggedOnly = 4
-    UnloggedOnly = 5
- End Enum
+    ftagTaggedRecords = 1
+    ftagUntaggedRecords = 2
+    eAllRecords = All
+    enmAllTaggedRecord = All
+    enmTaggedRecords = ftagTaggedRecords
+    LoggedOnly = ftagTaggedRecords
+    enmUnTaggedRecord = ftagUntaggedRecords
+    UnloggedOnly = ftagUntaggedRecords
+End Enum
 
 Public Enum genmTargetRecord
-    enmTargetRecord_AllRecords = 0
-    enmTargetRecord_CurrentRecord = 1
-    enmTargetRecord_ExactRecord = 2
-    enmTargetRecord_MarkRecords = 3
-    enmTargetRecord_NextRecord = 4
-    enmTargetRecord_PreviousRecord = 5
- End Enum
+    enmTargetRecord_CurrentRecord = 0
+    enmTargetRecord_PreviousRecord = 1
+    enmTargetRecord_NextRecord = 2
+    enmTargetRecord_AllRecords = 3
+    enmTargetRecord_ExactRecord = 4
+    enmTargetRecord_MarkRecords = 5
+    TARGETRECORD_DBCURRENT = enmTargetRecord_CurrentRecord
+    TARGETRECORD_DBPREVIOUS = enmTargetRecord_PreviousRecord
+    TARGETRECORD_DBNEXT = enmTargetRecord_NextRecord
+    TARGETRECORD_DBALL = enmTargetRecord_AllRecords
+    TARGETRECORD_DBSPECIFIC = enmTargetRecord_ExactRecord
+    TARGETRECORD_DBMARK = enmTargetRecord_MarkRecords
+End Enum
 
 Public Enum genmTaskType
-    enmTaskNormal = 0
-    ERROR_1 = 1
-    genmTaskTypeErrorTask = 2
-    gintTASKTYPE_EXTERNAL = 3
-    gintTASKTYPE_STARTTASK = 4
-    taskNormal = 5
-    taskStandard = 6
-    taskSub = 7
-    zzmOnStartup = 8
- End Enum
+    taskNormal = 0
+    genmTaskTypeErrorTask = 1
+    gintTASKTYPE_STARTTASK = 2
+    taskSub = 3
+    gintTASKTYPE_EXTERNAL = 4
+    enmTaskNormal = taskNormal
+    taskStandard = taskNormal
+    ERROR_1 = genmTaskTypeErrorTask
+    zzmOnStartup = gintTASKTYPE_STARTTASK
+End Enum
 
 Public Enum genmTechnology
-    actAS400 = 0
-    actEmail = 1
-    actExcel = 2
-    actPDF = 3
-    ceTechExcel = 4
-    ceTechHLLAPI = 5
-    genm_Emulator = 6
-    genm_Excel = 7
-    genm_FTP = 8
-    genm_NWC = 9
-    genm_PDF = 10
-    genm_Slack = 11
-    gentSQL = 12
- End Enum
+    actExcel = 0
+    actAS400 = 1
+    actPDF = 2
+    actEmail = 3
+    genm_FTP = 4
+    genm_NWC = 5
+    genm_Slack = 6
+    gentSQL = 7
+    ceTechExcel = actExcel
+    genm_Excel = actExcel
+    ceTechHLLAPI = actAS400
+    genm_Emulator = actAS400
+    genm_PDF = actPDF
+End Enum
 
 Public Enum genmTiming
     [Default] = 0
-    ExecuteImmediately = 1
-    FOX_UIA_NOWAIT = 2
-    FOX_UIA_UNTILFOUND = 3
-    FOX_UIA_WAITTIME = 4
-    Timeout = 5
-    TIMING_CUSTOM = 6
-    TIMING_IMMEDIATE = 7
-    TIMING_INDEFINITE = 8
-    TIMING_NOWAIT = 9
-    tmCustomTime = 10
-    tmDefault = 11
-    tmNonTimeout = 12
-    tmTillSuccess = 13
-    tmUndefined = 14
-    WaitForever = 15
- End Enum
+    TIMING_IMMEDIATE = 1
+    TIMING_CUSTOM = 2
+    TIMING_INDEFINITE = 3
+    tmDefault = [Default]
+    tmUndefined = [Default]
+    ExecuteImmediately = TIMING_IMMEDIATE
+    FOX_UIA_NOWAIT = TIMING_IMMEDIATE
+    TIMING_NOWAIT = TIMING_IMMEDIATE
+    tmNonTimeout = TIMING_IMMEDIATE
+    FOX_UIA_WAITTIME = TIMING_CUSTOM
+    Timeout = TIMING_CUSTOM
+    tmCustomTime = TIMING_CUSTOM
+    FOX_UIA_UNTILFOUND = TIMING_INDEFINITE
+    tmTillSuccess = TIMING_INDEFINITE
+    WaitForever = TIMING_INDEFINITE
+End Enum
 
 Public Enum genmTokenFunctionConst
     DatabasePrefix = 0
     Semicolon = 1
     VariablePrefix = 2
- End Enum
+End Enum
 
 Public Enum genmTokenType
-    DatabaseField = 0
-    emTT_DatabaseField = 1
-    emTT_Variable = 2
-    Genm_TokenType_Field = 3
-    Genm_TokenType_Variable = 4
-    Variable = 5
- End Enum
+    Variable = 0
+    DatabaseField = 1
+    emTT_Variable = Variable
+    Genm_TokenType_Variable = Variable
+    emTT_DatabaseField = DatabaseField
+    Genm_TokenType_Field = DatabaseField
+End Enum
 
 Public Enum genmTraceElapsedTime
     meOff = 0
- End Enum
+End Enum
 
 Public Enum genmTraceLineColor
-    AdminLevel = 0
-    Begin = 1
-    Black = 2
-    BlackOnWhite = 3
-    blkEntryExit = 4
-    blkError = 5
-    Blue = 6
-    ceTraceBlack = 7
-    ceTraceRed = 8
-    clrDefault = 9
-    clrError = 10
-    clrNormal = 11
-    clrRed = 12
-    Cyan = 13
-    DarkBlue = 14
-    DarkRed = 15
-    [Default] = 16
-    DEFAULT_COLOR = 17
-    defaultColor = 18
-    eBlack = 19
-    emTLC_Black = 20
-    emTLC_Red = 21
-    enmColorDefault = 22
-    enmColorError = 23
-    enmColorWarning = 24
-    enmTLC_Error = 25
-    enmTLC_Normal = 26
-    enmTraceBlack = 27
-    enmTraceLineColor_Red = 28
-    enmTraceRed = 29
-    enmTraceYellow = 30
-    eRed = 31
-    [Error] = 32
-    ERROR_COLOR = 33
-    ErrorText = 34
-    eTraceLineBlack = 35
-    eTraceLineRed = 36
-    Faulted = 37
-    FORCE_RED = 38
-    ftcError = 39
-    generic = 40
-    genmTLC_Default = 41
-    genmTLC_Error = 42
-    genmTraceLineColor_Black = 43
-    genmTraceLineColor_Error = 44
-    genmTraceLineColor_Excluded = 45
-    genmTraceLineColor_Magenta = 46
-    genmTraceLineColor_Red = 47
-    genmTraceLineColorBlack = 48
-    genmTraceLineColorDefault = 49
-    genmTraceLineColorError = 50
-    genmTraceLineColorNormal = 51
-    genmTraceLineColorRed = 52
-    gintTraceLineColor_Default = 53
-    gintTRACELINECOLOR_RED = 54
-    gintTraceLineColorError = 55
-    gintTraceLineColorException = 56
-    gintTraceLineColorFailed = 57
-    gintTraceLineColorNormal = 58
-    Gray = 59
-    Info = 60
-    LevelFour = 61
-    LightRed = 62
-    LineColor_Black = 63
-    meDefault = 64
-    mediumRed = 65
-    meGrayBackground = 66
-    menmTraceLineColor_Red = 67
-    meRed = 68
-    MM_TRACELINECOLOR_ERROR = 69
-    mtlcRegular = 70
-    None = 71
-    Normal = 72
-    Normal_GrayOnWhite = 73
-    Null = 74
-    Orange = 75
-    recBlack = 76
-    recBlue = 77
-    Red = 78
-    RedBrush = 79
-    RedOnWhite = 80
-    tlcError = 81
-    tlcNormal = 82
-    tlcRed = 83
-    Trace_Black = 84
-    Trace_Red = 85
-    TraceErrSQLErr = 86
-    TraceLine_Error = 87
-    TraceLine_NA = 88
-    TraceLineColor_Highlight = 89
-    TraceLineColor_Normal = 90
-    traceLineColorBlack = 91
-    traceLineColorRed = 92
-    TraceSubItemColor = 93
-    TraceTopItemColor = 94
-    TRC_EXCL_COLOR = 95
- End Enum
+    None = 0
+    Black = 1
+    Red = 2
+    DarkRed = 3
+    LightRed = 4
+    Blue = 5
+    DarkBlue = 6
+    Cyan = 7
+    Gray = 8
+    Orange = 9
+    enmTraceYellow = 10
+    genmTraceLineColor_Magenta = 11
+    AdminLevel = None
+    clrDefault = None
+    clrNormal = None
+    [Default] = None
+    DEFAULT_COLOR = None
+    defaultColor = None
+    enmColorDefault = None
+    enmTLC_Normal = None
+    generic = None
+    genmTLC_Default = None
+    genmTraceLineColorDefault = None
+    genmTraceLineColorNormal = None
+    gintTraceLineColor_Default = None
+    gintTraceLineColorNormal = None
+    Info = None
+    LevelFour = None
+    meDefault = None
+    mtlcRegular = None
+    Normal = None
+    Null = None
+    tlcNormal = None
+    TraceLine_NA = None
+    TraceLineColor_Normal = None
+    Begin = Black
+    BlackOnWhite = Black
+    blkEntryExit = Black
+    ceTraceBlack = Black
+    eBlack = Black
+    emTLC_Black = Black
+    enmTraceBlack = Black
+    eTraceLineBlack = Black
+    genmTraceLineColor_Black = Black
+    genmTraceLineColorBlack = Black
+    LineColor_Black = Black
+    recBlack = Black
+    Trace_Black = Black
+    traceLineColorBlack = Black
+    TraceTopItemColor = Black
+    blkError = Red
+    ceTraceRed = Red
+    clrError = Red
+    clrRed = Red
+    emTLC_Red = Red
+    enmColorError = Red
+    enmTLC_Error = Red
+    enmTraceLineColor_Red = Red
+    enmTraceRed = Red
+    eRed = Red
+    [Error] = Red
+    ERROR_COLOR = Red
+    ErrorText = Red
+    eTraceLineRed = Red
+    Faulted = Red
+    FORCE_RED = Red
+    ftcError = Red
+    genmTLC_Error = Red
+    genmTraceLineColor_Error = Red
+    genmTraceLineColor_Red = Red
+    genmTraceLineColorError = Red
+    genmTraceLineColorRed = Red
+    gintTRACELINECOLOR_RED = Red
+    gintTraceLineColorError = Red
+    gintTraceLineColorException = Red
+    gintTraceLineColorFailed = Red
+    mediumRed = Red
+    menmTraceLineColor_Red = Red
+    meRed = Red
+    MM_TRACELINECOLOR_ERROR = Red
+    RedBrush = Red
+    RedOnWhite = Red
+    tlcError = Red
+    tlcRed = Red
+    Trace_Red = Red
+    TraceErrSQLErr = Red
+    TraceLine_Error = Red
+    traceLineColorRed = Red
+    recBlue = Blue
+    genmTraceLineColor_Excluded = Gray
+    meGrayBackground = Gray
+    Normal_GrayOnWhite = Gray
+    TraceSubItemColor = Gray
+    TRC_EXCL_COLOR = Gray
+    enmColorWarning = Orange
+    TraceLineColor_Highlight = enmTraceYellow
+End Enum
 
 Public Enum genmTraceLineType
     genmTraceLineAlways = 0
- End Enum
+End Enum
 
 Public Enum genmTraceProcessType
     meDefault = 0
     mePubliclyExposed = 1
- End Enum
+End Enum
 
 Public Enum genmTriggerItemRunState
-    Armed = 0
-    Disabled = 1
-    ITRS_NotStarted = 2
-    ITRS_Started = 3
-    Paused = 4
-    Started = 5
-    Stopped = 6
-    TriggerItemCompleted = 7
-    TriggerItemNotExecuted = 8
-    TriggerItemRunStatePending = 9
- End Enum
+    ITRS_NotStarted = 0
+    Armed = 1
+    Paused = 2
+    Disabled = 3
+    TriggerItemCompleted = 4
+    Stopped = ITRS_NotStarted
+    TriggerItemNotExecuted = ITRS_NotStarted
+    TriggerItemRunStatePending = ITRS_NotStarted
+    ITRS_Started = Armed
+    Started = Armed
+End Enum
 
 Public Enum genmTriggerJobRunState
-    Idle = 0
-    Is_InProgress = 1
+    JRS_Unknown = 0
+    JRS_NotStarted = 1
     JRS_InProgress = 2
-    JRS_NotStarted = 3
-    JRS_TriggerJobCompleted = 4
-    JRS_Unknown = 5
- End Enum
+    JRS_TriggerJobCompleted = 3
+    Idle = JRS_NotStarted
+    Is_InProgress = JRS_InProgress
+End Enum
 
 Public Enum genmUndoItemType
     ciUndoItemAddExcelConnection = 0
@@ -3554,112 +3566,113 @@ Public Enum genmUndoItemType
     PdfConnectionDelete = 78
     PdfConnectionEdit = 79
     SlackConnectionAdd = 80
- End Enum
+End Enum
 
 Public Enum genmUserAccessLevel
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmVariableActionRequest
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum genmVariableDataType
-    [BOOLEAN] = 0
-    genmVariableDataTypeDate = 1
-    genmVariableDataTypeDouble = 2
-    genmVariableDataTypeInt = 3
-    genmVariableDataTypeLong = 4
-    gintVTypeBoolean = 5
-    gintVTypeByte = 6
-    gintVTypeDate = 7
-    gintVTypeDecimal = 8
-    gintVTypeNumber = 9
-    gintVTypeShort = 10
-    gintVTypeSingle = 11
-    gintVTypeText = 12
- End Enum
+    gintVTypeText = 0
+    gintVTypeNumber = 1
+    gintVTypeBoolean = 2
+    gintVTypeDate = 3
+    gintVTypeDecimal = 4
+    genmVariableDataTypeDouble = 5
+    gintVTypeSingle = 6
+    genmVariableDataTypeInt = 7
+    genmVariableDataTypeLong = 8
+    gintVTypeShort = 9
+    gintVTypeByte = 10
+    enmText = gintVTypeText
+    [BOOLEAN] = gintVTypeBoolean
+    genmVariableDataTypeDate = gintVTypeDate
+End Enum
 
 Public Enum genmVBNETMethod
     vbnetExecuteFromFile = 0
     vbnetUndefined = 1
- End Enum
+End Enum
 
 Public Enum genmVersionComparison
     enmFirstVersionLowerThanSecond = 0
-    enmVersionLess = 1
-    enmVersionNewer_EqualTo = 2
- End Enum
+    enmVersionNewer_EqualTo = 1
+    enmVersionLess = enmFirstVersionLowerThanSecond
+End Enum
 
 Public Enum genmVersionOperator
     GreaterThanOrEqualTo = 0
- End Enum
+End Enum
 
 Public Enum genmViewCenterView
-    enmViewSQLConnections = 0
-    enmViewTasks = 1
-    eSes_CredentialsCenWind = 2
-    eViewSlackConnections = 3
-    eViewSQLConnections = 4
-    ExcelConnectionsView = 5
-    FileTemplatesView = 6
-    FtpConnectionsView = 7
-    genmVIEWCENTERLinkedProjects = 8
-    genmVIEWCENTERVariables = 9
-    genmViewCenterView_Panels_Deployment = 10
-    genmViewCenterView_Rule_RulesNode = 11
-    genmViewCenterView_Task = 12
-    genmViewCenterViewProjectPanel = 13
-    genmViewCenterViewVariables = 14
-    genmViewEmulatorConnection = 15
-    genmViewExcelConnection = 16
-    genmViewid_ActionGrid = 17
-    genmViewid_LinkedProjectsGrid = 18
-    genmViewTaskView = 19
-    genmvwCredentials = 20
-    genmvwEmailAccounts = 21
-    genmvwEmulatorConnections = 22
-    genmvwExcelConnections = 23
-    genmvwFileTemplates = 24
-    genmvwFTPConnections = 25
-    genmvwLookupLists = 26
-    genmvwNWCConnections = 27
-    genmvwPdfConnections = 28
-    genmvwSlackConnections = 29
-    genmvwSQLConnections = 30
-    genmvwTasksView = 31
-    genmvwVariables = 32
-    gintViewEmailSenderAccounts = 33
-    gintViewEmulatorConnections = 34
-    LookupListsView = 35
-    NWCConnectionsView = 36
-    ViewCredentials = 37
-    ViewPdfConnections = 38
-    ViewSlackConnections = 39
-    viewSQLConnections = 40
-    viewVariables = 41
-    vk_Workstation = 42
- End Enum
+    enmViewTasks = 0
+    genmVIEWCENTERVariables = 1
+    ViewCredentials = 2
+    ExcelConnectionsView = 3
+    genmViewEmulatorConnection = 4
+    eViewSQLConnections = 5
+    FtpConnectionsView = 6
+    NWCConnectionsView = 7
+    ViewPdfConnections = 8
+    ViewSlackConnections = 9
+    genmvwEmailAccounts = 10
+    FileTemplatesView = 11
+    LookupListsView = 12
+    genmVIEWCENTERLinkedProjects = 13
+    genmViewCenterViewProjectPanel = 14
+    genmViewCenterView_Panels_Deployment = 15
+    genmViewCenterView_Rule_RulesNode = 16
+    vk_Workstation = 17
+    genmViewCenterView_Task = enmViewTasks
+    genmViewid_ActionGrid = enmViewTasks
+    genmViewTaskView = enmViewTasks
+    genmvwTasksView = enmViewTasks
+    genmViewCenterViewVariables = genmVIEWCENTERVariables
+    genmvwVariables = genmVIEWCENTERVariables
+    viewVariables = genmVIEWCENTERVariables
+    eSes_CredentialsCenWind = ViewCredentials
+    genmvwCredentials = ViewCredentials
+    genmViewExcelConnection = ExcelConnectionsView
+    genmvwExcelConnections = ExcelConnectionsView
+    genmvwEmulatorConnections = genmViewEmulatorConnection
+    gintViewEmulatorConnections = genmViewEmulatorConnection
+    enmViewSQLConnections = eViewSQLConnections
+    genmvwSQLConnections = eViewSQLConnections
+    viewSQLConnections = eViewSQLConnections
+    genmvwFTPConnections = FtpConnectionsView
+    genmvwNWCConnections = NWCConnectionsView
+    genmvwPdfConnections = ViewPdfConnections
+    eViewSlackConnections = ViewSlackConnections
+    genmvwSlackConnections = ViewSlackConnections
+    gintViewEmailSenderAccounts = genmvwEmailAccounts
+    genmvwFileTemplates = FileTemplatesView
+    genmvwLookupLists = LookupListsView
+    genmViewid_LinkedProjectsGrid = genmVIEWCENTERLinkedProjects
+End Enum
 
 Public Enum genmViewCenterViewFTMgr
-    Bot = 0
+    genmViewCenterViewFTMgr_None = 0
     Bots = 1
-    Functions = 2
-    genmViewCenterViewFTMgr_None = 3
-    GRID_BOTS = 4
-    GRID_JOBS = 5
-    GRID_SCHEDULE_ITEMS = 6
-    ItemsView_FTMgr_Bots = 7
-    ItemsView_FTMgr_Jobs = 8
-    Job = 9
-    Jobs = 10
-    ScheduleItem = 11
-    ScheduleItems = 12
-    vbots = 13
-    venmViewIsJob = 14
-    venmViewIsScheduleItem = 15
-    vjobs = 16
- End Enum
+    Jobs = 2
+    ScheduleItems = 3
+    Functions = genmViewCenterViewFTMgr_None
+    Bot = Bots
+    GRID_BOTS = Bots
+    ItemsView_FTMgr_Bots = Bots
+    vbots = Bots
+    GRID_JOBS = Jobs
+    ItemsView_FTMgr_Jobs = Jobs
+    Job = Jobs
+    venmViewIsJob = Jobs
+    vjobs = Jobs
+    GRID_SCHEDULE_ITEMS = ScheduleItems
+    ScheduleItem = ScheduleItems
+    venmViewIsScheduleItem = ScheduleItems
+End Enum
 
 Public Enum genmVolumeLevel
     vlDecrease = 0
@@ -3671,33 +3684,33 @@ Public Enum genmVolumeLevel
     vlLowest = 6
     vlMedium = 7
     vlNone = 8
- End Enum
+End Enum
 
 Public Enum genmWaitForDriveWaitFor
     AppearDialog = 0
     DisappearDialog = 1
- End Enum
+End Enum
 
 Public Enum genmWaitForPingTimeoutUnits
     Milliseconds = 0
     Minutes = 1
     Seconds = 2
- End Enum
+End Enum
 
 Public Enum genmWaitForPingWaitFor
     NetworkInterfaceDownThenUp = 0
     NetworkInterfaceUpThenDown = 1
- End Enum
+End Enum
 
 Public Enum genmWaitForProcessWaitFor
     KILL = 0
     START = 1
- End Enum
+End Enum
 
 Public Enum genmWaitForServiceWaitFor
     START = 0
     [STOP] = 1
- End Enum
+End Enum
 
 Public Enum genmWin32Error_Lib_UnZip
     CustomError1 = 0
@@ -3707,34 +3720,34 @@ Public Enum genmWin32Error_Lib_UnZip
     InvalidPath = 4
     Success = 5
     UnableToLoad = 6
- End Enum
+End Enum
 
 Public Enum genmWindowsUser
-    BotUser_Action = 0
-    BotUser_Owner = 1
-    CORP_Service = 2
-    CORP_User = 3
-    enmWU_UNKNOWN = 4
-    menmWindowsUser_Active = 5
-    menmWindowsUser_Exact = 6
-    NONE = 7
-    Robot = 8
-    SPECIFY_USER = 9
- End Enum
+    enmWU_UNKNOWN = -1
+    NONE = 0
+    menmWindowsUser_Active = 1
+    menmWindowsUser_Exact = 2
+    CORP_Service = 3
+    BotUser_Owner = menmWindowsUser_Active
+    CORP_User = menmWindowsUser_Active
+    BotUser_Action = menmWindowsUser_Exact
+    SPECIFY_USER = menmWindowsUser_Exact
+    Robot = CORP_Service
+End Enum
 
 Public Enum genmZipDuplicatesMode
     Unknown = 0
- End Enum
+End Enum
 
 Public Enum menmStartupStep
-    enmStep_BroadcastMsg = 0
-    enmStep_Exit = 1
-    ErrorOccured = 2
+    ssNone = 0
+    SS_ActivateProduct = 1
+    enmStep_BroadcastMsg = 2
     failedPPLicFileOpen = 3
     OFFLINE_LIMIT_IS_EXCEEDED = 4
-    ShowBroadcastMessage = 5
-    SS_ActivateProduct = 6
-    ssNone = 7
- End Enum
+    ErrorOccured = 5
+    enmStep_Exit = 6
+    ShowBroadcastMessage = enmStep_BroadcastMsg
+End Enum
 
 #End Region
