@@ -31,7 +31,7 @@ Public Class CEmulatorDefs
     ''' Converted to UTC and then to text in the current culture's format, so the stored string
     ''' depends on the machine's time zone and regional settings.
     ''' </summary>
-    Private mstrValrelixDefsDate As String = New Date(17, 1, 19).ToUniversalTime().ToString
+    Private mstrValrelixDefsDate As String = New Date(2017, 1, 19).ToUniversalTime().ToString
 
     ''' <summary>
     ''' Set once Dispose has run, so later calls do nothing.
@@ -124,10 +124,8 @@ Public Class CEmulatorDefs
 
             ' Positions are one-based here, running from 1 to Count.
             For i = 1 To MyBase.Count
-                If MyBase.ItemExists(i) Then
-                    EmulatorDef = CType(MyBase.ItemByIndex(i), CEmulatorDef)
-                End If
-                If EmulatorDef.EmulatorType = venmEmulatorType Then
+                EmulatorDef = If(MyBase.ItemExists(i), CType(MyBase.ItemByIndex(i), CEmulatorDef), Nothing)
+                If EmulatorDef IsNot Nothing AndAlso EmulatorDef.EmulatorType = venmEmulatorType Then
                     EmulatorTypeFound = True
                     Exit For
                 End If
