@@ -1596,8 +1596,8 @@ End Enum
 Public Enum genmEmulCoordinates
     TopParent
     PresentationSpace
-    EMUL_COORDINATES_ZERO_BASED = TopParent
-    EMUL_COORDINATES_ONE_BASED = PresentationSpace
+    EMUL_COORDINATES_ONE_BASED = 2
+    EMUL_COORDINATES_ZERO_BASED = 3
 End Enum
 
 
@@ -1870,17 +1870,17 @@ Public Enum genmDatabaseFieldType
 End Enum
 
 Public Enum genmDbDataTypes
-    genmDbDataTypeBool = 0
-    genmDbDataTypeCurrency = 1
-    genmDbDataTypeDate = 2
-    genmDbDataTypeDouble = 3
-    genmDbDataTypeFloat = 4
-    genmDbDataTypeID = 5
-    genmDbDataTypeInt = 6
-    genmDbDataTypeLong = 7
-    genmDbDataTypeNull = 8
-    genmDbDataTypeSignedLong = 9
-    genmDbDataTypeUnknown = 10
+    genmDbDataTypeUnknown = -1
+    genmDbDataTypeNull = 0
+    genmDbDataTypeBool = 1
+    genmDbDataTypeInt = 3
+    genmDbDataTypeLong = 4
+    genmDbDataTypeCurrency = 5
+    genmDbDataTypeFloat = 6
+    genmDbDataTypeDouble = 7
+    genmDbDataTypeDate = 8
+    genmDbDataTypeID = 15
+    genmDbDataTypeSignedLong = 16
 End Enum
 
 Public Enum genmEditionID
@@ -2084,15 +2084,15 @@ Public Enum genmFeaturePermissionType3
 End Enum
 
 Public Enum genmFieldTypeDAO
-    emDT_DAO_Boolean = 0
-    emDT_DAO_Decimal = 1
-    emDT_DAO_Doub = 2
-    emDT_DAO_Float = 3
-    emDT_DAO_Int = 4
-    emDT_DAO_Long = 5
-    emDT_DAO_Numeric = 6
-    emDT_DAO_Sing = 7
-    emDT_DAO_Text = 8
+    emDT_DAO_Boolean = 1
+    emDT_DAO_Int = 3
+    emDT_DAO_Long = 4
+    emDT_DAO_Sing = 6
+    emDT_DAO_Doub = 7
+    emDT_DAO_Text = 10
+    emDT_DAO_Numeric = 19
+    emDT_DAO_Decimal = 20
+    emDT_DAO_Float = 21
 End Enum
 
 Public Enum genmFormatListColumnColumn
