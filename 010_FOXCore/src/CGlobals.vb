@@ -9,6 +9,7 @@ Public Class CGlobals
     Private menmAuthMethod As genmAuthenticationMethods = genmAuthenticationMethods.StandardProfiles
     Private mblnRequireLogins As Boolean
     Private mobjBlockedFeatures As New CBlockedFeatures
+    Private mdicOptions As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
     Public Property GlobalPath As String
         Get
@@ -38,6 +39,15 @@ Public Class CGlobals
     End Property
 
     ''' <summary>
+    ''' The text of an option read by ReadGlobals, or strDefault when it is absent.
+    ''' </summary>
+    Public Function OptionValue(ByVal strOptionName As String, ByVal strDefault As String) As String
+        Dim strValue As String = Nothing
+        If mdicOptions.TryGetValue(strOptionName, strValue) Then Return strValue
+        Return strDefault
+    End Function
+
+    ''' <summary>
     ''' Reads the options; an option that is absent keeps its default.
     ''' </summary>
     Public Sub ReadGlobals()
@@ -49,6 +59,7 @@ Public Class CGlobals
         rst = objDB.OpenRecordset("Options", DAO.RecordsetTypeEnum.dbOpenTable)
         Do While Not rst.EOF
             strValue = CStr(rst.Fields("OptionValue").Value & "")
+            mdicOptions(CStr(rst.Fields("OptionName").Value)) = strValue
             Select Case CStr(rst.Fields("OptionName").Value).ToUpperInvariant
                 Case "AUTHMETHOD" : menmAuthMethod = CType(CInt(Val(strValue)), genmAuthenticationMethods)
                 Case "REQUIRELOGINS" : mblnRequireLogins = (Val(strValue) <> 0)
