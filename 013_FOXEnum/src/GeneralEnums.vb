@@ -1923,16 +1923,16 @@ Public Enum genmEventHandlerProperty
 End Enum
 
 Public Enum genmExcelAddressType
-    ceExcelAddressCell = 0
-    ceExcelAddressCurrent = 1
-    ceExcelAddressNamedRange = 2
-    ceExcelAddressNone = 3
+    ceExcelAddressNone = 0
+    ceExcelAddressCell = 1
+    ceExcelAddressCurrent = 2
+    ceExcelAddressNamedRange = 3
     ceExcelAddressRange = 4
 End Enum
 
 Public Enum genmExecuteReturn
-    glngERROR = 0
-    glngSUCCESS_CONTINUE = 1
+    glngERROR = -1
+    glngSUCCESS_CONTINUE = 0
 End Enum
 
 Public Enum genmExpBuilderShowEmulatorKeyType
@@ -3594,8 +3594,8 @@ Public Enum genmVariableDataType
 End Enum
 
 Public Enum genmVBNETMethod
-    vbnetExecuteFromFile = 0
-    vbnetUndefined = 1
+    vbnetUndefined = 0
+    vbnetExecuteFromFile = 1
 End Enum
 
 Public Enum genmVersionComparison
@@ -3675,15 +3675,15 @@ Public Enum genmViewCenterViewFTMgr
 End Enum
 
 Public Enum genmVolumeLevel
-    vlDecrease = 0
-    vlExactLevel = 1
-    vlHigh = 2
-    vlHighest = 3
-    vlIncrease = 4
-    vlLow = 5
-    vlLowest = 6
-    vlMedium = 7
-    vlNone = 8
+    vlNone = 0
+    vlDecrease = 1
+    vlExactLevel = 2
+    vlHigh = 3
+    vlHighest = 4
+    vlIncrease = 5
+    vlLow = 6
+    vlLowest = 7
+    vlMedium = 8
 End Enum
 
 Public Enum genmWaitForDriveWaitFor
@@ -3713,12 +3713,12 @@ Public Enum genmWaitForServiceWaitFor
 End Enum
 
 Public Enum genmWin32Error_Lib_UnZip
-    CustomError1 = 0
-    CustomError2 = 1
-    FileNotExtract = 2
-    FileNotFound = 3
-    InvalidPath = 4
-    Success = 5
+    Success = 0
+    CustomError1 = 1
+    CustomError2 = 2
+    FileNotExtract = 3
+    FileNotFound = 4
+    InvalidPath = 5
     UnableToLoad = 6
 End Enum
 
