@@ -30,6 +30,10 @@ Public Class CLanguage
     ''' Marks every string as [line:text], with its line in the language file (0: not in a file).
     ''' </summary>
     Public Property TestingNumbered As Boolean
+    ''' <summary>
+    ''' While its tracing is on, a key no file has and a refused SetLanguage are traced here.
+    ''' </summary>
+    Public Property Diag As FOXDiag.CDiag
 
     Public Sub New()
         mobjLanguageDefs.Add(New CLanguageDef(genmLanguage.English, "English", "en-US", genmFeatureID.Language_US_English))
@@ -68,6 +72,8 @@ Public Class CLanguage
 
         If strKey IsNot Nothing AndAlso GetStrings(objDef.CultureCode).TryGetValue(strKey.Trim(), objEntry) Then
             strText = objEntry.Key
+        ElseIf Diag IsNot Nothing AndAlso Diag.IsTraceOn Then
+            Diag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "No text for key '" & strKey & "' in " & objDef.CultureCode)
         End If
 
         If TestingNumbered Then
@@ -87,7 +93,10 @@ Public Class CLanguage
     Public Sub SetLanguage(venmLanguage As genmLanguage, Optional blnRaiseEvents As Boolean = True)
         Dim objDef As CLanguageDef = mobjLanguageDefs(venmLanguage)
 
-        If objDef Is Nothing OrElse Not objDef.Enabled Then Exit Sub
+        If objDef Is Nothing OrElse Not objDef.Enabled Then
+            If Diag IsNot Nothing AndAlso Diag.IsTraceOn Then Diag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "Language " & venmLanguage.ToString() & " is not available")
+            Exit Sub
+        End If
 
         menmCurrentLanguage = venmLanguage
         If blnRaiseEvents Then RaiseEvent LangChanged()
