@@ -16,7 +16,8 @@ namespace IxsaZo
     /// </summary>
     public class CNWCAPI : IDisposable
     {
-        private const    string strAPIURL = "https://us.nintex.io";
+        // The base URL comes from the environment variable IXSAZO_API_URL when it is set.
+        private static   string strAPIURL { get { string strSetting = Environment.GetEnvironmentVariable("IXSAZO_API_URL"); return String.IsNullOrEmpty(strSetting) ? "https://us.nintex.io" : strSetting.TrimEnd('/'); } }
         private          CDiag  mobjDiag;
         private          RestClient mobjClient;
         private          RestRequest mobjRequest;
