@@ -1286,7 +1286,9 @@ Public Enum genmDiagToolsMode
     Off = 0
     FullDiagTools = 1
     StartLogToolsOnly = 2
-    Close = Off
+    Close = 3
+    genmDiagToolsModePopup = 4
+    recHidden = 5
     DiagnosticsOff = Off
     DiagToolsMode_Off = Off
     Disabled = Off
@@ -1294,11 +1296,9 @@ Public Enum genmDiagToolsMode
     mdtmNone = Off
     NoDiagTools = Off
     None = Off
-    recHidden = Off
     DevMode = FullDiagTools
     DiagToolsMode_AllPreferences = FullDiagTools
     Enabled = FullDiagTools
-    genmDiagToolsModePopup = FullDiagTools
     DIAG_TOOLS_MODE_Standard = StartLogToolsOnly
     DiagToolsMode_CoreOnly = StartLogToolsOnly
     Normal = StartLogToolsOnly
@@ -1976,18 +1976,18 @@ Public Enum genmExperienceLevel
     Beginner = 1
     Intermediate = 2
     Advanced = 3
-    Inactive = NotSet
+    genmExperienceLevelAdministrator = 4
+    Inactive = 5
+    Michelangelo = 6
+    Raffaello = 7
     NotDefined = NotSet
     UNKNOWN = NotSet
     enmMgrBasic = Beginner
     ExpLev_A1_Initiate = Beginner
     Inexperienced = Beginner
-    Michelangelo = Beginner
     ExpLev_A2_HighPotential = Intermediate
-    Raffaello = Intermediate
     Expert = Advanced
     ExpLev_A3_FoxMaster = Advanced
-    genmExperienceLevelAdministrator = Advanced
     Pro = Advanced
 End Enum
 
@@ -2120,7 +2120,7 @@ Public Enum genmFormMode
     Modify_Declared = 3
     Modify_Published = 4
     genmFormMode_Activation = 5
-    genmFormMode_View = zzmFormNone
+    genmFormMode_View = 6
     Creation = Add
     ENUM_FORMMODE_ADD = Add
     genmFormMode_Add = Add
@@ -2269,7 +2269,7 @@ Public Enum genmHistoryEventID
     hevtEnterpriseHistoryPartiallyPurged = 11
     meBotflowRemoved = 12
     HistoryEventID_2029_ForceUnConnectionOfWebsite = 2029
-    Agent_Start_Time = GENM_HISTORYEVENTID_SESSIONSTART
+    Agent_Start_Time = 2030
     heFoxtrotSessionStarted = GENM_HISTORYEVENTID_SESSIONSTART
 End Enum
 
@@ -2531,37 +2531,37 @@ Public Enum genmMgrJobType
     Data = 1
     Solo = 2
     Trigger_Project = 3
+    AssignedRecords = 4
+    BOT = 5
+    BotRunner = 6
+    ConvertFile = 7
+    FoxBot = 8
+    Fusion = 9
+    Import = 10
+    InputOutput = 11
+    Job = 12
+    MgrJobTypeBotExec = 13
+    MgrJobTypeRecordProcessNoBot = 14
+    PackageServer = 15
+    Process = 16
+    Project = 17
+    Routine = 18
+    Team = 19
+    workflow = 20
     zzmMgrNone = none
-    AssignedRecords = Data
-    ConvertFile = Data
     DATA_JOB = Data
     Data_Project = Data
     DataJob = Data
     genmMgrJobTypeData = Data
     genmMgrJobTypeDataJob = Data
-    Import = Data
-    InputOutput = Data
     jobData = Data
     mgrJobType_Data = Data
-    MgrJobTypeRecordProcessNoBot = Data
     rpaDatabase = Data
-    BOT = Solo
-    BotRunner = Solo
-    FoxBot = Solo
-    Fusion = Solo
     genmMgrJobTypeSolo = Solo
     genmMgrJobTypeSoloJob = Solo
-    Job = Solo
-    MgrJobTypeBotExec = Solo
-    PackageServer = Solo
-    Process = Solo
-    Project = Solo
-    Routine = Solo
     SOLO_JOB = Solo
     SoloBot = Solo
-    Team = Solo
     venmMgrJobTypeSolo = Solo
-    workflow = Solo
     zzmMgrSoloJob = Solo
 End Enum
 
@@ -2579,15 +2579,19 @@ Public Enum genmMgrQueueItemRunState
     [Error] = 10
     NonRecoverable = 11
     Cancelled = 12
-    NotScheduled = 13
-    ProjectCompleted = 14
+    DataEngFinalized = 13
+    Interrupted = 14
+    Loaded = 15
+    LOADING = 16
+    NotScheduled = 17
+    ProjectCompleted = 18
+    Publish = 19
+    QueueItemRunState_Resume = 20
+    recMgrRun_Retrying = 21
     None = Unknown
     QueueItemRunState_New = Unknown
     genmMgrQueueItemRunStateReady = Ready
-    Loaded = Ready
-    LOADING = Ready
     mgrQueueItemRunState_Ready = Ready
-    Publish = Ready
     Queued = Ready
     QueueItemRunState_Initialized = Ready
     genmMgrQueueItemRunStateUnassigned = WaitingToRun
@@ -2601,12 +2605,9 @@ Public Enum genmMgrQueueItemRunState
     mgrQueueItemRunState_Running = Running
     MgrQueueItemRunStateRunning = Running
     MgrQueueItemRunStateRunningActive = Running
-    QueueItemRunState_Resume = Running
-    recMgrRun_Retrying = Running
     recRunning = Running
     genmMgrQueueItemRunStatePausing = Pausing
     genmMgrQueueItemRunStatePaused = Paused
-    Interrupted = Paused
     mgrQueueItemRunState_Paused = Paused
     MgrQueueItemRunStatePaused = Paused
     MgrQueueItemRunStateRunPaused = Paused
@@ -2617,7 +2618,6 @@ Public Enum genmMgrQueueItemRunState
     MgrQueueItemRunStateStopped = Stopped
     StoppedCanBeRestarted = Stopped
     COMPLETE = Completed
-    DataEngFinalized = Completed
     Finished = Completed
     genmMgrQueueItemRunStateFinished = Completed
     Is_Completed = Completed
@@ -3075,12 +3075,12 @@ Public Enum genmRunState
     Paused = 2
     genmRunStateAborting = 3
     RestartingEngine = 4
-    CancelNow = IDLE
+    CancelNow = 5
+    Executing_stop = 6
+    KILL_RUN = 7
     DESIGNMODE = IDLE
     emRS_Stopped = IDLE
-    Executing_stop = IDLE
     genmRSStop = IDLE
-    KILL_RUN = IDLE
     rsStop = IDLE
     Stopped = IDLE
     enmRunState_Script_Running = Running
@@ -3566,6 +3566,7 @@ Public Enum genmUndoItemType
     PdfConnectionDelete = 78
     PdfConnectionEdit = 79
     SlackConnectionAdd = 80
+    genmUndoItemTypeSetErrorTask = 81
 End Enum
 
 Public Enum genmUserAccessLevel
