@@ -1650,6 +1650,9 @@ Public Enum genmAccountPanelMenuType
     ThemesMenu = eTheme
 End Enum
 
+''' <summary>
+''' Compared with an action's ActionType, like genmActionType, genmActionTypes, CommandType and the others; each takes its own block of numbers, so two kinds of action never share one; the same kind shares it (CommandType.cmdComment is ceActionComment).
+''' </summary>
 Public Enum genmAction
     None = 0
     ceActionComment = 101
@@ -1869,6 +1872,9 @@ Public Enum genmDatabaseFieldType
     [Char] = 1
 End Enum
 
+''' <summary>
+''' DAO DataTypeEnum numbers, which the data engine's FieldType answers.
+''' </summary>
 Public Enum genmDbDataTypes
     genmDbDataTypeUnknown = -1
     genmDbDataTypeNull = 0
@@ -2083,6 +2089,9 @@ Public Enum genmFeaturePermissionType3
     genmFeaturePermissionType3No = 0
 End Enum
 
+''' <summary>
+''' DAO DataTypeEnum numbers, which the data engine's FieldType answers.
+''' </summary>
 Public Enum genmFieldTypeDAO
     emDT_DAO_Boolean = 1
     emDT_DAO_Int = 3
@@ -2175,6 +2184,9 @@ Public Enum genmFTDataTypes
     ftdNumeric = ftdNumber
 End Enum
 
+''' <summary>
+''' Preference IDs. Members named with a number keep it; the engine also casts 12304 and 12325.
+''' </summary>
 Public Enum genmFTO
     System_ExperienceLevel = 1500
     System_ExperienceLevel_OLD = 1501
@@ -3354,6 +3366,9 @@ Public Enum genmTraceElapsedTime
     meOff = 0
 End Enum
 
+''' <summary>
+''' One number a colour; the many spellings of a colour, and of normal and error lines, name it.
+''' </summary>
 Public Enum genmTraceLineColor
     None = 0
     Black = 1
@@ -3566,7 +3581,6 @@ Public Enum genmUndoItemType
     PdfConnectionDelete = 78
     PdfConnectionEdit = 79
     SlackConnectionAdd = 80
-    genmUndoItemTypeSetErrorTask = 81
 End Enum
 
 Public Enum genmUserAccessLevel
