@@ -237,16 +237,16 @@ Public Enum genmBlockableFeatures
 
     enmBF_ER = 5006
     enmBF_Review = 5007
+    FeatureBlk_FTMgr_MaxNbrQueueItems = 5008
+    FeatureBlk_FTMgr_NoLicCfg = 5009
+    FT_HISTORY_PANEL = 5010
     None = Unknown
     enmBF_Fox_OCR = RPA_OCRActions
     Browser_BrowseIntranet = Foxtrot_BrowserIntranetTargeting
     DatabaseConnections = Foxtrot_SQLActions
-    FeatureBlk_FTMgr_MaxNbrQueueItems = FoxHub
-    FeatureBlk_FTMgr_NoLicCfg = FoxHub
-    FT_HISTORY_PANEL = FoxHub
-    FT_SCHEDULE_PANEL = FoxHub
-    FT_TRIGGERS = FoxHub
     enmBF_FOXBOT = FoxBot
+    FT_SCHEDULE_PANEL = BotMgt_Scheduler
+    FT_TRIGGERS = BotMgt_Triggers
 End Enum
 
 ''' <summary>
