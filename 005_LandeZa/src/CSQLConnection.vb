@@ -1050,7 +1050,7 @@ ErrHnd:
         End If
 
         objMySqlCommand = New MySqlCommand(strProcedure, CType(mobjMySqlConnection, MySqlConnection))
-        objMySqlCommand.CommandType = CommandType.StoredProcedure
+        objMySqlCommand.CommandType = System.Data.CommandType.StoredProcedure
         objMySqlCommand.CommandTimeout = intTimeout
 
         ' When lstParameters is Nothing, the procedure is called with no parameters.
@@ -1251,7 +1251,7 @@ ErrHnd:
 
 
         objMySqlCommand = New MySqlCommand(strQuery, CType(mobjMySqlConnection, MySqlConnection))
-        objMySqlCommand.CommandType = CommandType.Text
+        objMySqlCommand.CommandType = System.Data.CommandType.Text
         objMySqlCommand.CommandTimeout = intTimeout
 
         objMySqlReader = objMySqlCommand.ExecuteReader
@@ -1530,8 +1530,9 @@ ErrHnd:
 
         If objMySqlReader.HasRows Then
             While objMySqlReader.Read() = True
-                ' Ordinal 5 is PARAMETER_NAME in the information_schema.parameters column order.
-                lstProcNames.Add(objMySqlReader(5).ToString)
+                ' Ordinal 5 is PARAMETER_NAME in the information_schema.parameters column order;
+                ' ordinal 1, SPECIFIC_SCHEMA, keeps out a procedure of the same name in another database.
+                If String.Equals(objMySqlReader(1).ToString, Database, StringComparison.OrdinalIgnoreCase) Then lstProcNames.Add(objMySqlReader(5).ToString)
             End While
         End If
 
