@@ -19,7 +19,8 @@ Public Module modppAPI
     Public Const ERR_MISSING_FILE As Integer = 15
     Public Const ERR_FILE_ACCESS_DENIED As Integer = 16
 
-    ' Fields of a licence file (FTSuite.lf and the RPA2 file).
+    ' Fields of a licence file (FTSuite.lf and the RPA2 file). FOXSession writes 9 (RPA2 site licence)
+    ' and 10 (run count) as literals; the other numbers only need to differ.
     Public Const gintVAR_COMPANY As Integer = 1
     Public Const gintVAR_EXPIRE_TYPE As Integer = 2
     Public Const gintVAR_EXP_DATE_HARD As Integer = 3
