@@ -1,5 +1,5 @@
 using System;
-using EvlaRo;
+using FOXDiag;
 using ValraRaAPI;
 
 namespace ValraRa
@@ -28,7 +28,7 @@ namespace ValraRa
 			/// adding or reordering members.
 			/// </summary>
 			[System.Runtime.InteropServices.DispId(1)]
-			EvlaRo.CDiag Diagnostics {get; set;}
+			FOXDiag.CDiag Diagnostics {get; set;}
 			[System.Runtime.InteropServices.DispId(2)]
 			ValraRaAPI.CMouseHookAPI.genmMouseButtonEvent MouseEvent {get; set;}
 			[System.Runtime.InteropServices.DispId(3)]
@@ -38,8 +38,8 @@ namespace ValraRa
 		}
 		
 		//local variable(s) to hold property value(s)
-		private EvlaRo.CDiag mobjDiagnostics;
-		public EvlaRo.CDiag Diagnostics
+		private FOXDiag.CDiag mobjDiagnostics;
+		public FOXDiag.CDiag Diagnostics
 		{
 			get
 			{

@@ -1,6 +1,6 @@
 using System;
-using DraveVik;
-using EvlaRo;
+using FOXCollection;
+using FOXDiag;
 
 namespace ValraRa
 {
@@ -26,7 +26,7 @@ namespace ValraRa
 			[System.Runtime.InteropServices.DispId(1)]
 			int Count {get;}
 			[System.Runtime.InteropServices.DispId(2)]
-			EvlaRo.CDiag Diagnostics {get; set;}
+			FOXDiag.CDiag Diagnostics {get; set;}
 			[System.Runtime.CompilerServices.IndexerName("NewMouseEvent")]
 			[System.Runtime.InteropServices.DispId(3)]
 			ValraRa.CMouseEvent this[int intPositionIndex] {get;}
@@ -56,8 +56,8 @@ namespace ValraRa
 		}
 
 		//local variable(s) to hold property value(s)
-		private EvlaRo.CDiag mobjDiagnostics;
-		public EvlaRo.CDiag Diagnostics
+		private FOXDiag.CDiag mobjDiagnostics;
+		public FOXDiag.CDiag Diagnostics
 		{
 			get
 			{
