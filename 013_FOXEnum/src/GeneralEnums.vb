@@ -2011,7 +2011,7 @@ Public Enum genmExpressionBuilderView
 End Enum
 
 Public Enum genmFeatureBotLicenseType
-    Unattended = 0
+    Unattended = 1
 End Enum
 
 Public Enum genmFeatureID
@@ -2073,8 +2073,8 @@ Public Enum genmFeaturePermissionType1
 End Enum
 
 Public Enum genmFeaturePermissionType2
-    eFeaturePermissionType_Allow = 0
-    Disallowed = 1
+    Disallowed = 0
+    eFeaturePermissionType_Allow = 1
     Red_Warning_OK_Permimission = 2
     TimeLimited = 3
     Activation_Not_Permitted = Disallowed
@@ -2331,8 +2331,8 @@ Public Enum genmIPAddressTypes
 End Enum
 
 Public Enum genmIsSoftwareVersionAllowed_Result
-    VersionChkQuerySuccessful_VersionAllowed = 0
-    VersionChkQuerySuccessful_VersionNotAllowed = 1
+    VersionChkQuerySuccessful_VersionNotAllowed = 0
+    VersionChkQuerySuccessful_VersionAllowed = 1
     enmResultVersionTooNew = 2
     enmResultVersionNotSupported = VersionChkQuerySuccessful_VersionNotAllowed
     VersionNotAllowed = VersionChkQuerySuccessful_VersionNotAllowed
@@ -2420,8 +2420,8 @@ Public Enum genmLicensePoolError
     enmPoolError_PKInUseUnexpectedProperty = 3
     LicensingNotConfigured = 4
     LicensePoolIdentical = 5
+    PoolNone = 6 ' the pool query failed: no match, so the licence check refuses
     enmAllPropertiesMatch = NoError
-    PoolNone = NoError
     PoolOk = NoError
     enmPoolError_LicensePathIncorrect = LicensePathIncorrect
     PoolPath = LicensePathIncorrect
