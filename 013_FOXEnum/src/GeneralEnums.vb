@@ -1890,7 +1890,7 @@ Public Enum genmDbDataTypes
 End Enum
 
 Public Enum genmEditionID
-    Edition_Enterprise = 0
+    Edition_Enterprise = 1
 End Enum
 
 Public Enum genmEmulatorType
@@ -2430,19 +2430,19 @@ Public Enum genmLicensePoolError
 End Enum
 
 Public Enum genmLicenseType
-    License_Type_Full = 0
-    licBASIC = 1
-    licFOXBOT = 2
-    genmLicenseType_FTX = 3
-    genmLicenseType_MultiAdmin = 4
-    GENM_LICENSETYPE_TARGET_ALL = License_Type_Full
-    licUNLIMITED = License_Type_Full
+    licBASIC = 0
+    licFOXBOT = 1
+    genmLicenseType_FTX = 2
+    genmLicenseType_MultiAdmin = 3
+    License_Type_Full = 4
     GENM_LICENSETYPE_FOXTROT = licBASIC
     genmLicenseTypeLitePlus = licBASIC
     FoxBotMassLicense = licFOXBOT
     GENM_LICENSETYPE_RPABOT = licFOXBOT
     genmLicenseType_admbot = licFOXBOT
     genmLicenseType_FoxBot = licFOXBOT
+    GENM_LICENSETYPE_TARGET_ALL = License_Type_Full
+    licUNLIMITED = License_Type_Full
 End Enum
 
 Public Enum genmListType
