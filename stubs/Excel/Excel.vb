@@ -1,8 +1,8 @@
 ' Stand-in for Excel's automation interface (Microsoft.Office.Interop.Excel): the members the
 ' files call. Workbooks.Open reads an .xlsx (Office Open XML) or .csv file into memory; values
 ' and number formats come from the file, nothing is written back. Each Application that is not
-' Quit counts as a running Excel, which GetRunningApplications lists as Windows' running object
-' table would.
+' Quit and still referenced counts as a running Excel (an automation Excel ends when its last
+' reference goes); GetRunningApplications lists them as Windows' running object table would.
 Imports System.IO
 Imports System.IO.Compression
 Imports System.Runtime.InteropServices
@@ -12,12 +12,12 @@ Namespace Microsoft.Office.Interop.Excel
 
     <ProgId("Excel.Application")>
     Public Class Application
-        Private Shared ReadOnly mlstRunning As New List(Of Application)
+        Private Shared ReadOnly mlstRunning As New List(Of WeakReference(Of Application))
 
         Public Sub New()
             Workbooks = New Workbooks(Me)
             SyncLock mlstRunning
-                mlstRunning.Add(Me)
+                mlstRunning.Add(New WeakReference(Of Application)(Me))
             End SyncLock
         End Sub
 
@@ -31,15 +31,27 @@ Namespace Microsoft.Office.Interop.Excel
         Public Sub Quit()
             Workbooks.Close()
             SyncLock mlstRunning
-                mlstRunning.Remove(Me)
+                mlstRunning.RemoveAll(AddressOf IsMe)
             End SyncLock
         End Sub
 
-        ''' <summary>The Excel instances running now (created and not yet Quit).</summary>
+        Private Function IsMe(ByVal objRef As WeakReference(Of Application)) As Boolean
+            Dim objApp As Application = Nothing
+            Return objRef.TryGetTarget(objApp) AndAlso objApp Is Me
+        End Function
+
+        ''' <summary>The Excel instances running now (created, still referenced and not yet Quit).</summary>
         Public Shared Function GetRunningApplications() As Application()
+            Dim lstApps As New List(Of Application)
             SyncLock mlstRunning
-                Return mlstRunning.ToArray()
+                mlstRunning.RemoveAll(Function(w)
+                                          Dim objApp As Application = Nothing
+                                          If Not w.TryGetTarget(objApp) Then Return True
+                                          lstApps.Add(objApp)
+                                          Return False
+                                      End Function)
             End SyncLock
+            Return lstApps.ToArray()
         End Function
     End Class
 
