@@ -141,6 +141,7 @@ Public Class ccToolbar
         If objItem.HostedControl IsNot Nothing Then Me.Controls.Add(objItem.HostedControl)
         mlstItems.Add(objItem)
         Call LayoutItems()
+        If mblnRedraw Then Me.Invalidate()
     End Sub
 
     ''' <summary>Raises MenuItemClicked for the visible, enabled menu entry whose shortcut is keyData; True when one was found.</summary>
@@ -214,7 +215,6 @@ Public Class ccToolbar
                 objItem.HostedControl.Location = New Point(objItem.Bounds.X + mintITEM_PADDING \ 2, (Me.Height - objItem.HostedControl.Height) \ 2)
             End If
         Next
-        If mblnRedraw Then Me.Invalidate()
     End Sub
 
     Private Function ItemAt(objPoint As Point) As CToolbarItem
@@ -224,6 +224,7 @@ Public Class ccToolbar
     Protected Overrides Sub OnResize(e As EventArgs)
         MyBase.OnResize(e)
         Call LayoutItems()
+        Me.Invalidate()
     End Sub
 
     Protected Overrides Sub OnPaint(e As PaintEventArgs)
