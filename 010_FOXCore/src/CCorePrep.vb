@@ -49,17 +49,27 @@ Public Class CCorePrep
                     strSQL = objReader.ReadToEnd()
                 End Using
             End Using
-            Using objConnection As New SqliteConnection("Data Source=" & strPath & ";Version=3")
-                objConnection.Open()
-                Using objCommand As SqliteCommand = objConnection.CreateCommand()
-                    objCommand.CommandText = strSQL
-                    objCommand.ExecuteNonQuery()
-                End Using
-            End Using
+            RunSQL(strPath, strSQL)
             Return True
         Catch ex As Exception
             FOXDiag.modDiag.MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, Err.Number, ex.Message & " (" & strDatabaseFile & ")")
             Return False
         End Try
     End Function
+    ''' <summary>
+    ''' Creates an empty database file (an SQLite file, as the DAO stand-in keeps Access databases).
+    ''' </summary>
+    Public Shared Sub CreateEmptyDatabase(ByVal strDatabaseFile As String)
+        RunSQL(strDatabaseFile.Replace("\"c, Path.DirectorySeparatorChar), "PRAGMA user_version = 0")
+    End Sub
+
+    Private Shared Sub RunSQL(ByVal strPath As String, ByVal strSQL As String)
+        Using objConnection As New SqliteConnection("Data Source=" & strPath & ";Version=3")
+            objConnection.Open()
+            Using objCommand As SqliteCommand = objConnection.CreateCommand()
+                objCommand.CommandText = strSQL
+                objCommand.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
 End Class
