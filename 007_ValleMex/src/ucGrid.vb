@@ -575,9 +575,13 @@ Public Class ucGrid
 #End Region
 
 #Region " Mouse "
+    ''' <summary>The grid acts on the press first (sort, check, select, icons), so MouseDown handlers see the new selection.</summary>
     Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+        If Not BlackedOut Then Call HandleMouseDown(e)
         MyBase.OnMouseDown(e)
-        If BlackedOut Then Exit Sub
+    End Sub
+
+    Private Sub HandleMouseDown(e As MouseEventArgs)
         If ShowHeaders AndAlso e.Y < HeaderHeight Then
             Dim intCol As Integer = ColumnAt(e.X)
             If intCol > 0 AndAlso mudtContents.lstCols(intCol - 1).Sortable Then
@@ -602,7 +606,7 @@ Public Class ucGrid
             ActiveRow = intRow
             Call RefreshView()
             RaiseEvent SelectionChanged()
-        ElseIf Not (mlstSelectedRows.Count = 1 AndAlso mlstSelectedRows(0) = intRow) Then
+        ElseIf Not (mlstSelectedRows.Count = 1 AndAlso mlstSelectedRows(0) = intRow) AndAlso Not (e.Button = MouseButtons.Right AndAlso mlstSelectedRows.Contains(intRow)) Then
             Call SetSelectedRow(intRow, True)
         End If
         If e.X >= IconsLeft() Then

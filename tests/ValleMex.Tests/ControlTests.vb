@@ -52,9 +52,12 @@ Public Class ControlTests
     Public Sub Grid_UserSelectsRow_RaisesSelectionChanged()
         Dim grd As UserGrid = NewGrid()
         Dim intRaised As Integer = 0
+        Dim intSeenByMouseDown As Integer = 0
         AddHandler grd.SelectionChanged, Sub() intRaised += 1
+        AddHandler grd.MouseDown, Sub(s, e) intSeenByMouseDown = grd.SelectedRows(0)
         grd.ClickRow(2)
         Assert.Equal(1, intRaised)
+        Assert.Equal(2, intSeenByMouseDown)
         Assert.Equal({2}, grd.SelectedRows.ToArray())
         grd.SetSelectedRow(3)
         Assert.Equal(1, intRaised)
