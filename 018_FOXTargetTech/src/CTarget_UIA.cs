@@ -6,7 +6,6 @@ using System.Windows.Automation;
 using interop.UIAutomationCore;
 using System.Drawing;
 using System.Windows;
-using System.Windows.Automation.Text;
 using System.Security.Principal;
 using Microsoft.VisualBasic;
 using UILight = System.Windows.Automation;
