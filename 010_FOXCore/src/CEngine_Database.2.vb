@@ -419,9 +419,9 @@ Partial Public Class CEngine_Database
 
     'Pick the reset value that matches the field's data type.
     Select Case intFieldType
-      ' Codes are grouped as the trace text labels them. Any code not listed, including 5, falls
-      ' through to the string reset.
-      Case 2, 3, 4, 6, 7, 16, 19, 20, 21
+      ' Codes are grouped as the trace text labels them. Any code not listed falls through to the
+      ' string reset.
+      Case 2, 3, 4, 5, 6, 7, 16, 19, 20, 21
         If Not mobjDiag Is Nothing AndAlso mobjDiag.IsTraceOn Then
           mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "Resetting NUMERIC field to Zero.", 0, 0, False, genmTraceLineColor.eBlack, True, False, -1)
         End If

@@ -53,7 +53,7 @@ Partial Public Class CEngine_Database
                 objDatabase.OpenRecordset(objDatabase.TableDefs.Item(i).Name)
                 If Left(objDatabase.TableDefs.Item(i).Name, 5).ToUpper <> "TEMP" Then
                     ' The names are joined with commas, for example "Customers,Orders".
-                    If Len(strTables) > 1 Then
+                    If Len(strTables) > 0 Then
                         strTables = strTables & ","
                     End If
                     strTables = strTables & objDatabase.TableDefs.Item(i).Name
