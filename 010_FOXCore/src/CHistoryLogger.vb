@@ -379,7 +379,7 @@ ErrorHandler:
             blnPurgeAllRecords = False
             ' The cutoff is a whole day. With intDaysToKeep = 30, rows dated before the day 30
             ' days ago are deleted and rows from that day on are kept. Time of day is ignored.
-            strPurgeTimestamp = Format(DateAdd(DateInterval.Day, -intDaysToKeep, Now), "MM/dd/yyyy")
+            strPurgeTimestamp = Format(DateAdd(DateInterval.Day, -intDaysToKeep, Now), "yyyy-MM-dd")
         End If
 
         If blnShowPrompt = True Then
