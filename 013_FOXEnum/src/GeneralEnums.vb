@@ -3581,6 +3581,7 @@ Public Enum genmUndoItemType
     PdfConnectionDelete = 78
     PdfConnectionEdit = 79
     SlackConnectionAdd = 80
+    genmUndoItemTypeSetErrorTask = 81
 End Enum
 
 Public Enum genmUserAccessLevel

@@ -411,14 +411,14 @@ ErrorHandler:
                 mobjTask.DeleteSpecificAction(objItem.Key.strActionGUID)
                 ' here we need to adjust COMPLEX action for the first IF action,
                 ' if by deleting the last ENDIF action of the IF/ENDIF block the IF/ENDIF becomes non complex 
-                If objItem.Value.ActionType = genmAction.genmActionBEGIN_IF Then
-                    ' The matching ENDIF is found by IFGUID among the actions before the deleted
-                    ' IF's recorded index. Only the first match has COMPLEX cleared.
+                If objItem.Value.ActionType = genmAction.genmActionEndIF Then
+                    ' The matching IF is found by IFGUID among the actions before the deleted
+                    ' ENDIF's recorded index. Only the first match has COMPLEX cleared.
                     Dim strIFGUID As String = CType(objItem.Value.ExtProp.Value("IFGUID"), String)
                     Dim intIndex As Integer
                     For intIndex = 1 To objItem.Key.intIndex - 1
                         Dim objLoopAction As CAction = mobjTask.Action(intIndex)
-                        If objLoopAction.ActionType = genmAction.genmActionEndIF Then
+                        If objLoopAction.ActionType = genmAction.genmActionBEGIN_IF Then
                             If strIFGUID = CType(objLoopAction.ExtProp.Value("IFGUID"), String) Then
                                 objLoopAction.ExtProp.SetValue("COMPLEX", False, True)
                                 Exit For
@@ -469,13 +469,13 @@ ErrorHandler:
                 ' if by inserting the last ENDIF action the IF/ENDIF block becomes complex again  
                 mlstActionIndexesToBeSelected.Add(objItem.Key.intIndex)
                 ' This is the same search as in Execute, setting COMPLEX back to True on the first
-                ' ENDIF with this IFGUID.
-                If objItem.Value.ActionType = genmAction.genmActionBEGIN_IF Then
+                ' IF with this IFGUID.
+                If objItem.Value.ActionType = genmAction.genmActionEndIF Then
                     Dim strIFGUID As String = CType(objItem.Value.ExtProp.Value("IFGUID"), String)
                     Dim intIndex As Integer
                     For intIndex = 1 To objItem.Key.intIndex - 1
                         Dim objLoopAction As CAction = mobjTask.Action(intIndex)
-                        If objLoopAction.ActionType = genmAction.genmActionEndIF Then
+                        If objLoopAction.ActionType = genmAction.genmActionBEGIN_IF Then
                             If strIFGUID = CType(objLoopAction.ExtProp.Value("IFGUID"), String) Then
                                 objLoopAction.ExtProp.SetValue("COMPLEX", True, True)
                                 Exit For

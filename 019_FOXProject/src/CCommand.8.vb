@@ -441,7 +441,7 @@ CommandError1:
                 mobjProject.SetErrorTask(mstrNewTaskName, True, False, False, False, "")
             End If
 
-            If objTask.TaskType = genmTaskType.enmTaskNormal Then
+            If objTask.TaskType = genmTaskType.enmTaskNormal AndAlso mobjProject.StartupTask Is Nothing Then
                 mobjProject.SetStartupTask(mstrNewTaskName, False, False, False, False)
             End If
 
@@ -485,7 +485,7 @@ CommandError1:
                 mobjProject.SetErrorTask(mstrOldTaskName, True, False, False, False, "")
             End If
 
-            If objTask.TaskType = genmTaskType.enmTaskNormal Then
+            If objTask.TaskType = genmTaskType.enmTaskNormal AndAlso mobjProject.StartupTask Is Nothing Then
                 mobjProject.SetStartupTask(mstrOldTaskName, False, False, False, False)
             End If
 

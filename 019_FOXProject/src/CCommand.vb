@@ -63,16 +63,15 @@ Partial Public Class CCommand
     ''' Raised so the interface can match its undo and redo buttons to whether each stack holds
     ''' anything.
     ''' </summary>
-    Public Event EnableUndoButton(ByVal blnEnabled As Boolean)
-    Public Event EnableRedoButton(ByVal blnEnabled As Boolean)
+    Public Event EnableUndoButton As EnableUndoButtonEventHandler
+    Public Event EnableRedoButton As EnableRedoButtonEventHandler
 
     ''' <summary>
-    ''' lstSelectionBeforeEdit is Nothing when these are raised for project and project panel
-    ''' commands.
+    ''' The selection is Nothing when these are raised for project and project panel commands.
     ''' </summary>
-    Public Event ActionsInTaskModified(ByVal strTaskGUID As String, ByVal lstSelectionBeforeEdit As List(Of String))
-    Public Event ItemsViewModified(ByVal eView As genmViewCenterView, ByVal lstSelectionBeforeEdit As List(Of String))
-    Public Event ProjectPanelModified(ByVal objResult As CProjectPanelResult)
+    Public Event ActionsInTaskModified As ActionsInTaskModifiedEventHandler
+    Public Event ItemsViewModified As ItemsViewModifiedEventHandler
+    Public Event ProjectPanelModified As ProjectPanelModifiedEventHandler
 #End Region
 
 #Region "Class Level Constructor & Destructor Code"

@@ -230,7 +230,7 @@ ProcError:
         Friend Function ItemType() As genmUndoItemType Implements CCommand.ICommand.ItemType
             On Error GoTo ProcError
 
-            ItemType = mintMaxStackSize
+            ItemType = genmUndoItemType.genmUndoItemTypeSetErrorTask
 
             On Error GoTo 0
 

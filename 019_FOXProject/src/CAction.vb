@@ -1,0 +1,170 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.Runtime.Serialization
+Imports FOXCore
+Imports FOXEnum
+
+''' <summary>
+''' One line of a task: its type, its GUID, its editor flags and its named values (ExtProp).
+''' </summary>
+<Serializable>
+Public Class CAction
+    Implements ISerializable
+
+    Private menmActionType As genmAction
+    Private mstrGUID As String
+    Private menmTargetTechnology As genmTechnology
+    Private mblnBreakpoint As Boolean
+    Private mblnBookmarked As Boolean
+    Private mblnDisabled As Boolean
+    Private mblnLocked As Boolean
+    Private mblnBlocked As Boolean
+    Private menmColor As genmActionColors
+    Private mobjExtProp As CProperties
+
+    Public Sub New()
+        mstrGUID = New FOXWin32.CWin32Helper().GenerateGUID(True, False)
+        mobjExtProp = New CProperties
+    End Sub
+
+    Public Property ActionType As genmAction
+        Get
+            Return menmActionType
+        End Get
+        Set(ByVal value As genmAction)
+            menmActionType = value
+        End Set
+    End Property
+
+    Public Property GUID As String
+        Get
+            Return mstrGUID
+        End Get
+        Set(ByVal value As String)
+            mstrGUID = value
+        End Set
+    End Property
+
+    Public Property TargetTechnology As genmTechnology
+        Get
+            Return menmTargetTechnology
+        End Get
+        Set(ByVal value As genmTechnology)
+            menmTargetTechnology = value
+        End Set
+    End Property
+
+    Public Property Breakpoint As Boolean
+        Get
+            Return mblnBreakpoint
+        End Get
+        Set(ByVal value As Boolean)
+            mblnBreakpoint = value
+        End Set
+    End Property
+
+    Public Property Bookmarked As Boolean
+        Get
+            Return mblnBookmarked
+        End Get
+        Set(ByVal value As Boolean)
+            mblnBookmarked = value
+        End Set
+    End Property
+
+    Public Property Disabled As Boolean
+        Get
+            Return mblnDisabled
+        End Get
+        Set(ByVal value As Boolean)
+            mblnDisabled = value
+        End Set
+    End Property
+
+    Public Property Locked As Boolean
+        Get
+            Return mblnLocked
+        End Get
+        Set(ByVal value As Boolean)
+            mblnLocked = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Set by the project when the edition does not allow the action.
+    ''' </summary>
+    Public Property Blocked As Boolean
+        Get
+            Return mblnBlocked
+        End Get
+        Set(ByVal value As Boolean)
+            mblnBlocked = value
+        End Set
+    End Property
+
+    Public Property Color As genmActionColors
+        Get
+            Return menmColor
+        End Get
+        Set(ByVal value As genmActionColors)
+            menmColor = value
+        End Set
+    End Property
+
+    Public ReadOnly Property ExtProp As CProperties
+        Get
+            Return mobjExtProp
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Makes this action a copy of objSource. Without blnCopyGUID the copy keeps its own GUID;
+    ''' without blnCopyProperties its named values are left as they are.
+    ''' </summary>
+    Public Sub Copy(ByVal objSource As CAction, ByVal blnCopyGUID As Boolean, ByVal blnCopyProperties As Boolean, ByVal blnSetDirty As Boolean)
+        If objSource Is Nothing Then Exit Sub
+        With objSource
+            If blnCopyGUID Then mstrGUID = .GUID
+            menmActionType = .ActionType
+            menmTargetTechnology = .TargetTechnology
+            mblnBreakpoint = .Breakpoint
+            mblnBookmarked = .Bookmarked
+            mblnDisabled = .Disabled
+            mblnLocked = .Locked
+            mblnBlocked = .Blocked
+            menmColor = .Color
+            If blnCopyProperties Then
+                mobjExtProp = New CProperties
+                For Each objProperty As CProperty In .ExtProp
+                    mobjExtProp.CreateProperty(objProperty.Name, objProperty.DataType, objProperty.PropertyType, objProperty.Value, Nothing, blnSetDirty)
+                Next
+            End If
+        End With
+    End Sub
+
+    Public Sub GetObjectData(ByVal info As SerializationInfo, ByVal context As StreamingContext) Implements ISerializable.GetObjectData
+        info.AddValue("ActionType", CInt(menmActionType))
+        info.AddValue("GUID", mstrGUID)
+        info.AddValue("TargetTechnology", CInt(menmTargetTechnology))
+        info.AddValue("Breakpoint", mblnBreakpoint)
+        info.AddValue("Bookmarked", mblnBookmarked)
+        info.AddValue("Disabled", mblnDisabled)
+        info.AddValue("Locked", mblnLocked)
+        info.AddValue("Color", CInt(menmColor))
+        info.AddValue("ExtProp", PackProperties(mobjExtProp))
+    End Sub
+
+    Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
+        menmActionType = CType(info.GetInt32("ActionType"), genmAction)
+        mstrGUID = info.GetString("GUID")
+        menmTargetTechnology = CType(info.GetInt32("TargetTechnology"), genmTechnology)
+        mblnBreakpoint = info.GetBoolean("Breakpoint")
+        mblnBookmarked = info.GetBoolean("Bookmarked")
+        mblnDisabled = info.GetBoolean("Disabled")
+        mblnLocked = info.GetBoolean("Locked")
+        menmColor = CType(info.GetInt32("Color"), genmActionColors)
+        mobjExtProp = UnpackProperties(CType(info.GetValue("ExtProp", GetType(Object())), Object()))
+    End Sub
+
+End Class

@@ -1,0 +1,160 @@
+Option Strict Off
+Option Explicit On
+
+Imports FOXCore
+
+''' <summary>
+''' The project file: a dictionary of the project's parts by name, written by BinaryFormatter.
+''' Tasks and actions are serialized as they are; each other collection is kept as the array of
+''' its items (each ISerializable in its own part) and filled back through its Add..ByObject.
+''' </summary>
+Friend Module modProjectFile
+
+    Friend Const gstrFILE_MARK As String = "FOXProject"
+    Private Const mintFILE_VERSION As Integer = 1
+
+    Friend Function WriteProject(ByVal objProject As CProject) As Dictionary(Of String, Object)
+        Dim objData As New Dictionary(Of String, Object)
+        With objProject
+            objData(gstrFILE_MARK) = mintFILE_VERSION
+            objData("Properties") = PackProperties(.ProjectProperties)
+            objData("IntegrationPackage") = .IntegrationPackage
+            Dim lstTasks As New List(Of CTask)
+            For Each objTask As CTask In .SystemTaskGroup.Tasks
+                lstTasks.Add(objTask)
+            Next
+            objData("Tasks") = lstTasks.ToArray
+            objData("TaskRoles") = .TaskRoleNames
+            objData("Variables") = ItemsOf(.Variables)
+            objData("Credentials") = ItemsOf(.Credentials)
+            objData("LookupLists") = ItemsOf(.LookupLists)
+            objData("FileTemplates") = ItemsOf(.FileTemplates)
+            objData("LinkedProjects") = ItemsOf(.LinkedProjects)
+            objData("EmailAccounts") = ItemsOf(.EmailAccounts)
+            objData("EmulatorConnections") = ItemsOf(.EmulatorConnections)
+            objData("ExcelConnections") = ItemsOf(.ExcelConnections)
+            objData("FTPConnections") = ItemsOf(.FTPConnections)
+            objData("PdfConnections") = ItemsOf(.PdfConnections)
+            objData("SlackConnections") = ItemsOf(.SlackConnections)
+            objData("SQLConnections") = ItemsOf(.SQLConnections)
+            objData("NWCConnections") = ItemsOf(.NWCConnections)
+        End With
+        Return objData
+    End Function
+
+    Friend Sub ReadProject(ByVal objProject As CProject, ByVal objData As Dictionary(Of String, Object))
+        With objProject
+            .SetContents(UnpackProperties(CType(objData("Properties"), Object())), CType(objData("IntegrationPackage"), CIntegrationPackage))
+            For Each objTask As CTask In CType(objData("Tasks"), CTask())
+                .SystemTaskGroup.Tasks.AddTaskObj(objTask, "", False)
+            Next
+            Dim aryRoles() As String = CType(objData("TaskRoles"), String())
+            .SetTaskRoles(aryRoles(0), aryRoles(1), aryRoles(2), aryRoles(3))
+            For Each objItem In Items(objData, "Variables")
+                .Variables.AddVariableByObject(objItem, False)
+            Next
+            For Each objItem In Items(objData, "Credentials")
+                .Credentials.AddCredentialByObject(objItem)
+            Next
+            For Each objItem In Items(objData, "LookupLists")
+                .LookupLists.AddLookupListByObject(objItem, False)
+            Next
+            For Each objItem In Items(objData, "FileTemplates")
+                .FileTemplates.AddFileTemplateByObject(objItem)
+            Next
+            .LinkedProjects.SessionSettings = .SessionSettings
+            .LinkedProjects.Edition = .Edition
+            .LinkedProjects.LanguageEngine = .LanguageEngine
+            For Each objItem In Items(objData, "LinkedProjects")
+                .LinkedProjects.AddLinkedProjectByObject(objItem, False)
+            Next
+            For Each objItem In Items(objData, "EmailAccounts")
+                .EmailAccounts.AddEmailAccountByObject(objItem, False, False)
+            Next
+            For Each objItem In Items(objData, "EmulatorConnections")
+                .EmulatorConnections.AddEmulatorConnectionByObject(objItem)
+            Next
+            For Each objItem In Items(objData, "ExcelConnections")
+                .ExcelConnections.AddExcelConnectionByObject(objItem)
+            Next
+            For Each objItem In Items(objData, "FTPConnections")
+                .FTPConnections.AddFtpConnectionByObject(objItem)
+            Next
+            For Each objItem In Items(objData, "PdfConnections")
+                .PdfConnections.AddPdfConnectionByObject(objItem)
+            Next
+            For Each objItem In Items(objData, "SlackConnections")
+                .SlackConnections.AddSlackConnectionByObject(objItem)
+            Next
+            For Each objItem In Items(objData, "SQLConnections")
+                .SQLConnections.AddSQLConnectionByObject(objItem)
+            Next
+            For Each objItem In Items(objData, "NWCConnections")
+                .NWCConnections.AddNWCConnectionByObject(objItem)
+            Next
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' Empties every collection of the project in place, so objects that hold them keep them.
+    ''' </summary>
+    Friend Sub ClearCollections(ByVal objProject As CProject)
+        With objProject
+            .Variables?.DeleteAllVariables(False)
+            .Credentials?.DeleteAllCredentials()
+            .LinkedProjects?.DeleteAllLinkedProjects(False)
+            .LookupLists?.Clear()
+            .FileTemplates?.Clear()
+            .EmailAccounts?.Clear()
+            .EmulatorConnections?.Clear()
+            .ExcelConnections?.Clear()
+            .FTPConnections?.Clear()
+            .PdfConnections?.Clear()
+            .SlackConnections?.Clear()
+            .SQLConnections?.Clear()
+            .NWCConnections?.Clear()
+        End With
+    End Sub
+
+    Private Function ItemsOf(ByVal objCollection As IEnumerable) As Object()
+        Dim lstItems As New List(Of Object)
+        If objCollection IsNot Nothing Then
+            For Each objItem As Object In objCollection
+                lstItems.Add(objItem)
+            Next
+        End If
+        Return lstItems.ToArray
+    End Function
+
+    Private Function Items(ByVal objData As Dictionary(Of String, Object), ByVal strKey As String) As Object()
+        If Not objData.ContainsKey(strKey) Then Return New Object() {}
+        Return CType(objData(strKey), Object())
+    End Function
+
+    ''' <summary>
+    ''' A CProperties as name, value, data type and type arrays.
+    ''' </summary>
+    Friend Function PackProperties(ByVal objProperties As CProperties) As Object()
+        Dim lstNames As New List(Of String), lstValues As New List(Of Object), lstDataTypes As New List(Of Integer), lstTypes As New List(Of Integer)
+        For Each objProperty As CProperty In objProperties
+            lstNames.Add(objProperty.Name)
+            lstValues.Add(objProperty.Value)
+            lstDataTypes.Add(CInt(objProperty.DataType))
+            lstTypes.Add(CInt(objProperty.PropertyType))
+        Next
+        Return New Object() {lstNames.ToArray, lstValues.ToArray, lstDataTypes.ToArray, lstTypes.ToArray}
+    End Function
+
+    Friend Function UnpackProperties(ByVal aryPacked() As Object) As CProperties
+        Dim objProperties As New CProperties
+        Dim aryNames() As String = CType(aryPacked(0), String())
+        Dim aryValues() As Object = CType(aryPacked(1), Object())
+        Dim aryDataTypes() As Integer = CType(aryPacked(2), Integer())
+        Dim aryTypes() As Integer = CType(aryPacked(3), Integer())
+        For intIndex As Integer = 0 To aryNames.Length - 1
+            objProperties.CreateProperty(aryNames(intIndex), CType(aryDataTypes(intIndex), FOXEnum.genmPropertyDataType), CType(aryTypes(intIndex), FOXEnum.genmPropertyType), aryValues(intIndex), Nothing, False)
+        Next
+        Return objProperties
+    End Function
+
+End Module
