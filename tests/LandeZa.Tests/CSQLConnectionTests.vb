@@ -75,6 +75,20 @@ Public Class CSQLConnectionTests
         objList = New CLookupList
         Assert.True(objConnection.ExecuteStoredProcedure("customers_in", objList, New List(Of String) From {"Rome", "1"}, strErr, 30, "List", "L"), strErr)
         Assert.Equal("Bob", Cell(objList, 1, 2))
+        Assert.False(objConnection.ExecuteStoredProcedure("customers_in", objList, New List(Of String) From {"Rome"}, strErr, 30, "List", "L"))
+        Assert.StartsWith("Parameters do not match up", strErr)
+    End Sub
+
+    <Fact>
+    Public Sub NewLetterIsAnnouncedToTheActions()
+        Dim strMoved As String = ""
+        AddHandler mobjConnections.UpdateSQLConnectionLetterInAllActionsEvent, Sub(strOld, strNew) strMoved = strOld & ">" & strNew
+        mobjConnections.UpdateSQLConnection("M", "S", "127.0.0.1", 0, "3306", 0, "", mstrDB, "", "30")
+        Assert.Equal("", strMoved)
+        mobjConnections.UpdateSQLConnection("M", "N", "127.0.0.1", FOXEnum.genmSQLServerType.MySQL, "3306", 0, "", mstrDB, "", "30")
+        Assert.Equal("M>N", strMoved)
+        Assert.Equal("N", mobjConnections.SQLConnection("N").Letter)
+        Assert.Null(mobjConnections.SQLConnection("M"))
     End Sub
 
 End Class
