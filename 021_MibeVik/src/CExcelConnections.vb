@@ -980,9 +980,10 @@ ErrorHandler:
             GoTo ExitHere
         End If
 
-        ' Only the new letter is normalised here. It is not checked against A to Z or against
-        ' letters already in use, so callers must supply a free letter.
+        ' Only the new letter is normalised here. It is not checked against A to Z; a letter that
+        ' another connection uses leaves everything unchanged.
         strNewLetter = UCase(Trim(strNewLetter))
+        If objExcelConnection.Letter <> strNewLetter AndAlso Not LetterIsAvailable(strNewLetter) Then GoTo ExitHere
 
         With objExcelConnection
             ' If nothing changed, the method exits without an event, without the dirty flag and

@@ -83,4 +83,16 @@ Public Class CExcelConnectionsTests
         Assert.Equal(2, objConnections.GetPermanentConnectionCount())
     End Sub
 
+    <Fact>
+    Public Sub UpdateExcelConnection_ToATakenLetterChangesNothing()
+        Dim objConnections As CExcelConnections = NewConnections()
+        objConnections.AddExcelConnection("A", "a.xlsx", "")
+        objConnections.AddExcelConnection("B", "b.xlsx", "")
+
+        objConnections.UpdateExcelConnection("A", "b", "new.xlsx", "")
+
+        Assert.Equal("a.xlsx", objConnections("A").WorkbookName)
+        Assert.Equal("b.xlsx", objConnections("B").WorkbookName)
+    End Sub
+
 End Class
