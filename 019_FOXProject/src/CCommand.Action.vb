@@ -29,10 +29,10 @@ Partial Public Class CCommand
         thisActionInfo = New CCommand.structActionInfo
         thisActionInfo.strActionGUID = objAction.GUID
         thisActionInfo.strTaskGUID = objTask.TaskGUID
-        ' Positions run consecutively from one after intLocation but never past the end of the
-        ' project's current task, counting the actions of this batch already placed. Example:
-        ' intLocation 4 and a current task of 3 actions gives 3, then 4, then 5.
-        thisActionInfo.intIndex = Math.Min(intLocation + 1, objProject.CurrentTask.ActionCount + intActionCtr)
+        ' Positions run consecutively from one after intLocation but never more than one past the
+        ' end of the project's current task, counting the actions of this batch already placed.
+        ' Example: intLocation 4 and a current task of 3 actions gives 4, then 5, then 6.
+        thisActionInfo.intIndex = Math.Min(intLocation + 1, objProject.CurrentTask.ActionCount + intActionCtr + 1)
         If objAction.ActionType = genmAction.actMouseMove Then
           'if this is a "Move Mouse To Position" action, we need to find its mouse sequence task so that when "Redo"
           'is selected from the UI, the mouse sequence task can be added back together with the action

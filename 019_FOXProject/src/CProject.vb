@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports System.IO
-Imports System.Runtime.Serialization.Formatters.Binary
 Imports FOXClientLicense
 Imports FOXCore
 Imports FOXDiag
@@ -411,7 +410,7 @@ Public Class CProject
         If Not blnLinkedProject Then RaiseEvent BeforeOpenProject(strName)
         Try
             Using objStream As New FileStream(strProjectPath, FileMode.Open, FileAccess.Read)
-                objData = TryCast(New BinaryFormatter().Deserialize(objStream), Dictionary(Of String, Object))
+                objData = TryCast(modProjectFile.NewFormatter().Deserialize(objStream), Dictionary(Of String, Object))
             End Using
         Catch ex As Exception
             MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod(), Err.Number, ex.Message)
@@ -443,8 +442,7 @@ Public Class CProject
         RaiseEvent BeforeSaveProject()
         Try
             Using objStream As New FileStream(mstrFullPath, FileMode.Create, FileAccess.Write)
-                Dim objFormatter As New BinaryFormatter
-                objFormatter.Serialize(objStream, modProjectFile.WriteProject(Me))
+                modProjectFile.NewFormatter().Serialize(objStream, modProjectFile.WriteProject(Me))
             End Using
         Catch ex As Exception
             MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod(), Err.Number, ex.Message)

@@ -1,17 +1,25 @@
 Option Strict Off
 Option Explicit On
 
+Imports System.Reflection
+Imports System.Runtime.Serialization
+Imports System.Runtime.Serialization.Formatters.Binary
 Imports FOXCore
 
 ''' <summary>
 ''' The project file: a dictionary of the project's parts by name, written by BinaryFormatter.
 ''' Tasks and actions are serialized as they are; each other collection is kept as the array of
-''' its items (each ISerializable in its own part) and filled back through its Add..ByObject.
+''' its items and filled back through its Add..ByObject. An item class not marked serializable is
+''' kept as its public read/write properties of plain types (CPlainPropertySurrogate).
 ''' </summary>
 Friend Module modProjectFile
 
     Friend Const gstrFILE_MARK As String = "FOXProject"
     Private Const mintFILE_VERSION As Integer = 1
+
+    Friend Function NewFormatter() As BinaryFormatter
+        Return New BinaryFormatter With {.SurrogateSelector = New CPlainPropertySurrogate}
+    End Function
 
     Friend Function WriteProject(ByVal objProject As CProject) As Dictionary(Of String, Object)
         Dim objData As New Dictionary(Of String, Object)
@@ -158,3 +166,53 @@ Friend Module modProjectFile
     End Function
 
 End Module
+
+''' <summary>
+''' Serializes an object of a class not marked serializable by its public read/write properties
+''' of plain types, and reads it back into a new object of that class.
+''' </summary>
+Friend Class CPlainPropertySurrogate
+    Implements ISurrogateSelector, ISerializationSurrogate
+
+    Private mobjNext As ISurrogateSelector
+
+    Public Sub ChainSelector(ByVal selector As ISurrogateSelector) Implements ISurrogateSelector.ChainSelector
+        mobjNext = selector
+    End Sub
+
+    Public Function GetNextSelector() As ISurrogateSelector Implements ISurrogateSelector.GetNextSelector
+        Return mobjNext
+    End Function
+
+    Public Function GetSurrogate(ByVal type As Type, ByVal context As StreamingContext, ByRef selector As ISurrogateSelector) As ISerializationSurrogate Implements ISurrogateSelector.GetSurrogate
+        If type.IsSerializable OrElse type.IsInterface Then Return Nothing
+        selector = Me
+        Return Me
+    End Function
+
+    Public Sub GetObjectData(ByVal obj As Object, ByVal info As SerializationInfo, ByVal context As StreamingContext) Implements ISerializationSurrogate.GetObjectData
+        For Each objProperty As PropertyInfo In PlainProperties(obj.GetType)
+            info.AddValue(objProperty.Name, objProperty.GetValue(obj, Nothing))
+        Next
+    End Sub
+
+    Public Function SetObjectData(ByVal obj As Object, ByVal info As SerializationInfo, ByVal context As StreamingContext, ByVal selector As ISurrogateSelector) As Object Implements ISerializationSurrogate.SetObjectData
+        Dim objNew As Object = Activator.CreateInstance(obj.GetType, True)
+        For Each objProperty As PropertyInfo In PlainProperties(obj.GetType)
+            Try
+                objProperty.SetValue(objNew, info.GetValue(objProperty.Name, objProperty.PropertyType), Nothing)
+            Catch ex As SerializationException
+                ' Not in the file: the property keeps its initial value.
+            End Try
+        Next
+        Return objNew
+    End Function
+
+    Private Shared Function PlainProperties(ByVal objType As Type) As List(Of PropertyInfo)
+        Return objType.GetProperties(BindingFlags.Public Or BindingFlags.Instance).Where(
+            Function(objProperty) objProperty.CanRead AndAlso objProperty.CanWrite AndAlso objProperty.GetIndexParameters.Length = 0 AndAlso
+                (objProperty.PropertyType.IsPrimitive OrElse objProperty.PropertyType.IsEnum OrElse objProperty.PropertyType Is GetType(String) OrElse
+                 objProperty.PropertyType Is GetType(Date) OrElse objProperty.PropertyType Is GetType(Decimal))).ToList
+    End Function
+
+End Class

@@ -1,0 +1,2 @@
+' The editor's commands are Friend; the tests run them as the editor does.
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("FOXProject.Tests")>
