@@ -1,6 +1,7 @@
 Imports System.IO
 Imports FOXCore
 Imports FOXEnum
+Imports DAO = Microsoft.Office.Interop.Access.Dao
 
 Public Class ImportTests
 
@@ -32,6 +33,30 @@ Public Class ImportTests
         Assert.Equal(8, objTemplate.LineWidth)
         Assert.True(objTemplate.ParseData(objTemplate.OutData))
         Assert.Equal("Ann|10/Bobby|200", Cells(objTemplate.RecordSet))
+    End Sub
+
+    <Fact>
+    Public Sub ConvertsACsvFileIntoAnAccessTable()
+        Dim objTemplate As CImportTemplate = NewTemplate(genmDataSourceType.dstCSV, "Customer,Amount" & vbCrLf & "Ann,10" & vbCrLf & "Bobby,200" & vbCrLf, ".csv")
+        objTemplate.Delimiter = ","
+        objTemplate.GetData()
+        objTemplate.GenerateCreationDefinitions(objTemplate.RawData(0))
+        objTemplate.DatabaseOutfile = Path.ChangeExtension(objTemplate.InputFile, ".accdb")
+        objTemplate.OutputDatabaseType = genmOutputDatabaseType.odtAccess
+        Dim objImport As New CDataImport
+
+        Assert.Equal(genmConvertErrorCode.Success, objImport.Convert(objTemplate, False))
+        Assert.Equal(genmConvertErrorCode.OverwriteDeclined, objImport.Convert(objTemplate, False))
+
+        Dim objDB As DAO.Database = New DAO.DBEngine().OpenDatabase(objTemplate.DatabaseOutfile)
+        Dim rst As DAO.Recordset = objDB.OpenRecordset("SELECT Customer, Amount FROM " & objImport.LegalizeTableName(Path.GetFileNameWithoutExtension(objTemplate.DatabaseOutfile)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+        Dim lstRows As New List(Of String)
+        Do While Not rst.EOF
+            lstRows.Add(CStr(rst.Fields(0).Value) & "|" & CStr(rst.Fields(1).Value))
+            rst.MoveNext()
+        Loop
+        objDB.Close()
+        Assert.Equal({"Ann|10", "Bobby|200"}, lstRows.ToArray())
     End Sub
 
     <Fact>
