@@ -152,6 +152,7 @@ Public Class CLookupLists
         Dim objList As CLookupList = LookupList(strListName)
         If objList Is Nothing Then Return False
         Dim intNew As Integer = If(intPosition < 1 OrElse intPosition > objList.RowCount, objList.RowCount + 1, intPosition)
+        objList.RowCount += 1
         MoveRows(objList, Function(intRow) If(intRow >= intNew, intRow + 1, intRow))
         objList.StoreValue(intNew, 1, "")
         For intColumn As Integer = 2 To objList.Columns.Count
