@@ -2401,14 +2401,6 @@ Public Enum genmLanguage
     User_Language = Current
 End Enum
 
-Public Enum genmLayoutWidth_Combo
-    Medium = 0
-End Enum
-
-Public Enum genmLayoutWidth_Textbox
-    Medium = 0
-End Enum
-
 Public Enum genmLicensableProducts
     genmLicensableProduct_FOX = 0
 End Enum
