@@ -183,6 +183,10 @@ Public Class CFileTemplates
         Return mlstTemplates.GetEnumerator()
     End Function
 
+    Public Sub Clear()
+        mlstTemplates.Clear()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         mlstTemplates.Clear()
     End Sub

@@ -146,6 +146,13 @@ Public Class CLookupLists
     End Sub
 
     ''' <summary>
+    ''' Empties the collection without events (a project being reloaded).
+    ''' </summary>
+    Public Sub Clear()
+        mlstLists.Clear()
+    End Sub
+
+    ''' <summary>
     ''' Inserts an empty row at intPosition (past the end: appended) and renumbers "Item No".
     ''' </summary>
     Public Function AddRow(ByVal strListName As String, ByVal intPosition As Integer, Optional ByVal strValue As String = "") As Boolean
