@@ -10,7 +10,7 @@ Imports FOXEnum
 ''' </summary>
 <Serializable>
 Public Class CAction
-    Implements ISerializable
+    Implements ISerializable, IDeserializationCallback
 
     Private menmActionType As genmAction
     Private mstrGUID As String
@@ -22,6 +22,7 @@ Public Class CAction
     Private mblnBlocked As Boolean
     Private menmColor As genmActionColors
     Private mobjExtProp As CProperties
+    Private maryDeserializedExtProp() As Object
 
     Public Sub New()
         mstrGUID = New FOXWin32.CWin32Helper().GenerateGUID(True, False)
@@ -164,7 +165,16 @@ Public Class CAction
         mblnDisabled = info.GetBoolean("Disabled")
         mblnLocked = info.GetBoolean("Locked")
         menmColor = CType(info.GetInt32("Color"), genmActionColors)
-        mobjExtProp = UnpackProperties(CType(info.GetValue("ExtProp", GetType(Object())), Object()))
+        maryDeserializedExtProp = CType(info.GetValue("ExtProp", GetType(Object())), Object())
+    End Sub
+
+    ''' <summary>
+    ''' The named values are taken over once the whole file is read.
+    ''' </summary>
+    Public Sub OnDeserialization(ByVal sender As Object) Implements IDeserializationCallback.OnDeserialization
+        If maryDeserializedExtProp Is Nothing Then Exit Sub
+        mobjExtProp = UnpackProperties(maryDeserializedExtProp)
+        maryDeserializedExtProp = Nothing
     End Sub
 
 End Class

@@ -75,8 +75,10 @@ Public Class CProject
     Private mobjDirty As New CDirty
     Private mobjPublish As New CPublish
     Private mobjSessionSettings As New CSessionSettings
+    Private mobjLinkedProjects As CLinkedProjects
 
     Public Sub New()
+        LinkedProjects = New CLinkedProjects
         Stack = LiveStack
         For Each objStack As CStack In {LiveStack, TestStack}
             objStack.Project = Me
@@ -105,7 +107,6 @@ Public Class CProject
     Public Property Credentials As New CCredentials
     Public Property LookupLists As New CLookupLists
     Public Property FileTemplates As New CFileTemplates
-    Public Property LinkedProjects As New CLinkedProjects
     Public Property EmailAccounts As New GalvaTor.CEmailAccounts
     Public Property EmulatorConnections As New FOXTechHllapi.CEmulatorConnections
     Public Property EmulatorDefs As FOXTechHllapi.CEmulatorDefs
@@ -146,6 +147,20 @@ Public Class CProject
         End Get
         Set(ByVal value As CSessionSettings)
             mobjSessionSettings = value
+            If mobjLinkedProjects IsNot Nothing Then mobjLinkedProjects.SessionSettings = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The linked projects get the project's session settings, which they need to open their files.
+    ''' </summary>
+    Public Property LinkedProjects As CLinkedProjects
+        Get
+            Return mobjLinkedProjects
+        End Get
+        Set(ByVal value As CLinkedProjects)
+            mobjLinkedProjects = value
+            If value IsNot Nothing Then value.SessionSettings = mobjSessionSettings
         End Set
     End Property
 

@@ -9,7 +9,7 @@ Imports FOXEnum
 ''' </summary>
 <Serializable>
 Public Class CTask
-    Implements ISerializable
+    Implements ISerializable, IDeserializationCallback
 
     Private mstrTaskName As String = ""
     Private mstrTaskGUID As String
@@ -21,6 +21,7 @@ Public Class CTask
     Private mblnLinkedToProject As Boolean
     Private mstrLinkedProject As String = ""
     Private mlstActions As New List(Of CAction)
+    Private maryDeserializedActions() As CAction
 
     Public Sub New()
         mstrTaskGUID = New FOXWin32.CWin32Helper().GenerateGUID(True, False)
@@ -244,7 +245,16 @@ Public Class CTask
         mblnIsAfterTask = info.GetBoolean("IsAfterTask")
         mblnLinkedToProject = info.GetBoolean("LinkedToProject")
         mstrLinkedProject = info.GetString("LinkedProject")
-        mlstActions = New List(Of CAction)(CType(info.GetValue("Actions", GetType(CAction())), CAction()))
+        maryDeserializedActions = CType(info.GetValue("Actions", GetType(CAction())), CAction())
+    End Sub
+
+    ''' <summary>
+    ''' The actions are taken over once the whole file is read, when the array holds them all.
+    ''' </summary>
+    Public Sub OnDeserialization(ByVal sender As Object) Implements IDeserializationCallback.OnDeserialization
+        If maryDeserializedActions Is Nothing Then Exit Sub
+        mlstActions = New List(Of CAction)(maryDeserializedActions)
+        maryDeserializedActions = Nothing
     End Sub
 
 End Class

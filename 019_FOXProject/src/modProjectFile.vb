@@ -70,9 +70,6 @@ Friend Module modProjectFile
             For Each objItem In Items(objData, "FileTemplates")
                 .FileTemplates.AddFileTemplateByObject(objItem)
             Next
-            .LinkedProjects.SessionSettings = .SessionSettings
-            .LinkedProjects.Edition = .Edition
-            .LinkedProjects.LanguageEngine = .LanguageEngine
             For Each objItem In Items(objData, "LinkedProjects")
                 .LinkedProjects.AddLinkedProjectByObject(objItem, False)
             Next

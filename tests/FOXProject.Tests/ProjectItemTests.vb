@@ -1,0 +1,133 @@
+Imports FOXEnum
+Imports FOXProject
+
+Public Class ProjectItemTests
+
+    <Fact>
+    Public Sub TasksAddEditDeleteWithUndo()
+        Dim objProject As CProject = ActionCommandTests.NewProject()
+        Dim lstViews As New List(Of String)
+        AddHandler objProject.ItemsViewModified, Sub(venmView, lst) lstViews.Add(String.Join(",", lst))
+        With objProject.Command
+            .RunNewCommand(New CCommand.CTasks_Add(objProject, "Second", genmTaskType.taskNormal, "notes"))
+            Assert.True(objProject.TaskExists("Second"))
+            .RunNewCommand(New CCommand.CTasks_Edit(objProject, "Second", "Renamed", "new notes"))
+            Assert.Equal("new notes", objProject.Task("Renamed", Nothing).TaskNotes)
+            Assert.Equal("Main", objProject.StartupTask.TaskName)
+            .RunNewCommand(New CCommand.CTasks_Delete(objProject, objProject.Task("Renamed", Nothing)))
+            Assert.False(objProject.TaskExists("Renamed"))
+            .Undo()
+            Assert.True(objProject.TaskExists("Renamed"))
+            .Undo()
+            Assert.Equal("notes", objProject.Task("Second", Nothing).TaskNotes)
+            .Undo()
+            Assert.False(objProject.TaskExists("Second"))
+        End With
+        Assert.Equal("Second", lstViews.Last)
+    End Sub
+
+    <Fact>
+    Public Sub RenamingTheStartupTaskKeepsItTheStartupTask()
+        Dim objProject As CProject = ActionCommandTests.NewProject()
+        objProject.AddTask("Other", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
+        objProject.Command.RunNewCommand(New CCommand.CTasks_Edit(objProject, "Main", "Start", ""))
+        Assert.Equal("Start", objProject.StartupTask.TaskName)
+        objProject.Command.Undo()
+        Assert.Equal("Main", objProject.StartupTask.TaskName)
+    End Sub
+
+    <Fact>
+    Public Sub TaskRolesSetAndUndo()
+        Dim objProject As CProject = ActionCommandTests.NewProject()
+        objProject.AddTask("OnError", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
+        With objProject.Command
+            .RunNewCommand(New CCommand.CTasks_SetErrorTask(objProject, "OnError"))
+            Assert.True(objProject.Task("OnError", Nothing).IsErrorTask)
+            Assert.Equal(genmUndoItemType.genmUndoItemTypeSetErrorTask, .UndoStack.Peek.ItemType)
+            .RunNewCommand(New CCommand.CTasks_SetStartupTask(objProject, "OnError"))
+            Assert.Equal("OnError", objProject.StartupTask.TaskName)
+            .Undo()
+            Assert.Equal("Main", objProject.StartupTask.TaskName)
+            .Undo()
+            Assert.Null(objProject.ErrorTask)
+            Assert.False(objProject.Task("OnError", Nothing).IsErrorTask)
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub VariablesAndCredentialsWithUndo()
+        Dim objProject As CProject = ActionCommandTests.NewProject()
+        Dim objCredential As FOXCore.CCredential = objProject.Credentials.CreateNewCredentialObject("Login")
+        With objProject.Command
+            .RunNewCommand(New CCommand.CVariables_Add(objProject, "V1", genmVariableDataType.gintVTypeText, "one", "", genmLanguage.English))
+            .RunNewCommand(New CCommand.CVariables_Edit(objProject, "V1", "V2", genmVariableDataType.gintVTypeText, "two", "", genmLanguage.English))
+            Assert.Equal("two", objProject.Variables.VariableByName("V2").Value)
+            .RunNewCommand(New CCommand.CCredential_Add(objProject, New List(Of FOXCore.CCredential) From {objCredential}))
+            Assert.True(objProject.Credentials.ExistsByName("Login"))
+            .Undo()
+            Assert.False(objProject.Credentials.ExistsByName("Login"))
+            .Undo()
+            Assert.Equal("one", objProject.Variables.VariableByName("V1").Value)
+            .RunNewCommand(New CCommand.CVariables_Delete(objProject, "V1"))
+            Assert.False(objProject.Variables.VariableExists("V1"))
+            .Undo()
+            Assert.True(objProject.Variables.VariableExists("V1"))
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub ConnectionsOfEachKindAddAndUndo()
+        Dim objProject As CProject = ActionCommandTests.NewProject()
+        Dim lstCommands As New List(Of CCommand.ICommand) From {
+            New CCommand.CExcel_AddConnection(objProject, "A", "book.xlsx", ""),
+            New CCommand.CEmulator_AddConnection(objProject, "A", genmEmulatorType.EMUL_AVIVA, genmHostType.Unknown, "S", ""),
+            New CCommand.CFtpConnection_Add(objProject, New List(Of FOXTechFTP.CFtpConnection) From {New FOXTechFTP.CFtpConnection With {.Letter = "A"}}),
+            New CCommand.CPdfConnection_Add(objProject, New List(Of FOXTechPDF.CPdfConnection) From {New FOXTechPDF.CPdfConnection With {.Letter = "A"}}),
+            New CCommand.CSlackConnection_Add(objProject, "A", "team", "http://127.0.0.1/hook", ""),
+            New CCommand.CNWCConnection_Add(objProject, "A", "flows", "token", ""),
+            New CCommand.CEmailAccount_Add(objProject, "A", "", False, genmEmailAccountPurpose.SendOnly, "me", "127.0.0.1", "25", False, "", "", False, "")}
+        Dim lstExists As New List(Of Func(Of Boolean)) From {
+            Function() objProject.ExcelConnections.ItemExists("A"),
+            Function() objProject.EmulatorConnections.ItemExists("A"),
+            Function() objProject.FTPConnections.ItemExists("A"),
+            Function() objProject.PdfConnections.ItemExists("A"),
+            Function() objProject.SlackConnections.ItemExists("A"),
+            Function() objProject.NWCConnections.ItemExists("A"),
+            Function() objProject.EmailAccounts.ItemExists("A")}
+        For Each objCommand As CCommand.ICommand In lstCommands
+            objProject.Command.RunNewCommand(objCommand)
+        Next
+        Assert.All(lstExists, Sub(fnExists) Assert.True(fnExists()))
+        For Each objCommand As CCommand.ICommand In lstCommands
+            objProject.Command.Undo()
+        Next
+        Assert.All(lstExists, Sub(fnExists) Assert.False(fnExists()))
+        objProject.Command.Execute()
+        Assert.True(lstExists(0)())
+    End Sub
+
+    <Fact>
+    Public Sub ProjectPropertiesAndNotesWithUndo()
+        Dim objProject As CProject = ActionCommandTests.NewProject()
+        objProject.ProjectProperties.SetValue("AUTHOR", "Ann")
+        Dim objEdited As New FOXCore.CProperties
+        objEdited.SetValue("AUTHOR", "Bob", True)
+        objEdited.SetValue("VERSION", "2", False)
+        Dim strPanel As String = Nothing
+        AddHandler objProject.ProjectPanelModified, Sub(strResult) strPanel = strResult
+        With objProject.Command
+            .RunNewCommand(New CCommand.CProjectProperties_Edit(objProject, 3, objEdited))
+            Assert.Equal("Bob", objProject.ProjectProperties.Value("AUTHOR"))
+            Assert.Null(objProject.ProjectProperties.Value("VERSION"))
+            Assert.Equal(3, objProject.IntegrationPackage.DeploymentVersion)
+            .RunNewCommand(New CCommand.CProjectProperties_EditNotes(objProject, "hello"))
+            Assert.Equal("hello", strPanel)
+            .Undo()
+            Assert.Null(objProject.ProjectProperties.Value("PROJECTNOTES"))
+            .Undo()
+            Assert.Equal("Ann", objProject.ProjectProperties.Value("AUTHOR"))
+            Assert.Equal(0, objProject.IntegrationPackage.DeploymentVersion)
+        End With
+    End Sub
+
+End Class
