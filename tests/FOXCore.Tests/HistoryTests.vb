@@ -28,6 +28,51 @@ Public Class HistoryTests
         Return lstRows
     End Function
 
+    <Fact(Skip:="Needs the DAO stand-in to hand out the AutoNumber at AddNew, as Jet does")>
+    Public Sub HistoryLoggerWritesSessionAndEventHistory()
+        Dim strLog As String = Path.Combine(NewFolder(), "FTSystem.mdb")
+        Assert.True(CCorePrep.PrepCoreFile(strLog, "FTSystem.sql"))
+        Dim objLogger As New CHistoryLogger
+        Dim intSession As Integer = objLogger.StartSessionHistoryRecord(strLog, "Foxtrot", "1.2.3", "0", genmLicenseType.GENM_LICENSETYPE_FOXTROT, "Alice")
+        Assert.True(intSession > 0)
+        objLogger.LogHistory(genmHistoryEventID.eCloseDatabase, "orders.mdb", "", "", "first", "second")
+        objLogger.StopSessionHistoryRecord()
+
+        Dim lstSession = Rows(strLog, "SELECT SessionHistoryID, Application, AppUsername, SessionEndTime FROM SessionHistory")
+        Assert.Single(lstSession)
+        Assert.Equal(intSession, CInt(lstSession(0)(0)))
+        Assert.Equal("alice", CStr(lstSession(0)(2)))
+        Assert.False(IsDBNull(lstSession(0)(3)))
+        Dim lstHistory = Rows(strLog, "SELECT SessionHistoryID, EventID, EventDescription, EventDetail1 FROM History")
+        Assert.Single(lstHistory)
+        Assert.Equal(intSession, CInt(lstHistory(0)(0)))
+        Assert.Equal(CInt(genmHistoryEventID.eCloseDatabase), CInt(lstHistory(0)(1)))
+        Assert.Contains("orders.mdb", CStr(lstHistory(0)(2)))
+        Assert.StartsWith("first second", CStr(lstHistory(0)(3)))
+    End Sub
+
+    <Fact(Skip:="Needs the DAO stand-in to hand out the AutoNumber at AddNew, as Jet does")>
+    Public Sub PurgeHistoryKeepsOnlyTheCurrentSession()
+        Dim strLog As String = Path.Combine(NewFolder(), "FTSystem.mdb")
+        CCorePrep.PrepCoreFile(strLog, "FTSystem.sql")
+        Dim objOld As New CHistoryLogger
+        objOld.StartSessionHistoryRecord(strLog, "Foxtrot", "1", "0", genmLicenseType.GENM_LICENSETYPE_FOXTROT)
+        objOld.LogHistory(genmHistoryEventID.eCloseDatabase)
+        Dim objCurrent As New CHistoryLogger
+        Dim intCurrent As Integer = objCurrent.StartSessionHistoryRecord(strLog, "Foxtrot", "1", "0", genmLicenseType.GENM_LICENSETYPE_FOXTROT)
+        objCurrent.LogHistory(genmHistoryEventID.eCloseDatabase)
+
+        Assert.True(objCurrent.PurgeHistory(0, False, True))
+
+        Dim lstSessions = Rows(strLog, "SELECT SessionHistoryID FROM SessionHistory")
+        Assert.Single(lstSessions)
+        Assert.Equal(intCurrent, CInt(lstSessions(0)(0)))
+        Dim lstEvents = Rows(strLog, "SELECT SessionHistoryID, EventID FROM History ORDER BY HistoryID")
+        Assert.Equal(2, lstEvents.Count)
+        Assert.True(lstEvents.TrueForAll(Function(aryRow) CInt(aryRow(0)) = intCurrent))
+        Assert.Equal(CInt(genmHistoryEventID.hevtEnterpriseHistoryPurged), CInt(lstEvents(1)(1)))
+    End Sub
+
     <Fact>
     Public Sub PurgeHistoryByAgeKeepsRecentEvents()
         Dim strLog As String = Path.Combine(NewFolder(), "FTSystem.mdb")
