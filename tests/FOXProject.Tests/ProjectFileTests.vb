@@ -39,6 +39,8 @@ Public Class ProjectFileTests
             .Credentials.AddCredentialByObject(objCredential)
             .Command.RunNewCommand(New CCommand.CExcel_AddConnection(objProject, "A", "book.xlsx", "n"))
             .Command.RunNewCommand(New CCommand.CFtpConnection_Add(objProject, New List(Of FOXTechFTP.CFtpConnection) From {New FOXTechFTP.CFtpConnection With {.Letter = "F", .Host = "127.0.0.1"}}))
+            .LookupLists.AddLookupListByObject(New FOXCore.CLookupList With {.Name = "Codes"})
+            .LookupLists.AddRow("Codes", 1, "X1")
             .FullPath = strPath
             Assert.True(.SaveProject())
             Assert.False(.Dirty.Dirty)
@@ -61,6 +63,7 @@ Public Class ProjectFileTests
             Assert.Equal("ann", .Credentials.CredentialByName("Login").Username)
             Assert.Equal("book.xlsx", .ExcelConnections.ExcelConnection("A").WorkbookName)
             Assert.Equal("127.0.0.1", .FTPConnections.FtpConnection("F").Host)
+            Assert.Equal(1, .LookupLists.LookupList("Codes").RowCount)
         End With
     End Sub
 

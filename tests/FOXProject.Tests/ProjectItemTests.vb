@@ -85,7 +85,8 @@ Public Class ProjectItemTests
             New CCommand.CPdfConnection_Add(objProject, New List(Of FOXTechPDF.CPdfConnection) From {New FOXTechPDF.CPdfConnection With {.Letter = "A"}}),
             New CCommand.CSlackConnection_Add(objProject, "A", "team", "http://127.0.0.1/hook", ""),
             New CCommand.CNWCConnection_Add(objProject, "A", "flows", "token", ""),
-            New CCommand.CEmailAccount_Add(objProject, "A", "", False, genmEmailAccountPurpose.SendOnly, "me", "127.0.0.1", "25", False, "", "", False, "")}
+            New CCommand.CEmailAccount_Add(objProject, "A", "", False, genmEmailAccountPurpose.SendOnly, "me", "127.0.0.1", "25", False, "", "", False, ""),
+            New CCommand.CSQLConnection_Add(objProject, "A", "127.0.0.1", genmSQLServerType.MySQL, genmSQLAuthenticationType.Unknown, "", "3306", "db", "", "30")}
         Dim lstExists As New List(Of Func(Of Boolean)) From {
             Function() objProject.ExcelConnections.ItemExists("A"),
             Function() objProject.EmulatorConnections.ItemExists("A"),
@@ -93,7 +94,8 @@ Public Class ProjectItemTests
             Function() objProject.PdfConnections.ItemExists("A"),
             Function() objProject.SlackConnections.ItemExists("A"),
             Function() objProject.NWCConnections.ItemExists("A"),
-            Function() objProject.EmailAccounts.ItemExists("A")}
+            Function() objProject.EmailAccounts.ItemExists("A"),
+            Function() objProject.SQLConnections.ItemExists("A")}
         For Each objCommand As CCommand.ICommand In lstCommands
             objProject.Command.RunNewCommand(objCommand)
         Next
@@ -104,6 +106,25 @@ Public Class ProjectItemTests
         Assert.All(lstExists, Sub(fnExists) Assert.False(fnExists()))
         objProject.Command.Execute()
         Assert.True(lstExists(0)())
+    End Sub
+
+    <Fact>
+    Public Sub LookupListsAddEditDeleteWithUndo()
+        Dim objProject As CProject = ActionCommandTests.NewProject()
+        Dim objList As New FOXCore.CLookupList With {.Name = "Codes", .Description = "old"}
+        Dim objEdited As New FOXCore.CLookupList With {.Name = "Codes2", .Description = "new"}
+        With objProject.Command
+            .RunNewCommand(New CCommand.CLookupList_Add(objProject, New List(Of FOXCore.CLookupList) From {objList}))
+            .RunNewCommand(New CCommand.CLookupList_Edit(objProject, "Codes", objEdited))
+            Assert.Equal("new", objProject.LookupLists.LookupList("Codes2").Description)
+            .RunNewCommand(New CCommand.CLookupList_Delete(objProject, New List(Of FOXCore.CLookupList) From {objProject.LookupLists.LookupList("Codes2")}))
+            Assert.False(objProject.LookupLists.ItemExists("Codes2"))
+            .Undo()
+            .Undo()
+            Assert.Equal("old", objProject.LookupLists.LookupList("Codes").Description)
+            .Undo()
+            Assert.False(objProject.LookupLists.ItemExists("Codes"))
+        End With
     End Sub
 
     <Fact>
