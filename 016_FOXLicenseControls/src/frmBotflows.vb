@@ -430,6 +430,7 @@ ErrorHandler:
         InitGridBotflows()
 
         With grdBotflows
+            .Reset()
             ' Which columns appear depends on the mode and the product key. ID, signature and
             ' product key ID are added only in Modify_Published, and the status column only when
             ' the product key has cooldown days. Other code finds columns by key, not by position.
@@ -445,7 +446,6 @@ ErrorHandler:
             .AddColumn(mobjLanguage.Lang("MAINFORM_BOTFLOWS_MACHINE", FOXEnum.genmLanguage.User_Language), mintColumnWidth_MACHINE, 10, True, False, False, 0, mstrCOLUMNKEY_MACHINE)
             .AddColumn(mobjLanguage.Lang("MAINFORM_BOTFLOWS_DOMIN", FOXEnum.genmLanguage.User_Language), mintColumnWidth_DOMAIN, 10, True, False, False, 0, mstrCOLUMNKEY_DOMAIN)
             If mvenmFormMode = FOXEnum.genmFormMode.Modify_Published Then .AddColumn(mobjLanguage.Lang("MAINFORM_BOTFLOWS_PRODUCTKEYID", FOXEnum.genmLanguage.User_Language), mintColumnWidth_PRODUCTKEYID, 10, True, False, False, 0, mstrCOLUMNKEY_PRODUCTKEYID)
-            Reset()
         End With
 
         On Error GoTo 0
