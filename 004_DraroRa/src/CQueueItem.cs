@@ -162,7 +162,7 @@ namespace DraroRa
                     this.mstrProjectPath = objProject.FullPath;
                     // Only the file name and extension are kept. Example: a path ending
                     // "Jobs\Run.prj" gives "Run.prj".
-                    this.mobjFTWin32.GetPathElements(this.mstrProjectPath, ref strDrive, ref strFolder, ref strFileWithoutExt, ref strExt, ref blnIsUNC);
+                    this.mobjFTWin32.GetPathElements(this.mstrProjectPath, ref strFolder, ref strFileWithoutExt, ref strExt, ref strDrive, ref blnIsUNC);
                     this.mstrProjectFileName = strFileWithoutExt + strExt;
                 }
 
@@ -442,7 +442,7 @@ namespace DraroRa
                 bool blnIsUNC = false;
                 // Setting the path always recomputes ProjectFileName. mobjFTWin32 must exist, so
                 // this throws after Dispose has cleared it.
-                this.mobjFTWin32.GetPathElements(this.mstrProjectPath, ref strDrive, ref strFolder, ref strFileWithoutExt, ref strExt, ref blnIsUNC);
+                this.mobjFTWin32.GetPathElements(this.mstrProjectPath, ref strFolder, ref strFileWithoutExt, ref strExt, ref strDrive, ref blnIsUNC);
                 this.mstrProjectFileName = strFileWithoutExt + strExt;
 
             }

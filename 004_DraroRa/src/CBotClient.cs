@@ -1,0 +1,51 @@
+using System;
+using System.Reflection;
+using FOXDiag;
+using FOXEnum;
+
+namespace DraroRa
+{
+    /// <summary>The hub's end towards one bot's listener.</summary>
+    public class CBotClient : IDisposable
+    {
+        public CDiag Diag { get; set; }
+        public string MgrExeVersion { get; set; } = CRemoting.Version;
+        public bool UseCustomPort { get; set; }
+        public string CustomPort { get; set; } = "0";
+
+        private int Port => UseCustomPort && int.TryParse(CustomPort, out int intPort) && intPort > 0 ? intPort : CRemoting.BotPort;
+
+        /// <summary>Sends a request to the bot on strComputerName; False when it cannot be reached.</summary>
+        public bool SendMsgToBot(string strComputerName, genmBotTransactionEventType venmType, ref object objReturn, object[] aryParams)
+        {
+            try
+            {
+                objReturn = CRemoting.Send(strComputerName, Port, CRemoting.BotUri, (int)venmType, aryParams);
+                return true;
+            }
+            catch (Exception ex)
+            {
+                if (Diag != null && Diag.IsTraceOn)
+                    Diag.AddTraceItem(MethodBase.GetCurrentMethod(), "Bot(" + strComputerName + ":" + Port + ") -> " + venmType + " -> Error: " + ex.Message, 0, 0, true, genmTraceLineColor.Red);
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Asks an errored bot to return to Ready; its answer [version, state, detail] is set on
+        /// objBot. True when the bot answered with a state that is not an error.
+        /// </summary>
+        public bool ResetErroredBot(ref CBot objBot)
+        {
+            object objReturn = null;
+            if (!SendMsgToBot(objBot.BotComputerName, genmBotTransactionEventType.RecoverErroredBot, ref objReturn, new object[] { MgrExeVersion, objBot.BotRunState_Detail }))
+                return false;
+            object[] aryReturn = objReturn as object[];
+            if (aryReturn == null || aryReturn.Length < 3) return false;
+            objBot.SetBotRunState((genmBotRunState)aryReturn[1], (genmBotRunState_Detail)aryReturn[2], true);
+            return objBot.BotRunState != genmBotRunState.Error && objBot.BotRunState != genmBotRunState.Bot_Error;
+        }
+
+        public void Dispose() { }
+    }
+}

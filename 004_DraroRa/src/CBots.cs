@@ -1,0 +1,102 @@
+using System;
+using System.Collections.Generic;
+
+namespace DraroRa
+{
+    /// <summary>
+    /// The hub's bots keyed by BotID. BotRunStateChanged passes on each bot's state change with
+    /// the bot as sender.
+    /// </summary>
+    public class CBots
+    {
+        private readonly Dictionary<int, CBot> mdicBots = new Dictionary<int, CBot>();
+
+        public event EventHandler BotRunStateChanged;
+
+        public CBot this[int intBotID] => Bot(intBotID);
+
+        /// <summary>The bot with that ID, or null.</summary>
+        public CBot Bot(int intBotID)
+        {
+            lock (mdicBots)
+                return mdicBots.TryGetValue(intBotID, out CBot objBot) ? objBot : null;
+        }
+
+        public bool ContainsKey(int intBotID)
+        {
+            lock (mdicBots) return mdicBots.ContainsKey(intBotID);
+        }
+
+        public int Count
+        {
+            get { lock (mdicBots) return mdicBots.Count; }
+        }
+
+        public List<CBot> Values
+        {
+            get { lock (mdicBots) return new List<CBot>(mdicBots.Values); }
+        }
+
+        public void AddBot(CBot objBot)
+        {
+            lock (mdicBots) mdicBots[objBot.BotID] = objBot;
+            objBot.BotRunStateChanged += HandleBotRunStateChanged;
+        }
+
+        public void RemoveByKey(int intBotID)
+        {
+            CBot objBot = Bot(intBotID);
+            if (objBot == null) return;
+            objBot.BotRunStateChanged -= HandleBotRunStateChanged;
+            lock (mdicBots) mdicBots.Remove(intBotID);
+        }
+
+        public void HandleBotRunStateChanged(object sender, EventArgs e)
+        {
+            BotRunStateChanged?.Invoke(sender, e);
+        }
+
+        /// <summary>Computer name to (BotID to port) for the bots that have a port of their own.</summary>
+        public Dictionary<string, Dictionary<int, int>> Ports
+        {
+            get
+            {
+                var dicPorts = new Dictionary<string, Dictionary<int, int>>(StringComparer.OrdinalIgnoreCase);
+                foreach (CBot objBot in Values)
+                {
+                    if (objBot.Port == 0) continue;
+                    if (!dicPorts.ContainsKey(objBot.BotComputerName))
+                        dicPorts[objBot.BotComputerName] = new Dictionary<int, int>();
+                    dicPorts[objBot.BotComputerName][objBot.BotID] = objBot.Port;
+                }
+                return dicPorts;
+            }
+        }
+
+        /// <summary>True when the bot listens on a port of its own, given in intPort.</summary>
+        public bool BotRequiresPort(int intBotID, out int intPort)
+        {
+            CBot objBot = Bot(intBotID);
+            intPort = objBot == null ? 0 : objBot.Port;
+            return intPort != 0;
+        }
+
+        /// <summary>
+        /// Hands the bot that a copy of objQueueItem owns (same QueueItemID) to objQueueItem and
+        /// returns its BotID; 0 when no bot is owned by that item.
+        /// </summary>
+        public int SetBotsNewOwnerQueueItem(ref CQueueItem objQueueItem)
+        {
+            foreach (CBot objBot in Values)
+            {
+                CQueueItem objOwner = objBot.OwnerQueueItem;
+                if (objOwner != null && objOwner.QueueItemID == objQueueItem.QueueItemID)
+                {
+                    objBot.OwnerQueueItem = objQueueItem;
+                    return objBot.BotID;
+                }
+            }
+            return 0;
+        }
+    }
+}
