@@ -1,0 +1,121 @@
+Imports FOXControls
+Imports FOXEnum
+Imports FOXThemes
+Imports ValleMex
+
+Public Class ControlsTests
+
+    Private Shared Function Host(ctl As Control) As Form
+        Dim frm As New Form With {.Size = New Size(700, 500)}
+        frm.Controls.Add(ctl)
+        frm.Show()
+        Application.DoEvents()
+        Return frm
+    End Function
+
+    <Fact>
+    Public Sub ThemeSwitchRecolorsAControl()
+        Dim objTheme As New CTheme
+        Dim uc As New ucStartupMsg_MsgWithOk With {.Theme = objTheme}
+        Dim clrLight As Color = uc.BackColor
+        objTheme.SwitchTheme(genmAppThemes.Dark)
+        Assert.NotEqual(clrLight, uc.BackColor)
+        Assert.Equal(objTheme.FormBackcolor, uc.BackColor)
+    End Sub
+
+    <Fact>
+    Public Sub LoginOkHandsBackTheUserAndRefusesWithoutHisDatabase()
+        Dim uc As New ucStartupMsg_Login With {.UserDatabasePath = "/nonexistent/FTConfiguration.mdb"}
+        Dim strUser As String = Nothing
+        Dim blnAuth As Boolean = True
+        AddHandler uc.UserLogon, Sub(bln, str, int)
+                                     blnAuth = bln
+                                     strUser = str
+                                 End Sub
+        uc.txtUserName.Text = "alice"
+        uc.txtPassword.Text = "secret"
+        uc.btnOk.PerformClick()
+        Assert.Equal("alice", strUser)
+        Assert.False(blnAuth)
+        Assert.Equal("", uc.txtPassword.Text)
+    End Sub
+
+    <Fact>
+    Public Sub AccountPanelSignOutRaisesItsEvent()
+        Dim uc As New ucAccountPanel
+        Dim blnSignedOut As Boolean
+        AddHandler uc.SignOutClicked, Sub() blnSignedOut = True
+        uc.ClickRow("SignOut")
+        Assert.True(blnSignedOut)
+    End Sub
+
+    <Fact>
+    Public Sub ThemeSubPanelSwitchesTheTheme()
+        Dim objTheme As New CTheme
+        Dim uc As New ucAccountSubPanel With {.Theme = objTheme, .MenuType = genmAccountPanelMenuType.eTheme}
+        Dim lbl As Label = uc.Controls.OfType(Of Label).First(Function(o) o.Name = "itemDark")
+        Dim mi = GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        mi.Invoke(lbl, {EventArgs.Empty})
+        Assert.True(objTheme.IsThemeDark)
+    End Sub
+
+    <Fact>
+    Public Sub LayoutEngineHandsOnEventsWithTheirKeysAndHotkeys()
+        Dim objEngine As New CFormLayoutEngine
+        Dim frm As New Form With {.Size = New Size(600, 400)}
+        Dim strKey As String = Nothing
+        Dim enmButton As CFormLayoutEngine.menmButtonBarButton
+        AddHandler objEngine.ComboSelectionChanged, Sub(ByRef cbo As ccCombo, k As String) strKey = k
+        AddHandler objEngine.ButtonBarButtonClick, Sub(b, r) enmButton = b
+        With objEngine.AddSection("SECTION1", 1).Column(1)
+            .AddLabelTextbox("LBL_NAME", "Name:", "TXT_NAME")
+            .AddLabelCombo("LBL_KIND", "Kind:", "CBO_KIND").AddItem("File", 1)
+        End With
+        objEngine.AddBottomButtonBar(CFormLayoutEngine.menmButtonBarButtonCombo.OKCancelHelp, True)
+        objEngine.BottomButtonBar.ButtonBarItem(CFormLayoutEngine.menmButtonBarButton.OK).HotKeys = New KeyEventArgs(Keys.Enter)
+        objEngine.Display(frm)
+        frm.Show()
+
+        DirectCast(objEngine.Control("CBO_KIND"), ccCombo).SelectItemByIndex(0, True)
+        Assert.Equal("CBO_KIND", strKey)
+        Assert.True(objEngine.BottomButtonBar.HandleHotkeys(Keys.Enter))
+        Assert.Equal(CFormLayoutEngine.menmButtonBarButton.OK, enmButton)
+        Assert.False(objEngine.BottomButtonBar.HandleHotkeys(Keys.Escape))
+
+        Dim txt As Control = DirectCast(objEngine.Control("TXT_NAME"), Control)
+        objEngine.SetCellVisibility("TXT_NAME", False)
+        Assert.False(txt.Visible)
+        Assert.True(DirectCast(objEngine.Control("CBO_KIND"), Control).Top < 30)
+        frm.Close()
+    End Sub
+
+    <Fact>
+    Public Sub EachControlAndFormOpensOnAForm()
+        For Each typ As Type In {GetType(ucHomeScreen), GetType(ucBuilderBar), GetType(ucProjectBar), GetType(ucRunBar), GetType(ucTaskEditor), GetType(ucItemsView),
+                                 GetType(ucNotificationBar), GetType(ucTrialCountdownBar), GetType(ucUnpublishedBar), GetType(ucAccountPanel), GetType(ucAccountSubPanel),
+                                 GetType(ucStartupMsg_Login), GetType(ucStartupMsg_MsgWithClose), GetType(ucStartupMsg_MsgWithOk), GetType(ucStartupMsg_UnsupportedCoreCount),
+                                 GetType(ucStartupMsg_SelectExperienceLevel), GetType(ucPassword), GetType(ucRunSettingsPanel), GetType(ucRoundedImage), GetType(frmMsg_UnauthorizedVersion)}
+            Dim ctl As Control = DirectCast(Activator.CreateInstance(typ), Control)
+            Dim frm As Form = Host(ctl)
+            If TypeOf ctl Is Form Then ctl.Show()
+            Assert.True(ctl.Visible, typ.Name)
+            frm.Close()
+        Next
+        For Each typ As Type In {GetType(frmImageEditor), GetType(frmConvertProjectNotice), GetType(frmConvertProjectAgainNotice), GetType(frmMsgListener), GetType(frmMouseRoutine), GetType(frmRunRemote_Tiny)}
+            Dim frm As Form = DirectCast(Activator.CreateInstance(typ), Form)
+            frm.Show()
+            Application.DoEvents()
+            Assert.True(frm.Visible, typ.Name)
+            frm.Close()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ImportRefusesADatabaseItCannotOpen()
+        Dim objImport As New CImport
+        Dim strMsg As String = Nothing
+        AddHandler objImport.SessionError, Sub(m As String, ByRef t As String, n As Integer, f As Integer) strMsg = m
+        Assert.False(objImport.OpenDatabase("/nonexistent/data.mdb"))
+        Assert.Contains("/nonexistent/data.mdb", strMsg)
+    End Sub
+End Class
