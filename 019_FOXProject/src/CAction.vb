@@ -22,6 +22,8 @@ Public Class CAction
     Private mblnBlocked As Boolean
     Private menmColor As genmActionColors
     Private mobjExtProp As CProperties
+    Private mstrNotes As String = ""
+    Private mobjLanguageEngine As FOXLanguage.CLanguage
     Private maryDeserializedExtProp() As Object
 
     Public Sub New()
@@ -113,6 +115,24 @@ Public Class CAction
         End Set
     End Property
 
+    Public Property Notes As String
+        Get
+            Return mstrNotes
+        End Get
+        Set(ByVal value As String)
+            mstrNotes = value
+        End Set
+    End Property
+
+    Public Property LanguageEngine As FOXLanguage.CLanguage
+        Get
+            Return mobjLanguageEngine
+        End Get
+        Set(ByVal value As FOXLanguage.CLanguage)
+            mobjLanguageEngine = value
+        End Set
+    End Property
+
     Public ReadOnly Property ExtProp As CProperties
         Get
             Return mobjExtProp
@@ -135,6 +155,7 @@ Public Class CAction
             mblnLocked = .Locked
             mblnBlocked = .Blocked
             menmColor = .Color
+            mstrNotes = .Notes
             If blnCopyProperties Then
                 mobjExtProp = New CProperties
                 For Each objProperty As CProperty In .ExtProp
@@ -153,6 +174,7 @@ Public Class CAction
         info.AddValue("Disabled", mblnDisabled)
         info.AddValue("Locked", mblnLocked)
         info.AddValue("Color", CInt(menmColor))
+        info.AddValue("Notes", mstrNotes)
         info.AddValue("ExtProp", PackProperties(mobjExtProp))
     End Sub
 
@@ -165,6 +187,7 @@ Public Class CAction
         mblnDisabled = info.GetBoolean("Disabled")
         mblnLocked = info.GetBoolean("Locked")
         menmColor = CType(info.GetInt32("Color"), genmActionColors)
+        mstrNotes = info.GetString("Notes")
         maryDeserializedExtProp = CType(info.GetValue("ExtProp", GetType(Object())), Object())
     End Sub
 

@@ -12,6 +12,32 @@ Public Class CActionDef
     Public Property ActionType As genmAction
     Public Property ActionName As String = ""
     Public Property ActionNameLangKey As String = ""
+
+    ''' <summary>
+    ''' The lines after this action are indented (it opens an If, Else or loop block).
+    ''' </summary>
+    Public ReadOnly Property StartsIndentBlock As Boolean
+        Get
+            Select Case ActionType
+                Case genmAction.actIf, genmAction.actElse, genmAction.actLoop, genmAction.genmActionBEGIN_WHILE, genmAction.genmActionBeginForEach
+                    Return True
+            End Select
+            Return False
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' This action closes a block (End If, Else or the end of a loop).
+    ''' </summary>
+    Public ReadOnly Property EndsIndentBlock As Boolean
+        Get
+            Select Case ActionType
+                Case genmAction.actEnd_Of_If, genmAction.actElse, genmAction.actEnd_Loop, genmAction.genmActionEndWhile, genmAction.genmActionEndForEach
+                    Return True
+            End Select
+            Return False
+        End Get
+    End Property
 End Class
 
 ''' <summary>

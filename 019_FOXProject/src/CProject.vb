@@ -100,6 +100,9 @@ Public Class CProject
     Public Property CurrentUser As CUser
     Public Property Engine_Database As CEngine_Database
     Public Property BotMode As Boolean
+    Public Property HasClipboard As Boolean
+    Public Property OrignalBotflowID As Integer
+    Public Property SpecialItems As CSpecialItems
     Public Property AfterTaskTurnedOn As Boolean
     Public Property BeforeTaskTurnedOn As Boolean
 
@@ -291,6 +294,7 @@ Public Class CProject
     ''' </summary>
     Public Function AddTaskObj(ByVal objTask As CTask, ByVal strAfterTaskName As String, ByVal blnRaiseEvents As Boolean, ByVal strReserved As String, ByVal blnReserved As Boolean) As Boolean
         If Not mobjSystemTaskGroup.Tasks.AddTaskObj(objTask, strAfterTaskName, True) Then Return False
+        If objTask.TaskId = 0 Then objTask.TaskId = mobjSystemTaskGroup.Tasks.Cast(Of CTask).Max(Function(objEach) objEach.TaskId) + 1
         If objTask.TaskType = genmTaskType.taskNormal Then
             If StartupTask Is Nothing Then mstrStartupTaskName = objTask.TaskName
             If CurrentTask Is Nothing Then mstrCurrentTaskName = objTask.TaskName
@@ -408,6 +412,48 @@ Public Class CProject
         Return Edition Is Nothing OrElse Not Edition.Enabled
     End Function
 #End Region
+
+    ''' <summary>
+    ''' Asks the session (GetTargetInfoTextEvent) for the text that describes the action's target.
+    ''' </summary>
+    Public Sub GetTargetInfoText(ByRef objAction As CAction, ByRef strTargetInfoText As String)
+        RaiseEvent GetTargetInfoTextEvent(objAction, strTargetInfoText)
+    End Sub
+
+    ''' <summary>
+    ''' A SQL connection's letter changed: actions that used the old letter use the new one.
+    ''' </summary>
+    Public Sub UpdateSQLLetterInAllActions(ByVal strOldLetter As String, ByVal strNewLetter As String)
+        ReplaceInAllActions(Function(strName) strName = "SQL_LETTER", strOldLetter, strNewLetter)
+    End Sub
+
+    ''' <summary>
+    ''' A credential was renamed from strOldName: the action values naming it take its new name.
+    ''' </summary>
+    Public Sub UpdateCredentialNameInAllActions(ByVal objCredential As CCredential, ByVal strOldName As String)
+        If objCredential Is Nothing OrElse String.Equals(objCredential.Name, strOldName) Then Exit Sub
+        ReplaceInAllActions(Function(strName) strName.StartsWith("CREDENTIAL"), strOldName, objCredential.Name)
+    End Sub
+
+    Private Sub ReplaceInAllActions(ByVal fnIsProperty As Func(Of String, Boolean), ByVal strOldValue As String, ByVal strNewValue As String)
+        For Each objTask As CTask In mobjSystemTaskGroup.Tasks
+            For Each objAction As CAction In objTask.Actions
+                For Each objProperty As CProperty In objAction.ExtProp
+                    If fnIsProperty(UCase(objProperty.Name)) AndAlso TypeOf objProperty.Value Is String AndAlso String.Equals(CStr(objProperty.Value), strOldValue, StringComparison.OrdinalIgnoreCase) Then
+                        objProperty.Value = strNewValue
+                        SetDirty()
+                    End If
+                Next
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Re-reads a linked project's items into this project, as an undoable edit.
+    ''' </summary>
+    Public Sub Command_LinkedProject_Edit(ByVal strName As String, ByVal objLinkedProject As CLinkedProject)
+        mobjCommand.RunNewCommand(New CCommand.CLinkedProjects_Edit(Me, strName, objLinkedProject))
+    End Sub
 
 #Region "Open, save, close"
     ''' <summary>

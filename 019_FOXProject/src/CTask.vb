@@ -14,6 +14,7 @@ Public Class CTask
     Private mstrTaskName As String = ""
     Private mstrTaskGUID As String
     Private mstrTaskNotes As String = ""
+    Private mintTaskId As Integer
     Private menmTaskType As genmTaskType = genmTaskType.taskNormal
     Private mblnIsErrorTask As Boolean
     Private mblnIsBeforeTask As Boolean
@@ -42,6 +43,18 @@ Public Class CTask
         End Get
         Set(ByVal value As String)
             mstrTaskGUID = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The task's number in its project, given when the project takes the task.
+    ''' </summary>
+    Public Property TaskId As Integer
+        Get
+            Return mintTaskId
+        End Get
+        Set(ByVal value As Integer)
+            mintTaskId = value
         End Set
     End Property
 
@@ -226,6 +239,7 @@ Public Class CTask
         info.AddValue("TaskName", mstrTaskName)
         info.AddValue("TaskGUID", mstrTaskGUID)
         info.AddValue("TaskNotes", mstrTaskNotes)
+        info.AddValue("TaskId", mintTaskId)
         info.AddValue("TaskType", CInt(menmTaskType))
         info.AddValue("IsErrorTask", mblnIsErrorTask)
         info.AddValue("IsBeforeTask", mblnIsBeforeTask)
@@ -239,6 +253,7 @@ Public Class CTask
         mstrTaskName = info.GetString("TaskName")
         mstrTaskGUID = info.GetString("TaskGUID")
         mstrTaskNotes = info.GetString("TaskNotes")
+        mintTaskId = info.GetInt32("TaskId")
         menmTaskType = CType(info.GetInt32("TaskType"), genmTaskType)
         mblnIsErrorTask = info.GetBoolean("IsErrorTask")
         mblnIsBeforeTask = info.GetBoolean("IsBeforeTask")

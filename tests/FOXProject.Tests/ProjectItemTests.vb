@@ -109,6 +109,21 @@ Public Class ProjectItemTests
     End Sub
 
     <Fact>
+    Public Sub QuickEditRepointsOnlyTheConnectionsActions()
+        Dim objProject As CProject = ActionCommandTests.NewProject()
+        Dim objTask As CTask = objProject.CurrentTask
+        For Each venmTechnology As genmTechnology In {genmTechnology.gentSQL, genmTechnology.actExcel}
+            Dim objAction As New CAction With {.TargetTechnology = venmTechnology}
+            objAction.ExtProp.SetValue("SQL_LETTER", "A")
+            objTask.AddAction(objAction, objTask.ActionCount + 1, False)
+        Next
+        objProject.Command.RunNewCommand(New CCommand.CSQLConnection_QuickEdit(objProject, "B", New List(Of Integer) From {1, 2}, objTask))
+        Assert.Equal({"B", "A"}, objTask.Actions.Select(Function(objAction) CStr(objAction.ExtProp.Value("SQL_LETTER"))))
+        objProject.Command.Undo()
+        Assert.Equal("A", objTask(1).ExtProp.Value("SQL_LETTER"))
+    End Sub
+
+    <Fact>
     Public Sub LookupListsAddEditDeleteWithUndo()
         Dim objProject As CProject = ActionCommandTests.NewProject()
         Dim objList As New FOXCore.CLookupList With {.Name = "Codes", .Description = "old"}
