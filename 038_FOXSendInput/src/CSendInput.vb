@@ -7,6 +7,8 @@ Public Class CSendInput
     Private mobjDiag As FOXDiag.CDiag
     Private mobjSessionSettings As FOXCore.CSessionSettings
     Private mobjRunSettings As FOXCore.CRunSettings
+    Private mobjAbort As FOXCore.CAbort
+    Private mobjEngine_Tokens As FOXTokens.CEngine_Tokens
 
     Public Property Diag() As FOXDiag.CDiag
         Get
@@ -26,6 +28,18 @@ Public Class CSendInput
     Public WriteOnly Property RunSettings() As FOXCore.CRunSettings
         Set(ByVal value As FOXCore.CRunSettings)
             mobjRunSettings = value
+        End Set
+    End Property
+
+    Public WriteOnly Property Abort() As FOXCore.CAbort
+        Set(ByVal value As FOXCore.CAbort)
+            mobjAbort = value
+        End Set
+    End Property
+
+    Public WriteOnly Property Engine_Tokens() As FOXTokens.CEngine_Tokens
+        Set(ByVal value As FOXTokens.CEngine_Tokens)
+            mobjEngine_Tokens = value
         End Set
     End Property
 
