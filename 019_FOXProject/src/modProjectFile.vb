@@ -27,6 +27,7 @@ Friend Module modProjectFile
             objData(gstrFILE_MARK) = mintFILE_VERSION
             objData("Properties") = PackProperties(.ProjectProperties)
             objData("IntegrationPackage") = .IntegrationPackage
+            objData("Publish") = New Object() {.Publish.CurrentBotflowID, .Publish.Hash, .Publish.RequiresPublishing}
             Dim lstTasks As New List(Of CTask)
             For Each objTask As CTask In .SystemTaskGroup.Tasks
                 lstTasks.Add(objTask)
@@ -56,6 +57,10 @@ Friend Module modProjectFile
             For Each objTask As CTask In CType(objData("Tasks"), CTask())
                 .SystemTaskGroup.Tasks.AddTaskObj(objTask, "", False)
             Next
+            Dim aryPublish() As Object = CType(objData("Publish"), Object())
+            .Publish.CurrentBotflowID = CInt(aryPublish(0))
+            .Publish.Hash = CStr(aryPublish(1))
+            .Publish.RequiresPublishing = CBool(aryPublish(2))
             Dim aryRoles() As String = CType(objData("TaskRoles"), String())
             .SetTaskRoles(aryRoles(0), aryRoles(1), aryRoles(2), aryRoles(3))
             For Each objItem In Items(objData, "Variables")

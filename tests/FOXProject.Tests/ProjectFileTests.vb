@@ -41,6 +41,8 @@ Public Class ProjectFileTests
             .Command.RunNewCommand(New CCommand.CFtpConnection_Add(objProject, New List(Of FOXTechFTP.CFtpConnection) From {New FOXTechFTP.CFtpConnection With {.Letter = "F", .Host = "127.0.0.1"}}))
             .LookupLists.AddLookupListByObject(New FOXCore.CLookupList With {.Name = "Codes"})
             .LookupLists.AddRow("Codes", 1, "X1")
+            .LinkedProjects.AddLinkedProjectByName("Lib", "lib.fox", Nothing)
+            .Publish.CurrentBotflowID = 7
             .FullPath = strPath
             Assert.True(.SaveProject())
             Assert.False(.Dirty.Dirty)
@@ -64,6 +66,8 @@ Public Class ProjectFileTests
             Assert.Equal("book.xlsx", .ExcelConnections.ExcelConnection("A").WorkbookName)
             Assert.Equal("127.0.0.1", .FTPConnections.FtpConnection("F").Host)
             Assert.Equal(1, .LookupLists.LookupList("Codes").RowCount)
+            Assert.Equal("lib.fox", .LinkedProjects.LinkedProject("Lib").Path)
+            Assert.Equal(7, .Publish.CurrentBotflowID)
         End With
     End Sub
 
