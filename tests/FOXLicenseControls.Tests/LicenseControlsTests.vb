@@ -29,11 +29,17 @@ Public Class LicenseControlsTests
     <Fact>
     Public Sub ShowBotflowsListsNoBotflowOfARefusedKey()
         Dim intRows As Integer = -1
+        Dim blnAddIcon As Boolean
         Dim objKey As New FOXClientLicense.CProductKeyInfo With {.ProductKey = "NO-SUCH-KEY"}
         Dim lstSeen = WindowsOpenedBy(Sub() NewControls().ShowBotflows(genmFormMode.genmFormMode_Activation, objKey, IntPtr.Zero),
-                                      Sub(frm) If TypeOf frm Is frmBotflows Then intRows = DirectCast(frm, frmBotflows).grdBotflows.RowCount)
+                                      Sub(frm)
+                                          If Not TypeOf frm Is frmBotflows Then Exit Sub
+                                          intRows = DirectCast(frm, frmBotflows).grdBotflows.RowCount
+                                          blnAddIcon = DirectCast(frm, frmBotflows).grdBotflows.MainImageList.Images.ContainsKey("ADD_LIGHT")
+                                      End Sub)
         Assert.Contains(lstSeen, Function(s) s.StartsWith("frmBotflows:"))
         Assert.Equal(0, intRows)
+        Assert.True(blnAddIcon)
     End Sub
 
     <Fact>
