@@ -317,6 +317,14 @@ Namespace Microsoft.Office.Interop.Access.Dao
       Return Nothing
     End Function
 
+    Friend Function NextAutoNumber(ByVal strTable As String, ByVal strColumn As String) As Integer
+      Dim lngNext As Long = Convert.ToInt64(Scalar("SELECT COALESCE(MAX([" & strColumn & "]), 0) FROM [" & strTable & "]"))
+      If Convert.ToInt64(Scalar("SELECT count(*) FROM sqlite_master WHERE name = 'sqlite_sequence'")) > 0 Then
+        lngNext = Math.Max(lngNext, Convert.ToInt64(If(Scalar("SELECT seq FROM sqlite_sequence WHERE name = @p0", strTable), 0L)))
+      End If
+      Return CInt(lngNext + 1)
+    End Function
+
     Friend Function TableNames() As List(Of String)
       Dim lstNames As New List(Of String)
       Using objCommand As New SqliteCommand("SELECT name FROM sqlite_master WHERE type IN ('table','view') AND name NOT LIKE 'sqlite_%' ORDER BY name", mobjConnection)
@@ -1136,6 +1144,13 @@ Namespace Microsoft.Office.Interop.Access.Dao
       If Not Updatable Then Err.Raise(3027, "DAO.Recordset", "Cannot update. Database or object is read-only.")
       mobjBuffer = Enumerable.Repeat(CObj(DBNull.Value), mlstColumns.Count).ToArray()
       mblnChanged = New Boolean(mlstColumns.Count - 1) {}
+      ' Jet hands out the AutoNumber at AddNew; the row is then inserted with it.
+      For intIndex As Integer = 0 To mlstColumns.Count - 1
+        If mlstColumns(intIndex).Auto Then
+          mobjBuffer(intIndex) = mobjDatabase.NextAutoNumber(mstrTable, mlstColumns(intIndex).Name)
+          mblnChanged(intIndex) = True
+        End If
+      Next
       mintEditMode = 2
     End Sub
 

@@ -28,7 +28,7 @@ Public Class HistoryTests
         Return lstRows
     End Function
 
-    <Fact(Skip:="Needs the DAO stand-in to hand out the AutoNumber at AddNew, as Jet does")>
+    <Fact>
     Public Sub HistoryLoggerWritesSessionAndEventHistory()
         Dim strLog As String = Path.Combine(NewFolder(), "FTSystem.mdb")
         Assert.True(CCorePrep.PrepCoreFile(strLog, "FTSystem.sql"))
@@ -51,7 +51,7 @@ Public Class HistoryTests
         Assert.StartsWith("first second", CStr(lstHistory(0)(3)))
     End Sub
 
-    <Fact(Skip:="Needs the DAO stand-in to hand out the AutoNumber at AddNew, as Jet does")>
+    <Fact>
     Public Sub PurgeHistoryKeepsOnlyTheCurrentSession()
         Dim strLog As String = Path.Combine(NewFolder(), "FTSystem.mdb")
         CCorePrep.PrepCoreFile(strLog, "FTSystem.sql")
