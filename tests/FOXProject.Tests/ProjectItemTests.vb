@@ -109,6 +109,64 @@ Public Class ProjectItemTests
     End Sub
 
     <Fact>
+    Public Sub ConnectionsOfEachKindDeleteAndUndo()
+        Dim objProject As CProject = ActionCommandTests.NewProject()
+        Dim lstAdd As New List(Of CCommand.ICommand) From {
+            New CCommand.CExcel_AddConnection(objProject, "A", "book.xlsx", ""),
+            New CCommand.CEmulator_AddConnection(objProject, "A", genmEmulatorType.EMUL_AVIVA, genmHostType.Unknown, "S", ""),
+            New CCommand.CFtpConnection_Add(objProject, New List(Of FOXTechFTP.CFtpConnection) From {New FOXTechFTP.CFtpConnection With {.Letter = "A"}}),
+            New CCommand.CPdfConnection_Add(objProject, New List(Of FOXTechPDF.CPdfConnection) From {New FOXTechPDF.CPdfConnection With {.Letter = "A"}}),
+            New CCommand.CSlackConnection_Add(objProject, "A", "team", "http://127.0.0.1/hook", ""),
+            New CCommand.CNWCConnection_Add(objProject, "A", "flows", "token", ""),
+            New CCommand.CEmailAccount_Add(objProject, "A", "", False, genmEmailAccountPurpose.SendOnly, "me", "127.0.0.1", "25", False, "", "", False, ""),
+            New CCommand.CSQLConnection_Add(objProject, "A", "127.0.0.1", genmSQLServerType.MySQL, genmSQLAuthenticationType.Unknown, "", "3306", "db", "", "30")}
+        For Each objCommand As CCommand.ICommand In lstAdd
+            objProject.Command.RunNewCommand(objCommand)
+        Next
+        Dim lstLetter As New List(Of String) From {"A"}
+        Dim lstDelete As New List(Of CCommand.ICommand) From {
+            New CCommand.CExcel_DeleteConnection(objProject, lstLetter),
+            New CCommand.CEmulator_DeleteConnection(objProject, lstLetter),
+            New CCommand.CFtpConnection_Delete(objProject, New List(Of FOXTechFTP.CFtpConnection) From {objProject.FTPConnections.FtpConnection("A")}),
+            New CCommand.CPdfConnection_Delete(objProject, New List(Of FOXTechPDF.CPdfConnection) From {objProject.PdfConnections.PdfConnection("A")}),
+            New CCommand.CSlackConnection_Delete(objProject, New List(Of FOXTechSlack.CSlackConnection) From {objProject.SlackConnections.SlackConnection("A")}),
+            New CCommand.CNWCConnection_Delete(objProject, New List(Of IxsaZo.CNWCConnection) From {objProject.NWCConnections.NWCConnection("A")}),
+            New CCommand.CEmailAccount_Delete(objProject, New List(Of GalvaTor.CEmailAccount) From {objProject.EmailAccounts.EmailAccount("A")}),
+            New CCommand.CSQLConnection_Delete(objProject, New List(Of LandeZa.CSQLConnection) From {objProject.SQLConnections.SQLConnection("A")})}
+        Dim lstCount As New List(Of Func(Of Integer)) From {
+            Function() objProject.ExcelConnections.Count, Function() objProject.EmulatorConnections.Count, Function() objProject.FTPConnections.Count,
+            Function() objProject.PdfConnections.Count, Function() objProject.SlackConnections.Count, Function() objProject.NWCConnections.Count,
+            Function() objProject.EmailAccounts.Count, Function() objProject.SQLConnections.Count}
+        For Each objCommand As CCommand.ICommand In lstDelete
+            objProject.Command.RunNewCommand(objCommand)
+        Next
+        Assert.Equal(New Integer(7) {}, lstCount.Select(Function(fnCount) fnCount()))
+        For Each objCommand As CCommand.ICommand In lstDelete
+            objProject.Command.Undo()
+        Next
+        Assert.Equal(Enumerable.Repeat(1, 8), lstCount.Select(Function(fnCount) fnCount()))
+    End Sub
+
+    <Fact>
+    Public Sub CredentialEditAndDeleteWithUndo()
+        Dim objProject As CProject = ActionCommandTests.NewProject()
+        Dim objCredential As FOXCore.CCredential = objProject.Credentials.CreateNewCredentialObject("Login")
+        objProject.Credentials.AddCredentialByObject(objCredential)
+        Dim objEdited As FOXCore.CCredential = objCredential.Clone
+        objEdited.Name = "Admin"
+        With objProject.Command
+            .RunNewCommand(New CCommand.CCredential_Edit(objProject, objCredential, objEdited))
+            Assert.True(objProject.Credentials.ExistsByName("Admin"))
+            .RunNewCommand(New CCommand.CCredential_Delete(objProject, New List(Of FOXCore.CCredential) From {objEdited}))
+            Assert.Equal(0, objProject.Credentials.Count)
+            .Undo()
+            .Undo()
+            Assert.True(objProject.Credentials.ExistsByName("Login"))
+            Assert.False(objProject.Credentials.ExistsByName("Admin"))
+        End With
+    End Sub
+
+    <Fact>
     Public Sub QuickEditRepointsOnlyTheConnectionsActions()
         Dim objProject As CProject = ActionCommandTests.NewProject()
         Dim objTask As CTask = objProject.CurrentTask
