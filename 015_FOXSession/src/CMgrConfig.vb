@@ -11,7 +11,7 @@ Imports FOXEnum
 ''' DAO table recordsets, so no value is put into SQL text. Setting ConfigPath makes the database
 ''' from the schema the part ships (Schemas\FTManager.sql) when it does not exist yet.
 ''' </summary>
-Public Class CMgrConfig
+Partial Public Class CMgrConfig
 
     Private Const mstrMANAGER_FILE As String = "FTManager.mdb"
 
@@ -236,256 +236,7 @@ Public Class CMgrConfig
     End Function
 #End Region
 
-#Region "Bots"
-    Public Function LocalBotExistsForAnyUser() As Boolean
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db)
-                Dim rsBots As DAO.Recordset = db.OpenRecordset("tblBots", DAO.RecordsetTypeEnum.dbOpenDynaset)
-                Do Until rsBots.EOF
-                    If String.Equals(CStr(FieldVal(rsBots, "BotComputerName", "")).Trim, Environment.MachineName, StringComparison.OrdinalIgnoreCase) Then Return True
-                    rsBots.MoveNext()
-                Loop
-                Return False
-            End Function)
-    End Function
 
-    ''' <summary>
-    ''' Stores a bot for the computer and Windows user unless one is stored already
-    ''' (blnAlreadyExists, intBotID its ID); otherwise intBotID is the new bot's ID.
-    ''' </summary>
-    Public Function SaveBotToBotsTableAndGetBotID(ByVal strBotComputerName As String, ByVal venmWindowsUser As genmWindowsUser, ByVal strWindowsUsername As String,
-                                                  ByRef intBotID As Integer, ByRef blnAlreadyExists As Boolean) As Boolean
-        Dim intID As Integer = 0
-        Dim blnExists As Boolean = False
-        SaveBotToBotsTableAndGetBotID = WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db)
-                Dim rsBots As DAO.Recordset = db.OpenRecordset("tblBots", DAO.RecordsetTypeEnum.dbOpenDynaset)
-                Do Until rsBots.EOF
-                    If String.Equals(CStr(FieldVal(rsBots, "BotComputerName", "")).Trim, strBotComputerName.Trim, StringComparison.OrdinalIgnoreCase) AndAlso
-                       CInt(FieldVal(rsBots, "WindowsUser", 0)) = venmWindowsUser AndAlso
-                       String.Equals(CStr(FieldVal(rsBots, "WindowsUsername", "")), If(strWindowsUsername, ""), StringComparison.OrdinalIgnoreCase) Then
-                        intID = CInt(rsBots.Fields("BotID").Value)
-                        blnExists = True
-                        Exit Do
-                    End If
-                    rsBots.MoveNext()
-                Loop
-                rsBots.Close()
-                If Not blnExists Then
-                    intID = AddRow(db, "tblBots", "BotID",
-                        Sub(rs)
-                            rs.Fields("BotComputerName").Value = strBotComputerName.Trim
-                            rs.Fields("WindowsUser").Value = CInt(venmWindowsUser)
-                            rs.Fields("WindowsUsername").Value = If(strWindowsUsername, "")
-                            rs.Fields("Notes").Value = ""
-                        End Sub)
-                End If
-                Return True
-            End Function)
-        intBotID = intID
-        blnAlreadyExists = blnExists
-    End Function
-
-    ''' <summary>
-    ''' Adds each stored bot that the session's bots lack.
-    ''' </summary>
-    Public Function ReadBotsFromConfig() As Boolean
-        If mobjBots Is Nothing Then Return False
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db)
-                Dim rsBots As DAO.Recordset = db.OpenRecordset("tblBots", DAO.RecordsetTypeEnum.dbOpenDynaset)
-                Do Until rsBots.EOF
-                    Dim intBotID As Integer = CInt(rsBots.Fields("BotID").Value)
-                    If Not mobjBots.ContainsKey(intBotID) Then
-                        Dim objBot As New CBot(CStr(FieldVal(rsBots, "BotComputerName", "")), intBotID)
-                        objBot.Diag = mobjDiag
-                        objBot.WindowsUser = CInt(FieldVal(rsBots, "WindowsUser", 0))
-                        objBot.WindowsUsername = CStr(FieldVal(rsBots, "WindowsUsername", ""))
-                        objBot.Notes = CStr(FieldVal(rsBots, "Notes", ""))
-                        mobjBots.AddBot(objBot)
-                    End If
-                    rsBots.MoveNext()
-                Loop
-                rsBots.Close()
-                Return True
-            End Function)
-    End Function
-
-    Public Function UpdateBotNotes(ByVal objBot As CBot) As Boolean
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db) EditRow(db, "tblBots", "BotID", objBot.BotID, Sub(rs) rs.Fields("Notes").Value = If(objBot.Notes, "")))
-    End Function
-
-    Public Function SaveEditedBotValues(ByVal objBot As CBot) As Boolean
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db) EditRow(db, "tblBots", "BotID", objBot.BotID,
-                Sub(rs)
-                    rs.Fields("BotComputerName").Value = objBot.BotComputerName
-                    rs.Fields("WindowsUser").Value = CInt(objBot.WindowsUser)
-                    rs.Fields("WindowsUsername").Value = If(objBot.WindowsUsername, "")
-                    rs.Fields("Notes").Value = If(objBot.Notes, "")
-                End Sub))
-    End Function
-
-    ''' <summary>
-    ''' Deletes the bot and the links of jobs and queue items to it.
-    ''' </summary>
-    Public Function RemoveBot(ByVal objBot As CBot) As Boolean
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db)
-                DeleteRows(db, "tblBots", "BotID", objBot.BotID)
-                DeleteRows(db, "tblJobBots", "BotID", objBot.BotID)
-                DeleteRows(db, "tblQueueItemBots", "BotID", objBot.BotID)
-                Return True
-            End Function)
-    End Function
-
-    Public Function AddBotPort(ByVal objBot As CBot) As Boolean
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db)
-                AddRow(db, "tblMachinePorts", "MachinePortID",
-                    Sub(rs)
-                        rs.Fields("BotID").Value = objBot.BotID
-                        rs.Fields("BotComputerName").Value = objBot.BotComputerName
-                        rs.Fields("PortNumber").Value = objBot.PortNumber
-                    End Sub)
-                Return True
-            End Function)
-    End Function
-
-    Public Function EditBotPort(ByVal objBot As CBot) As Boolean
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db) EditRow(db, "tblMachinePorts", "BotID", objBot.BotID, Sub(rs) rs.Fields("PortNumber").Value = objBot.PortNumber))
-    End Function
-
-    Public Function DeleteBotPort(ByVal objBot As CBot) As Boolean
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db)
-                DeleteRows(db, "tblMachinePorts", "BotID", objBot.BotID)
-                Return True
-            End Function)
-    End Function
-
-    ''' <summary>
-    ''' Fills dicPorts: upper-cased computer name to (bot ID to port).
-    ''' </summary>
-    Public Function ReadMachinePorts(ByVal dicPorts As Dictionary(Of String, Dictionary(Of Integer, Integer))) As Boolean
-        If dicPorts Is Nothing Then Return False
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db)
-                Dim rsPorts As DAO.Recordset = db.OpenRecordset("tblMachinePorts", DAO.RecordsetTypeEnum.dbOpenDynaset)
-                Do Until rsPorts.EOF
-                    Dim strMachine As String = CStr(FieldVal(rsPorts, "BotComputerName", "")).ToUpper.Trim
-                    If Not dicPorts.ContainsKey(strMachine) Then dicPorts.Add(strMachine, New Dictionary(Of Integer, Integer))
-                    dicPorts(strMachine)(CInt(FieldVal(rsPorts, "BotID", 0))) = CInt(FieldVal(rsPorts, "PortNumber", 0))
-                    rsPorts.MoveNext()
-                Loop
-                rsPorts.Close()
-                Return True
-            End Function)
-    End Function
-#End Region
-
-#Region "Jobs"
-    ''' <summary>
-    ''' Stores a new job unless one of that name is stored already (blnJobExists); intJobID is the
-    ''' new or the stored job's ID.
-    ''' </summary>
-    Public Function SaveJobToJobsTableAndGetJobID(ByVal strJobName As String, ByVal venmJobType As genmMgrJobType, ByVal strProjectPath As String,
-                                                  ByVal strDatabasePath As String, ByRef intJobID As Integer, ByRef blnJobExists As Boolean) As Boolean
-        Dim intID As Integer = 0
-        Dim blnExists As Boolean = False
-        SaveJobToJobsTableAndGetJobID = WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db)
-                Dim rsJobs As DAO.Recordset = db.OpenRecordset("tblJobs", DAO.RecordsetTypeEnum.dbOpenDynaset)
-                Do Until rsJobs.EOF
-                    If String.Equals(CStr(FieldVal(rsJobs, "JobName", "")).Trim, strJobName.Trim, StringComparison.OrdinalIgnoreCase) Then
-                        intID = CInt(rsJobs.Fields("JobID").Value)
-                        blnExists = True
-                        Exit Do
-                    End If
-                    rsJobs.MoveNext()
-                Loop
-                rsJobs.Close()
-                If Not blnExists Then
-                    intID = AddRow(db, "tblJobs", "JobID",
-                        Sub(rs)
-                            rs.Fields("JobName").Value = strJobName.Trim
-                            rs.Fields("JobType").Value = CInt(venmJobType)
-                            rs.Fields("ProjectPath").Value = If(strProjectPath, "")
-                            rs.Fields("DatabasePath").Value = If(strDatabasePath, "")
-                        End Sub)
-                End If
-                Return True
-            End Function)
-        intJobID = intID
-        blnJobExists = blnExists
-    End Function
-
-    Public Function ReadJobs(ByVal objJobs As CJobs) As Boolean
-        If objJobs Is Nothing Then Return False
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db)
-                Dim rsJobs As DAO.Recordset = db.OpenRecordset("tblJobs", DAO.RecordsetTypeEnum.dbOpenDynaset)
-                Do Until rsJobs.EOF
-                    Dim intJobID As Integer = CInt(rsJobs.Fields("JobID").Value)
-                    Dim objJob As New CJob(CStr(FieldVal(rsJobs, "JobName", "")), intJobID, Nothing, Nothing, ReadLinks(db, "tblJobBots", "JobID", intJobID, "BotID"))
-                    objJob.JobType = CInt(FieldVal(rsJobs, "JobType", 0))
-                    objJob.FullProjectPath = CStr(FieldVal(rsJobs, "ProjectPath", ""))
-                    objJob.FullDatabasePath = CStr(FieldVal(rsJobs, "DatabasePath", ""))
-                    objJob.Notes = CStr(FieldVal(rsJobs, "Notes", ""))
-                    objJob.StartupTaskID = CInt(FieldVal(rsJobs, "StartupTaskID", 0))
-                    objJobs.Add(intJobID.ToString, objJob)
-                    rsJobs.MoveNext()
-                Loop
-                rsJobs.Close()
-                Return True
-            End Function)
-    End Function
-
-    Public Function UpdateJobNotes(ByVal objJob As CJob) As Boolean
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db) EditRow(db, "tblJobs", "JobID", objJob.JobID,
-                Sub(rs)
-                    rs.Fields("Notes").Value = If(objJob.Notes, "")
-                    rs.Fields("StartupTaskID").Value = objJob.StartupTaskID
-                End Sub))
-    End Function
-
-    Public Function UpdateJobBots(ByVal objJob As CJob) As Boolean
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db)
-                WriteLinks(db, "tblJobBots", "JobID", objJob.JobID, "BotID", objJob.BotIDs)
-                Return True
-            End Function)
-    End Function
-
-    Public Function SaveEditedJobValues(ByVal objJob As CJob) As Boolean
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db)
-                If Not EditRow(db, "tblJobs", "JobID", objJob.JobID,
-                    Sub(rs)
-                        rs.Fields("JobName").Value = objJob.JobName
-                        rs.Fields("JobType").Value = CInt(objJob.JobType)
-                        rs.Fields("ProjectPath").Value = If(objJob.FullProjectPath, "")
-                        rs.Fields("DatabasePath").Value = If(objJob.FullDatabasePath, "")
-                        rs.Fields("Notes").Value = If(objJob.Notes, "")
-                        rs.Fields("StartupTaskID").Value = objJob.StartupTaskID
-                    End Sub) Then Return False
-                WriteLinks(db, "tblJobBots", "JobID", objJob.JobID, "BotID", objJob.BotIDs)
-                Return True
-            End Function)
-    End Function
-
-    Public Function RemoveJob(ByVal objJob As CJob) As Boolean
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db)
-                DeleteRows(db, "tblJobs", "JobID", objJob.JobID)
-                DeleteRows(db, "tblJobBots", "JobID", objJob.JobID)
-                Return True
-            End Function)
-    End Function
-#End Region
 
 #Region "Queue items"
     ''' <summary>
@@ -598,12 +349,12 @@ Public Class CMgrConfig
             Function(db)
                 Dim rsItems As DAO.Recordset = db.OpenRecordset("tblQueueItems", DAO.RecordsetTypeEnum.dbOpenDynaset)
                 Do Until rsItems.EOF
-                    Dim objQueueItem As New CQueueItem
+                    Dim intQueueItemID As Integer = CInt(rsItems.Fields("QueueItemID").Value)
+                    Dim objQueueItem As New CQueueItem(CStr(FieldVal(rsItems, "Nickname", "")), Nothing, Nothing,
+                                                       ReadLinks(db, "tblQueueItemBots", "QueueItemID", intQueueItemID, "BotID"), objBots)
                     With objQueueItem
                         .Diag = mobjDiag
-                        .Bots = objBots
-                        .QueueItemID = CInt(rsItems.Fields("QueueItemID").Value)
-                        .Nickname = CStr(FieldVal(rsItems, "Nickname", ""))
+                        .QueueItemID = intQueueItemID
                         .JobID = CStr(FieldVal(rsItems, "JobID", ""))
                         .JobType = CInt(FieldVal(rsItems, "JobType", 0))
                         .ProjectPath = CStr(FieldVal(rsItems, "ProjectPath", ""))
@@ -614,7 +365,6 @@ Public Class CMgrConfig
                         .ScheduleItemID = CInt(FieldVal(rsItems, "ScheduleItemID", 0))
                         .TriggerFilepath = CStr(FieldVal(rsItems, "TriggerFilepath", ""))
                         .QueueItemRunState = CInt(FieldVal(rsItems, "RunState", 0))
-                        .BotIDs = ReadLinks(db, "tblQueueItemBots", "QueueItemID", .QueueItemID, "BotID")
                     End With
                     objQueueItems.Add(objQueueItem.QueueItemID.ToString, objQueueItem)
                     rsItems.MoveNext()
@@ -625,103 +375,6 @@ Public Class CMgrConfig
     End Function
 #End Region
 
-#Region "Schedule items"
-    Private Shared Sub WriteScheduleItem(ByVal rs As DAO.Recordset, ByVal objItem As CScheduleItem)
-        With objItem
-            rs.Fields("ScheduleItemName").Value = If(.ScheduleItemName, "")
-            rs.Fields("ScheduleType").Value = CInt(.ScheduleType)
-            rs.Fields("ScheduleItemType").Value = CInt(.ScheduleItemType)
-            rs.Fields("ScheduledTriggerType").Value = CInt(.ScheduledTriggerType)
-            rs.Fields("RecurrenceRule").Value = CInt(.RecurrenceRule)
-            rs.Fields("EndType").Value = CInt(.EndType)
-            rs.Fields("StartDateTime").Value = .StartDateTime
-            rs.Fields("EndDateTime").Value = .EndDateTime
-            rs.Fields("Sunday").Value = .Sunday
-            rs.Fields("Monday").Value = .Monday
-            rs.Fields("Tuesday").Value = .Tuesday
-            rs.Fields("Wednesday").Value = .Wednesday
-            rs.Fields("Thursday").Value = .Thursday
-            rs.Fields("Friday").Value = .Friday
-            rs.Fields("Saturday").Value = .Saturday
-            rs.Fields("NumberOfMinutes").Value = CStr(.NumberOfMinutes)
-            rs.Fields("NumberOfHours").Value = CStr(.NumberOfHours)
-            rs.Fields("NumberOfDays").Value = CStr(.NumberOfDays)
-            rs.Fields("NumberOfWeeks").Value = CStr(.NumberOfWeeks)
-            rs.Fields("NumberOfRuns").Value = CStr(.NumberOfRuns)
-            rs.Fields("Notes").Value = If(.Notes, "")
-        End With
-    End Sub
-
-    ''' <summary>
-    ''' Stores a new schedule item with its jobs and sets its ScheduleID.
-    ''' </summary>
-    Public Function SaveScheduleItemToScheduleItemsTable(ByVal objScheduleItem As CScheduleItem) As Boolean
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db)
-                objScheduleItem.ScheduleID = AddRow(db, "tblScheduleItems", "ScheduleID", Sub(rs) WriteScheduleItem(rs, objScheduleItem))
-                WriteJobNames(db, "tblScheduleItemJobs", "ScheduleID", objScheduleItem.ScheduleID, objScheduleItem.JobIDs)
-                Return True
-            End Function)
-    End Function
-
-    Public Function UpdateScheduleItem(ByVal objScheduleItem As CScheduleItem) As Boolean
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db)
-                If Not EditRow(db, "tblScheduleItems", "ScheduleID", objScheduleItem.ScheduleID, Sub(rs) WriteScheduleItem(rs, objScheduleItem)) Then Return False
-                WriteJobNames(db, "tblScheduleItemJobs", "ScheduleID", objScheduleItem.ScheduleID, objScheduleItem.JobIDs)
-                Return True
-            End Function)
-    End Function
-
-    Public Function RemoveScheduleItem(ByVal objScheduleItem As CScheduleItem) As Boolean
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db)
-                DeleteRows(db, "tblScheduleItems", "ScheduleID", objScheduleItem.ScheduleID)
-                DeleteRows(db, "tblScheduleItemJobs", "ScheduleID", objScheduleItem.ScheduleID)
-                Return True
-            End Function)
-    End Function
-
-    Public Function ReadScheduleItems(ByVal objScheduleItems As CScheduleItems) As Boolean
-        If objScheduleItems Is Nothing Then Return False
-        Return WithDatabase(MethodBase.GetCurrentMethod,
-            Function(db)
-                Dim rsItems As DAO.Recordset = db.OpenRecordset("tblScheduleItems", DAO.RecordsetTypeEnum.dbOpenDynaset)
-                Do Until rsItems.EOF
-                    Dim objItem As New CScheduleItem
-                    With objItem
-                        .ScheduleID = CInt(rsItems.Fields("ScheduleID").Value)
-                        .ScheduleItemName = CStr(FieldVal(rsItems, "ScheduleItemName", ""))
-                        .ScheduleType = CInt(FieldVal(rsItems, "ScheduleType", 0))
-                        .ScheduleItemType = CInt(FieldVal(rsItems, "ScheduleItemType", 0))
-                        .ScheduledTriggerType = CInt(FieldVal(rsItems, "ScheduledTriggerType", 0))
-                        .RecurrenceRule = CInt(FieldVal(rsItems, "RecurrenceRule", 0))
-                        .EndType = CInt(FieldVal(rsItems, "EndType", 0))
-                        .StartDateTime = CDate(FieldVal(rsItems, "StartDateTime", Date.MinValue))
-                        .EndDateTime = CDate(FieldVal(rsItems, "EndDateTime", Date.MinValue))
-                        .Sunday = CBool(FieldVal(rsItems, "Sunday", False))
-                        .Monday = CBool(FieldVal(rsItems, "Monday", False))
-                        .Tuesday = CBool(FieldVal(rsItems, "Tuesday", False))
-                        .Wednesday = CBool(FieldVal(rsItems, "Wednesday", False))
-                        .Thursday = CBool(FieldVal(rsItems, "Thursday", False))
-                        .Friday = CBool(FieldVal(rsItems, "Friday", False))
-                        .Saturday = CBool(FieldVal(rsItems, "Saturday", False))
-                        .NumberOfMinutes = FieldVal(rsItems, "NumberOfMinutes", "")
-                        .NumberOfHours = FieldVal(rsItems, "NumberOfHours", "")
-                        .NumberOfDays = FieldVal(rsItems, "NumberOfDays", "")
-                        .NumberOfWeeks = FieldVal(rsItems, "NumberOfWeeks", "")
-                        .NumberOfRuns = FieldVal(rsItems, "NumberOfRuns", "")
-                        .Notes = CStr(FieldVal(rsItems, "Notes", ""))
-                    End With
-                    ReadJobNames(db, "tblScheduleItemJobs", "ScheduleID", objItem.ScheduleID, objItem.JobIDs)
-                    objScheduleItems.Add(objItem.ScheduleID, objItem)
-                    rsItems.MoveNext()
-                Loop
-                rsItems.Close()
-                Return True
-            End Function)
-    End Function
-#End Region
 
 #Region "Triggers"
     Private Shared Sub WriteTrigger(ByVal rs As DAO.Recordset, ByVal objTrigger As CTriggerItem)

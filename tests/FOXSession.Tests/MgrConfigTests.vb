@@ -1,0 +1,80 @@
+Imports System.IO
+Imports DraroRa
+Imports FOXEnum
+Imports FOXSession
+
+Public Class MgrConfigTests
+
+    Private Shared Function NewConfig() As CMgrConfig
+        Dim objConfig As New CMgrConfig With {.Bots = New CBots}
+        objConfig.ConfigPath = Path.Combine(Path.GetTempPath(), "foxsession-" & Guid.NewGuid.ToString("N"))
+        Return objConfig
+    End Function
+
+    <Fact>
+    Public Sub QueueItemIsStoredReadUpdatedAndRemoved()
+        Dim objConfig As CMgrConfig = NewConfig()
+        Assert.True(File.Exists(objConfig.DatabasePath))
+        Dim objItem As New CQueueItem("Nightly", Nothing, Nothing, New List(Of Integer) From {3, 5}, objConfig.Bots) With {
+            .JobID = "7", .JobType = genmMgrJobType.DataJob, .ProjectPath = "/bots/a.fox", .FullDataPath = "/data/a.mdb!T", .SourceType = genmMgrSourceType.API}
+        Dim intID As Integer
+        Assert.True(objConfig.SaveQueueItemToQueueItemsTableAndGetQueueItemID(objItem, True, intID, #2026-03-01 08:00#))
+        Assert.True(intID > 0)
+        objItem.QueueItemID = intID
+        Assert.True(objConfig.UpdateQueueItemBots(objItem))
+        objItem.QueueItemRunState = genmMgrQueueItemRunState.Paused
+        Assert.True(objConfig.UpdateQueueItemRunState(objItem, "2026-03-01 09:00"))
+
+        Dim strStart As String = "", strCreate As String = "", strCode As String = "", strText As String = ""
+        Dim venmState As genmMgrQueueItemRunState, blnRet As Boolean, venmSource As genmMgrSourceType
+        Assert.True(objConfig.QueryExistingQueueItem(intID, strStart, strCreate, venmState, blnRet, venmSource, strCode, strText))
+        Assert.Equal("2026-03-01 09:00", strStart)
+        Assert.Equal(genmMgrQueueItemRunState.Paused, venmState)
+        Assert.Equal(genmMgrSourceType.API, venmSource)
+
+        Dim objItems As New CQueueItems
+        Assert.True(objConfig.ReadQueueItems(objItems, objConfig.Bots))
+        Dim objRead As CQueueItem = objItems.Item(intID.ToString)
+        Assert.Equal("Nightly", objRead.Nickname)
+        Assert.Equal("/data/a.mdb!T", objRead.FullDataPath)
+        Assert.True(objRead.RunAfterTask)
+        Assert.Equal({3, 5}, objRead.BotIDs)
+
+        Assert.True(objConfig.RemoveQueueItem(objItem))
+        Assert.False(objConfig.QueueItemIDExists(intID))
+        Assert.False(objConfig.QueryExistingQueueItem(intID, strStart, strCreate, venmState, blnRet, venmSource, strCode, strText))
+    End Sub
+
+    <Fact>
+    Public Sub TriggerIsStoredOnceEditedDisabledAndRemoved()
+        Dim objConfig As CMgrConfig = NewConfig()
+        Dim objTrigger As New CTriggerItem With {.TriggerItemName = "Inbox", .TriggerType = genmMgrTriggerType.File_Trigger, .FolderToLookIn = "/in"}
+        objTrigger.FilesToLookFor.Add("*.TXT")
+        objTrigger.JobIDs.Add(7, "Nightly")
+        Dim intID As Integer, blnExists As Boolean
+        Assert.True(objConfig.SaveFileTriggerAndGetTriggerID(objTrigger, intID, blnExists))
+        Assert.False(blnExists)
+        objTrigger.TriggerItemID = intID
+        Dim intSecondID As Integer
+        Assert.True(objConfig.SaveIdleTriggerAndGetTriggerID(New CTriggerItem With {.TriggerItemName = " inbox"}, intSecondID, blnExists))
+        Assert.True(blnExists)
+        Assert.Equal(intID, intSecondID)
+
+        objTrigger.FolderToMoveTo = "/done"
+        Assert.True(objConfig.SaveEditedFileTriggerValues(objTrigger))
+        Assert.True(objConfig.SetTriggerStatus(objTrigger, True))
+        Dim objTriggers As New CTriggerItems
+        Assert.True(objConfig.ReadTriggerItems(objTriggers))
+        Dim objRead As CTriggerItem = objTriggers.TriggerItem(intID)
+        Assert.Equal(1, objTriggers.Count)
+        Assert.Equal("/done", objRead.FolderToMoveTo)
+        Assert.True(objRead.Disabled)
+        Assert.Equal({"*.TXT"}, objRead.FilesToLookFor)
+        Assert.Equal("Nightly", objRead.JobIDs(7))
+
+        Assert.True(objConfig.RemoveTrigger(objTrigger))
+        objTriggers = New CTriggerItems
+        Assert.True(objConfig.ReadTriggerItems(objTriggers))
+        Assert.Equal(0, objTriggers.Count)
+    End Sub
+End Class
