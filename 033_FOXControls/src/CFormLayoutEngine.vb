@@ -168,7 +168,10 @@ Public Class CFormLayoutEngine
     ''' <summary>Places the sections, the notes and the button bar on ctlHost (a form or panel).</summary>
     Public Sub Display(ctlHost As Control)
         mctlHost = ctlHost
-        If mpnlMain Is Nothing Then mpnlMain = New Panel With {.Dock = DockStyle.Fill, .AutoScroll = True}
+        If mpnlMain Is Nothing Then
+            mpnlMain = New Panel With {.Dock = DockStyle.Fill, .AutoScroll = True}
+            AddHandler mpnlMain.Resize, Sub(s, e) RefreshDisplay()
+        End If
         If ThemeOf() IsNot Nothing Then mpnlMain.BackColor = ThemeOf().FormBackcolor
         For Each objSection As CLayoutSection In mlstSections
             If objSection.RealSectionPanel.Parent IsNot mpnlMain Then mpnlMain.Controls.Add(objSection.RealSectionPanel)
@@ -177,7 +180,6 @@ Public Class CFormLayoutEngine
         ctlHost.Controls.Add(mpnlMain)
         If mobjButtonBar IsNot Nothing Then ctlHost.Controls.Add(mobjButtonBar)
         mpnlMain.BringToFront()
-        AddHandler mpnlMain.Resize, Sub(s, e) RefreshDisplay()
         Call RefreshDisplay()
     End Sub
 
@@ -255,7 +257,6 @@ Public Class CFormLayoutEngine
             mdicControls(strKey) = ctl
             mdicCells(strKey) = objCell
         End If
-        ctl.Tag = If(ctl.Tag, strKey)
         Call ApplyTheme(ctl)
         If TypeOf ctl Is ucTextbox Then
             AddHandler DirectCast(ctl, ucTextbox).TextChanged, Sub(s, e)

@@ -159,7 +159,7 @@ Public Class ucStartupMsg_Login
         If AppSecurity Is Nothing OrElse strUser = "" OrElse Not IO.File.Exists(UserDatabasePath) Then Return False
         intProfileID = CInt(AppSecurity.GetProfileIDFromUsername(UserDatabasePath, strUser))
         If intProfileID <= 0 Then Return False
-        objUsers = New FOXCore.CUsers With {.UserCfgPath = IO.Path.GetDirectoryName(UserDatabasePath)}
+        objUsers = New FOXCore.CUsers With {.Core = New FOXCore.CCore, .UserCfgPath = IO.Path.GetDirectoryName(UserDatabasePath)}
         If Not objUsers.ReadUser(intProfileID) Then Return False
         With objUsers.CurrentUser
             Return Not .Disabled AndAlso Not .Locked AndAlso .Password = strPassword

@@ -1,3 +1,4 @@
+Imports DAO = Microsoft.Office.Interop.Access.Dao
 Imports FOXControls
 Imports FOXEnum
 Imports FOXThemes
@@ -24,20 +25,28 @@ Public Class ControlsTests
     End Sub
 
     <Fact>
-    Public Sub LoginOkHandsBackTheUserAndRefusesWithoutHisDatabase()
-        Dim uc As New ucStartupMsg_Login With {.UserDatabasePath = "/nonexistent/FTConfiguration.mdb"}
-        Dim strUser As String = Nothing
-        Dim blnAuth As Boolean = True
-        AddHandler uc.UserLogon, Sub(bln, str, int)
-                                     blnAuth = bln
-                                     strUser = str
-                                 End Sub
-        uc.txtUserName.Text = "alice"
-        uc.txtPassword.Text = "secret"
+    Public Sub LoginOkHandsBackTheUserWhosePasswordMatches()
+        Dim strFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "foxcontrols-" & Guid.NewGuid.ToString("N"))
+        Dim strConfig As String = IO.Path.Combine(strFolder, "FTConfiguration.mdb")
+        IO.Directory.CreateDirectory(strFolder)
+        Assert.True(New FOXCore.CCorePrep().PrepAllCoreFiles(strConfig, IO.Path.Combine(strFolder, "FTGlobals.mdb"), IO.Path.Combine(strFolder, "FTSystem.mdb"), ""))
+        Dim objDB As DAO.Database = New DAO.DBEngine().OpenDatabase(strConfig)
+        Dim rst As DAO.Recordset = objDB.OpenRecordset("Users", DAO.RecordsetTypeEnum.dbOpenTable)
+        Using objEncryption As New FOXEncryption.CAESEncryption
+            rst.AddNew() : rst.Fields("Username").Value = "Bob" : rst.Fields("ProfileType").Value = 1
+            rst.Fields("AccessCode").Value = objEncryption.Encrypt("s3cret") & "|2|{U}|{D}|0|0|0|0|0" : rst.Update()
+        End Using
+        rst.Close() : objDB.Close()
+
+        Dim uc As New ucStartupMsg_Login With {.UserDatabasePath = strConfig, .AppSecurity = New FOXCore.CCore().AppSecurity}
+        Dim lstLogons As New List(Of String)
+        AddHandler uc.UserLogon, Sub(bln, str, int) lstLogons.Add(bln & ":" & str & ":" & int)
+        uc.txtUserName.Text = "bob"
+        uc.txtPassword.Text = "wrong"
         uc.btnOk.PerformClick()
-        Assert.Equal("alice", strUser)
-        Assert.False(blnAuth)
-        Assert.Equal("", uc.txtPassword.Text)
+        uc.txtPassword.Text = "s3cret"
+        uc.btnOk.PerformClick()
+        Assert.Equal({"False:bob:0", "True:bob:1"}, lstLogons)
     End Sub
 
     <Fact>
