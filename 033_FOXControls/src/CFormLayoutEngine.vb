@@ -338,31 +338,4 @@ Public Class CLayoutButtonBarItem
     Friend Sub New(btn As ccButton)
         Button = btn
     End Sub
-
-    Public Property Text As String
-        Get
-            Return Button.Text
-        End Get
-        Set(value As String)
-            Button.Text = value
-        End Set
-    End Property
-
-    Public Property Enabled As Boolean
-        Get
-            Return Button.Enabled
-        End Get
-        Set(value As Boolean)
-            Button.Enabled = value
-        End Set
-    End Property
-
-    Public Property Visible As Boolean
-        Get
-            Return Button.Visible
-        End Get
-        Set(value As Boolean)
-            Button.Visible = value
-        End Set
-    End Property
 End Class

@@ -236,12 +236,6 @@ Public Class CLayoutCell
         mobjColumn = objColumn
     End Sub
 
-    Public ReadOnly Property Controls As List(Of Control)
-        Get
-            Return mlstControls.Select(Function(o) o.Key).ToList()
-        End Get
-    End Property
-
     Friend Sub Add(ctl As Control, intWidth As Integer)
         mlstControls.Add(New KeyValuePair(Of Control, Integer)(ctl, intWidth))
     End Sub
