@@ -73,7 +73,7 @@ namespace DraroRa
             {
                 if (!CRemoting.IsListening("127.0.0.1", intPort))
                 {
-                    string strExe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, mstrBOT_EXE);
+                    string strExe = Path.Combine(Path.GetDirectoryName(typeof(CServiceListener).Assembly.Location), mstrBOT_EXE);
                     Notify(EventLogEntryType.Information, "Starting " + strExe + " for hub " + strHub + " on port " + intPort + ".");
                     Process.Start(new ProcessStartInfo(strExe, "/HUB=\"" + strHub + "\" /PORT=" + intPort) { UseShellExecute = false });
 

@@ -1,0 +1,58 @@
+using System;
+using System.CodeDom.Compiler;
+using System.Diagnostics;
+using System.IO;
+using System.Threading;
+using DraroRa;
+using FOXEnum;
+using Microsoft.CSharp;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace DraroRa.Tests
+{
+    public class ServiceTests
+    {
+        // Stands in for FoxBot.exe: notes its arguments, then listens on the port it was given.
+        private const string mstrFAKE_BOT = @"class P { static void Main(string[] a) {
+            System.IO.File.WriteAllText(System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, ""FoxBot.args""), string.Join("" "", a));
+            var l = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, int.Parse(a[1].Substring(6))); l.Start();
+            System.Threading.Thread.Sleep(5000); } }";
+
+        [Fact]
+        public void ServiceUnderMonoServiceAnswersAliveAndStartsTheBot()
+        {
+            string strDir = AppDomain.CurrentDomain.BaseDirectory;
+            string strLock = Path.Combine(Path.GetTempPath(), "FoxServiceTest.lock");
+            string strArgs = Path.Combine(strDir, "FoxBot.args");
+            File.Delete(strArgs);
+            var objOptions = new CompilerParameters { GenerateExecutable = true, OutputAssembly = Path.Combine(strDir, "FoxBot.exe") };
+            objOptions.ReferencedAssemblies.Add("System.dll");
+            Assert.False(new CSharpCodeProvider().CompileAssemblyFromSource(objOptions, mstrFAKE_BOT).Errors.HasErrors);
+
+            Process.Start("mono-service", "-l:" + strLock + " -d:" + strDir + " FoxService.exe").WaitForExit();
+            try
+            {
+                var objClient = new CServiceClient();
+                object objReply = null;
+                for (int i = 0; i < 50 && !objClient.SendMsgToSvc(Environment.MachineName, genmServiceTransactionEventType.ClientRequest_CheckServiceAlive, ref objReply, null); i++)
+                    Thread.Sleep(200);
+                Assert.Equal(true, objReply);
+
+                string[] aryParams = { "HUBPC", "", "user", "", "0", "12700" };
+                Assert.True(objClient.SendMsgToSvc(Environment.MachineName, genmServiceTransactionEventType.StartBot, ref objReply, aryParams));
+                object[] aryReply = (object[])objReply;
+                Assert.Equal(true, aryReply[1]);
+                Assert.Equal(genmBotRunState.Ready, (genmBotRunState)aryReply[2]);
+                Assert.Equal("/HUB=HUBPC /PORT=12700", File.ReadAllText(strArgs));
+            }
+            finally
+            {
+                if (File.Exists(strLock))
+                    Process.Start("kill", File.ReadAllText(strLock).Trim()).WaitForExit();
+                File.Delete(Path.Combine(strDir, "FoxBot.exe"));
+            }
+        }
+    }
+}
