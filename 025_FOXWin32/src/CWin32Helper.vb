@@ -56,6 +56,8 @@ Partial Public Class CWin32Helper
     ''' Splits a full path into its folder (with the trailing separator), the file name without
     ''' extension, and the extension (with its dot). strTableName gets the file name without
     ''' extension too (the table of a dBASE-style file); blnIsUNC tells a \\machine\share path.
+    ''' An Access table written file!table ("C:\d\sales.mdb!Orders") gives the file as the path,
+    ''' the table as file and table name, and no extension.
     ''' </summary>
     Public Sub GetPathElements(ByVal strFullPath As String, ByRef strPath As String, ByRef strFileName As String,
                                Optional ByRef strExt As String = "", Optional ByRef strTableName As String = "",
@@ -63,6 +65,14 @@ Partial Public Class CWin32Helper
         Dim strLocal As String = If(strFullPath, "")
         blnIsUNC = strLocal.StartsWith("\\") OrElse strLocal.StartsWith("//")
         strLocal = LocalPath(strLocal)
+        Dim intBang As Integer = strLocal.LastIndexOf("!"c)
+        If intBang > 0 AndAlso strLocal.IndexOf(Path.DirectorySeparatorChar, intBang) < 0 Then
+            strPath = strLocal.Substring(0, intBang)
+            strFileName = strLocal.Substring(intBang + 1)
+            strExt = ""
+            strTableName = strFileName
+            Return
+        End If
         Dim intSep As Integer = strLocal.LastIndexOf(Path.DirectorySeparatorChar)
         Dim strName As String = strLocal.Substring(intSep + 1)
         strPath = strLocal.Substring(0, intSep + 1)
