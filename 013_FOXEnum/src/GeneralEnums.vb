@@ -1098,7 +1098,7 @@ Public Enum genmDataSourceType
     dstExcel50 = 214
     dstExcel90 = 215
     dstExcelReportTable = 216
-    dstLocalDirectory = 217
+    dstLocalDirectory = AccessFiles
     dstLocalOrPrinter = 218
     dstText = 219
     dstTextReport = 220
@@ -1116,7 +1116,7 @@ Public Enum genmDataSourceType
     fdstVisionExclusive = 232
     genmDataSourceActiveDatabase = 233
     genmDataSourceDatabase = 234
-    genmDataSourceQuery = 235
+    genmDataSourceQuery = AccessFiles
     POLImport = 236
     genmDataSourceTypeUnknown = Unknown
     None = Unknown
@@ -1155,8 +1155,8 @@ Public Enum genmDataSourceType
     dstDBase = DBaseFiles
     dstDBASE3 = DBaseFiles
     enmDST_DBF = DBaseFiles
-    gintCONNECTION_DBASE = DBaseFiles
-    gintCONNECTION_ODBC_DBASE = DBaseFiles
+    gintCONNECTION_DBASE = 237
+    gintCONNECTION_ODBC_DBASE = 238
     dstExcel = ExcelFiles
     dstExcel30 = ExcelFiles
     dstEXL = ExcelFiles
