@@ -37,8 +37,9 @@ Public Class ProjectFileTests
             Dim objCredential As FOXCore.CCredential = .Credentials.CreateNewCredentialObject("Login")
             objCredential.Username = "ann"
             .Credentials.AddCredentialByObject(objCredential)
-            .Command.RunNewCommand(New CCommand.CExcel_AddConnection(objProject, "A", "book.xlsx", "n"))
-            .Command.RunNewCommand(New CCommand.CFtpConnection_Add(objProject, New List(Of FOXTechFTP.CFtpConnection) From {New FOXTechFTP.CFtpConnection With {.Letter = "F", .Host = "127.0.0.1"}}))
+            For Each objCommand As CCommand.ICommand In ProjectItemTests.AddConnectionCommands(objProject)
+                .Command.RunNewCommand(objCommand)
+            Next
             .LookupLists.AddLookupListByObject(New FOXCore.CLookupList With {.Name = "Codes"})
             .LookupLists.AddRow("Codes", 1, "X1")
             .LinkedProjects.AddLinkedProjectByName("Lib", "lib.fox", Nothing)
@@ -63,8 +64,11 @@ Public Class ProjectFileTests
             Assert.Equal("notes", .ProjectProperties.Value("PROJECTNOTES"))
             Assert.Equal("one", .Variables.VariableByName("V1").Value)
             Assert.Equal("ann", .Credentials.CredentialByName("Login").Username)
+            Assert.Equal({1, 1, 1, 1, 1, 1, 1, 1}, {.ExcelConnections.Count, .EmulatorConnections.Count, .FTPConnections.Count, .PdfConnections.Count,
+                                                    .SlackConnections.Count, .NWCConnections.Count, .EmailAccounts.Count, .SQLConnections.Count})
             Assert.Equal("book.xlsx", .ExcelConnections.ExcelConnection("A").WorkbookName)
-            Assert.Equal("127.0.0.1", .FTPConnections.FtpConnection("F").Host)
+            Assert.Equal("127.0.0.1", .EmailAccounts.EmailAccount("A").SMTPServer)
+            Assert.Equal("db", .SQLConnections.SQLConnection("A").Database)
             Assert.Equal(1, .LookupLists.LookupList("Codes").RowCount)
             Assert.Equal("lib.fox", .LinkedProjects.LinkedProject("Lib").Path)
             Assert.Equal(7, .Publish.CurrentBotflowID)

@@ -3,6 +3,21 @@ Imports FOXProject
 
 Public Class ProjectItemTests
 
+    ''' <summary>
+    ''' One add command for each connection kind, each adding its connection under letter A.
+    ''' </summary>
+    Friend Shared Function AddConnectionCommands(ByVal objProject As CProject) As List(Of CCommand.ICommand)
+        Return New List(Of CCommand.ICommand) From {
+            New CCommand.CExcel_AddConnection(objProject, "A", "book.xlsx", ""),
+            New CCommand.CEmulator_AddConnection(objProject, "A", genmEmulatorType.EMUL_AVIVA, genmHostType.Unknown, "S", ""),
+            New CCommand.CFtpConnection_Add(objProject, New List(Of FOXTechFTP.CFtpConnection) From {New FOXTechFTP.CFtpConnection With {.Letter = "A"}}),
+            New CCommand.CPdfConnection_Add(objProject, New List(Of FOXTechPDF.CPdfConnection) From {New FOXTechPDF.CPdfConnection With {.Letter = "A"}}),
+            New CCommand.CSlackConnection_Add(objProject, "A", "team", "http://127.0.0.1/hook", ""),
+            New CCommand.CNWCConnection_Add(objProject, "A", "flows", "token", ""),
+            New CCommand.CEmailAccount_Add(objProject, "A", "", False, genmEmailAccountPurpose.SendOnly, "me", "127.0.0.1", "25", False, "", "", False, ""),
+            New CCommand.CSQLConnection_Add(objProject, "A", "127.0.0.1", genmSQLServerType.MySQL, genmSQLAuthenticationType.Unknown, "", "3306", "db", "", "30")}
+    End Function
+
     <Fact>
     Public Sub TasksAddEditDeleteWithUndo()
         Dim objProject As CProject = ActionCommandTests.NewProject()
@@ -78,15 +93,7 @@ Public Class ProjectItemTests
     <Fact>
     Public Sub ConnectionsOfEachKindAddAndUndo()
         Dim objProject As CProject = ActionCommandTests.NewProject()
-        Dim lstCommands As New List(Of CCommand.ICommand) From {
-            New CCommand.CExcel_AddConnection(objProject, "A", "book.xlsx", ""),
-            New CCommand.CEmulator_AddConnection(objProject, "A", genmEmulatorType.EMUL_AVIVA, genmHostType.Unknown, "S", ""),
-            New CCommand.CFtpConnection_Add(objProject, New List(Of FOXTechFTP.CFtpConnection) From {New FOXTechFTP.CFtpConnection With {.Letter = "A"}}),
-            New CCommand.CPdfConnection_Add(objProject, New List(Of FOXTechPDF.CPdfConnection) From {New FOXTechPDF.CPdfConnection With {.Letter = "A"}}),
-            New CCommand.CSlackConnection_Add(objProject, "A", "team", "http://127.0.0.1/hook", ""),
-            New CCommand.CNWCConnection_Add(objProject, "A", "flows", "token", ""),
-            New CCommand.CEmailAccount_Add(objProject, "A", "", False, genmEmailAccountPurpose.SendOnly, "me", "127.0.0.1", "25", False, "", "", False, ""),
-            New CCommand.CSQLConnection_Add(objProject, "A", "127.0.0.1", genmSQLServerType.MySQL, genmSQLAuthenticationType.Unknown, "", "3306", "db", "", "30")}
+        Dim lstCommands As List(Of CCommand.ICommand) = AddConnectionCommands(objProject)
         Dim lstExists As New List(Of Func(Of Boolean)) From {
             Function() objProject.ExcelConnections.ItemExists("A"),
             Function() objProject.EmulatorConnections.ItemExists("A"),
@@ -111,15 +118,7 @@ Public Class ProjectItemTests
     <Fact>
     Public Sub ConnectionsOfEachKindDeleteAndUndo()
         Dim objProject As CProject = ActionCommandTests.NewProject()
-        Dim lstAdd As New List(Of CCommand.ICommand) From {
-            New CCommand.CExcel_AddConnection(objProject, "A", "book.xlsx", ""),
-            New CCommand.CEmulator_AddConnection(objProject, "A", genmEmulatorType.EMUL_AVIVA, genmHostType.Unknown, "S", ""),
-            New CCommand.CFtpConnection_Add(objProject, New List(Of FOXTechFTP.CFtpConnection) From {New FOXTechFTP.CFtpConnection With {.Letter = "A"}}),
-            New CCommand.CPdfConnection_Add(objProject, New List(Of FOXTechPDF.CPdfConnection) From {New FOXTechPDF.CPdfConnection With {.Letter = "A"}}),
-            New CCommand.CSlackConnection_Add(objProject, "A", "team", "http://127.0.0.1/hook", ""),
-            New CCommand.CNWCConnection_Add(objProject, "A", "flows", "token", ""),
-            New CCommand.CEmailAccount_Add(objProject, "A", "", False, genmEmailAccountPurpose.SendOnly, "me", "127.0.0.1", "25", False, "", "", False, ""),
-            New CCommand.CSQLConnection_Add(objProject, "A", "127.0.0.1", genmSQLServerType.MySQL, genmSQLAuthenticationType.Unknown, "", "3306", "db", "", "30")}
+        Dim lstAdd As List(Of CCommand.ICommand) = AddConnectionCommands(objProject)
         For Each objCommand As CCommand.ICommand In lstAdd
             objProject.Command.RunNewCommand(objCommand)
         Next
