@@ -919,7 +919,7 @@ Partial Public Class CEngine_Database
               On Error GoTo Error_Handler
 
               ' For dBASE-style sources the TEMP table is a file in strFilePath. That is why the
-              ' other source types rename "Temp" & strFileExt on disk.
+              ' other source types rename "TEMP" & strFileExt on disk.
               odbNewTableDef.Name = "TEMP"
 
 
@@ -1249,10 +1249,10 @@ Partial Public Class CEngine_Database
                     objInputDatabase = Nothing
                   End If
 
-                  ' RenameFile takes a bare new name, not a path. "C:\data\Temp.dbf" becomes
+                  ' RenameFile takes a bare new name, not a path. "C:\data\TEMP.dbf" becomes
                   ' "C:\data\sales.dbf". The database is closed just before this so the file is
                   ' not held open.
-                  My.Computer.FileSystem.RenameFile(strFilePath & "Temp" & strFileExt, strFileName & strFileExt)
+                  My.Computer.FileSystem.RenameFile(strFilePath & "TEMP" & strFileExt, strFileName & strFileExt)
 
               End Select
 

@@ -477,11 +477,18 @@ Namespace Microsoft.Office.Interop.Access.Dao
       If strName Is Nothing Then Return
       If Not mdicFiles.ContainsKey(strName) Then
         Dim strFile As String = strName
-        If strFile.Contains("#") Then strFile = strFile.Replace("#"c, "."c) Else strFile &= If(mstrIsam = "DBF", ".dbf", ".txt")
+        If strFile.Contains("#") Then strFile = strFile.Replace("#"c, "."c) Else strFile &= NewFileExt()
         mdicFiles(strName) = Path.Combine(mstrFolder, strFile)
       End If
       If mstrIsam = "DBF" Then CIsam.SaveDbf(Me, strName, mdicFiles(strName)) Else CIsam.SaveText(Me, strName, mdicFiles(strName))
     End Sub
+
+    ''' <summary>A new table's file takes the extension the folder's text tables share (e.g. .csv), as the callers expect.</summary>
+    Private Function NewFileExt() As String
+      If mstrIsam = "DBF" Then Return ".dbf"
+      Dim lstExts As List(Of String) = mdicFiles.Values.Select(Function(f) Path.GetExtension(f)).Distinct(StringComparer.OrdinalIgnoreCase).ToList()
+      Return If(lstExts.Count = 1, lstExts(0), ".txt")
+    End Function
 
     Private Sub DropIsamFile(ByVal strTable As String)
       If mstrIsam <> "" AndAlso mdicFiles.ContainsKey(strTable) Then
