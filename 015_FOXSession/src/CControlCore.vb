@@ -26,7 +26,7 @@ Public Class CControlCore
 #End Region
 
 
-    Public Property Diagnostics As CDiag Implements IControlCore.Diagnostics
+    Public Property Diagnostics As CDiag Implements IControlCore.Diag
         Get
             Return mobjDiag
         End Get

@@ -7,8 +7,8 @@ Imports FOXEnum
 
 Partial Public Class CSession
     Implements IDisposable
-    Implements FOXCore.ISession
-    Implements FOXCore.IControlCore
+    Implements ISession
+    Implements IControlCore
 
     'SPECIAL EVENTS FOR OPERATING AGAINST THE TBV LAYER
     '****************************************************

@@ -231,7 +231,7 @@ procError:
     ''' Raises the event for the form. An error in a handler is logged, and Resume Next carries on
     ''' to the exit.
     ''' </summary>
-    Public Sub SelectorTargetingStarted() Implements FOXCore.ISession.SelectorTargetingStarted
+    Public Sub SelectorTargetingStarted() Implements ISession.SelectorTargetingStarted
 #Region "Error Handling"
         On Error GoTo procError
 #End Region
@@ -257,7 +257,7 @@ procError:
     ''' <summary>
     ''' blnAnimateBuilderBar is passed through unchanged to the handlers.
     ''' </summary>
-    Public Sub SelectorTargetingStopped(Optional ByVal blnAnimateBuilderBar As Boolean = True) Implements FOXCore.ISession.SelectorTargetingStopped
+    Public Sub SelectorTargetingStopped(Optional ByVal blnAnimateBuilderBar As Boolean = True) Implements ISession.SelectorTargetingStopped
 #Region "Error Handling"
         On Error GoTo procError
 #End Region
@@ -284,7 +284,7 @@ procError:
     ''' mode nothing is shown here. strMsgTitle is ByRef, so the title replaced below is also seen
     ''' by the caller.
     ''' </summary>
-    Public Sub SessionError(ByVal strMsg As String, ByRef strMsgTitle As String, ByVal intErrNum As Integer, ByVal intFlags As Integer) Implements FOXCore.ISession.SessionError
+    Public Sub SessionError(ByVal strMsg As String, ByRef strMsgTitle As String, ByVal intErrNum As Integer, ByVal intFlags As Integer) Implements ISession.SessionError
         Dim blnShowError As Boolean
 #Region "Error Handling"
         On Error GoTo procError
@@ -341,7 +341,7 @@ procError:
         End If
         MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod(), intErrNumber, strErrDescription)
     End Sub
-    Public Sub SessionNotify(ByVal strMsg As String) Implements FOXCore.ISession.SessionNotify
+    Public Sub SessionNotify(ByVal strMsg As String) Implements ISession.SessionNotify
 #Region "Error Handling"
         On Error GoTo procError
 #End Region
@@ -376,7 +376,7 @@ procError:
         MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod(), intErrNumber, strErrDescription)
         Resume Next
     End Sub
-    Public Sub SetActiveAction(intActiveAction As Integer) Implements FOXCore.ISession.SetActiveAction
+    Public Sub SetActiveAction(intActiveAction As Integer) Implements ISession.SetActiveAction
 #Region "Error Handling"
         On Error GoTo procError
 #End Region
@@ -398,7 +398,7 @@ procError:
     ''' objProject takes the edition of the session's current project. If mobjProject is Nothing,
     ''' the error is logged and the edition is left as it was.
     ''' </summary>
-    Public Sub SetProjectEdition(ByRef objProject As FOXProject.CProject) Implements FOXCore.ISession.SetProjectEdition
+    Public Sub SetProjectEdition(ByRef objProject As FOXProject.CProject) Implements ISession.SetProjectEdition
 #Region "Error Handling"
         On Error GoTo procError
 #End Region
@@ -468,7 +468,7 @@ procError:
     ''' Results come back through the ByRef strNewValue and blnValueChanged, which the event handler
     ''' sets. With no handler attached they keep the values the caller passed.
     ''' </summary>
-    Public Sub ShowExpressionBuilderLegacy(strOrigValue As String, ByRef strNewValue As String, ByRef blnValueChanged As Boolean, venmMode As genmExpressionBuilderMode, venmShowFields As genmExpBuilderShowFieldsType, venmShowVariables As genmExpBuilderShowVariablesType, venmShowKeys As genmExpBuilderShowKeysType, venmShowSpecial As genmExpBuilderShowSpecialType, venmShowLookup As genmExpBuilderShowListType, venmShowLoops As genmExpBuilderShowLoopType, venmShowInsert As genmExpBuilderShowInsertType, venmShowImage As genmExpBuilderShowImageType, venmShowEmulatorKeys As genmExpBuilderShowEmulatorKeyType, venmDefaultView As genmExpressionBuilderView) Implements FOXCore.ISession.ShowExpressionBuilderLegacy
+    Public Sub ShowExpressionBuilderLegacy(strOrigValue As String, ByRef strNewValue As String, ByRef blnValueChanged As Boolean, venmMode As genmExpressionBuilderMode, venmShowFields As genmExpBuilderShowFieldsType, venmShowVariables As genmExpBuilderShowVariablesType, venmShowKeys As genmExpBuilderShowKeysType, venmShowSpecial As genmExpBuilderShowSpecialType, venmShowLookup As genmExpBuilderShowListType, venmShowLoops As genmExpBuilderShowLoopType, venmShowInsert As genmExpBuilderShowInsertType, venmShowImage As genmExpBuilderShowImageType, venmShowEmulatorKeys As genmExpBuilderShowEmulatorKeyType, venmDefaultView As genmExpressionBuilderView) Implements ISession.ShowExpressionBuilderLegacy
 
 #Region "Error Handling"
         On Error GoTo procError
@@ -495,7 +495,7 @@ procError:
     ''' Returns what the handler writes into blnRetVal. With no handler attached, or when the
     ''' handler fails, the result is False.
     ''' </summary>
-    Public Function ShowExpressionBuilder(ByRef objExpBldrArgs As FOXCore.CExpBldrArgs) As Boolean Implements FOXCore.ISession.ShowExpressionBuilder
+    Public Function ShowExpressionBuilder(ByRef objExpBldrArgs As FOXCore.CExpBldrArgs) As Boolean Implements ISession.ShowExpressionBuilder
         Dim blnRetVal As Boolean = False
 #Region "Error Handling"
         On Error GoTo procError
@@ -539,7 +539,7 @@ procError:
     ''' strSelectedFilePath to an empty string. An error returns False and leaves
     ''' strSelectedFilePath as the caller passed it.
     ''' </summary>
-    Public Function ShowFileDialog(hwndOwner As IntPtr, ByRef strSelectedFilePath As String, Optional strFileFilter As String = "", Optional strDefaultPath As String = "", Optional strTitle As String = "Select File", Optional strDefaultExt As String = "") As Boolean Implements FOXCore.ISession.ShowFileDialog
+    Public Function ShowFileDialog(hwndOwner As IntPtr, ByRef strSelectedFilePath As String, Optional strFileFilter As String = "", Optional strDefaultPath As String = "", Optional strTitle As String = "Select File", Optional strDefaultExt As String = "") As Boolean Implements ISession.ShowFileDialog
 #Region "Error Handling"
         On Error GoTo procError
 #End Region
@@ -606,7 +606,7 @@ procError:
     ''' The handler receives blnIsBotFlow unchanged. This error handler has no Resume, so an error
     ''' ends the method after logging.
     ''' </summary>
-    Public Sub ShowManageDeclarationsForm(ByVal blnIsBotFlow As Boolean) Implements FOXCore.ISession.ShowManageDeclarationsForm
+    Public Sub ShowManageDeclarationsForm(ByVal blnIsBotFlow As Boolean) Implements ISession.ShowManageDeclarationsForm
 #Region "Error Handling"
         On Error GoTo procError
 #End Region
@@ -628,7 +628,7 @@ procError:
         End If
         MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod(), intErrNumber, strErrDescription)
     End Sub
-    Public Sub ShowWhatsNewScreen() Implements FOXCore.ISession.ShowWhatsNewScreen
+    Public Sub ShowWhatsNewScreen() Implements ISession.ShowWhatsNewScreen
 #Region "Error Handling"
         On Error GoTo procError
 #End Region
@@ -656,7 +656,7 @@ procError:
     ''' that order. SelectorTargetingStarted traps its own handler errors, and Resume Next here
     ''' moves past a failing step, so all three are attempted.
     ''' </summary>
-    Public Sub StartRecording() Implements FOXCore.ISession.StartRecording
+    Public Sub StartRecording() Implements ISession.StartRecording
 #Region "Error Handling"
         On Error GoTo procError
 #End Region
@@ -685,7 +685,7 @@ procError:
     ''' Opens a help article from HelpFilePath, owned by the application window handle. A failure is
     ''' only traced: nothing is shown to the user and no result is returned.
     ''' </summary>
-    Public Sub ShowHelp(strArticleName As String) Implements FOXCore.ISession.ShowHelp
+    Public Sub ShowHelp(strArticleName As String) Implements ISession.ShowHelp
         ' Only used in the failure trace below.
         Dim strHelpError As String = String.Empty
 

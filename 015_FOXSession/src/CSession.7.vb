@@ -1,7 +1,7 @@
 Partial Public Class CSession
     Implements FOXSession.ISession
     Implements IDisposable
-    Implements FOXControlCore.IControlCore
+    Implements IControlCore
 
 #Region "Events"
     ''' <summary>
