@@ -1,0 +1,63 @@
+Imports FOXTarget
+
+''' <summary>
+''' Creates a CTarget and wires it as CSession does: project, variables, lists, run settings,
+''' token engine, core (whose translation requests the token engine answers).
+''' </summary>
+Public Class CSessionLike
+    Public ReadOnly Target As New CTarget
+    Public ReadOnly Project As New FOXProject.CProject
+    Public ReadOnly Variables As FOXCore.CVariables
+    Public ReadOnly RunSettings As FOXCore.CRunSettings
+    Public ReadOnly Tokens As New FOXTokens.CEngine_Tokens
+    Public ReadOnly Core As New FOXCore.CCore
+    Public ReadOnly DataEng As New FOXCore.CEngine_Database
+    Public ReadOnly Folder As String = IO.Path.Combine(IO.Path.GetTempPath, "foxtarget-" & Guid.NewGuid.ToString("N"))
+
+    Public Sub New()
+        IO.Directory.CreateDirectory(Folder)
+        Variables = Project.Variables
+        RunSettings = Project.RunSettings
+        AddHandler Core.TranslateEntireStringEvent, Sub(strIn As String, ByRef strOut As String) strOut = Tokens.TranslateEntireString(strIn, , False)
+        With Tokens
+            .Variables = Variables
+            .Engine_Database = DataEng
+            .LookupLists = Project.LookupLists
+            .Project = Project
+            .RunSettings = RunSettings
+            .Core = Core
+        End With
+        With Target
+            .DataEng = DataEng
+            .Credentials = Project.Credentials
+            .Variables = Variables
+            .Lists = Project.LookupLists
+            .RunSettings = RunSettings
+            .Project = Project
+            .ActionDefs = New FOXProject.CActionDefs
+            .Abort = New FOXCore.CAbort
+            .Engine_Tokens = Tokens
+            .Core = Core
+            .FTWin32Helper = New FOXWin32.CWin32Helper
+            .SessionSettings = New FOXCore.CSessionSettings
+            .LanguageEngine = New FOXLanguage.CLanguage
+        End With
+        Target.Target_None.Globals = New FOXCore.CGlobals
+    End Sub
+
+    Public Function NewAction(ParamArray arrNameValues() As Object) As FOXProject.CAction
+        Dim objAction As New FOXProject.CAction
+        For intCnt As Integer = 0 To arrNameValues.Length - 2 Step 2
+            objAction.ExtProp.SetValue(CStr(arrNameValues(intCnt)), arrNameValues(intCnt + 1))
+        Next
+        Return objAction
+    End Function
+
+    Public Sub AddVariable(strName As String, Optional objValue As Object = "")
+        Variables.AddVariableByName(strName, FOXEnum.genmVariableDataType.enmText, FOXEnum.genmLanguage.EnglishUSA, objValue)
+    End Sub
+
+    Public Function Value(strName As String) As String
+        Return CStr(Variables.RetrieveVariableValue(strName))
+    End Function
+End Class
