@@ -147,7 +147,7 @@ Partial Public Class CSession
       End Set
    End Property
 
-   Public Property FTWin32Helper() As CWin32Helper
+   Public Property FTWin32Helper() As CWin32Helper Implements ISession.FTWin32Helper
       Get
          Return mobjFTWin32
       End Get
@@ -172,7 +172,7 @@ ErrorHandler:
       End Set
    End Property
 
-   Public Property Globals() As CGlobals
+   Public Property Globals() As CGlobals Implements ISession.Globals
       Get
          Return mobjGlobals
       End Get
@@ -211,7 +211,7 @@ ErrorHandler:
       End Get
    End Property
 
-   Public Property IsBotLicOverRide() As Boolean
+   Public Property IsBotLicOverRide() As Boolean Implements ISession.IsBotLicOverRide
       Get
          Return mblnBotLicenseOverRide
       End Get
@@ -220,7 +220,7 @@ ErrorHandler:
       End Set
    End Property
 
-   Public Property LanguageEngine() As CLanguage
+   Public Property LanguageEngine() As CLanguage Implements IControlCore.LanguageEngine
       Get
          Return mobjLanguage
       End Get
@@ -266,7 +266,7 @@ ErrorHandler:
       End Set
    End Property
 
-   Public Property LicenseActivationHelper() As FOXClientLicense.CLicenseActivationHelper
+   Public Property LicenseActivationHelper() As FOXClientLicense.CLicenseActivationHelper Implements ISession.LicenseActivationHelper
       Get
          Return mobjLicActivationHelper
       End Get
@@ -314,7 +314,7 @@ ErrorHandler:
       End Get
    End Property
 
-   Public Property MainImageList() As ImageList
+   Public Property MainImageList() As ImageList Implements ISession.MainImageList, IControlCore.MainImageList
       Get
          Return mobjMainImageList
       End Get
@@ -472,7 +472,7 @@ ErrorHandler:
       End Get
    End Property
 
-   Public Property SessionID() As String
+   Public Property SessionID() As String Implements ISession.SessionID
       Get
          Return mstrSessionID
       End Get
@@ -486,7 +486,7 @@ ErrorHandler:
       End Set
    End Property
 
-   Public ReadOnly Property SessionNumber() As Integer
+   Public ReadOnly Property SessionNumber() As Integer Implements ISession.SessionNumber
 
       Get
          ' Each product reads its own licence counter; any product not listed here gives -1.
@@ -512,7 +512,7 @@ ErrorHandler:
       End Get
    End Property
 
-   Public Property SessionSettings() As CSessionSettings
+   Public Property SessionSettings() As CSessionSettings Implements ISession.SessionSettings
       Get
          Return mobjSessionSettings
       End Get
@@ -724,7 +724,7 @@ ErrorHandler:
       End Set
    End Property
 
-   Public Property Theme() As CTheme Implements IControlCore.Theme
+   Public Property Theme() As CTheme Implements IControlCore.Theme, ISession.Theme
       Get
          Return mobjTheme
       End Get
@@ -758,7 +758,7 @@ ErrorHandler:
          mblnDeclarationAdded = Value
       End Set
    End Property
-   Public Property Workstation() As CWorkstation
+   Public Property Workstation() As CWorkstation Implements ISession.Workstation
       Get
          Return mobjWorkstation
       End Get

@@ -568,7 +568,7 @@ PROC_ERR:
 
 	End Function
 
-	Public Function Lang(ByVal strKey As String, Optional ByVal enmLanguage As genmLanguage = genmLanguage.genmNoLanguage) As String
+	Public Function Lang(ByVal strKey As String, Optional ByVal enmLanguage As genmLanguage = genmLanguage.genmNoLanguage) As String Implements IControlCore.Lang
 
 		Dim strResult As String
 

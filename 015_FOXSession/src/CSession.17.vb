@@ -32,7 +32,7 @@ Partial Public Class CSession
 
     Public Function StartSession(ByRef strSplashScreenMessage As String,
                                         ByRef venmStartupStep As menmStartupStep,
-                                        ByRef objRecordSet As DAO.Recordset) As Boolean
+                                        ByRef objRecordSet As DAO.Recordset) As Boolean Implements ISession.StartSession
 
         ' Needs mobjCore, mobjWorkstation and Target set before the call. A Nothing reference
         ' raises, goes through the handler below, and execution carries on with the next step.

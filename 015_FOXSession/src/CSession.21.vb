@@ -607,7 +607,7 @@ ErrorHandler:
     ''' here, so the caller must have put the recordset in edit or add mode and must call Update
     ''' afterwards.
     ''' </summary>
-    Public Sub UpdateSessionRecord(objRecordSet As DAO.Recordset)
+    Public Sub UpdateSessionRecord(objRecordSet As DAO.Recordset) Implements ISession.UpdateSessionRecord
         On Error GoTo ErrorHandler
 
         With objRecordSet

@@ -102,7 +102,7 @@ Partial Public Class CSession
     '
     'Modified:
     '****************************************************************************************************
-    Public Property BuildDef() As CBuildDef
+    Public Property BuildDef() As CBuildDef Implements ISession.BuildDef
         Get
             BuildDef = mobjBuildDef
         End Get
@@ -140,7 +140,7 @@ Partial Public Class CSession
     '
     'Modified:
     '****************************************************************************************************
-    Public Property Core() As CCore Implements IControlCore.Core
+    Public Property Core() As CCore Implements IControlCore.Core, ISession.Core
 
         Get
             Core = mobjCore
@@ -165,7 +165,7 @@ Partial Public Class CSession
     '
     'Modified: 07/13/12 - #355 Support basic for local dlls
     '****************************************************************************************************
-    Public Property CurrentUser() As CUser
+    Public Property CurrentUser() As CUser Implements ISession.CurrentUser
         Get
             CurrentUser = mobjCurrentUser
         End Get
