@@ -33,7 +33,6 @@ Imports FOXThemes
 Imports FOXTimer
 Imports FOXTokens
 Imports FOXWin32API
-Imports FOXWin32 = FOXWin32API
 Imports System.Xml.Schema
 Imports FOXDATAOBJProject
 Imports Newtonsoft.Json
