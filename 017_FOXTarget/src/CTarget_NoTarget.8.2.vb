@@ -115,11 +115,10 @@ Partial Public Class CTarget_NoTarget
         intNewRowOrder = 0
         For Each kvp As KeyValuePair(Of Tuple(Of Integer, Integer), String) In dicNewRecordset
 
-            ' Column 1 cells are written to rows 1, 2, 3… in the order they were added here. Other
-            ' columns go to their relabelled row.
+            ' Every cell, column 1 included, goes to its relabelled row, so a row's cells move together.
             If kvp.Key.Item2 = 1 Then
                 intNewRowOrder += 1 'increment the row after a column 1 has been processed
-                objLookupList.StoreValue(intNewRowOrder, kvp.Key.Item2, kvp.Value, False) 'new order
+                objLookupList.StoreValue(kvp.Key.Item1, kvp.Key.Item2, kvp.Value, False) 'new order
             Else
                 objLookupList.StoreValue(kvp.Key.Item1, kvp.Key.Item2, kvp.Value, False)    'keep order for other columns
             End If

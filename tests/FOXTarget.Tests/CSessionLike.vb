@@ -18,6 +18,7 @@ Public Class CSessionLike
         IO.Directory.CreateDirectory(Folder)
         Variables = Project.Variables
         RunSettings = Project.RunSettings
+        RunSettings.RunState = FOXEnum.genmRunState.Running
         AddHandler Core.TranslateEntireStringEvent, Sub(strIn As String, ByRef strOut As String) strOut = Tokens.TranslateEntireString(strIn, , False)
         With Tokens
             .Variables = Variables
