@@ -13,13 +13,6 @@ Partial Public Class frmManager
     ' MEMBER PROPERTIES
     ' =====================================================================================================================================================================================================================================================================================================================================
 #Region "Member Properties"
-    Private Property mobjDiag As FOXDiag.CDiag
-    Private Property mobjTheme As FOXThemes.CTheme
-    Private Property mobjSession As FOXSession.CMgrSession
-    Private Property mobjAccountPanel As FOXControls.ucAccountPanel
-    Private Property mobjThemePanel As FOXControls.ucAccountSubPanel
-    Private Property mobjStartupMsg_MsgWithClose As FOXControls.ucStartupMsg_MsgWithClose
-    Private Property mobjStartupMsg_MsgWithOk As FOXControls.ucStartupMsg_MsgWithOk
 #End Region
 
 #Region "Methods"

@@ -1,109 +1,21 @@
 Option Explicit On
-Imports FoxHub.FOXEnum
-Imports FoxHub.FOXHubAlerts
-Imports FoxHub.FOXSession
-Imports FoxHub.DraroRa
-Imports FoxHub.FOXWin32
-Imports FoxHub.FOXControls
-Imports FoxHub.FOXThemes
+Imports FOXEnum
+Imports FOXHubAlerts
+Imports FOXSession
+Imports DraroRa
+Imports FOXWin32
+Imports FOXControls
+Imports FOXThemes
 Imports System.ComponentModel
-Imports FoxHub.FOXProject
-Imports FoxHub.FOXCore
-Imports FoxHub.FOXCollection
-Imports FoxHub.ValleMex
-Imports FoxHub.FOXDiag
+Imports FOXProject
+Imports FOXCore
+Imports FOXCollection
+Imports ValleMex
+Imports FOXDiag
 
 Partial Public Class frmManager
     Inherits System.Windows.Forms.Form
 
-#Region " Member Variables "
-
-    '************************************************************************
-    'Purpose: Diag object, used for tracing
-    'Scope: Any
-    Private WithEvents mobjDiag As FOXDiag.CDiag
-    'Purpose: theme object
-    'Scope: Any
-    Private WithEvents mobjTheme As FOXThemes.CTheme
-    '**********************************************************************************************+**
-    'Purpose: Config object, used to read/write config info to/from DB
-    'Member Declaration -- Hub Level
-    'MemberObjectName: mobjMgrConfig
-    'MemberScope: Private
-    'MemberType: CMgrConfig
-    Private mobjMgrConfig As CMgrConfig
-    '**********************************************************************************************
-    'Purpose: User object, used to read user data
-    Private WithEvents mobjUsers As CUsers
-    '**********************************************************************************************
-    'Purpose: This enum holds values for startup steps
-    'Declaration -- Set "ShowStep"
-    Private mvenmStartupStep As genmManagerStartupStep
-
-    'Purpose: Session object
-    Private WithEvents mobjSession As FOXSession.CMgrSession
-    'Purpose: Scanbots object
-    Private WithEvents mobjScanBotsThread As DraroRa.CScanBotsThread
-    'Purpose: Scheduler object
-    Private WithEvents mobjSchedulerThread As DraroRa.CScheduleThread
-    'Purpose: Bools that store whether or not a logout is taking place or has taken place
-    Private mblnLoggedOut As Boolean
-    Private mblnLoggedOutComplete As Boolean
-    'Purpose: Holds session starter object
-    Private mobjSessionStarter As FOXSession.CSessionStarter
-    'Purpose: Startup login control
-    Private WithEvents mobjStartupMsg_Login As FOXControls.ucStartupMsg_Login
-
-#Region " Session Object (Standard) "
-
-    '************************************************************************
-    'Purpose: Enum member for the current manager view
-    'Scope: Any
-    Private mvenmCurrentMgrView As FOXEnum.genmMgrView
-
-#End Region
-
-    'Purpose: Bool that store if the hub has been locked
-    'Scope: Any
-    'Notes: Should add to MgrSession object
-    Private mblnHubLocked As Boolean
-
-#Region " Member Variables "
-
-    'Popup menu 'Bots'
-    Private Const mstrPOPUPMENU_BOTS As String = "mnuPopupBots"
-    'Purpose: Bool that determines whether gridrefresh should change the text on the "lblStatus" control
-    Private mblnStopStatusUpdate As Boolean
-
-#Region " Popup Menus "
-
-    Private Const mstrPOPUPMENU_BOTS_FIND As String = "mnuPopupBotsFind"
-
-
-#End Region
-
-    'Popup menu 'Bots' items
-
-    Private Const mstrPOPUPMENU_BOTS_FINDDIV As String = "mnuPopupBotsFindDiv"
-    Private Const mstrPOPUPMENU_BOTS_EDIT As String = "mnuPopupBotsEdit"
-    Private Const mstrPOPUPMENU_BOTS_DELETE As String = "mnuPopupBotsDelete"
-
-    Private Const mstrPOPUPMENU_BOTS_RESET As String = "mnuPopupBotsRestart"
-
-#End Region
-
-#Region " Controls "
-
-    Private WithEvents pnlActivationMessages As System.Windows.Forms.Panel
-    Friend WithEvents tbrMain As ValleMex.ccToolbar
-    Friend WithEvents ucRunningView_FTMgr1 As ucRunningView_FTMgr
-    Friend WithEvents ucJobView_FTMgr1 As ucJobView_FTMgr
-    Friend WithEvents ucTriggerView_FTMgr1 As ucTriggerView_FTMgr
-    Friend WithEvents ucQueueItemView_FTMgr1 As ucQueueItemView_FTMgr
-
-#End Region
-
-#End Region
 
 #Region " Methods - Form Events "
 

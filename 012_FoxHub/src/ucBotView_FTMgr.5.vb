@@ -20,37 +20,6 @@ Imports DraroRa.CBot.genmBotProcessState_Detail
 Partial Public Class ucBotView_FTMgr
 	Inherits UserControl
 
-	Friend WithEvents UcGrid1 As ValleMex.ucGrid
-
-	Private WithEvents mobjDiag As FOXDiag.CDiag
-	Private WithEvents mobjBots As DraroRa.CBots
-	Private WithEvents mobjScanBotsThread As DraroRa.CScanBotsThread
-	Private WithEvents mobjServiceClient As DraroRa.CServiceClient
-
-	''' <summary>
-	''' Both events carry only the BotID; the pause or resume work belongs to whoever handles them.
-	''' </summary>
-	Public Event PauseBot As PauseBotEventHandler
-	Public Event ResumeBot As ResumeBotEventHandler
-
-#Region "Helper Classes and references"
-
-	Private mobjSession As CMgrSession
-	Private mobjMgrConfig As CMgrConfig
-
-#End Region
-
-#Region "UserDefined Port Variables"
-	Private mblnShowFutureFeatures As Boolean
-
-	''' <summary>
-	''' Outer key is the computer name upper-cased and trimmed; the inner dictionary maps BotID to
-	''' port. For example, " bot01 " with BotID 7 on port 5000 gives {"BOT01": {7: 5000}}. Every
-	''' lookup must normalise the name the same way or it will miss the entry.
-	''' </summary>
-	Private mdicUserDefinedPorts As Dictionary(Of String, Dictionary(Of Integer, Integer))
-
-#End Region
 
 #Region "Add Bot Methods"
 

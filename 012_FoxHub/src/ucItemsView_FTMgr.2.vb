@@ -17,11 +17,6 @@ Partial Public Class ucItemsView_FTMgr
 
 #Region " Member Variables "
 
-    ''' <summary>
-    ''' This is the height of the header strip. Resize uses it to offset the grid, and the mouse
-    ''' handlers use it to decide whether a point is in the header.
-    ''' </summary>
-    Private Const mintHEADER_HEIGHT As Int32 = 41
 #Disable Warning IDE0044 ' Add readonly modifier
 #Disable Warning IDE0044 ' Add readonly modifier
 
@@ -96,9 +91,6 @@ ErrorHandler:
 
 #Region " Properties "
 
-#Disable Warning IDE1006 ' Naming Styles
-    Public Property Bots As DraroRa.CBots
-#Enable Warning IDE1006 ' Naming Styles
 
     Public Property BlackedOut As Boolean
         Get
