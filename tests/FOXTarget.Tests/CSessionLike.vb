@@ -54,8 +54,10 @@ Public Class CSessionLike
         Return objAction
     End Function
 
-    Public Sub AddVariable(strName As String, Optional objValue As Object = "")
-        Variables.AddVariableByName(strName, FOXEnum.genmVariableDataType.enmText, FOXEnum.genmLanguage.EnglishUSA, objValue)
+    Public Sub AddVariable(strName As String, Optional objValue As Object = "",
+                           Optional venmType As FOXEnum.genmVariableDataType = FOXEnum.genmVariableDataType.enmText,
+                           Optional venmCulture As FOXEnum.genmLanguage = FOXEnum.genmLanguage.EnglishUSA)
+        Variables.AddVariableByName(strName, venmType, venmCulture, objValue)
     End Sub
 
     Public Function Value(strName As String) As String
