@@ -19,6 +19,9 @@ Public Class CSessionLike
         Variables = Project.Variables
         RunSettings = Project.RunSettings
         RunSettings.RunState = FOXEnum.genmRunState.Running
+        Dim objSessionSettings As New FOXCore.CSessionSettings
+        DataEng.RunSettings = RunSettings
+        DataEng.SessionSettings = objSessionSettings
         AddHandler Core.TranslateEntireStringEvent, Sub(strIn As String, ByRef strOut As String) strOut = Tokens.TranslateEntireString(strIn, , False)
         With Tokens
             .Variables = Variables
@@ -40,7 +43,7 @@ Public Class CSessionLike
             .Engine_Tokens = Tokens
             .Core = Core
             .FTWin32Helper = New FOXWin32.CWin32Helper
-            .SessionSettings = New FOXCore.CSessionSettings
+            .SessionSettings = objSessionSettings
             .LanguageEngine = New FOXLanguage.CLanguage
         End With
         Target.Target_None.Globals = New FOXCore.CGlobals
