@@ -1985,7 +1985,7 @@ Err_Handler:
     ''' checks. When the session's own StartSession fails, this returns False and drops mobjSession,
     ''' after which UpdateSessionRecord and Dispose skip the session.
     ''' </summary>
-    Public Function StartSession(ByRef strSplashScreenMessage As String, ByRef venmStartupStep As menmStartupStep) As Boolean
+    Public Function StartSession(Optional ByRef strSplashScreenMessage As String = "", Optional ByRef venmStartupStep As menmStartupStep = Nothing) As Boolean
 
         On Error GoTo Err_Handler
 
