@@ -151,6 +151,8 @@ Partial Public Class CTarget_NoTarget
                 If mobjDiag IsNot Nothing Then
                     If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "AFTER .objProcess complete.")
                 End If
+                ' The timed wait can return before the redirected output has all been read.
+                .WaitForExit()
             End With
 
             strOutput = mobjStringBuilder.ToString()

@@ -25,7 +25,7 @@ Partial Public Class CTarget_NoTarget
     ''' Fixed output path for compiled scripts. CompileExecuteCode overwrites it on each run and
     ''' deletes it in Cleanup.
     ''' </summary>
-    Private Const strSCRIPTPATH As String = "C:\ProgramData\Foxtrot Suite\ScriptTemp.exe"
+    Private Shared ReadOnly strSCRIPTPATH As String = New FOXWin32.CWin32Helper().GetFoxtrotProgramDataFolder() & "ScriptTemp.exe"
 
     'Used to identify RPAEngine.SetVar function calls in code given to CompileExecuteCode
 #End Region
@@ -442,6 +442,8 @@ ErrorHandler:
             GoTo Cleanup
         Else
             If Not mobjDiag Is Nothing Then If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodInfo.GetCurrentMethod, "AFTER .objProcess complete.")
+            ' The timed wait can return before the redirected output has all been read.
+            objProcess.WaitForExit()
         End If
 
         'cleans

@@ -49,6 +49,14 @@ Public Class CSessionLike
         Target.Target_None.Globals = New FOXCore.CGlobals
     End Sub
 
+    ''' <summary>Puts stubs/cmd (the cmd.exe stand-in) first on PATH.</summary>
+    Public Sub UseCommandStandIn()
+        Dim strStubs As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "cmd"))
+        If Not Environment.GetEnvironmentVariable("PATH").StartsWith(strStubs) Then
+            Environment.SetEnvironmentVariable("PATH", strStubs & IO.Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+        End If
+    End Sub
+
     Public Function NewAction(ParamArray arrNameValues() As Object) As FOXProject.CAction
         Dim objAction As New FOXProject.CAction
         For intCnt As Integer = 0 To arrNameValues.Length - 2 Step 2

@@ -1,0 +1,40 @@
+Imports FOXEnum
+
+Public Class ScriptTests
+    <Fact>
+    Public Sub CSharp_CompilesAndRunsTheCode_SetVarLinesSetVariables()
+        Dim objSession As New CSessionLike
+        objSession.AddVariable("Answer")
+        objSession.AddVariable("Output")
+        Dim strCode As String = "using System;" & vbLf &
+            "class Script { static void Main() { int x = 6 * 7;" & vbLf &
+            "RPAENGINE.SETVAR(""Answer"", x);" & vbLf &
+            "Console.WriteLine(""hello [%Answer]""); } }"
+        objSession.AddVariable("Dummy")
+
+        objSession.Target.Target_None.Execute_CSharp(objSession.NewAction("CSHARPMETHOD", genmCSharpMethod.Code, "CSHARPTIMEOUT", "60",
+            "CSHARPCODE", strCode, "CSHARPSAVERESULT", True, "CSHARPSAVERESULTTO", "Output"))
+
+        Assert.False(objSession.RunSettings.Error_Action.ErrorOccurred, objSession.RunSettings.Error_Action.ErrorDesc)
+        Assert.Equal("42", objSession.Value("Answer"))
+        Assert.Equal("hello", objSession.Value("Output"))
+    End Sub
+End Class
+
+Public Class DOSCommandTests
+    <Fact>
+    Public Sub DOSCommand_SavesTheCommandsOutputToTheVariable()
+        Dim objSession As New CSessionLike
+        objSession.UseCommandStandIn()
+        objSession.AddVariable("Word", "fox")
+        objSession.AddVariable("Output")
+        Dim objAction = objSession.NewAction("DOSCOMMANDCOMMAND", "echo quick [%Word]", "DOSCOMMANDTIMEOUT", "30",
+            "DOSCOMMANDSAVERESULT", True, "DOSCOMMANDSAVERESULTTO", "Output")
+        objAction.ActionType = CType(GenmActionType.mintActionType_DOSCommand, genmAction)
+
+        objSession.Target.Target_None.Execute_DOSCommand(objAction)
+
+        Assert.False(objSession.RunSettings.Error_Action.ErrorOccurred, objSession.RunSettings.Error_Action.ErrorDesc)
+        Assert.Equal("quick fox", objSession.Value("Output"))
+    End Sub
+End Class
