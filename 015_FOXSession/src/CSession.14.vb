@@ -305,6 +305,8 @@ ErrHandler1:
 
                 ' Finally close the project...
                 mobjProject.CloseProject(False, False, False, False, False)
+                ' The bot closes after a close-me action (BotClosed).
+                RaiseEvent CloseRPABot()
 
             Case Else
 

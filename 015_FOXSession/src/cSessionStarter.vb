@@ -1946,7 +1946,7 @@ Err_Handler:
                                            strCurrentDir, strFTSessionControlCFG)
 
         strManagerSettingsPathLocation = mobjFTWin32.GetPrivateProfileString(
-                                               "PATHS", "ManagerSettingsPath",
+                                               "PATHS", "ManagerPath",
                                                strCurrentDir, strFTSessionControlCFG)
 
         ' The ByRef outputs are written only here, after every read has been done.
@@ -2438,9 +2438,9 @@ Err_UpdateSessionRecord:
                     End If
                 End If
 
-                ' All license types position on SessionNumber here, with no zero-based adjustment.
+                ' FTX session numbers start at 1 (row SessionNumber - 1), as in UpdateSessionRecord.
                 If mobjWorkstation.LicenseType = genmLicenseType.genmLicenseType_FTX Then
-                    .AbsolutePosition = mobjSession.SessionNumber
+                    .AbsolutePosition = mobjSession.SessionNumber - 1
                 ElseIf mobjWorkstation.LicenseType = genmLicenseType.genmLicenseType_FoxBot OrElse
                     mobjWorkstation.LicenseType = genmLicenseType.genmLicenseType_admbot Then
 
