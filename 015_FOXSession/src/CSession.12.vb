@@ -42,6 +42,7 @@ Partial Public Class CSession
         Dim blnSignatureMatches As Boolean = False
         Dim intBotFlowPublishedInfoIndex As Integer = 0
         Dim intRegisteredBotflowID As Integer = 0
+        Dim intRegisteredProductKeyID As Integer = 0
         Dim strScaledRegisteredBotFlowSignature As String = String.Empty
         Dim blnIsBotflowRegistered As Boolean = False
         Dim intErrorNumber As Integer
@@ -201,7 +202,7 @@ Partial Public Class CSession
             ' decides whether the declare form or the update event follows.
             If BotflowExists(strProjectFullPath, mobjLicActivationHelper.GetDomainName(True, ""), mobjFTWin32.GetComputerName,
                                                   intRegisteredBotflowID, _
-                                                  intEnumBotflowPublishErrorCode, strScaledRegisteredBotFlowSignature,
+                                                  intRegisteredProductKeyID, strScaledRegisteredBotFlowSignature,
                                                   blnSignatureMatches) = False Then
 
                 blnIsBotflowRegistered = False
