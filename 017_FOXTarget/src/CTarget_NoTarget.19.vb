@@ -237,9 +237,9 @@ Partial Public Class CTarget_NoTarget
                 If mobjDiag IsNot Nothing Then If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "Bef -> Starting Request")
                 mobjHTTPRequest = TryCast(System.Net.WebRequest.Create(mstrProtocol & mstrURL), System.Net.HttpWebRequest)
                 mobjHTTPRequest.KeepAlive = False
-                ' The verb sent is the enum member's name as text, so renaming a member changes
-                ' what goes on the wire.
-                mobjHTTPRequest.Method = menmRESTMethod.ToString
+                ' The verb sent is the enum member's name without its genmRESTMethod_ prefix, so
+                ' renaming a member changes what goes on the wire.
+                mobjHTTPRequest.Method = menmRESTMethod.ToString.Replace("genmRESTMethod_", "")
                 If mobjDiag IsNot Nothing Then If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "Aft -> Starting Request")
 
                 'SET ACCEPT
