@@ -191,7 +191,8 @@ Public Class CMgrSession
         End Try
     End Function
 
-XX whose automation went down.
+    ''' <summary>
+    ''' Sends the alert for a bot whose automation went down.
     ''' </summary>
     Public Sub HandleBotAlerts(ByVal venmBotRunState As genmBotRunState, ByVal venmDetail As genmBotRunState_Detail, ByVal strBotName As String, ByVal intBotID As Integer)
         SendAlert(strBotName & " (" & intBotID.ToString & "): " & FriendlyBotRunStateText(intBotID, venmBotRunState) & " - " & FriendlyBotRunState_DetailText(venmDetail))
