@@ -382,7 +382,7 @@ L0:
                         Select Case strSave
                             Case "Data"
                                 If mobjDiag?.IsTraceOn Then mobjDiag.addTraceitem(Reflection.MethodBase.GetCurrentMethod, "BEFORE calling .WriteListToFile() -> (strFile=""" & strFile & """)")
-                                If objList.WriteListToFile(genmListWriteType.ACCDB, strFile, blnOverwrite) = False Then
+                                If objList.WriteListToFile(genmListWriteType.ACCDB, strFile, blnOverwrite, , , strName) = False Then
                                     If mobjDiag?.IsTraceOn Then
                                         mobjDiag.addTraceitem(Reflection.MethodBase.GetCurrentMethod, "FAILED to create the ACCDB file!")
                                     End If
@@ -585,14 +585,12 @@ L1:
                 If objList.RowCount > 0 Then
                     Select Case strSave
                         Case "Data"
-                            If objList.WriteListToFile(genmListWriteType.ACCDB, strFile, blnOverwrite) = False Then
+                            If objList.WriteListToFile(genmListWriteType.ACCDB, strFile, blnOverwrite, , , strName) = False Then
                                 If mobjDiag?.IsTraceOn Then mobjDiag.AddTraceItem(Reflection.MethodBase.GetCurrentMethod, "Failed Create ACCDB for Data Import", , , True)
                                 GoTo L0
                             End If
-                            ' The database is registered under the procedure name, while
-                            ' Execute_ExecuteSQL uses the saved name. For example,
-                            ' "C:\Out\r.accdb" and "GetOrders" give "C:\Out\r.accdb!GetOrders".
-                            mobjDataEng.GetDatabase(strFile & "!" & strProcedure, genmDataSourceType.ACCDB, True)
+                            ' The table is written and opened under the saved name, as in Execute_ExecuteSQL.
+                            mobjDataEng.GetDatabase(strFile & "!" & strName, genmDataSourceType.ACCDB, True)
                         Case "List"
                             With mobjProject.LookupLists
                                 If .LookupListExists(objList.Name) = True Then

@@ -1,0 +1,56 @@
+Imports FOXEnum
+Imports MySql.Data.MySqlClient
+
+''' <summary>Local MariaDB (127.0.0.1:3306, user fox/fox), as .ci/run starts it.</summary>
+Public Class SQLTests
+    Private Const mstrDB As String = "foxtarget_test"
+    Private ReadOnly mobjSession As New CSessionLike
+
+    Public Sub New()
+        Using objSetup As New MySqlConnection("server=127.0.0.1;port=3306;User Id=fox;Password=fox;")
+            objSetup.Open()
+            For Each strSQL As String In {"DROP DATABASE IF EXISTS " & mstrDB, "CREATE DATABASE " & mstrDB,
+                    "CREATE TABLE " & mstrDB & ".customers (id INT, name VARCHAR(40), city VARCHAR(40))",
+                    "INSERT INTO " & mstrDB & ".customers VALUES (1, 'Ann', 'Oslo'), (2, 'Bob', 'Rome'), (3, 'Cy', 'Oslo')"}
+                Call New MySqlCommand(strSQL, objSetup).ExecuteNonQuery()
+            Next
+        End Using
+        Dim objCredential As FOXCore.CCredential = mobjSession.Project.Credentials.CreateNewCredentialObject("db")
+        objCredential.Username = "fox"
+        objCredential.SetPassword("fox")
+        mobjSession.Project.Credentials.AddCredentialByObject(objCredential)
+        With mobjSession.Project.SQLConnections
+            .Credentials = mobjSession.Project.Credentials
+            .DLLChecker = New FOXCore.CDLLChecker
+            .AddSQLConnection("M", "127.0.0.1", genmSQLServerType.MySQL, "3306", 0, objCredential.GUID, mstrDB, "", "30")
+        End With
+        mobjSession.AddVariable("City", "Oslo")
+    End Sub
+
+    Private Function SQLAction(strSave As String, Optional strFile As String = "") As FOXProject.CAction
+        Return mobjSession.NewAction("SQL_LETTER", "m", "SQLEXECUTEQUERY", "SELECT name FROM customers WHERE city = '[%City]' ORDER BY id",
+            "SQLEXECUTENAME", "OsloCustomers", "SQLEXECUTESAVE", strSave, "SQLEXECUTEFILE", strFile, "SQLEXECUTEOVERWRITE", True, "SQLEXECUTETIMEOUT", "30")
+    End Function
+
+    <Fact>
+    Public Sub ExecuteSQL_ResultsGoToAProjectList()
+        Assert.True(mobjSession.Target.Target_SQL.Execute_ExecuteSQL(SQLAction("List")), mobjSession.RunSettings.Error_Action.ErrorDesc)
+
+        Dim objList = mobjSession.Project.LookupLists.LookupList("OsloCustomers")
+        Dim strCy As String = ""
+        objList.GetLookupValueRowColumn(2, 2, strCy)
+        Assert.Equal(2, objList.RowCount)
+        Assert.Equal("Cy", strCy)
+    End Sub
+
+    <Fact>
+    Public Sub ExecuteSQL_ResultsGoToADataFileThatBecomesTheOpenData()
+        Dim strFile As String = IO.Path.Combine(mobjSession.Folder, "result.accdb")
+        Assert.True(mobjSession.Target.Target_SQL.Execute_ExecuteSQL(SQLAction("Data", strFile)), mobjSession.RunSettings.Error_Action.ErrorDesc)
+
+        Assert.True(IO.File.Exists(strFile))
+        Assert.Equal(2, mobjSession.DataEng.RecordCount)
+        mobjSession.DataEng.MoveTo(2)
+        Assert.Equal("Cy", CStr(mobjSession.DataEng.FieldVal("name")))
+    End Sub
+End Class
