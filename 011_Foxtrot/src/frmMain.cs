@@ -1075,10 +1075,7 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				// The lambda is rebuilt on every set, so the "-=" with a new delegate instance
-				// cannot remove the Leave handler attached by an earlier set. Each reassignment
-				// leaves the old panel's Leave wired.
-				EventHandler local1 = (sender, e) => mobjRunSettingsPanel_Leave();
+				EventHandler local1 = mobjRunSettingsPanel_Leave;
 				ucRunSettingsPanel.UpdateRunSettingsTextEventHandler local2 = mobjRunSettingsPanel_UpdateRunSettingsText;
 				ucRunSettingsPanel.OpenDataEventHandler local3 = mobjRunSettingsPanel_OpenData;
 				var obj = _mobjRunSettingsPanel;
@@ -1507,12 +1504,10 @@ namespace Foxtrot
 							if (IsTracing())
 							{
 								TraceItem("Aft -> Invoke(CopyProjectFromMgrShare(strSharedFilePath = " + strSharedFilePath + ") -> Returned: blnRet(" + Conversions.ToString(blnRet) + "), intErrorCode(" + Conversions.ToString(intErrorCode) + "), strErrorDescription(" + strErrorDescription + ")");
-								TraceItem("Aft -> Invoke(CopyProjectFromMgrShare) -> Returned: objParamArray[2](intErrorCode = " + Conversions.ToString(Conversions.ToInteger(aryInvokeParams[2])) + "), objParamArray[3](strErrorDescription = '" + Conversions.ToString(aryInvokeParams[3]) + "')");
+								TraceItem("Aft -> Invoke(CopyProjectFromMgrShare) -> Returned: objParamArray[3](intErrorCode = " + Conversions.ToString(Conversions.ToInteger(aryInvokeParams[3])) + "), objParamArray[4](strErrorDescription = '" + Conversions.ToString(aryInvokeParams[4]) + "')");
 							}
 							// For CopyProjectFromMgrShare the ref outputs sit in slots 3 and 4,
-							// because three inputs come first. The trace line above reads slots 2
-							// and 3, so it shows the queue item id and the error code rather than
-							// the code and the description.
+							// because three inputs come first.
 							intErrorCode = Conversions.ToInteger(aryInvokeParams[3]);
 							strErrorDescription = Conversions.ToString(aryInvokeParams[4]);
 							if (!blnRet)
@@ -1670,14 +1665,24 @@ namespace Foxtrot
 							object[] aryParams = (object[])e.Parameters;
 							objMgrVersion = new CVersion(Conversions.ToString(aryParams[0]));
 							TraceItem("MgrVersion(" + objMgrVersion.GetVersionAsString() + ")");
-							TraceItem("BEF Call to mobjSession.RunAfterTask() BotComputerName(" + Environment.MachineName + ") -> " + BotStateText());
+							TraceItem("BEF Call to mobjSession.PauseRunningBot() BotComputerName(" + Environment.MachineName + ") -> " + BotStateText());
 							aryReturn = (object[])this.Invoke(new PauseRunningBotDelegate(mobjSession.PauseRunningBot), new object[] { intThreadID });
-							if (IsTracing())
-							{
-								TraceItem("AFT The call to  mobjSession.PauseRunningBot()");
-								TraceStateResult(aryReturn);
-							}
 							e.Response = aryReturn;
+							// A paused solo job returns the short state layout, a paused record run
+							// the record-result layout, as for ResumeBot. The reply is set first, so
+							// a trace that fails does not keep it from the hub.
+							if (mobjSession.Run.RunSettings.IsRunningSoloJob)
+							{
+								if (IsTracing())
+								{
+									TraceItem("AFT The call to  mobjSession.PauseRunningBot()");
+									TraceStateResult(aryReturn);
+								}
+							}
+							else if (IsTracing())
+							{
+								TraceRecordResult(aryReturn);
+							}
 						}
 						catch (Exception ex)
 						{

@@ -2807,6 +2807,7 @@ End Enum
 
 Public Enum genmMsgBoxResult
     OK = 1
+    Cancel = 2
 End Enum
 
 Public Enum genmMuteUnmuteType
