@@ -208,8 +208,7 @@ ErrorHandler:
         ' The view is refreshed even when LoadJobs failed, showing whatever mobjSession.Jobs
         ' already holds.
         If Me.InvokeRequired Then
-            Dim LoadJobsViewDelegate As Action = Sub() ucJobView_FTMgr1.RefreshView(False, False, 0, False, 0, False)
-            Me.Invoke(LoadJobsViewDelegate)
+            Me.Invoke(New Action(Of Boolean, Boolean, Integer, Boolean, Integer, Boolean)(AddressOf ucJobView_FTMgr1.RefreshView), False, False, 0, False, 0, False)
         Else
             ucJobView_FTMgr1.RefreshView(False, False, 0, False, 0, False)
         End If

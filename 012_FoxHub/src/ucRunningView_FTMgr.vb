@@ -123,9 +123,9 @@ Partial Public Class ucRunningView_FTMgr
 #End Region
 
 #Region "   Events"
-    Public Event ButtonClickedClick()
-    Public Event ShowContextMenu(mouseEventArgs As MouseEventArgs, sourceGuid As Guid, stackItemGuid As Guid?)
-    Public Event ShowBotViewQueueItem(QueueItem As DraroRa.CQueueItem, RunState As FOXControls.genmDiagControlMode)
+    Public Event ButtonClickedClick As ButtonClickedClickEventHandler
+    Public Event ShowContextMenu As ShowContextMenuEventHandler
+    Public Event ShowBotViewQueueItem As ShowBotViewQueueItemEventHandler
 #End Region
 
     'NOTE: The following procedure is required by the Windows Form Designer

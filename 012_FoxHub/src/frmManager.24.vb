@@ -1,0 +1,81 @@
+Imports DraroRa
+Imports FOXCore
+Imports FOXDiag.modDiag
+Imports FOXEnum
+
+Partial Public Class frmManager
+
+    ' The API's requests arrive on the listener's thread; through these the handler has the UI
+    ' thread (Invoke) run the project's, queue's and form's work.
+    Private Delegate Sub GetComputerNameCallback(ByVal strComputerName As String)
+    Private Delegate Function OpenAProjectCallback() As Boolean
+    Private Delegate Function GetDatabaseForAPIHandler() As CEngine_Database
+    Private Delegate Function GetDatabaseForAPINoProjectSaveHandler() As CEngine_Database
+    Private Delegate Function GetDatabaseForAPIWithoutProjectHandler() As CEngine_Database
+    Private Delegate Function GetDatabaseForConvertHandler() As CEngine_Database
+    Private Delegate Function ReadInTemplateHandler() As Boolean
+    Private Delegate Sub SetDatabaseSettingsHandler(ByVal venmDataSourceType As genmDataSourceType)
+    Private Delegate Sub SetDatabaseOptionalSettingsHandler()
+    Private Delegate Function ParseDataHandler() As Boolean
+    Private Delegate Sub BuildVariantTableHandler()
+    Private Delegate Sub BuildCounterTableAndKeyConstraintsHandler()
+    Private Delegate Function ConvertDatabaseHandler() As genmConvertErrorCode
+    Private Delegate Function AddItemToQueueFromAPIHandler(ByVal objJob As CJob) As Boolean
+    Private Delegate Function LoginUserHandler(ByVal strUsername As String, ByVal strPassword As String, ByVal strDomain As String) As Boolean
+    Private Delegate Sub RemoveQueueItemFromCompletedQueueWithIDHandler(ByVal strQueueItemID As String)
+    Private Delegate Sub ResendQueueItem(ByVal strQueueItemID As String)
+
+    ''' <summary>
+    ''' The application that announced itself (AddNewBotProject) is the one told when its queue
+    ''' items are done.
+    ''' </summary>
+    Private Sub GetComputerNameFromAnnouncements(ByVal strComputerName As String)
+        SetupAppAPIClient(strComputerName)
+    End Sub
+
+    ''' <summary>
+    ''' Logs the user in as the login panel does: True when the user exists, is neither disabled
+    ''' nor locked and the password is his. A hub waiting at its login goes on as signed in.
+    ''' </summary>
+    Private Function SubmitLoginCredentialsFromAPI(ByVal strUsername As String, ByVal strPassword As String, ByVal strDomain As String) As Boolean
+        Dim intProfileID As Integer
+        Try
+            intProfileID = CInt(mobjSession.Core.AppSecurity.GetProfileIDFromUsername(mobjSession.Core.AppSecurity.DatabasePath, strUsername))
+            If intProfileID <= 0 OrElse Not mobjUsers.ReadUser(intProfileID) Then Return False
+            With mobjUsers.CurrentUser
+                If .Disabled OrElse .Locked OrElse .Password <> strPassword Then Return False
+            End With
+            If mobjStartupMsg_Login IsNot Nothing Then mobjStartupMsg_Login_UserLogon(True, strUsername, intProfileID)
+            Return True
+        Catch ex As Exception
+            MyPrintErr(Reflection.MethodBase.GetCurrentMethod, Err.Number, ex.Message)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Takes a completed queue item off the completed items that wait for their delete date.
+    ''' </summary>
+    Private Sub RemoveQueueItemFromCompletedQueueWithID(ByVal strQueueItemID As String)
+        Dim objQueueItem As CQueueItem = mobjQueueItems.QueueItem(strQueueItemID)
+        If objQueueItem Is Nothing Then Exit Sub
+        objQueueItem.DeletQueueItemAfterTimeSpan = False
+        mobjMgrConfig.SaveQueueItemDeleteDate(objQueueItem.QueueItemID, "")
+    End Sub
+
+    ''' <summary>
+    ''' Runs the queue item's job again.
+    ''' </summary>
+    Private Sub ReQueueJobWithID(ByVal strQueueItemID As String)
+        Dim objQueueItem As CQueueItem = mobjQueueItems.QueueItem(strQueueItemID)
+        If objQueueItem Is Nothing Then Exit Sub
+        ucRunningView_FTMgr1.DoCmd_StartSelectedProject(objQueueItem, False)
+    End Sub
+
+    ''' <summary>
+    ''' The home screen's constants; the first commit gives it none to set.
+    ''' </summary>
+    Private Sub TMIS_Main_Constants()
+    End Sub
+
+End Class

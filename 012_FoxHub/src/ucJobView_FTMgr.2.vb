@@ -1,0 +1,36 @@
+Imports DraroRa
+Imports FOXDiag.modDiag
+
+Partial Public Class ucJobView_FTMgr
+
+    ''' <summary>
+    ''' The run thread: queues each job of mlstJobsToBeRun on the control's thread, in the order
+    ''' DoCmd_RunJob gave them (also those added while it runs). A job whose project is missing is
+    ''' reported through InvalidJobProject instead. Ends with LoadingQueueItems(False).
+    ''' </summary>
+    Private Sub ThreadWroker_RunJobs()
+        Dim objJob As CJob
+        Try
+            Do
+                SyncLock mlstJobsToBeRun
+                    If mlstJobsToBeRun.Count = 0 Then Exit Do
+                    objJob = mlstJobsToBeRun(0)
+                    mlstJobsToBeRun.RemoveAt(0)
+                End SyncLock
+                Dim objQueuedJob As CJob = objJob
+                Me.Invoke(Sub()
+                              If objQueuedJob.Project Is Nothing OrElse Not IO.File.Exists(objQueuedJob.FullProjectPath) Then
+                                  RaiseEvent InvalidJobProject(objQueuedJob)
+                              Else
+                                  AddQueueItem(objQueuedJob, objQueuedJob.DataEng, objQueuedJob.Project)
+                              End If
+                              If mlstQueueItemsLoading IsNot Nothing Then mlstQueueItemsLoading.Remove(objQueuedJob.JobName)
+                          End Sub)
+            Loop
+            Me.Invoke(Sub() RaiseEvent LoadingQueueItems(False))
+        Catch ex As Exception
+            MyPrintErr(Reflection.MethodBase.GetCurrentMethod, Err.Number, ex.Message)
+        End Try
+    End Sub
+
+End Class
