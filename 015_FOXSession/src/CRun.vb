@@ -37,6 +37,12 @@ Public Class CRun
     Private mobjDiag As CDiag
     Private mobjSessionSettings As CSessionSettings
     Private mobjCurrentUser As CUser
+    Private mobjProject As CProject
+    Private mobjTarget As CTarget
+    Private mobjVariables As CVariables
+    Private mobjLookupLists As CLookupLists
+    Private mobjDataEng As CEngine_Database
+    Private mintRepeatEndingDbaseRec As Integer
     Private ReadOnly mobjRunSettings As New CRunSettings
     Private ReadOnly mobjStack As New CStack
     Private ReadOnly mobjLiveStack As New CStack
@@ -82,6 +88,63 @@ Public Class CRun
         End Get
         Set(value As CUser)
             mobjCurrentUser = value
+        End Set
+    End Property
+
+    Public Property Project As CProject
+        Get
+            Return mobjProject
+        End Get
+        Set(value As CProject)
+            mobjProject = value
+        End Set
+    End Property
+
+    Public Property Target As CTarget
+        Get
+            Return mobjTarget
+        End Get
+        Set(value As CTarget)
+            mobjTarget = value
+        End Set
+    End Property
+
+    Public Property Variables As CVariables
+        Get
+            Return mobjVariables
+        End Get
+        Set(value As CVariables)
+            mobjVariables = value
+        End Set
+    End Property
+
+    Public Property LookupLists As CLookupLists
+        Get
+            Return mobjLookupLists
+        End Get
+        Set(value As CLookupLists)
+            mobjLookupLists = value
+        End Set
+    End Property
+
+    Public Property DataEng As CEngine_Database
+        Get
+            Return mobjDataEng
+        End Get
+        Set(value As CEngine_Database)
+            mobjDataEng = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The last data record of a run over records (0 when the run does not stop at a record).
+    ''' </summary>
+    Public Property RepeatEndingDbaseRec As Integer
+        Get
+            Return mintRepeatEndingDbaseRec
+        End Get
+        Set(value As Integer)
+            mintRepeatEndingDbaseRec = value
         End Set
     End Property
 
@@ -171,7 +234,7 @@ Public Class CRun
     ''' True when the project has an error task to run after an action error.
     ''' </summary>
     Public Function UseErrorTask() As Boolean
-        Return mobjSession IsNot Nothing AndAlso mobjSession.Project IsNot Nothing AndAlso mobjSession.Project.ErrorTask IsNot Nothing
+        Return mobjProject IsNot Nothing AndAlso mobjProject.ErrorTask IsNot Nothing
     End Function
 
     Public Sub UpdateRunMode()
@@ -201,8 +264,8 @@ Public Class CRun
         Dim datStart As Date = Now
         Dim blnFinished As Boolean
 
-        If mblnScriptIsRunning OrElse mobjSession Is Nothing Then Exit Sub
-        objProject = mobjSession.Project
+        If mblnScriptIsRunning Then Exit Sub
+        objProject = mobjProject
         If objProject Is Nothing OrElse objProject.StartupTask Is Nothing Then Exit Sub
         Try
             mblnScriptIsRunning = True
@@ -278,7 +341,7 @@ Public Class CRun
     ''' block markers do nothing here.
     ''' </summary>
     Private Sub ExecuteAction(ByVal objAction As CAction)
-        Dim objTarget As CTarget = mobjSession.Target
+        Dim objTarget As CTarget = mobjTarget
         Dim strName As String = [Enum].GetName(GetType(genmAction), objAction.ActionType)
         Dim objMember As Tuple(Of PropertyInfo, MethodInfo) = Nothing
 
@@ -332,6 +395,8 @@ Public Class CRun
 
     Public Sub Dispose() Implements IDisposable.Dispose
         mobjSession = Nothing
+        mobjProject = Nothing
+        mobjTarget = Nothing
         mobjDiag = Nothing
     End Sub
 #End Region

@@ -430,7 +430,7 @@ ErrorHandler:
             ' The event fires when no signature matched and publishing is not flagged as required.
             ' This also covers a blank hash, where the guard skipped the lookup entirely.
             If Not blnIsVersionFound AndAlso Not .RequiresPublishing Then
-                RaiseEvent BotflowUnPublished(blnDoNotAllowRun:=False, blnVeryFirstTime:=False)
+                RaiseEvent BotflowUnPublished(False, False)
             End If
         End With
 

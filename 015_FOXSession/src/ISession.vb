@@ -9,6 +9,7 @@ Imports FOXWin32
 ''' CMgrSession). Its events use CSession's delegates.
 ''' </summary>
 Public Interface ISession
+    Inherits IDisposable
     Delegate Sub BeginSessionRecordUpdateEventHandler()
 
     Property FTWin32Helper() As CWin32Helper
