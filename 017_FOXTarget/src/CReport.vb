@@ -109,8 +109,9 @@ Partial Public Class CReport
         ' previous run's file.
         strTempFile = FileIO.FileSystem.CombinePath(IO.Path.GetTempPath, "Temp.pdf")
 
-        ' Each run starts with a new document.
+        ' Each run starts with a new document and allocates its first page afresh.
         objPdfDocument = New FOXPDFEngine.Pdf.PdfDocument()
+        mobjCurrentPage = Nothing
 
         ' Only the PDF title metadata is set here. gintREPORTTYPE_DICTIONARY has no case in this
         ' Select and is drawn below as a variable report.

@@ -6,6 +6,7 @@ Namespace Global.FOXPDFEngine.Pdf
 
     Public Class PdfDocument
         Private ReadOnly mobjDocument As New PdfSharp.Pdf.PdfDocument
+        Private mabytSaved As Byte()
 
         Shared Sub New()
             If PdfSharp.Fonts.GlobalFontSettings.FontResolver Is Nothing Then PdfSharp.Fonts.GlobalFontSettings.FontResolver = New Drawing.CFontResolver
@@ -33,8 +34,15 @@ Namespace Global.FOXPDFEngine.Pdf
             Return New PdfPage(mobjDocument.AddPage())
         End Function
 
+        ''' <summary>Writes the document to strPath; a later save writes the same file again.</summary>
         Public Sub Save(ByVal strPath As String)
-            mobjDocument.Save(strPath)
+            If mabytSaved Is Nothing Then
+                Using objStream As New IO.MemoryStream
+                    mobjDocument.Save(objStream, False)
+                    mabytSaved = objStream.ToArray
+                End Using
+            End If
+            IO.File.WriteAllBytes(strPath, mabytSaved)
         End Sub
     End Class
 

@@ -1,0 +1,64 @@
+Imports FOXEnum
+Imports FOXTarget
+
+Public Class ReportTests
+    Private ReadOnly mobjSession As New CSessionLike
+
+    Friend Function NewReport(Optional objProject As FOXProject.CProject = Nothing) As CReport
+        Dim objImages As New ImageList
+        For Each strKey As String In {"REPORTICON_DATE", "REPORTICON_FILE", "START_DARK", "ERRORTASK_DARK", "LOCK", "BOOKMARK", "BREAKPOINT"}
+            objImages.Images.Add(strKey, New Bitmap(16, 16))
+        Next
+        Return New CReport With {.Project = If(objProject, mobjSession.Project), .LanguageEngine = New FOXLanguage.CLanguage, .ImageList = objImages, .Theme = New FOXThemes.CTheme}
+    End Function
+
+    Friend Shared Function PageCount(strFile As String) As Integer
+        Return PdfSharp.Pdf.IO.PdfReader.Open(strFile, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import).PageCount
+    End Function
+
+    <Fact>
+    Public Sub VariableReport_IsWrittenAsAPdfFile()
+        For intCnt As Integer = 1 To 60
+            mobjSession.AddVariable("Var" & intCnt, "value " & intCnt)
+        Next
+        Dim strFile As String = IO.Path.Combine(mobjSession.Folder, "variables.pdf")
+
+        NewReport().CreateReport(genmReportType.gintREPORTTYPE_VARIABLE, False, strFile)
+
+        Assert.True(PageCount(strFile) >= 2)
+    End Sub
+
+    <Fact>
+    Public Sub ASecondReportOfTheSameInstanceStartsItsOwnPages()
+        mobjSession.AddVariable("Only", "1")
+        Dim objReport As CReport = NewReport()
+        Dim strFirst As String = IO.Path.Combine(mobjSession.Folder, "first.pdf")
+        Dim strSecond As String = IO.Path.Combine(mobjSession.Folder, "second.pdf")
+
+        objReport.CreateReport(genmReportType.gintREPORTTYPE_VARIABLE, False, strFirst)
+        objReport.CreateReport(genmReportType.gintREPORTTYPE_VARIABLE, False, strSecond)
+
+        Assert.Equal(1, PageCount(strSecond))
+    End Sub
+End Class
+
+Public Class OtherReportTests
+    <Fact>
+    Public Sub TaskListAndCredentialReports_AreWrittenAsPdfFiles()
+        Dim objSession As New CSessionLike
+        Dim objTable As New DataTable
+        objTable.Columns.Add("City")
+        objTable.Rows.Add("Oslo")
+        objSession.Project.LookupLists.CreateAndAddLookupList(objTable, "Cities", True)
+        Dim objCredential As FOXCore.CCredential = objSession.Project.Credentials.CreateNewCredentialObject("Mail")
+        objCredential.Username = "fox"
+        objSession.Project.Credentials.AddCredentialByObject(objCredential)
+        Dim objTest As New ReportTests
+
+        For Each venmType As genmReportType In {genmReportType.gintREPORTTYPE_TASK, genmReportType.gintREPORTTYPE_LIST, genmReportType.gintREPORTTYPE_CREDENTIAL}
+            Dim strFile As String = IO.Path.Combine(objSession.Folder, venmType.ToString & ".pdf")
+            objTest.NewReport(objSession.Project).CreateReport(venmType, False, strFile)
+            Assert.Equal(1, ReportTests.PageCount(strFile))
+        Next
+    End Sub
+End Class
