@@ -22,7 +22,7 @@ Public Class ImapClient
                    ByVal venmMethod As AuthMethod, ByVal blnSSL As Boolean, ByVal objValidate As RemoteCertificateValidationCallback)
         mobjClient.Timeout = 15000
         If objValidate IsNot Nothing Then mobjClient.ServerCertificateValidationCallback = objValidate
-        mobjClient.Connect(strHostname, intPort, If(blnSSL, SecureSocketOptions.SslOnConnect, SecureSocketOptions.Auto))
+        mobjClient.Connect(strHostname, intPort, If(blnSSL, SecureSocketOptions.SslOnConnect, SecureSocketOptions.None))
         ' With no SASL mechanism left, MailKit signs in by the LOGIN command.
         If venmMethod = AuthMethod.Login Then mobjClient.AuthenticationMechanisms.Clear()
         mobjClient.Authenticate(strUsername, strPassword)
