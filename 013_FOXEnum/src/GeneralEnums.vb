@@ -2484,10 +2484,10 @@ Public Enum genmManagerStartupStep
     ApplyingCountriesPreferences = 12
     Loading = 13
     genmManagerStartupStepUpdateAllBotsQueueItems = 14
-    DisplayBotGrid = 15
     Step3_CreateRPB = 16
     Step4_CreateTrigger = 17
     Step5_StartApp = 18
+    DisplayBotGrid = Step5_StartApp
     genmFTStartupEndspring = 19
     genmFTStartupGodzilla = 20
     FinalStep = 21
