@@ -6,6 +6,7 @@ using System.Threading;
 using System.Windows.Forms;
 using DraroRa;
 using FOXControls;
+using FOXProject;
 using FOXSession;
 using ValleMex;
 using FOXEnum;
@@ -95,11 +96,8 @@ namespace Foxtrot.Tests
         public void ProjectMenuNewSaveAndReopen()
         {
             string strPath = Path.Combine(Path.GetTempPath(), "FoxtrotTest_" + Guid.NewGuid().ToString("N") + ".fsp");
-            using (var frm = new frmMain())
+            using (var frm = NewFormWithSession())
             {
-                IntPtr hwnd = frm.Handle;
-                Set(frm, "mobjSession", new CSession());
-                Call(frm, "InitializeToolbars");
                 Assert.True((bool)Call(frm, "NewProject", strPath));
                 Assert.True(File.Exists(strPath));
                 Assert.StartsWith(Path.GetFileNameWithoutExtension(strPath), frm.Text);
@@ -110,6 +108,124 @@ namespace Foxtrot.Tests
                 Assert.StartsWith(Path.GetFileNameWithoutExtension(strPath), frm.Text);
             }
             File.Delete(strPath);
+        }
+
+        /// <summary>The form behind the licence check: its handle, a session of its own and its menus.</summary>
+        private static frmMain NewFormWithSession()
+        {
+            var frm = new frmMain();
+            IntPtr hwnd = frm.Handle;
+            var objSession = new CSession();
+            Set(frm, "mobjSession", objSession);
+            Set(frm, "mobjRun", objSession.Run);
+            var objStarter = new CSessionStarter(objSession, new FOXDiag.CDiag(false), new FOXThemes.CTheme(), null);
+            objStarter.InitializePaths();
+            Set(frm, "mobjSessionStarter", objStarter);
+            Set(frm, "mobjBotRunState", new CBotRunState { BotRunState = genmBotRunState.Ready, BotRunState_Detail = genmBotRunState_Detail.None });
+            Call(frm, "InitializeToolbars");
+            return frm;
+        }
+
+        /// <summary>Sends a hub command from another thread while this one runs the form's messages (the listener invokes onto it).</summary>
+        private static object[] SendToBot(int intPort, genmBotTransactionEventType venmType, object[] aryParams)
+        {
+            object objReply = null;
+            bool blnSent = false;
+            var objThread = new Thread(() => blnSent = new CBotClient { UseCustomPort = true, CustomPort = intPort.ToString() }.SendMsgToBot(Environment.MachineName, venmType, ref objReply, aryParams));
+            objThread.Start();
+            while (!objThread.Join(20)) Application.DoEvents();
+            Assert.True(blnSent);
+            return (object[])objReply;
+        }
+
+        /// <summary>
+        /// A hub sends a project by value, then closes it: the bot opens it under the hub's ID and
+        /// answers [version, ok, error, text, domain, user], then [version, state, detail].
+        /// </summary>
+        [Fact]
+        public void BotListenerReceivesAndClosesTheHubsProject()
+        {
+            var objHubProject = new CProject();
+            objHubProject.AddTask("Main", genmTaskType.taskNormal, "", "", "", false, false, false, false, false);
+            using (var frm = NewFormWithSession())
+            {
+                var objListener = new CBotListener { Port = 12792 };
+                Set(frm, "mobjBotListener", objListener);
+                objListener.Initialize();
+                try
+                {
+                    object[] aryReply = SendToBot(12792, genmBotTransactionEventType.ReceiveProject, new object[] { "1.0.0.0", new CRemotableProjectCore(objHubProject), "P-7", "HubProject" });
+                    Assert.Equal(6, aryReply.Length);
+                    Assert.Equal(true, aryReply[1]);
+                    Assert.Equal(Environment.UserName, aryReply[5]);
+                    var objSession = (CSession)typeof(frmMain).GetProperty("mobjSession", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(frm);
+                    Assert.Equal("P-7", objSession.Project.RemoteProjectID);
+                    Assert.True(objSession.Project.TaskExists("Main"));
+
+                    aryReply = SendToBot(12792, genmBotTransactionEventType.CloseProject, new object[] { "1.0.0.0" });
+                    Assert.Equal(3, aryReply.Length);
+                    Assert.Equal(genmBotRunState_Detail.NoProject, (genmBotRunState_Detail)aryReply[2]);
+                    Assert.Equal("", objSession.Project.FullPath);
+                }
+                finally
+                {
+                    objListener.Dispose();
+                }
+            }
+        }
+
+        [Fact]
+        public void DataMenuTurnsTheRecordsOnAndOffAndClosesTheData()
+        {
+            string strPath = Path.Combine(Path.GetTempPath(), "FoxtrotData_" + Guid.NewGuid().ToString("N") + ".csv");
+            File.WriteAllText(strPath, "NAME,CITY\r\nAnn,Oslo\r\nBob,Rome\r\n");
+            using (var frm = NewFormWithSession())
+            {
+                var objSession = (CSession)typeof(frmMain).GetProperty("mobjSession", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(frm);
+                Call(frm, "OpenData", strPath);
+                Assert.True(objSession.DataEng.IsOpen);
+                Call(frm, "tbrMain_MenuItemClicked", "mnuDataTurnOnAllRecords", "", false);
+                Assert.Equal(2, objSession.DataEng.MarkedRecords());
+                Call(frm, "tbrMain_MenuItemClicked", "mnuDataTurnOffAllRecords", "", false);
+                Assert.Equal(0, objSession.DataEng.MarkedRecords());
+                Call(frm, "tbrMain_MenuItemClicked", "mnuDataCloseData", "", false);
+                Assert.False(objSession.DataEng.IsOpen);
+            }
+        }
+
+        [Fact]
+        public void TasksReportIsWrittenAsPdf()
+        {
+            string strPath = Path.Combine(Path.GetTempPath(), "FoxtrotReport_" + Guid.NewGuid().ToString("N") + ".pdf");
+            using (var frm = NewFormWithSession())
+            {
+                Assert.True((bool)Call(frm, "NewProject", Path.ChangeExtension(strPath, ".fsp")));
+                Call(frm, "CreateProjectReport", genmReportType.gintREPORTTYPE_TASK, strPath);
+                Assert.True(File.Exists(strPath));
+                Assert.Equal("%PDF", File.ReadAllText(strPath).Substring(0, 4));
+            }
+        }
+
+        [Fact]
+        public void ViewMenuKeepsTheWindowOnTop()
+        {
+            using (var frm = NewFormWithSession())
+            {
+                Call(frm, "tbrMain_MenuItemClicked", "mnuViewStayOnTop", "", false);
+                Assert.True(frm.TopMost);
+                Call(frm, "tbrMain_MenuItemClicked", "mnuViewStayOnTop", "", false);
+                Assert.False(frm.TopMost);
+            }
+        }
+
+        [Fact]
+        public void DiagnosticsToolbarOpensTheStackWindow()
+        {
+            using (var frm = NewFormWithSession())
+            {
+                Call(frm, "tbrDiag_MenuItemClicked", "mnuToolsStack", "", false);
+                Assert.Contains(Application.OpenForms.Cast<Form>(), o => o is FOXDiag.frmDiag_Stack && o.Visible);
+            }
         }
     }
 }
