@@ -244,6 +244,7 @@ procError:
             ' The help path, handle, build definition and exe name are all set before
             ' InitializePaths. The Workstation paths used below are read only after it.
             .InitializePaths()                                                                              'IT564mod,IT1338
+            mobjLicenseActivationHelper = .LicActivationHelper
             With .LicActivationHelper                                                                       'IT2035
                 .CurrentProduct = genmProduct.Product_FoxHub                                                'IT2035mod
                 .LicensePath = mobjSessionStarter.Workstation.LicenseSvrPath                                'IT2035mod

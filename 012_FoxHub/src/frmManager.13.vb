@@ -132,6 +132,7 @@ Partial Public Class frmManager
                 .AddMenuItem(mstrPOPUPMENU_SCHEDULEITEMS_ADD, ccToolbar.genmMenuItemType.cctlMenuItemButton, "Add...")
                 .AddMenuItem(mstrPOPUPMENU_SCHEDULEITEMS_EDIT, ccToolbar.genmMenuItemType.cctlMenuItemButton, "Edit...", , , , New KeyEventArgs(Keys.E + Keys.Control))
                 .AddMenuItem(mstrPOPUPMENU_SCHEDULEITEMS_DELETE, ccToolbar.genmMenuItemType.cctlMenuItemButton, "Delete", , , , New KeyEventArgs(Keys.Delete))
+                .AddMenuItem(mstrPOPUPMENU_SCHEDULEITEMS_ENABLE, ccToolbar.genmMenuItemType.cctlMenuItemButton, "Enable")
                 .AddMenuItem(mstrPOPUPMENU_SCHEDULEITEMS_DETAILSDIV, ccToolbar.genmMenuItemType.cctlMenuItemDivider, , , False, False)
                 .AddMenuItem(mstrPOPUPMENU_SCHEDULEITEMS_DETAILS, ccToolbar.genmMenuItemType.cctlMenuItemButton, "Details...", , False, False)
             End With

@@ -123,6 +123,7 @@ Partial Public Class frmManager
                             Case mstrPOPUPMENU_SCHEDULEITEMS_DELETE : ucScheduleView_FTMgr1.DoCmd_DeleteScheduleItem()
                             Case mstrPOPUPMENU_SCHEDULEITEMS_DETAILS : ucScheduleView_FTMgr1.DoCmd_ShowScheduleItemDetails()
                             Case mstrPOPUPMENU_SCHEDULEITEMS_EDIT : ucScheduleView_FTMgr1.DoCmd_EditScheduleItem()
+                            Case mstrPOPUPMENU_SCHEDULEITEMS_ENABLE : ucScheduleView_FTMgr1.DoCmd_SetActiveScheduleItem(Not tbrMain.MenuItem(mstrPOPUPMENU_SCHEDULEITEMS_ENABLE).Checked)
                             Case Else
                                 MyPrintMsg(System.Reflection.MethodBase.GetCurrentMethod(), "tbrMain_MenuItemClicked() -> UNHANDLED KEY: '" & strKey & "'")
                         End Select
@@ -721,6 +722,7 @@ PROC_ERR:
         With tbrMain
             ' Delete, Edit and Enable need exactly one selected schedule item. Otherwise the menu
             ' opens with them disabled.
+            .MenuItem(mstrPOPUPMENU_SCHEDULEITEMS_ENABLE).Checked = blnActive
             If intSelectedCount = 1 Then
                 .MenuItem(mstrPOPUPMENU_SCHEDULEITEMS_DELETE).Enabled = True
                 .MenuItem(mstrPOPUPMENU_SCHEDULEITEMS_EDIT).Enabled = True

@@ -1563,7 +1563,7 @@ ErrorHandler:
             End If
 
             venmFeaturePermissionID = mobjSession.LicenseActivationHelper.Edition.Features.ItemByFeatureID(FOXEnum.genmFeatureID.Idle_Triggers).Value
-            venmFeatureId = mobjSession.LicenseActivationHelper.Edition.Features.ItemByFeatureID(FOXEnum.genmFeatureID.File_Triggers).FeatureID
+            venmFeatureId = mobjSession.LicenseActivationHelper.Edition.Features.ItemByFeatureID(FOXEnum.genmFeatureID.Idle_Triggers).FeatureID
 
             If venmFeaturePermissionID <> genmFeaturePermissionType2.BlockUsage Then
                 .AddItem(.CreateItem(genmMgrTriggerType.Idle_Trigger, mobjSession.Lang("UC_TRIGGERVIEW_IDLETRIGGERNAME"), mobjSession.Lang("UC_TRIGGERVIEW_IDLETRIGGERDESC"), venmFeaturePermissionID, venmFeatureId))
