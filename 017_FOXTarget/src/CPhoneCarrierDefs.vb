@@ -1,23 +1,28 @@
 ''' <summary>
 ''' The phone carriers a Text Message action can send through: each carrier's e-mail to SMS
-''' gateway, written as a format in which PHONE_NUMBER_TOKEN stands for the phone number.
-''' Keyed by the carrier's index as the action stores it ("0", "1", ...).
+''' gateway, written as a format in which PHONE_NUMBER_TOKEN stands for the phone number. They are
+''' read from PhoneCarriers.txt in the product's ProgramData folder, one "key|format" a line, e.g.
+''' "carrier1|~PHONENUMBER~@sms.example.com"; without that file there are none.
 ''' </summary>
 Public Class CPhoneCarrierDefs
     Public ReadOnly PHONE_NUMBER_TOKEN As String = "~PHONENUMBER~"
-    Private ReadOnly mlstDefs As New List(Of CPhoneCarrierDef)
+    Private Const mstrFILE_NAME As String = "PhoneCarriers.txt"
+    Private ReadOnly mdicDefs As New Dictionary(Of String, CPhoneCarrierDef)(StringComparer.OrdinalIgnoreCase)
 
     Public Sub New()
-        For Each strGateway As String In {"txt.att.net", "tmomail.net", "vtext.com", "messaging.sprintpcs.com"}
-            mlstDefs.Add(New CPhoneCarrierDef(PHONE_NUMBER_TOKEN & "@" & strGateway))
+        Dim strFile As String = New FOXWin32.CWin32Helper().GetFoxtrotProgramDataFolder() & mstrFILE_NAME
+        If Not IO.File.Exists(strFile) Then Exit Sub
+        For Each strLine As String In IO.File.ReadAllLines(strFile)
+            Dim intBar As Integer = strLine.IndexOf("|"c)
+            If intBar > 0 Then mdicDefs(strLine.Substring(0, intBar).Trim) = New CPhoneCarrierDef(strLine.Substring(intBar + 1).Trim)
         Next
     End Sub
 
-    ''' <summary>The carrier at the index strKey; Nothing when there is none.</summary>
+    ''' <summary>The carrier of key strKey; Nothing when there is none.</summary>
     Public Function ItemByStrKey(ByVal strKey As String) As CPhoneCarrierDef
-        Dim intIndex As Integer
-        If Integer.TryParse(Trim(strKey), intIndex) AndAlso intIndex >= 0 AndAlso intIndex < mlstDefs.Count Then Return mlstDefs(intIndex)
-        Return Nothing
+        Dim objDef As CPhoneCarrierDef = Nothing
+        mdicDefs.TryGetValue(If(strKey, String.Empty).Trim, objDef)
+        Return objDef
     End Function
 End Class
 
