@@ -30,7 +30,9 @@ namespace DraroRa
         public string WindowsPassword { get; set; } = "";
         public genmWindowsUser WindowsUser { get; set; }
         /// <summary>The bot's own listener port; 0 when it listens on the default one.</summary>
-        public int Port { get; set; }
+        public int PortNumber { get; set; }
+        public string Notes { get; set; } = "";
+        public FOXDiag.CDiag Diag { get; set; }
         public CQueueItem OwnerQueueItem { get; set; }
 
         public genmBotRunState BotRunState

@@ -64,10 +64,10 @@ namespace DraroRa
                 var dicPorts = new Dictionary<string, Dictionary<int, int>>(StringComparer.OrdinalIgnoreCase);
                 foreach (CBot objBot in Values)
                 {
-                    if (objBot.Port == 0) continue;
+                    if (objBot.PortNumber == 0) continue;
                     if (!dicPorts.ContainsKey(objBot.BotComputerName))
                         dicPorts[objBot.BotComputerName] = new Dictionary<int, int>();
-                    dicPorts[objBot.BotComputerName][objBot.BotID] = objBot.Port;
+                    dicPorts[objBot.BotComputerName][objBot.BotID] = objBot.PortNumber;
                 }
                 return dicPorts;
             }
@@ -77,7 +77,7 @@ namespace DraroRa
         public bool BotRequiresPort(int intBotID, out int intPort)
         {
             CBot objBot = Bot(intBotID);
-            intPort = objBot == null ? 0 : objBot.Port;
+            intPort = objBot == null ? 0 : objBot.PortNumber;
             return intPort != 0;
         }
 

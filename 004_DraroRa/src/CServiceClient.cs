@@ -37,7 +37,7 @@ namespace DraroRa
 
         private bool AskBot(CBot objBot, genmBotTransactionEventType venmType)
         {
-            var objClient = new CBotClient { Diag = Diag, UseCustomPort = objBot.Port != 0, CustomPort = objBot.Port.ToString() };
+            var objClient = new CBotClient { Diag = Diag, UseCustomPort = objBot.PortNumber != 0, CustomPort = objBot.PortNumber.ToString() };
             object objReturn = null;
             if (!objClient.SendMsgToBot(objBot.BotComputerName, venmType, ref objReturn, new object[] { CRemoting.Version }))
                 return false;

@@ -1662,17 +1662,15 @@ namespace DraroRa
                         // Process the TriggerItem based on its TriggerType
                         try
                         {
-                            // TT_Idle and unknown types are accepted but do nothing on a tick.
-                            // Only TT_File and TT_IdleTask do work.
+                            // Unknown types are accepted but do nothing on a tick.
                             switch (mobjTriggerItem.TriggerType)
                             {
                                 case genmMgrTriggerType.TT_File:
                                     ProcessFileTriggerItem();
                                     break;
                                 case genmMgrTriggerType.TT_IdleTask:
-                                    ProcessIdleTriggerItem();
-                                    break;
                                 case genmMgrTriggerType.TT_Idle:
+                                    ProcessIdleTriggerItem();
                                     break;
                                 default:
                                     break;
