@@ -49,12 +49,12 @@ Public Class CSessionLike
         Target.Target_None.Globals = New FOXCore.CGlobals
     End Sub
 
-    ''' <summary>Puts stubs/cmd (the cmd.exe stand-in) first on PATH.</summary>
-    Public Sub UseCommandStandIn()
-        Dim strStubs As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "cmd"))
-        If Not Environment.GetEnvironmentVariable("PATH").StartsWith(strStubs) Then
+    ''' <summary>Puts the stand-ins stubs/cmd (cmd.exe) and stubs/vbnc (the VB compiler) first on PATH.</summary>
+    Shared Sub New()
+        For Each strName As String In {"cmd", "vbnc"}
+            Dim strStubs As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", strName))
             Environment.SetEnvironmentVariable("PATH", strStubs & IO.Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
-        End If
+        Next
     End Sub
 
     Public Function NewAction(ParamArray arrNameValues() As Object) As FOXProject.CAction

@@ -10,7 +10,6 @@ Public Class ScriptTests
             "class Script { static void Main() { int x = 6 * 7;" & vbLf &
             "RPAENGINE.SETVAR(""Answer"", x);" & vbLf &
             "Console.WriteLine(""hello [%Answer]""); } }"
-        objSession.AddVariable("Dummy")
 
         objSession.Target.Target_None.Execute_CSharp(objSession.NewAction("CSHARPMETHOD", genmCSharpMethod.Code, "CSHARPTIMEOUT", "60",
             "CSHARPCODE", strCode, "CSHARPSAVERESULT", True, "CSHARPSAVERESULTTO", "Output"))
@@ -19,13 +18,25 @@ Public Class ScriptTests
         Assert.Equal("42", objSession.Value("Answer"))
         Assert.Equal("hello", objSession.Value("Output"))
     End Sub
+
+    <Fact>
+    Public Sub VBNET_CompilesAndRunsTheCode()
+        Dim objSession As New CSessionLike
+        objSession.AddVariable("Output")
+        Dim strCode As String = "Module Script" & vbLf & "Sub Main()" & vbLf & "System.Console.WriteLine(""sum "" & (20 + 22))" & vbLf & "End Sub" & vbLf & "End Module"
+
+        objSession.Target.Target_None.Execute_VBNET(objSession.NewAction("VBNETMETHOD", 0, "VBNETTIMEOUT", "60",
+            "VBNETCODE", strCode, "VBNETSAVERESULT", True, "VBNETSAVERESULTTO", "Output"))
+
+        Assert.False(objSession.RunSettings.Error_Action.ErrorOccurred, objSession.RunSettings.Error_Action.ErrorDesc)
+        Assert.Equal("sum 42", objSession.Value("Output"))
+    End Sub
 End Class
 
 Public Class DOSCommandTests
     <Fact>
     Public Sub DOSCommand_SavesTheCommandsOutputToTheVariable()
         Dim objSession As New CSessionLike
-        objSession.UseCommandStandIn()
         objSession.AddVariable("Word", "fox")
         objSession.AddVariable("Output")
         Dim objAction = objSession.NewAction("DOSCOMMANDCOMMAND", "echo quick [%Word]", "DOSCOMMANDTIMEOUT", "30",
