@@ -1,0 +1,73 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports FoxHub
+Imports FoxHubAPI
+Imports FOXControls
+Imports FOXEnum
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The hub as its start leaves it: the licence check refuses here, so every test begins behind it,
+''' setting what the start would have set the way the start sets it.
+''' </summary>
+Public Class ManagerTests
+
+    Private Const menmFLAGS As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+
+    Private Shared Function Find(Of T As Control)(ByVal ctlParent As Control) As T
+        For Each ctlChild As Control In ctlParent.Controls
+            If TypeOf ctlChild Is T Then Return DirectCast(ctlChild, T)
+            Dim objInner As T = Find(Of T)(ctlChild)
+            If objInner IsNot Nothing Then Return objInner
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>A private member of the form: WithEvents fields are properties, the others fields.</summary>
+    Private Shared Function GetMember(ByVal frm As frmManager, ByVal strName As String) As Object
+        Dim objProperty As PropertyInfo = GetType(frmManager).GetProperty(strName, menmFLAGS)
+        If objProperty IsNot Nothing Then Return objProperty.GetValue(frm)
+        Return GetType(frmManager).GetField(strName, menmFLAGS).GetValue(frm)
+    End Function
+
+    Private Shared Sub SetMember(ByVal frm As frmManager, ByVal strName As String, ByVal objValue As Object)
+        Dim objProperty As PropertyInfo = GetType(frmManager).GetProperty(strName, menmFLAGS)
+        If objProperty IsNot Nothing Then objProperty.SetValue(frm, objValue) Else GetType(frmManager).GetField(strName, menmFLAGS).SetValue(frm, objValue)
+    End Sub
+
+    ''' <summary>Starts the hub as My.Application does and lets its start run up to the licence check.</summary>
+    Private Shared Function StartHub() As frmManager
+        Dim frm As New frmManager
+        frm.Show()
+        For i As Integer = 1 To 20
+            Application.DoEvents()
+        Next
+        Return frm
+    End Function
+
+    <Fact>
+    Public Sub StartStopsAtTheLicenceRefusal()
+        Using frm As frmManager = StartHub()
+            Dim objMsg As ucStartupMsg_MsgWithClose = Find(Of ucStartupMsg_MsgWithClose)(frm)
+            Assert.NotNull(objMsg)
+            Assert.Contains("Invalid Licensing Library", objMsg.Message)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub APIListenerAnswersTheHubStatus()
+        Using frm As frmManager = StartHub()
+            SetMember(frm, "mobjAPIListener", New CHubAPIListener)
+            Try
+                Using objClient As New FoxHubAPIClient
+                    Dim aryAnswer As Object() = CType(objClient.SendRequest(Environment.MachineName, genmFoxHubAPITransactionEventType.CheckHubManagerStatus, New Object() {"1.0.0.0"}), Object())
+                    Assert.True(CBool(aryAnswer(1)))
+                End Using
+            Finally
+                CType(GetMember(frm, "mobjAPIListener"), CHubAPIListener).Dispose()
+            End Try
+        End Using
+    End Sub
+
+End Class
