@@ -23,4 +23,17 @@ Public Class FileTests
         Dim lstFiles = Directory.GetFiles(strTarget, "*.txt", SearchOption.AllDirectories).Select(Function(f) File.ReadAllText(f)).OrderBy(Function(s) s)
         Assert.Equal({"alpha", "beta"}, lstFiles)
     End Sub
+
+    <Fact>
+    Public Sub DriveExists_WritesTheAnswerToTheVariable()
+        Dim objSession As New CSessionLike
+        objSession.AddVariable("Root")
+        objSession.AddVariable("Nowhere")
+
+        objSession.Target.Target_None.Execute_DriveExists(objSession.NewAction("DRIVEEXISTS_LETTER", "/", "DRIVEEXISTS_SENDRESULTO", "[%Root]"))
+        objSession.Target.Target_None.Execute_DriveExists(objSession.NewAction("DRIVEEXISTS_LETTER", "/no-such-drive", "DRIVEEXISTS_SENDRESULTO", "[%Nowhere]"))
+
+        Assert.Equal("True", objSession.Value("Root"))
+        Assert.Equal("False", objSession.Value("Nowhere"))
+    End Sub
 End Class
