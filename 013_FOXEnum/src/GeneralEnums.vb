@@ -2700,8 +2700,8 @@ Public Enum genmMgrView
     History = 8
     Credentials = 9
     QueueItems = 10
-    AlertScreen = 11
     Email_Settings = 12
+    AlertScreen = Email_Settings
     enmMgrAll = 13
     venmGrpMgrIsFTMgr = 14
     genmMgrViewRunningAndBots = 15
