@@ -3,9 +3,10 @@ Imports FOXTarget
 ''' <summary>
 ''' The session's run engine. It holds the run settings, the run's stacks (run, live and test),
 ''' loop trackers and abort flag that the session hands to its engines, and the run state. It also
-''' runs the project: each action of the running task is carried out by the target member
-''' Execute_Name, where Name is the action type's name. A Call Task action runs the task that it
-''' names. After an action error the error task runs, when the project has one.
+''' runs the project: the before task (when turned on), the running task, then the after task
+''' (when turned on). Each action is carried out by the target member Execute_Name, where Name is
+''' the action type's name. A Call Task action runs the task that it names. After an action error
+''' the error task runs, when the project has one.
 ''' </summary>
 Public Class CRun
     Implements IDisposable
@@ -276,7 +277,14 @@ Public Class CRun
             mintActionsRun = 0
             RunState = genmRunState.Running
 
-            blnFinished = RunTask(objProject, mobjStack.GetTopStackItem)
+            blnFinished = True
+            If objProject.BeforeTaskTurnedOn AndAlso objProject.BeforeTask IsNot Nothing AndAlso mobjStack.GetTopStackItem.ActionPointer = 1 Then
+                blnFinished = RunTask(objProject, New CStackItem With {.TaskName = objProject.BeforeTask.TaskName})
+            End If
+            If blnFinished Then blnFinished = RunTask(objProject, mobjStack.GetTopStackItem)
+            If blnFinished AndAlso objProject.AfterTaskTurnedOn AndAlso objProject.AfterTask IsNot Nothing Then
+                blnFinished = RunTask(objProject, New CStackItem With {.TaskName = objProject.AfterTask.TaskName})
+            End If
             If Not blnFinished AndAlso mobjRunSettings.Error_Action.ErrorOccurred AndAlso UseErrorTask() AndAlso StackType <> genmStackType.ErrorTaskStack Then
                 SetStackType(genmStackType.ErrorTaskStack, "")
                 RunTask(objProject, New CStackItem With {.TaskName = objProject.ErrorTask.TaskName})

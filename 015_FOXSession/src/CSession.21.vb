@@ -519,6 +519,7 @@ ErrorHandler:
             GoTo ErrorResume
         End If
         strUnresolvedRecordDatabasePath = mobjFTWin32.FinishPath(mstrManagerConfigPath, "FTManager.mdb")
+        CMgrConfig.PrepManagerFile(strUnresolvedRecordDatabasePath)
         objGenericAccessDatabase = New FOXCore.CGeneric_AccessDatabase
         objDatabase = objGenericAccessDatabase.OpenAccessDatabase(strUnresolvedRecordDatabasePath, False, True, "<database-password>", True)
         ' Double quotes inside text values are doubled to fit Access SQL string literals. For
