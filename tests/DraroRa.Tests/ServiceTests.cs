@@ -50,7 +50,11 @@ namespace DraroRa.Tests
             finally
             {
                 if (File.Exists(strLock))
-                    Process.Start("kill", File.ReadAllText(strLock).Trim()).WaitForExit();
+                {
+                    Process objService = Process.GetProcessById(int.Parse(File.ReadAllText(strLock).Trim()));
+                    Process.Start("kill", objService.Id.ToString()).WaitForExit();
+                    objService.WaitForExit(10000);
+                }
                 File.Delete(Path.Combine(strDir, "FoxBot.exe"));
             }
         }

@@ -1,0 +1,121 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Threading;
+using DraroRa;
+using FOXCore;
+using FOXDiag;
+using FOXEnum;
+using FOXProject;
+using Xunit;
+
+namespace DraroRa.Tests
+{
+    /// <summary>A hub with its queue and a bot machine (service and bot listener) in this process.</summary>
+    public sealed class CHubRig : IDisposable
+    {
+        public readonly CBots Bots = new CBots();
+        public readonly CQueueItems QueueItems = new CQueueItems();
+        public readonly CQueueItemsThread Dispatcher = new CQueueItemsThread();
+        public readonly CBotListener BotListener = new CBotListener { Port = 12701 };
+        private readonly CServiceListener mobjService = new CServiceListener();
+        public readonly string Folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "draro" + Guid.NewGuid().ToString("N"))).FullName;
+
+        public CHubRig()
+        {
+            Bots.AddBot(new CBot(Environment.MachineName, 1) { PortNumber = 12701 });
+            mobjService.Initialize();
+            BotListener.Initialize();
+            Dispatcher.StartThread(new CDiag(), QueueItems, Bots, new CServiceClient());
+        }
+
+        /// <summary>A Data job over a CSV of the given customers (or a Solo job when none).</summary>
+        public CQueueItem Queue(int intID, int intPriority, params string[] aryCustomers)
+        {
+            CEngine_Database objDataEng = null;
+            if (aryCustomers.Length > 0)
+            {
+                string strFile = Path.Combine(Folder, "orders" + intID + ".csv");
+                File.WriteAllText(strFile, "Customer\r\n" + string.Join("\r\n", aryCustomers) + "\r\n");
+                objDataEng = new CEngine_Database { RunSettings = new CRunSettings { RunState = genmRunState.rsRun }, SessionSettings = new CSessionSettings(), MgrDatabase = true };
+                objDataEng.GetDatabase(strFile, genmDataSourceType.dstText, true);
+            }
+            var objProject = new CProject();
+            objProject.AddTask("Main", genmTaskType.taskNormal, "", "", "", false, false, false, false, false);
+            var objItem = new CQueueItem("Job" + intID, ref objProject, ref objDataEng, new List<int> { 1 }, Bots)
+            {
+                QueueItemID = intID,
+                Priority = intPriority,
+                JobType = aryCustomers.Length > 0 ? genmMgrJobType.Data : genmMgrJobType.Solo,
+                AssignedRecords = new CAssignedRecords()
+            };
+            objItem.QueueItemRunStateChanged += QueueItems.HandleQueueItemRunStateChanged;
+            QueueItems.Add(intID.ToString(), objItem);
+            objItem.InitializeRunningQueueItem(false, genmMgrSourceType.genmMgrSourceTypeManual);
+            return objItem;
+        }
+
+        public static bool WaitFor(Func<bool> fnDone, int intSeconds = 20)
+        {
+            DateTime dtGiveUp = DateTime.Now.AddSeconds(intSeconds);
+            while (!fnDone())
+            {
+                if (DateTime.Now > dtGiveUp) return false;
+                Thread.Sleep(100);
+            }
+            return true;
+        }
+
+        public void Dispose()
+        {
+            Dispatcher.StopThread();
+            BotListener.Dispose();
+            mobjService.Dispose();
+        }
+    }
+
+    public class DispatchTests
+    {
+        private static readonly string mstrVER = "15.0.0.0";
+
+        [Fact]
+        public void DataJobSendsEachRecordToTheBotAndMarksTheResults()
+        {
+            using (var objRig = new CHubRig())
+            {
+                var lstSeen = new List<string>();
+                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
+                {
+                    switch (e.Type)
+                    {
+                        case genmBotTransactionEventType.ReceiveProject:
+                            Assert.IsType<CRemotableProjectCore>(((object[])e.Parameters)[1]);
+                            e.Response = new object[] { mstrVER, true, 0, "", "", "" };
+                            break;
+                        case genmBotTransactionEventType.ProcessRecord:
+                            var objRecord = (CRecord)((object[])e.Parameters)[1];
+                            string strCustomer = (string)objRecord.FieldValueDictionary["Customer"];
+                            lstSeen.Add(strCustomer);
+                            if (strCustomer.StartsWith("Z")) Thread.Sleep(200);
+                            objRecord.FieldValueDictionary["Customer"] = "done " + objRecord.FieldValueDictionary["Customer"];
+                            e.Response = new object[] { mstrVER, objRecord, genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
+                            break;
+                        default:
+                            e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
+                            break;
+                    }
+                };
+                CQueueItem objLow = objRig.Queue(2, 2, "Z1", "Z2", "Z3", "Z4", "Z5", "Z6");
+                CQueueItem objItem = objRig.Queue(1, 1, "Ann", "Bob");
+                objRig.QueueItems.RaiseEvent_AddedQueueItem();
+
+                Assert.True(CHubRig.WaitFor(() => objItem.CompletedRecords == 2 && objLow.CompletedRecords == 6));
+                // The higher-priority item takes the bot from the lower one, which goes on afterwards.
+                Assert.True(lstSeen.IndexOf("Bob") < lstSeen.IndexOf("Z6"));
+                Assert.Equal(8, lstSeen.Count);
+                string strCsv = File.ReadAllText(Path.Combine(objRig.Folder, "orders1.csv"));
+                Assert.Contains("done Bob,,1,A,2", strCsv);
+            }
+        }
+    }
+}
