@@ -18,7 +18,7 @@ Partial Public Class CMgrConfig
     Private mobjDiag As CDiag
     Private mstrConfigPath As String = ""
     Private mobjBots As CBots
-    Private mobjEmailAccount As Object
+    Private mobjEmailAccount As FOXHubAlerts.CEmailAlert
 
 #Region "Properties"
     Public Property Diag As CDiag
@@ -64,11 +64,11 @@ Partial Public Class CMgrConfig
     ''' <summary>
     ''' The session's alert e-mail account, which ReadEmailAccount fills and WriteEmailAccount saves.
     ''' </summary>
-    Public Property EmailAccount As Object
+    Public Property EmailAccount As FOXHubAlerts.CEmailAlert
         Get
             Return mobjEmailAccount
         End Get
-        Set(value As Object)
+        Set(value As FOXHubAlerts.CEmailAlert)
             mobjEmailAccount = value
         End Set
     End Property
@@ -494,9 +494,6 @@ Partial Public Class CMgrConfig
 #End Region
 
 #Region "E-mail account"
-    Private Shared ReadOnly mstrEMAIL_FIELDS As String() = {"Letter", "Email", "Password", "Purpose", "DisplayName", "SMTPServer", "SMTPPort", "SMTPSSL",
-                                                           "IMAPServer", "IMAPPort", "IMAPSSL", "Note", "RequireAuth", "SendAlerts", "AlertsCC", "AlertsTo"}
-
     ''' <summary>
     ''' Fills EmailAccount from the stored account; True also when none is stored.
     ''' </summary>
@@ -506,11 +503,24 @@ Partial Public Class CMgrConfig
             Function(db)
                 Dim rsAccount As DAO.Recordset = db.OpenRecordset("tblEmailAccount", DAO.RecordsetTypeEnum.dbOpenDynaset)
                 If Not rsAccount.EOF Then
-                    For Each strField As String In mstrEMAIL_FIELDS
-                        If Not IsDBNull(rsAccount.Fields(strField).Value) Then
-                            CallByName(mobjEmailAccount, strField, CallType.Let, rsAccount.Fields(strField).Value)
-                        End If
-                    Next
+                    With mobjEmailAccount
+                        .Letter = CStr(FieldVal(rsAccount, "Letter", ""))
+                        .Email = CStr(FieldVal(rsAccount, "Email", ""))
+                        .Password = CStr(FieldVal(rsAccount, "Password", ""))
+                        .Purpose = CInt(FieldVal(rsAccount, "Purpose", 0))
+                        .DisplayName = CStr(FieldVal(rsAccount, "DisplayName", ""))
+                        .SMTPServer = CStr(FieldVal(rsAccount, "SMTPServer", ""))
+                        .SMTPPort = CStr(FieldVal(rsAccount, "SMTPPort", ""))
+                        .SMTPSSL = CBool(FieldVal(rsAccount, "SMTPSSL", False))
+                        .IMAPServer = CStr(FieldVal(rsAccount, "IMAPServer", ""))
+                        .IMAPPort = CStr(FieldVal(rsAccount, "IMAPPort", ""))
+                        .IMAPSSL = CBool(FieldVal(rsAccount, "IMAPSSL", False))
+                        .Note = CStr(FieldVal(rsAccount, "Note", ""))
+                        .RequireAuth = CBool(FieldVal(rsAccount, "RequireAuth", False))
+                        .SendAlerts = CBool(FieldVal(rsAccount, "SendAlerts", False))
+                        .AlertsCC = CStr(FieldVal(rsAccount, "AlertsCC", ""))
+                        .AlertsTo = CStr(FieldVal(rsAccount, "AlertsTo", ""))
+                    End With
                 End If
                 rsAccount.Close()
                 Return True
@@ -526,10 +536,24 @@ Partial Public Class CMgrConfig
             Function(db)
                 Dim rsAccount As DAO.Recordset = db.OpenRecordset("tblEmailAccount", DAO.RecordsetTypeEnum.dbOpenDynaset)
                 If rsAccount.EOF Then rsAccount.AddNew() Else rsAccount.Edit()
-                For Each strField As String In mstrEMAIL_FIELDS
-                    Dim objValue As Object = CallByName(mobjEmailAccount, strField, CallType.Get)
-                    rsAccount.Fields(strField).Value = If(TypeOf objValue Is [Enum], CInt(objValue), objValue)
-                Next
+                With mobjEmailAccount
+                    rsAccount.Fields("Letter").Value = .Letter
+                    rsAccount.Fields("Email").Value = If(.Email, "")
+                    rsAccount.Fields("Password").Value = If(.Password, "")
+                    rsAccount.Fields("Purpose").Value = CInt(.Purpose)
+                    rsAccount.Fields("DisplayName").Value = .DisplayName
+                    rsAccount.Fields("SMTPServer").Value = .SMTPServer
+                    rsAccount.Fields("SMTPPort").Value = .SMTPPort
+                    rsAccount.Fields("SMTPSSL").Value = .SMTPSSL
+                    rsAccount.Fields("IMAPServer").Value = .IMAPServer
+                    rsAccount.Fields("IMAPPort").Value = .IMAPPort
+                    rsAccount.Fields("IMAPSSL").Value = .IMAPSSL
+                    rsAccount.Fields("Note").Value = .Note
+                    rsAccount.Fields("RequireAuth").Value = .RequireAuth
+                    rsAccount.Fields("SendAlerts").Value = .SendAlerts
+                    rsAccount.Fields("AlertsCC").Value = .AlertsCC
+                    rsAccount.Fields("AlertsTo").Value = .AlertsTo
+                End With
                 rsAccount.Update()
                 rsAccount.Close()
                 Return True

@@ -30,7 +30,6 @@ Public Class CMgrSession
         mobjMgrConfig.Bots = mobjBots
         mobjMgrConfig.EmailAccount = mobjEmailAccount
         mobjHubListener.Diag = objDiag
-        mobjQueueItemsThread.QueueItems = mobjQueueItems
     End Sub
 
 #Region "Properties"

@@ -77,4 +77,20 @@ Public Class MgrConfigTests
         Assert.True(objConfig.ReadTriggerItems(objTriggers))
         Assert.Equal(0, objTriggers.Count)
     End Sub
+
+    <Fact>
+    Public Sub AlertAccountIsWrittenAndReadBack()
+        Dim objConfig As CMgrConfig = NewConfig()
+        objConfig.EmailAccount = New FOXHubAlerts.CEmailAlert With {.Letter = "A", .Email = "hub@example.org", .SMTPServer = "127.0.0.1", .SMTPPort = "2525",
+                                                                    .Purpose = genmEmailAccountPurpose.ENUM_EMAILACCOUNT_PURPOSE_SEND, .SendAlerts = True, .AlertsTo = "ops@example.org"}
+        Assert.True(objConfig.WriteEmailAccount())
+        Dim objRead As New FOXHubAlerts.CEmailAlert
+        Dim objOther As New CMgrConfig With {.EmailAccount = objRead, .ConfigPath = objConfig.ConfigPath}
+        Assert.True(objOther.ReadEmailAccount())
+        Assert.Equal("hub@example.org", objRead.Email)
+        Assert.Equal("2525", objRead.SMTPPort)
+        Assert.Equal(genmEmailAccountPurpose.ENUM_EMAILACCOUNT_PURPOSE_SEND, objRead.Purpose)
+        Assert.True(objRead.SendAlerts)
+        Assert.Equal("ops@example.org", objRead.AlertsTo)
+    End Sub
 End Class
