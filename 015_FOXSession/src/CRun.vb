@@ -20,7 +20,7 @@ Public Class CRun
     Public Event StackTypeChanged(ByVal venmNewStackType As genmStackType)
     Public Event SetActionSelection(ByVal blnClearAllSelectedActions As Boolean, ByVal intMoveToActionPtr As Integer, ByVal blnDeselectPrevCurrentAction As Boolean)
     Public Event UpdateExecutionPointer()
-    Public Event ProcessSingleAction(ByVal objAction As CAction)
+    Public Event ProcessSingleAction()
     Public Event UpdateExecutionStatusEvent(ByVal strStatus As String)
     Public Event FullSpeedLock(ByVal blnLocked As Boolean)
     Public Event IgnoreBreakpointsToggled(ByVal blnIgnoreBreakpoints As Boolean)
@@ -330,7 +330,7 @@ Public Class CRun
             objItem.ActionPointer += 1
             If Not objAction.Disabled Then
                 mintActionsRun += 1
-                RaiseEvent ProcessSingleAction(objAction)
+                RaiseEvent ProcessSingleAction()
                 If objAction.ActionType = genmAction.actCallTask Then
                     Dim objCalled As CTask = objProject.TaskByGUID(CStr(objAction.ExtProp.Value("SEQGUID")), Nothing)
                     If objCalled IsNot Nothing AndAlso Not RunTask(objProject, New CStackItem With {.TaskName = objCalled.TaskName}) Then Return False
