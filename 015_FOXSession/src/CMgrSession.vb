@@ -5,10 +5,12 @@ Imports FOXTokens
 ''' The hub's session: a session (language, user, settings, licence helper, run settings, targets)
 ''' that also holds the hub's bots, jobs, queue items, schedule items and triggers, their threads,
 ''' the listener and service client that reach the bots, the configuration store (FTManager.mdb)
-''' and the alert e-mail account.
+''' and the alert e-mail account. Once the session has started (behind the licence check), the hub
+''' listens for its bots and its queue and trigger threads run.
 ''' </summary>
 Public Class CMgrSession
     Inherits CSession
+    Implements ISession
 
     Private ReadOnly mobjMgrConfig As New CMgrConfig
     Private ReadOnly mobjBots As New CBots
@@ -20,6 +22,8 @@ Public Class CMgrSession
     Private ReadOnly mobjTriggerItemsThread As New CTriggerItemsThread
     Private ReadOnly mobjHubListener As New CHubListener
     Private ReadOnly mobjEmailAccount As New CEmailAlert
+    Private ReadOnly mobjServiceClient As New CServiceClient
+    Private mblnHubStarted As Boolean
     Private mobjSchedulerThread As CScheduleThread
     Private mblnSuppressMessages As Boolean
 
@@ -30,6 +34,8 @@ Public Class CMgrSession
         mobjMgrConfig.Bots = mobjBots
         mobjMgrConfig.EmailAccount = mobjEmailAccount
         mobjHubListener.Diag = objDiag
+        mobjServiceClient.Diag = objDiag
+        MyBase.ServiceClient = mobjServiceClient
     End Sub
 
 #Region "Properties"
@@ -99,6 +105,12 @@ Public Class CMgrSession
         End Get
     End Property
 
+    Public Shadows ReadOnly Property ServiceClient As CServiceClient
+        Get
+            Return mobjServiceClient
+        End Get
+    End Property
+
     Public ReadOnly Property MgrListener As CQueueItemsThread
         Get
             Return mobjQueueItemsThread
@@ -152,6 +164,31 @@ Public Class CMgrSession
 #End Region
 
 #Region "Methods"
+    ''' <summary>
+    ''' Starts the session; when it starts, the hub begins to listen for its bots and to run its
+    ''' queue and trigger threads.
+    ''' </summary>
+    Public Shadows Function StartSession(ByRef strSplashScreenMessage As String, ByRef venmStartupStep As menmStartupStep, ByRef objRecordSet As DAO.Recordset) As Boolean Implements ISession.StartSession
+        If Not MyBase.StartSession(strSplashScreenMessage, venmStartupStep, objRecordSet) Then Return False
+        If Not mblnHubStarted Then
+            mobjHubListener.Initialize()
+            mobjQueueItemsThread.StartThread(Diag, mobjQueueItems, mobjBots, mobjServiceClient)
+            mobjTriggerItemsThread.StartThread(Diag, mobjTriggerItems, mobjServiceClient)
+            mblnHubStarted = True
+        End If
+        Return True
+    End Function
+
+    Protected Overrides Sub Dispose(ByVal blnDisposing As Boolean)
+        If mblnHubStarted Then
+            mobjQueueItemsThread.StopThread()
+            mobjTriggerItemsThread.StopThread()
+            mobjHubListener.Dispose()
+            mblnHubStarted = False
+        End If
+        MyBase.Dispose(blnDisposing)
+    End Sub
+
     ''' <summary>
     ''' The bot's run state as the hub's views show it.
     ''' </summary>
