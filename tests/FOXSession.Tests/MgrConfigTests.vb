@@ -93,4 +93,33 @@ Public Class MgrConfigTests
         Assert.True(objRead.SendAlerts)
         Assert.Equal("ops@example.org", objRead.AlertsTo)
     End Sub
+
+    <Fact>
+    Public Sub BotIsStoredOnceWithItsPortReadIntoTheBotsAndRemoved()
+        Dim objConfig As CMgrConfig = NewConfig()
+        Dim intID As Integer, blnExists As Boolean, intAgain As Integer
+        Assert.True(objConfig.SaveBotToBotsTableAndGetBotID("PC1", genmWindowsUser.SPECIFY_USER, "ann", intID, blnExists))
+        Assert.False(blnExists)
+        Assert.True(objConfig.SaveBotToBotsTableAndGetBotID("pc1", genmWindowsUser.SPECIFY_USER, "ann", intAgain, blnExists))
+        Assert.True(blnExists)
+        Assert.Equal(intID, intAgain)
+        Dim objBot As New CBot("PC1", intID) With {.Notes = "front desk", .PortNumber = 8101}
+        Assert.True(objConfig.UpdateBotNotes(objBot))
+        Assert.True(objConfig.AddBotPort(objBot))
+
+        Assert.True(objConfig.ReadBotsFromConfig())
+        Assert.Equal("front desk", objConfig.Bots.Bot(intID).Notes)
+        Assert.Equal("ann", objConfig.Bots.Bot(intID).WindowsUsername)
+        Dim objPorts As New Dictionary(Of String, Dictionary(Of Integer, Integer))
+        Assert.True(objConfig.ReadMachinePorts(objPorts))
+        Assert.Equal(8101, objPorts("PC1")(intID))
+
+        Assert.True(objConfig.DeleteBotPort(objBot))
+        Assert.True(objConfig.RemoveBot(objBot))
+        objPorts.Clear()
+        Assert.True(objConfig.ReadMachinePorts(objPorts))
+        Assert.Empty(objPorts)
+        Assert.True(objConfig.SaveBotToBotsTableAndGetBotID("PC1", genmWindowsUser.SPECIFY_USER, "ann", intAgain, blnExists))
+        Assert.False(blnExists)
+    End Sub
 End Class
