@@ -1098,7 +1098,6 @@ Public Enum genmDataSourceType
     dstExcel50 = 214
     dstExcel90 = 215
     dstExcelReportTable = 216
-    dstLocalDirectory = AccessFiles
     dstLocalOrPrinter = 218
     dstText = 219
     dstTextReport = 220
@@ -1116,8 +1115,9 @@ Public Enum genmDataSourceType
     fdstVisionExclusive = 232
     genmDataSourceActiveDatabase = 233
     genmDataSourceDatabase = 234
-    genmDataSourceQuery = AccessFiles
     POLImport = 236
+    gintCONNECTION_DBASE = 237
+    gintCONNECTION_ODBC_DBASE = 238
     genmDataSourceTypeUnknown = Unknown
     None = Unknown
     dstParadox3 = OLD_Paradox3
@@ -1138,9 +1138,11 @@ Public Enum genmDataSourceType
     AccessFiles_200 = AccessFiles
     DATASOURCE_MS_ACCESS_2000_OR_HIGHER = AccessFiles
     dstAccess = AccessFiles
+    dstLocalDirectory = AccessFiles
     eDAOAccess = AccessFiles
     enmDST_MDB = AccessFiles
     fdstAccess = AccessFiles
+    genmDataSourceQuery = AccessFiles
     gintCONNECTION_ODBC_MSACCESS = AccessFiles
     MSJetOLEDB = AccessFiles
     CSV = CSVFiles
@@ -1155,8 +1157,6 @@ Public Enum genmDataSourceType
     dstDBase = DBaseFiles
     dstDBASE3 = DBaseFiles
     enmDST_DBF = DBaseFiles
-    gintCONNECTION_DBASE = 237
-    gintCONNECTION_ODBC_DBASE = 238
     dstExcel = ExcelFiles
     dstExcel30 = ExcelFiles
     dstEXL = ExcelFiles
@@ -2487,7 +2487,6 @@ Public Enum genmManagerStartupStep
     Step3_CreateRPB = 16
     Step4_CreateTrigger = 17
     Step5_StartApp = 18
-    DisplayBotGrid = Step5_StartApp
     genmFTStartupEndspring = 19
     genmFTStartupGodzilla = 20
     FinalStep = 21
@@ -2506,6 +2505,7 @@ Public Enum genmManagerStartupStep
     Startup_Step_Users = CurrentUserCheck
     UserAccessCheck = CurrentUserCheck
     SelectExperienceLevel = ExperienceLevel
+    DisplayBotGrid = Step5_StartApp
     AppStartup_Ended = FinalStep
     ManagerStartupComplete = FinalStep
     Startup_Step_Done = FinalStep
@@ -2701,7 +2701,6 @@ Public Enum genmMgrView
     Credentials = 9
     QueueItems = 10
     Email_Settings = 12
-    AlertScreen = Email_Settings
     enmMgrAll = 13
     venmGrpMgrIsFTMgr = 14
     genmMgrViewRunningAndBots = 15
@@ -2775,6 +2774,7 @@ Public Enum genmMgrView
     QueueItemForm = QueueItems
     QUEUES = QueueItems
     RunningViewDetails = QueueItems
+    AlertScreen = Email_Settings
 End Enum
 
 Public Enum genmMode
