@@ -6,7 +6,6 @@ Public Module modSession
     Public gblnFoxtrotX As Boolean
     Public gblnDistributor As Boolean
     Public gblnDistributorMode As Boolean
-    Public gblnAlviTroBrinovoBuild As Boolean
     Public gblnIgnore_Licensing As Boolean
     Public gblnIgnore_Login As Boolean
     Public gblnPrerelease As Boolean
@@ -20,4 +19,16 @@ Public Module modSession
     Public gintComputerID As Integer
     Public gstrHelpFilePath As String = ""
     Public gstrMgrHelpFilePath As String = ""
+
+    ''' <summary>
+    ''' The partner build flag, kept under the licence module's name.
+    ''' </summary>
+    Public Property gblnAlviTroBrinovoBuild As Boolean
+        Get
+            Return FOXClientLicense.modLicense.gblnAlviTroContentverseBuild
+        End Get
+        Set(value As Boolean)
+            FOXClientLicense.modLicense.gblnAlviTroContentverseBuild = value
+        End Set
+    End Property
 End Module
