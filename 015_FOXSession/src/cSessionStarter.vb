@@ -622,6 +622,8 @@ Err_:
             End If
 
             mblnTerminating = True
+            ' The seat row is cleared at shutdown, while the workstation and session are still held.
+            CloseSessionRecord()
 
             ' The semaphore handle is cleared after closing, so a later close is skipped.
             If gptrSemaphoreFileHandle <> Nothing Then
