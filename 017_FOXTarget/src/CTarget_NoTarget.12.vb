@@ -560,7 +560,7 @@ ErrorHandler:
         End If
 
         'Execute the hibernate.
-        Execute_Hibernate = System.Windows.Forms.Application.SetSuspendState(System.Windows.Forms.PowerState.Hibernate, boolForce, False)
+        Execute_Hibernate = SetSuspendState(System.Windows.Forms.PowerState.Hibernate, boolForce, False)
 
         'We put this line AFTER we issue the hibernate command because after this line, the project stops executing so this line won't work if we run it before doing the hibernate.
         'Also, because of the hibernate, we want to wait for our command to complete before aborting the script.  That's why this line is after the hibernate process.

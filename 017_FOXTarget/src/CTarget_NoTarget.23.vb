@@ -62,7 +62,7 @@ Partial Public Class CTarget_NoTarget
             ' force True suspends at once; False lets Windows send a suspend request to every
             ' application first. Wake events stay enabled. The script is aborted whether or not
             ' the suspend succeeded.
-            Execute_Sleep = Application.SetSuspendState(PowerState.Suspend, blnForce, False)
+            Execute_Sleep = SetSuspendState(PowerState.Suspend, blnForce, False)
 
             'abort the current script, this will bring focus back to Foxtrot
             mobjAbort.AbortScript(genmAbortCondition.genmAbortConditionNoTargetSleep, False)
