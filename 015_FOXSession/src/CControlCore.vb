@@ -26,7 +26,7 @@ Public Class CControlCore
 #End Region
 
 
-    Public Property Diagnostics As CDiag Implements IControlCore.Diag
+    Public Property Diagnostics As CDiag Implements IControlCore.Diag, IControlCore.Diagnostics
         Get
             Return mobjDiag
         End Get

@@ -207,6 +207,19 @@ Public Class CMgrSession
     End Function
 
     ''' <summary>
+    ''' Whether objProject's botflow is among the licence's published botflows with no changes that
+    ''' need publishing (the hub asks about the project it queues, not the session's own).
+    ''' </summary>
+    Public Overloads Function IsBotFlowPublished(ByVal objProject As CProject) As Boolean
+        If objProject Is Nothing OrElse LicenseActivationHelper Is Nothing Then Return False
+        If LicenseActivationHelper.BotflowCount <= 0 OrElse objProject.Publish.CurrentBotflowID = 0 Then Return False
+        For Each objInfo In LicenseActivationHelper.Botflows
+            If objInfo.BotflowID = objProject.Publish.CurrentBotflowID Then Return Not objProject.Publish.RequiresPublishing
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
     ''' Mails strMessage to the alert addresses when alerts are on; False when it could not be sent.
     ''' </summary>
     Public Function SendAlert(ByVal strMessage As String) As Boolean

@@ -258,7 +258,7 @@ Partial Public Class CSession
     '
     'Modified:
     '****************************************************************************************************
-    Public Property Diag() As FOXDiag.CDiag Implements ISession.Diag, IControlCore.Diag
+    Public Property Diag() As FOXDiag.CDiag Implements ISession.Diag, IControlCore.Diag, IControlCore.Diagnostics
 
         Get
             Diag = mobjDiag

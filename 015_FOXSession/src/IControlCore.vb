@@ -10,6 +10,7 @@ Imports FOXThemes
 ''' </summary>
 Public Interface IControlCore
     Property Diag As CDiag
+    Property Diagnostics As CDiag
     Property Core As CCore
     Property Theme As CTheme
     Property MainImageList As System.Windows.Forms.ImageList
