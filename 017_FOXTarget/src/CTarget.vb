@@ -26,6 +26,7 @@ Public Class CTarget : Implements IDisposable
     Private ReadOnly mobjTarget_File As New CTarget_File
     Private ReadOnly mobjTarget_Loops As New CTarget_Loops
     Private ReadOnly mobjTargetInfo As New CTargetInfo
+    Private WithEvents mobjExcelConnections As MibeVik.CExcelConnections = mobjTarget_Excel.ExcelConnections
     Private mobjDiag As FOXDiag.CDiag
     Private mobjTheme As FOXThemes.CTheme
     Private mobjMainImageList As ImageList
@@ -349,6 +350,14 @@ Public Class CTarget : Implements IDisposable
 
     Private Sub mobjTarget_None_BringTinyFormToFront() Handles mobjTarget_None.BringTinyFormToFront
         RaiseEvent BringTinyFormToFront()
+    End Sub
+
+    Private Sub mobjExcelConnections_ExcelConnectionAdded(ByVal objExcelConnection As MibeVik.CExcelConnection) Handles mobjExcelConnections.ExcelConnectionAdded
+        RaiseEvent ExcelConnectionAdded()
+    End Sub
+
+    Private Sub mobjExcelConnections_ExcelConnectionChanged(ByVal objExcelConnection As MibeVik.CExcelConnection, ByVal strOriginalLetter As String) Handles mobjExcelConnections.ExcelConnectionChanged
+        RaiseEvent ExcelConnectionChanged(objExcelConnection, strOriginalLetter)
     End Sub
 #End Region
 
