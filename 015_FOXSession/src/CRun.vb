@@ -287,6 +287,8 @@ Public Class CRun
             End If
             If Not blnFinished AndAlso mobjRunSettings.Error_Action.ErrorOccurred AndAlso UseErrorTask() AndAlso StackType <> genmStackType.ErrorTaskStack Then
                 SetStackType(genmStackType.ErrorTaskStack, "")
+                ' The error task handles the error: its own actions run with the error cleared.
+                mobjRunSettings.Error_Action.ClearError()
                 RunTask(objProject, New CStackItem With {.TaskName = objProject.ErrorTask.TaskName})
                 SetStackType(genmStackType.TaskListStack, "")
             ElseIf Not blnFinished AndAlso mobjRunSettings.Error_Action.ErrorOccurred Then
