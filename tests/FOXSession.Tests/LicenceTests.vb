@@ -1,0 +1,21 @@
+' Waits for FOXSession to compile CSession, CRun, CMgrSession (and DraroRa's CJob/CScheduleItem for the hub
+' store): the #If lines go then. Checked against a temporary full build of the part.
+#If SESSION_BUILDS Then
+Imports FOXSession
+
+Public Class LicenceTests
+    <Fact>
+    Public Sub SessionDoesNotStartWithoutALicence()
+        Dim objSession As New CSession
+        Using objStarter As New CSessionStarter(objSession, New FOXDiag.CDiag, New FOXThemes.CTheme, New System.Windows.Forms.ImageList)
+            objStarter.BuildDef = New FOXCore.CBuildDef
+            objStarter.AppExeName = "Foxtrot.exe"
+            objStarter.InitializePaths()
+            Dim strMsg As String = ""
+            Assert.False(objStarter.StartSession(strMsg))
+            Assert.Contains("Licensing Library", strMsg)
+            Assert.False(FOXClientLicense.modLicense.gblnLicensed)
+        End Using
+    End Sub
+End Class
+#End If
