@@ -694,6 +694,11 @@ namespace DraroRa
                     mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), "Resume running QueueItem(" + intQueueItemID + ")", 0, genmTraceLineColor.Black, intManagedThreadId);
                 }
 
+                // A paused item is marked for resuming, so its thread wakes its paused bot threads.
+                CQueueItem objQueueItem = mobjQueueItems.QueueItem(intQueueItemID.ToString());
+                if (objQueueItem != null && objQueueItem.QueueItemRunState == genmMgrQueueItemRunState.Paused)
+                    objQueueItem.QueueItemRunState = genmMgrQueueItemRunState.QueueItemRunState_Resume;
+
                 // Start that QueueItem (so that new Bots will be launched to process it)
                 foreach (CQueueItemThread objQueueItemThreadToStop in this)
                 {

@@ -117,5 +117,63 @@ namespace DraroRa.Tests
                 Assert.Contains("done Bob,,1,A,2", strCsv);
             }
         }
+            [Fact]
+        public void PauseHoldsTheItemAndItsBotUntilResumedAndStopEndsIt()
+        {
+            using (var objRig = new CHubRig())
+            {
+                bool blnPaused = false;
+                CRecord objHeld = null;
+                int intProcessed = 0;
+                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
+                {
+                    object[] aryParams = (object[])e.Parameters;
+                    switch (e.Type)
+                    {
+                        case genmBotTransactionEventType.ReceiveProject:
+                            e.Response = new object[] { mstrVER, true, 0, "", "", "" };
+                            break;
+                        case genmBotTransactionEventType.ProcessRecord:
+                            Thread.Sleep(300);
+                            objHeld = (CRecord)aryParams[1];
+                            e.Response = blnPaused
+                                ? new object[] { mstrVER, objHeld, genmBotRunState.Paused, genmBotRunState_Detail.PausedByMgr }
+                                : new object[] { mstrVER, objHeld, genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
+                            if (!blnPaused) intProcessed++;
+                            break;
+                        case genmBotTransactionEventType.PauseRunningBot:
+                            blnPaused = true;
+                            e.Response = new object[] { mstrVER, genmBotRunState.Paused, genmBotRunState_Detail.PausedByMgr };
+                            break;
+                        case genmBotTransactionEventType.ResumeRunningBot:
+                            blnPaused = false;
+                            intProcessed++;
+                            e.Response = new object[] { mstrVER, objHeld, genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
+                            break;
+                        default:
+                            e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
+                            break;
+                    }
+                };
+                CQueueItem objItem = objRig.Queue(1, 1, "A", "B", "C", "D", "E", "F");
+                objRig.QueueItems.RaiseEvent_AddedQueueItem();
+                Assert.True(CHubRig.WaitFor(() => intProcessed >= 1));
+
+                objRig.Dispatcher.PauseQueueItem(1);
+                Assert.Equal(genmMgrQueueItemRunState.Paused, objItem.QueueItemRunState);
+                Thread.Sleep(1000);
+                int intAtPause = intProcessed;
+                Thread.Sleep(1000);
+                Assert.Equal(intAtPause, intProcessed);
+                Assert.Equal(genmBotRunState.Paused, objRig.Bots[1].BotRunState);
+
+                objRig.Dispatcher.ResumeQueueItemThread(1);
+                Assert.True(CHubRig.WaitFor(() => objItem.CompletedRecords == 6));
+                Assert.NotEqual(genmMgrQueueItemRunState.Paused, objItem.QueueItemRunState);
+
+                objRig.Dispatcher.StopQueueItem(1);
+                Assert.Equal(genmMgrQueueItemRunState.Stopped, objItem.QueueItemRunState);
+            }
+        }
     }
 }
