@@ -118,6 +118,33 @@ namespace DraroRa.Tests
             }
         }
             [Fact]
+        public void SoloJobRunsOnceAndCompletes()
+        {
+            using (var objRig = new CHubRig())
+            {
+                int intRuns = 0;
+                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
+                {
+                    if (e.Type == genmBotTransactionEventType.ReceiveProject)
+                        e.Response = new object[] { mstrVER, true, 0, "", "", "" };
+                    else if (e.Type == genmBotTransactionEventType.RunSoloJob)
+                    {
+                        intRuns++;
+                        e.Response = new object[] { mstrVER, genmBotRunState.Success, genmBotRunState_Detail.SoloJobFinished_Successfully };
+                    }
+                    else
+                        e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
+                };
+                CQueueItem objItem = objRig.Queue(3, 1);
+                objRig.QueueItems.RaiseEvent_AddedQueueItem();
+
+                Assert.True(CHubRig.WaitFor(() => objItem.QueueItemRunState == genmMgrQueueItemRunState.Completed));
+                Thread.Sleep(500);
+                Assert.Equal(1, intRuns);
+            }
+        }
+
+        [Fact]
         public void PauseHoldsTheItemAndItsBotUntilResumedAndStopEndsIt()
         {
             using (var objRig = new CHubRig())
