@@ -1,0 +1,44 @@
+using System;
+using System.Threading;
+using DraroRa;
+using FOXEnum;
+using Xunit;
+
+namespace DraroRa.Tests
+{
+    public class ScheduleTests
+    {
+        [Fact]
+        public void SchedulerStartsTheScheduledJobsAtTheirTime()
+        {
+            DateTime dtAt = DateTime.Now.AddSeconds(2);
+            var objItem = new CScheduleItem { ScheduleID = 4, ScheduleType = genmScheduleType.Once, StartDateTime = dtAt };
+            objItem.JobIDs.Add(7, "Job7");
+            var objItems = new CScheduleItems();
+            objItems.Add(4, objItem);
+            var objFired = new ManualResetEvent(false);
+            DateTime dtFired = DateTime.MinValue;
+            AddJobEventArgs objArgs = null;
+            using (var objScheduler = new CScheduleThread { ScheduleItems = objItems })
+            {
+                objScheduler.AddJob += (s, e) => { objArgs = e; dtFired = DateTime.Now; objFired.Set(); };
+                objScheduler.StartThread();
+
+                Assert.True(objFired.WaitOne(8000));
+            }
+            Assert.True(dtFired >= dtAt);
+            Assert.Equal(7, objArgs.intJobID);
+            Assert.Equal(4, objArgs.intScheduleID);
+            Assert.False(objItem.Active);
+        }
+
+        [Fact]
+        public void RecurringSchedulesRunOnTheirRule()
+        {
+            var objWeekdays = new CScheduleItem { ScheduleType = genmScheduleType.Recurring, RecurrenceRule = genmScheduleRecurrenceRule.Weekdays, StartDateTime = new DateTime(2026, 1, 5, 10, 0, 0), Wednesday = true };
+            Assert.Equal(new DateTime(2026, 1, 7, 10, 0, 0), objWeekdays.GetNextRecurringRunDate(new DateTime(2026, 1, 5, 11, 0, 0)));
+            var objMinutes = new CScheduleItem { ScheduleType = genmScheduleType.Recurring, RecurrenceRule = genmScheduleRecurrenceRule.Minutes, NumberOfMinutes = "15", StartDateTime = new DateTime(2026, 1, 5, 10, 0, 0) };
+            Assert.Equal(new DateTime(2026, 1, 5, 10, 30, 0), objMinutes.GetNextRecurringRunDate(new DateTime(2026, 1, 5, 10, 20, 0)));
+        }
+    }
+}
