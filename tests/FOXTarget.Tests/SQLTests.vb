@@ -11,7 +11,8 @@ Public Class SQLTests
             objSetup.Open()
             For Each strSQL As String In {"DROP DATABASE IF EXISTS " & mstrDB, "CREATE DATABASE " & mstrDB,
                     "CREATE TABLE " & mstrDB & ".customers (id INT, name VARCHAR(40), city VARCHAR(40))",
-                    "INSERT INTO " & mstrDB & ".customers VALUES (1, 'Ann', 'Oslo'), (2, 'Bob', 'Rome'), (3, 'Cy', 'Oslo')"}
+                    "INSERT INTO " & mstrDB & ".customers VALUES (1, 'Ann', 'Oslo'), (2, 'Bob', 'Rome'), (3, 'Cy', 'Oslo')",
+                    "CREATE PROCEDURE " & mstrDB & ".customers_in(IN p_city VARCHAR(40)) SELECT name FROM customers WHERE city = p_city ORDER BY id"}
                 Call New MySqlCommand(strSQL, objSetup).ExecuteNonQuery()
             Next
         End Using
@@ -52,5 +53,17 @@ Public Class SQLTests
         Assert.Equal(2, mobjSession.DataEng.RecordCount)
         mobjSession.DataEng.MoveTo(2)
         Assert.Equal("Cy", CStr(mobjSession.DataEng.FieldVal("name")))
+    End Sub
+
+    <Fact>
+    Public Sub StoredProcedure_ResultsGoToADataFileThatBecomesTheOpenData()
+        Dim strFile As String = IO.Path.Combine(mobjSession.Folder, "proc.accdb")
+        Assert.True(mobjSession.Target.Target_SQL.Execute_StoredProcedure(mobjSession.NewAction("SQL_LETTER", "M", "STOREDPROCEDUREPROC", "customers_in",
+            "STOREDPROCEDURENUMPARAM", 1, "STOREDPROCEDUREPARAM1", "[%City]", "STOREDPROCEDURESAVE", "Data", "STOREDPROCEDUREFILE", strFile,
+            "STOREDPROCEDURENAME", "InCity", "STOREDPROCEDUREOVERWRITE", True, "STOREDPROCEDURETIMEOUT", "30")), mobjSession.RunSettings.Error_Action.ErrorDesc)
+
+        Assert.Equal(2, mobjSession.DataEng.RecordCount)
+        mobjSession.DataEng.MoveTo(1)
+        Assert.Equal("Ann", CStr(mobjSession.DataEng.FieldVal("name")))
     End Sub
 End Class
