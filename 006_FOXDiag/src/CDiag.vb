@@ -223,11 +223,11 @@ Public Class CDiag : Implements IDisposable, Runtime.Serialization.ISerializable
             DiagToolsMode = Me.mvenmDiagToolsMode
         End Get
         Set(ByVal value As genmDiagToolsMode)
-            ' Only a real change does anything or raises the event. Going to Off while tracing
+            ' Only a real change does anything or raises the event. Going to None while tracing
             ' stops the trace with StopTrace's defaults, so the log is offered and the items are
             ' cleared before the new mode is stored.
             If Me.mvenmDiagToolsMode <> value Then
-                If value = genmDiagToolsMode.Off Then
+                If value = genmDiagToolsMode.None Then
                     If Me.mblnTraceOn Then
                         ' Force the log to be displayed
                         Me.mblnTraceOn = False
