@@ -38,4 +38,26 @@ Public Class ListTests
         Assert.NotEqual(Enumerable.Range(1, 30).Select(Function(i) CStr(i)), lstFirstColumn)
         Assert.Equal(Enumerable.Range(1, 30).Select(Function(i) CStr(i)), lstFirstColumn.OrderBy(Function(s) CInt(s)))
     End Sub
+
+    <Fact>
+    Public Sub SetListValue_WritesTheTranslatedValueIntoTheNamedColumnsRow()
+        Dim objSession As New CSessionLike
+        Dim objTable As New DataTable
+        objTable.Columns.Add("Name")
+        objTable.Columns.Add("City")
+        objTable.Rows.Add("Ann", "Oslo")
+        objTable.Rows.Add("Bob", "Rome")
+        objSession.Project.LookupLists.CreateAndAddLookupList(objTable, "People", True)
+        objSession.AddVariable("Row", "2")
+        objSession.AddVariable("Town", "Lima")
+
+        objSession.Target.Target_None.Execute_SetListValue(objSession.NewAction("SETLISTVALUELIST", "People", "SETLISTVALUECOLUMN", "City",
+            "SETLISTVALUEROW", "[%Row]", "SETLISTVALUEVALUE", "[%Town]"))
+
+        Dim objList = objSession.Project.LookupLists.LookupList("People")
+        Dim strValue As String = ""
+        objList.GetLookupValueRowColumn(2, objList.Columns.GetColumnByName("City").ColumnOrder, strValue)
+        Assert.False(objSession.RunSettings.Error_Action.ErrorOccurred, objSession.RunSettings.Error_Action.ErrorDesc)
+        Assert.Equal("Lima", strValue)
+    End Sub
 End Class
