@@ -9,14 +9,16 @@ Public Class DatabaseTests
     Private ReadOnly mobjEngine As New CEngine_Database With {.RunSettings = mobjRunSettings, .SessionSettings = New CSessionSettings}
     Private ReadOnly mstrFolder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "foxcore-" & Guid.NewGuid.ToString("N"))).FullName
 
-    Private Function NewAccessFile(ByVal ParamArray astrRows() As String) As String
+    Private Function NewAccessFile(ByVal ParamArray aobjRows() As Object) As String
         Dim strFile As String = Path.Combine(mstrFolder, "orders.mdb")
         CCorePrep.CreateEmptyDatabase(strFile)
         Dim objDB As DAO.Database = New DAO.DBEngine().OpenDatabase(strFile)
         objDB.Execute("CREATE TABLE Orders (Customer VARCHAR(20), Amount INTEGER)")
-        For Each strRow As String In astrRows
-            objDB.Execute("INSERT INTO Orders (Customer, Amount) VALUES (" & strRow & ")")
+        Dim rst As DAO.Recordset = objDB.OpenRecordset("Orders", DAO.RecordsetTypeEnum.dbOpenDynaset)
+        For i As Integer = 0 To aobjRows.Length - 1 Step 2
+            rst.AddNew() : rst.Fields("Customer").Value = aobjRows(i) : rst.Fields("Amount").Value = aobjRows(i + 1) : rst.Update()
         Next
+        rst.Close()
         objDB.Close()
         Return strFile
     End Function
@@ -34,7 +36,7 @@ Public Class DatabaseTests
 
     <Fact>
     Public Sub OpensAnAccessTableAddsItsColumnsAndMarksRecords()
-        Dim strFile As String = NewAccessFile("'Ann', 10", "'Bob', 20", "'Cy', 30")
+        Dim strFile As String = NewAccessFile("Ann", 10, "Bob", 20, "Cy", 30)
         mobjEngine.MgrDatabase = True
         mobjEngine.GetDatabase(strFile & "!Orders", genmDataSourceType.ACCDB, True)
         Assert.Equal("", mobjRunSettings.Error_Action.ErrorDesc)
