@@ -110,20 +110,23 @@ namespace Foxtrot.Tests
             File.Delete(strPath);
         }
 
-        /// <summary>The form behind the licence check: its handle, a session of its own and its menus.</summary>
+        /// <summary>The form behind the licence check: its handle, a session of its own with a signed-in user, and its menus.</summary>
         private static frmMain NewFormWithSession()
         {
             var frm = new frmMain();
-            IntPtr hwnd = frm.Handle;
-            var objSession = new CSession();
-            Set(frm, "mobjSession", objSession);
-            Set(frm, "mobjRun", objSession.Run);
-            var objStarter = new CSessionStarter(objSession, new FOXDiag.CDiag(false), new FOXThemes.CTheme(), null);
-            objStarter.InitializePaths();
-            Set(frm, "mobjSessionStarter", objStarter);
+            Set(frm, "mobjDiag", new FOXDiag.CDiag(false));
+            Set(frm, "mobjTheme", new FOXThemes.CTheme());
+            Set(frm, "mobjBuildDef", new FOXCore.CBuildDef());
             Set(frm, "mobjBotRunState", new CBotRunState { BotRunState = genmBotRunState.Ready, BotRunState_Detail = genmBotRunState_Detail.None });
+            Call(frm, "CreateSession");
+            Session(frm).CurrentUser = new FOXCore.CUser { UserName = "tester" };
             Call(frm, "InitializeToolbars");
             return frm;
+        }
+
+        private static CSession Session(frmMain frm)
+        {
+            return (CSession)typeof(frmMain).GetProperty("mobjSession", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(frm);
         }
 
         /// <summary>Sends a hub command from another thread while this one runs the form's messages (the listener invokes onto it).</summary>
@@ -158,7 +161,7 @@ namespace Foxtrot.Tests
                     Assert.Equal(6, aryReply.Length);
                     Assert.Equal(true, aryReply[1]);
                     Assert.Equal(Environment.UserName, aryReply[5]);
-                    var objSession = (CSession)typeof(frmMain).GetProperty("mobjSession", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(frm);
+                    var objSession = Session(frm);
                     Assert.Equal("P-7", objSession.Project.RemoteProjectID);
                     Assert.True(objSession.Project.TaskExists("Main"));
 
@@ -177,11 +180,13 @@ namespace Foxtrot.Tests
         [Fact]
         public void DataMenuTurnsTheRecordsOnAndOffAndClosesTheData()
         {
-            string strPath = Path.Combine(Path.GetTempPath(), "FoxtrotData_" + Guid.NewGuid().ToString("N") + ".csv");
+            string strFolder = Path.Combine(Path.GetTempPath(), "FoxtrotData_" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(strFolder);
+            string strPath = Path.Combine(strFolder, "people.csv");
             File.WriteAllText(strPath, "NAME,CITY\r\nAnn,Oslo\r\nBob,Rome\r\n");
             using (var frm = NewFormWithSession())
             {
-                var objSession = (CSession)typeof(frmMain).GetProperty("mobjSession", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(frm);
+                var objSession = Session(frm);
                 Call(frm, "OpenData", strPath);
                 Assert.True(objSession.DataEng.IsOpen);
                 Call(frm, "tbrMain_MenuItemClicked", "mnuDataTurnOnAllRecords", "", false);
@@ -191,6 +196,7 @@ namespace Foxtrot.Tests
                 Call(frm, "tbrMain_MenuItemClicked", "mnuDataCloseData", "", false);
                 Assert.False(objSession.DataEng.IsOpen);
             }
+            Directory.Delete(strFolder, true);
         }
 
         [Fact]
@@ -204,6 +210,8 @@ namespace Foxtrot.Tests
                 Assert.True(File.Exists(strPath));
                 Assert.Equal("%PDF", File.ReadAllText(strPath).Substring(0, 4));
             }
+            File.Delete(strPath);
+            File.Delete(Path.ChangeExtension(strPath, ".fsp"));
         }
 
         [Fact]
