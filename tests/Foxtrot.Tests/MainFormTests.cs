@@ -235,5 +235,54 @@ namespace Foxtrot.Tests
                 Assert.Contains(Application.OpenForms.Cast<Form>(), o => o is FOXDiag.frmDiag_Stack && o.Visible);
             }
         }
+
+        /// <summary>
+        /// With tracing on, a paused record run still answers the hub with the record layout
+        /// [version, record, state, detail].
+        /// </summary>
+        [Fact]
+        public void BotListenerAnswersPauseWhileTracing()
+        {
+            using (var frm = NewFormWithSession())
+            {
+                var objDiag = new FOXDiag.CDiag(true);
+                Set(frm, "mobjDiag", objDiag);
+                var objListener = new CBotListener { Port = 12793 };
+                Set(frm, "mobjBotListener", objListener);
+                objListener.Initialize();
+                try
+                {
+                    object[] aryReply = SendToBot(12793, genmBotTransactionEventType.PauseBot, new object[] { "1.0.0.0" });
+                    Assert.Equal(4, aryReply.Length);
+                }
+                finally
+                {
+                    objListener.Dispose();
+                }
+            }
+        }
+
+        /// <summary>The hub the bot belongs to closes it; the reply is [version, port, -].</summary>
+        [Fact]
+        public void BotListenerClosesTheBotForItsHub()
+        {
+            var frm = NewFormWithSession();
+            Session(frm).SessionSettings.ControlledByHub = true;
+            Session(frm).SessionSettings.HubMachineName = "HUBPC";
+            Set(frm, "mintBotPort", 12794);
+            var objListener = new CBotListener { Port = 12794 };
+            Set(frm, "mobjBotListener", objListener);
+            objListener.Initialize();
+            try
+            {
+                object[] aryReply = SendToBot(12794, genmBotTransactionEventType.CloseBot, new object[] { "HUBPC" });
+                Assert.Equal(12794, aryReply[1]);
+                Assert.True(frm.IsDisposed);
+            }
+            finally
+            {
+                objListener.Dispose();
+            }
+        }
     }
 }
