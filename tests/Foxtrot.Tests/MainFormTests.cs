@@ -284,5 +284,20 @@ namespace Foxtrot.Tests
                 objListener.Dispose();
             }
         }
+
+        /// <summary>F5 runs the project; the run's statistics reach the info panel.</summary>
+        [Fact]
+        public void RunHotkeyRunsTheProjectAndShowsItsStatistics()
+        {
+            string strPath = Path.Combine(Path.GetTempPath(), "FoxtrotRun_" + Guid.NewGuid().ToString("N") + ".fsp");
+            using (var frm = NewFormWithSession())
+            {
+                Assert.True((bool)Call(frm, "NewProject", strPath));
+                Assert.True(Find<ccToolbar>(frm, o => o.Name == "tbrMain").HandleHotkeys(Keys.F5));
+                Assert.Matches(@"^\d\d:\d\d:\d\d$", Find<ccInfoPanel>(frm).TimeElapsed);
+                Assert.Equal(genmRunState.Stopped, Session(frm).Run.RunState);
+            }
+            File.Delete(strPath);
+        }
     }
 }
