@@ -299,5 +299,19 @@ namespace Foxtrot.Tests
             }
             File.Delete(strPath);
         }
+
+        /// <summary>Sign out from the account panel closes the project and asks for a login again.</summary>
+        [Fact]
+        public void AccountPanelSignOutShowsTheLogin()
+        {
+            using (var frm = NewFormWithSession())
+            {
+                Call(frm, "ShowMainWindow");
+                Call(frm, "ShowAccountPanel");
+                Call(frm, "mobjAccountPanel_SignOutClicked");
+                Assert.NotNull(Find<ucStartupMsg_Login>(frm));
+                Assert.False(Find<Panel>(frm, o => o.Name == "pnlMain").Visible);
+            }
+        }
     }
 }
