@@ -310,7 +310,25 @@ namespace Foxtrot.Tests
                 Call(frm, "ShowAccountPanel");
                 Call(frm, "mobjAccountPanel_SignOutClicked");
                 Assert.NotNull(Find<ucStartupMsg_Login>(frm));
-                Assert.False(Find<Panel>(frm, o => o.Name == "pnlMain").Visible);
+                Assert.Equal(0, frm.Controls.GetChildIndex(Find<Panel>(frm, o => o.Name == "pnlSplash")));
+            }
+        }
+
+        /// <summary>
+        /// Behind the licence check the login lets the user in; a user without an experience level
+        /// picks one, then the main window comes to the front.
+        /// </summary>
+        [Fact]
+        public void LoginAndExperienceLevelOpenTheMainWindow()
+        {
+            using (var frm = NewFormWithSession())
+            {
+                var objStarter = (CSessionStarter)typeof(frmMain).GetProperty("mobjSessionStarter", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(frm);
+                Call(frm, "mobjStartupMsg_Login_UserLogon", true, "default user", objStarter.Users.CurrentUser.ProfileID);
+                Assert.NotNull(Find<ucStartupMsg_SelectExperienceLevel>(frm));
+                Call(frm, "mobjStartupMsg_SelectExperienceLevel_ExperienceLevelSelected", genmExperienceLevel.Beginner);
+                Assert.Equal(0, frm.Controls.GetChildIndex(Find<Panel>(frm, o => o.Name == "pnlMain")));
+                Assert.Equal((int)genmExperienceLevel.Beginner, Convert.ToInt32(Session(frm).CurrentUser.FTOPrefVal(genmFTO.System_ExperienceLevel)));
             }
         }
     }
