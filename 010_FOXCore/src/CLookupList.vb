@@ -123,9 +123,55 @@ Public Class CLookupList
         mintRowCount = 0
     End Sub
 
-    Public Sub ClearRecordset()
+    ''' <summary>
+    ''' Empties the rows; with blnKeepColumns False the columns go too.
+    ''' </summary>
+    Public Sub ClearRecordset(ByVal blnKeepColumns As Boolean)
         InitializeRecordset()
+        If Not blnKeepColumns Then mobjColumns = New CLookupListCols
     End Sub
+
+    ''' <summary>
+    ''' Sorts the rows (after row 1 when blnHasHeaderRow) on the column named strColumn, or at
+    ''' that position; NumericDate puts numbers, then dates, in value order before the other texts.
+    ''' The sort is stable. False when the column is not in the list.
+    ''' </summary>
+    Public Function SortRecordSet(ByVal strColumn As String, ByVal venmSortMode As genmSortListSortMode, ByVal venmComparison As genmSortListComparisonType,
+                                  ByVal blnHasHeaderRow As Boolean) As Boolean
+        Dim intColumn As Integer = mobjColumns.IndexOf(strColumn)
+        If intColumn = 0 AndAlso IsNumeric(strColumn) Then intColumn = CInt(strColumn)
+        If intColumn < 1 OrElse intColumn > mobjColumns.Count Then Return False
+        Dim intFirst As Integer = If(blnHasHeaderRow, 2, 1)
+        Dim lstRows As New List(Of Integer)
+        For intRow As Integer = intFirst To mintRowCount
+            lstRows.Add(intRow)
+        Next
+        Dim fnKey = Function(intRow As Integer) As String
+                        Dim strValue As String = ""
+                        mdicRows.TryGetValue(Tuple.Create(intRow, intColumn), strValue)
+                        Return If(strValue, "")
+                    End Function
+        Dim fnCompare As Comparison(Of String) =
+            Function(strA As String, strB As String) As Integer
+                If venmComparison = genmSortListComparisonType.NumericDate Then
+                    Dim intRankA As Integer = If(IsNumeric(strA), 0, If(IsDate(strA), 1, 2))
+                    Dim intRankB As Integer = If(IsNumeric(strB), 0, If(IsDate(strB), 1, 2))
+                    If intRankA <> intRankB Then Return intRankA.CompareTo(intRankB)
+                    If intRankA = 0 Then Return CDbl(strA).CompareTo(CDbl(strB))
+                    If intRankA = 1 Then Return CDate(strA).CompareTo(CDate(strB))
+                End If
+                Return String.Compare(strA, strB, StringComparison.CurrentCultureIgnoreCase)
+            End Function
+        Dim intSign As Integer = If(venmSortMode = genmSortListSortMode.Descending, -1, 1)
+        Dim lstSorted As List(Of Integer) = lstRows.OrderBy(Function(intRow) fnKey(intRow), Comparer(Of String).Create(Function(strA, strB) intSign * fnCompare(strA, strB))).ToList()
+        Dim dicRows As New Dictionary(Of Tuple(Of Integer, Integer), String)
+        For Each objCell As KeyValuePair(Of Tuple(Of Integer, Integer), String) In mdicRows
+            Dim intNewRow As Integer = If(objCell.Key.Item1 < intFirst, objCell.Key.Item1, lstSorted.IndexOf(objCell.Key.Item1) + intFirst)
+            dicRows(Tuple.Create(intNewRow, objCell.Key.Item2)) = objCell.Value
+        Next
+        mdicRows = dicRows
+        Return True
+    End Function
 
     ''' <summary>
     ''' Stores a cell; a row past the last one extends the list. blnCheckColumn refuses a column

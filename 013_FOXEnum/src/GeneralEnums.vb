@@ -3203,10 +3203,13 @@ End Enum
 
 Public Enum genmSortListComparisonType
     NumericDate = 0
+    Text = 1
 End Enum
 
 Public Enum genmSortListSortMode
     Unknown = 0
+    Ascending = 1
+    Descending = 2
 End Enum
 
 Public Enum genmSortOrder

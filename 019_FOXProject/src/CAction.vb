@@ -25,6 +25,9 @@ Public Class CAction
     Private mstrNotes As String = ""
     Private mobjLanguageEngine As FOXLanguage.CLanguage
     Private maryDeserializedExtProp() As Object
+    Private mintVersion As Integer
+    Private mintVersionMinor As Integer
+    Private mintVersionBuild As Integer
 
     Public Sub New()
         mstrGUID = New FOXWin32.CWin32Helper().GenerateGUID(True, False)
@@ -140,6 +143,49 @@ Public Class CAction
     End Property
 
     ''' <summary>
+    ''' The version (major, minor, build) of the program that wrote the action.
+    ''' </summary>
+    Public Property Version As Integer
+        Get
+            Return mintVersion
+        End Get
+        Set(ByVal value As Integer)
+            mintVersion = value
+        End Set
+    End Property
+
+    Public Property VersionMinor As Integer
+        Get
+            Return mintVersionMinor
+        End Get
+        Set(ByVal value As Integer)
+            mintVersionMinor = value
+        End Set
+    End Property
+
+    Public Property VersionBuild As Integer
+        Get
+            Return mintVersionBuild
+        End Get
+        Set(ByVal value As Integer)
+            mintVersionBuild = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The text under the action's name: its text settings that are not empty, one a line.
+    ''' </summary>
+    Public Function GetDetailLineCaption() As String
+        Dim lstLines As New List(Of String)
+        If mobjExtProp IsNot Nothing Then
+            For Each objProperty As CProperty In mobjExtProp
+                If TypeOf objProperty.Value Is String AndAlso CStr(objProperty.Value).Trim <> "" Then lstLines.Add(CStr(objProperty.Value))
+            Next
+        End If
+        Return String.Join(Environment.NewLine, lstLines)
+    End Function
+
+    ''' <summary>
     ''' Makes this action a copy of objSource. Without blnCopyGUID the copy keeps its own GUID;
     ''' without blnCopyProperties its named values are left as they are.
     ''' </summary>
@@ -156,6 +202,9 @@ Public Class CAction
             mblnBlocked = .Blocked
             menmColor = .Color
             mstrNotes = .Notes
+            mintVersion = .Version
+            mintVersionMinor = .VersionMinor
+            mintVersionBuild = .VersionBuild
             If blnCopyProperties Then
                 mobjExtProp = New CProperties
                 For Each objProperty As CProperty In .ExtProp
@@ -176,6 +225,9 @@ Public Class CAction
         info.AddValue("Color", CInt(menmColor))
         info.AddValue("Notes", mstrNotes)
         info.AddValue("ExtProp", PackProperties(mobjExtProp))
+        info.AddValue("Version", mintVersion)
+        info.AddValue("VersionMinor", mintVersionMinor)
+        info.AddValue("VersionBuild", mintVersionBuild)
     End Sub
 
     Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
@@ -189,6 +241,14 @@ Public Class CAction
         menmColor = CType(info.GetInt32("Color"), genmActionColors)
         mstrNotes = info.GetString("Notes")
         maryDeserializedExtProp = CType(info.GetValue("ExtProp", GetType(Object())), Object())
+        ' Actions saved before the version was kept have none.
+        For Each objEntry As SerializationEntry In info
+            Select Case objEntry.Name
+                Case "Version" : mintVersion = CInt(objEntry.Value)
+                Case "VersionMinor" : mintVersionMinor = CInt(objEntry.Value)
+                Case "VersionBuild" : mintVersionBuild = CInt(objEntry.Value)
+            End Select
+        Next
     End Sub
 
     ''' <summary>

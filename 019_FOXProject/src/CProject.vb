@@ -80,6 +80,7 @@ Public Class CProject
     Public Sub New()
         LinkedProjects = New CLinkedProjects
         Stack = LiveStack
+        mobjSystemTaskGroup.Tasks.Project = Me
         For Each objStack As CStack In {LiveStack, TestStack}
             objStack.Project = Me
             objStack.LoopTrackers = LoopTrackers
@@ -410,6 +411,53 @@ Public Class CProject
     ''' </summary>
     Public Function IsActionBlocked(ByVal objAction As CAction, ByVal objTask As CTask, ByVal objReserved As Object, ByVal intReserved As Integer) As Boolean
         Return Edition Is Nothing OrElse Not Edition.Enabled
+    End Function
+    ''' <summary>
+    ''' The name a mouse sequence task is shown by: the name of the task that holds strKey (its
+    ''' "{...}" part) without it; strKey itself when no task or no other text is there.
+    ''' </summary>
+    Public Function GetMouseSequenceFriendlyName(ByVal strKey As String) As String
+        For Each objTask As CTask In mobjSystemTaskGroup.Tasks
+            If objTask.TaskName.Contains(strKey) Then
+                Dim strName As String = objTask.TaskName.Replace(strKey, "").Trim
+                If strName <> "" Then Return strName
+            End If
+        Next
+        Return strKey
+    End Function
+
+    ''' <summary>
+    ''' An import template for an Open Data or Open List action: source type and file (DIModeProp
+    ''' and SOURCEFILEPROP, or DATABASETYPE and SOURCEPATH), the Excel sheet or XML table
+    ''' (TABLENAME), the output file (DESTFILE), with the action's version, its data read by
+    ''' GetData(blnCreateDefns, blnRaiseEvents, blnCreateRecordSet).
+    ''' </summary>
+    Public Function CreateImportTemplateFromAction(ByVal objAction As CAction, ByVal blnCreateDefns As Boolean, ByVal blnRaiseEvents As Boolean,
+                                                   Optional ByVal blnCreateRecordSet As Boolean = True, Optional ByVal strActionVersion As String = "") As CImportTemplate
+        Dim objTemplate As New CImportTemplate
+        objTemplate.LanguageEngine = LanguageEngine
+        objTemplate.RunSettings = RunSettings
+        objTemplate.SessionSettings = SessionSettings
+        objTemplate.CurrentActionVersion = strActionVersion
+        With objAction.ExtProp
+            If .PropertyExists("DIModeProp") Then
+                objTemplate.InputDatabaseType = CType(.Value("DIModeProp"), genmDataSourceType)
+                objTemplate.InputFile = CStr(.Value("SOURCEFILEPROP"))
+            Else
+                objTemplate.InputDatabaseType = CType(.Value("DATABASETYPE"), genmDataSourceType)
+                objTemplate.InputFile = CStr(.Value("SOURCEPATH"))
+            End If
+            If .PropertyExists("TABLENAME") Then
+                objTemplate.SheetName = CStr(.Value("TABLENAME"))
+                objTemplate.XMLTable = CStr(.Value("TABLENAME"))
+            End If
+            If .PropertyExists("DESTFILE") Then
+                objTemplate.DatabaseOutfile = CStr(.Value("DESTFILE"))
+                objTemplate.OutputDatabaseType = genmOutputDatabaseType.odtAccess
+            End If
+        End With
+        objTemplate.GetData(blnCreateDefns, blnRaiseEvents, blnCreateRecordSet)
+        Return objTemplate
     End Function
 #End Region
 

@@ -23,6 +23,7 @@ Public Class CTask
     Private mstrLinkedProject As String = ""
     Private mlstActions As New List(Of CAction)
     Private maryDeserializedActions() As CAction
+    <NonSerialized> Private mobjCurrentAction As CAction
 
     Public Sub New()
         mstrTaskGUID = New FOXWin32.CWin32Helper().GenerateGUID(True, False)
@@ -118,6 +119,18 @@ Public Class CTask
         End Get
         Set(ByVal value As String)
             mstrLinkedProject = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The action of this task that is being run or edited.
+    ''' </summary>
+    Public Property CurrentAction As CAction
+        Get
+            Return mobjCurrentAction
+        End Get
+        Set(ByVal value As CAction)
+            mobjCurrentAction = value
         End Set
     End Property
 
@@ -281,6 +294,28 @@ Public Class CTasks
     Implements IEnumerable
 
     Private mlstTasks As New List(Of CTask)
+    Private mobjProject As CProject
+
+    ''' <summary>
+    ''' The project whose tasks these are (its current task is theirs).
+    ''' </summary>
+    Friend Property Project As CProject
+        Get
+            Return mobjProject
+        End Get
+        Set(ByVal value As CProject)
+            mobjProject = value
+        End Set
+    End Property
+
+    Public ReadOnly Property CurrentTask As CTask
+        Get
+            If mobjProject Is Nothing Then Return Nothing
+            Dim objTask As CTask = mobjProject.CurrentTask
+            If objTask Is Nothing OrElse Not mlstTasks.Contains(objTask) Then Return Nothing
+            Return objTask
+        End Get
+    End Property
 
     Public ReadOnly Property Count As Integer
         Get

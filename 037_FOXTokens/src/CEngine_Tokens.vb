@@ -14,7 +14,7 @@ Public Class CEngine_Tokens
     Private mobjEngine_Database As FOXCore.CEngine_Database
     Private mobjLookupLists As FOXCore.CLookupLists
     Private mobjProject As FOXProject.CProject
-    Private mobjEngine_ScriptControl As Object
+    Private mobjEngine_ScriptControl As FOXCore.CEngine_ScriptControl
     Private mobjAbort As FOXCore.CAbort
     Private mobjStack As FOXProject.CStack
     Private mobjLoopTrackers As FOXProject.CLoopTrackers
@@ -60,11 +60,11 @@ Public Class CEngine_Tokens
     End Property
 
     ''' <summary>The session's script engine (FOXCore.CEngine_ScriptControl).</summary>
-    Public Property Engine_ScriptControl As Object
+    Public Property Engine_ScriptControl As FOXCore.CEngine_ScriptControl
         Get
             Return mobjEngine_ScriptControl
         End Get
-        Set(value As Object)
+        Set(value As FOXCore.CEngine_ScriptControl)
             mobjEngine_ScriptControl = value
         End Set
     End Property

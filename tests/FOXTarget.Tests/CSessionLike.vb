@@ -24,6 +24,7 @@ Public Class CSessionLike
         DataEng.SessionSettings = objSessionSettings
         AddHandler Core.TranslateEntireStringEvent, Sub(strIn As String, ByRef strOut As String) strOut = Tokens.TranslateEntireString(strIn, , False)
         With Tokens
+            .Engine_ScriptControl = New FOXCore.CEngine_ScriptControl
             .Variables = Variables
             .Engine_Database = DataEng
             .LookupLists = Project.LookupLists
@@ -47,6 +48,7 @@ Public Class CSessionLike
             .LanguageEngine = New FOXLanguage.CLanguage
         End With
         Target.Target_None.Globals = New FOXCore.CGlobals
+        Target.Target_None.Engine_ScriptControl = Tokens.Engine_ScriptControl
     End Sub
 
     ''' <summary>Puts the stand-ins stubs/cmd (cmd.exe) and stubs/vbnc (the VB compiler) first on PATH.</summary>

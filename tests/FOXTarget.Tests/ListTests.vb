@@ -60,4 +60,54 @@ Public Class ListTests
         Assert.False(objSession.RunSettings.Error_Action.ErrorOccurred, objSession.RunSettings.Error_Action.ErrorDesc)
         Assert.Equal("Lima", strValue)
     End Sub
+    <Fact>
+    Public Sub SortList_SortsTheRowsBelowTheHeaderOnTheColumnByValue()
+        Dim objSession As New CSessionLike
+        Dim objTable As New DataTable
+        objTable.Columns.Add("Name")
+        objTable.Columns.Add("Amount")
+        For Each arrRow As String() In {({"Name", "Amount"}), ({"Ann", "10"}), ({"Bob", "9"}), ({"Cid", "100"})}
+            objTable.Rows.Add(arrRow(0), arrRow(1))
+        Next
+        objSession.Project.LookupLists.CreateAndAddLookupList(objTable, "Sales", True)
+
+        objSession.Target.Target_None.Execute_SortList(objSession.NewAction("genmSortListListName", "Sales", "genmSortListColumn", "Amount",
+            "genmSortListOrder", FOXEnum.genmSortListSortMode.Descending, "genmSortListDataType", FOXEnum.genmSortListComparisonType.NumericDate,
+            "genmSortListHasHeaderRow", True))
+
+        Dim objList = objSession.Project.LookupLists.LookupList("Sales")
+        Dim lstNames As New List(Of String)
+        For intRow As Integer = 1 To 4
+            Dim strName As String = ""
+            objList.GetLookupValueRowColumn(intRow, objList.Columns.GetColumnByName("Name").ColumnOrder, strName)
+            lstNames.Add(strName)
+        Next
+        Assert.False(objSession.RunSettings.Error_Action.ErrorOccurred, objSession.RunSettings.Error_Action.ErrorDesc)
+        Assert.Equal({"Name", "Cid", "Ann", "Bob"}, lstNames)
+    End Sub
+
+    <Fact>
+    Public Sub SortList_AColumnTheListLacksFailsTheAction()
+        Dim objSession As New CSessionLike
+        Dim objTable As New DataTable
+        objTable.Columns.Add("Name")
+        objTable.Rows.Add("Ann")
+        objSession.Project.LookupLists.CreateAndAddLookupList(objTable, "People", True)
+
+        objSession.Target.Target_None.Execute_SortList(objSession.NewAction("genmSortListListName", "People", "genmSortListColumn", "City",
+            "genmSortListOrder", FOXEnum.genmSortListSortMode.Ascending, "genmSortListDataType", FOXEnum.genmSortListComparisonType.Text,
+            "genmSortListHasHeaderRow", False))
+
+        Assert.True(objSession.RunSettings.Error_Action.ErrorOccurred)
+    End Sub
+
+    <Fact>
+    Public Sub Calculate_WithAPowerEvaluatesThroughTheScriptEngine()
+        Dim objSession As New CSessionLike
+        objSession.AddVariable("N", "3")
+        objSession.AddVariable("Result")
+
+        Assert.True(objSession.Target.Target_None.Execute_Calculate(objSession.NewAction("CALCULATEDESTINATION", "[%Result]", "CALCULATEEQUATION", "2 ^ [%N] * 5 - 1")))
+        Assert.Equal("39", objSession.Value("Result"))
+    End Sub
 End Class

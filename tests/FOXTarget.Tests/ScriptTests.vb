@@ -31,7 +31,18 @@ Public Class ScriptTests
         Assert.False(objSession.RunSettings.Error_Action.ErrorOccurred, objSession.RunSettings.Error_Action.ErrorDesc)
         Assert.Equal("sum 42", objSession.Value("Output"))
     End Sub
+    <Fact>
+    Public Sub VBScript_RunsTheCodeAndReportsItsRuntimeError()
+        Dim objSession As New CSessionLike
+        objSession.AddVariable("Divisor", "0")
+        Dim strCode As String = "Dim total" & vbLf & "For i = 1 To 4" & vbLf & "If i Mod 2 = 0 Then total = total + i" & vbLf & "Next" & vbLf &
+            "If total <> 6 Then Err.Raise 5, ""test"", ""loop total "" & total" & vbLf & "x = total / [%Divisor]"
+
+        Assert.False(objSession.Target.Target_None.Execute_VBScript(objSession.NewAction("VBSCRIPTSEEXTERNALFILE", False, "VBSCRIPTCODE", strCode)))
+        Assert.Contains("Division by zero", objSession.RunSettings.Error_Action.ErrorDesc)
+    End Sub
 End Class
+
 
 Public Class DOSCommandTests
     <Fact>
