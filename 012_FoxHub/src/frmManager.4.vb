@@ -511,10 +511,7 @@ ErrorHandler:
             ' Controls may only be touched on the thread that created them, so a call from a
             ' worker thread sends the refresh to the UI thread. Invoke blocks this thread until
             ' the refresh has run.
-            With ucHistoryView_FTMgr1
-                objRefreshView = New Action(Sub() .RefreshView(True))
-            End With
-            Me.Invoke(objRefreshView)
+            Me.Invoke(New Action(Of Boolean)(AddressOf ucHistoryView_FTMgr1.RefreshView), True)
         Else
             Call ucHistoryView_FTMgr1.RefreshView(True)
         End If

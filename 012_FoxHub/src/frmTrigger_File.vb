@@ -811,7 +811,7 @@ ErrorHandler:
             '*************************************
             'LOAD THE PROJECT:
             '*************************************
-            If Not CBool(Invoke(Function() objProject.OpenProject(Handle, strFOXFilepath, True, False, False, True, True, False, True, False, False))) Then
+            If Not CBool(Invoke(New Func(Of IntPtr, String, Boolean, Boolean, Boolean, Boolean, Boolean, Boolean, Boolean, Boolean, Boolean, Boolean)(AddressOf objProject.OpenProject), Handle, strFOXFilepath, True, False, False, True, True, False, True, False, False)) Then
                 ' Reached when OpenProject, run through Invoke on the form's thread, reports
                 ' failure. The mapping combo then keeps whatever items it listed before.
                 If Not mobjDiag Is Nothing Then

@@ -3,5 +3,8 @@
 ''' build so far only pass it on.
 ''' </summary>
 Public Class CTarget_Images
-
+    ''' <summary>
+    ''' The picture box of the photo editor that the hub opens for the user's picture.
+    ''' </summary>
+    Public Property PhotoEditorPictureBox As PictureBox
 End Class
