@@ -140,10 +140,13 @@ Public Class CError_Action
     Private mstrExtraErrorInfo As String = ""
     Private mblnShowError As Boolean
 
-    Public ReadOnly Property ErrorOccurred As Boolean
+    Public Property ErrorOccurred As Boolean
         Get
             Return mblnErrorOccurred
         End Get
+        Set(ByVal value As Boolean)
+            mblnErrorOccurred = value
+        End Set
     End Property
 
     Public ReadOnly Property ErrorType As genmActionErrorType
