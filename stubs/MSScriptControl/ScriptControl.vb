@@ -424,11 +424,17 @@ Namespace MSScriptControl
                 Return If(blnRun AndAlso blnNeg, Apply("-", 0, objValue), objValue)
             End If
             Dim objBase As Object = ParsePrimary(blnRun)
-            If Peek() = "^" Then
+            ' ^ binds before negation and runs left to right; its right side may carry a sign.
+            While Peek() = "^"
                 mintPos += 1
-                Dim objExp As Object = ParseUnary(blnRun)
-                If blnRun Then Return Math.Pow(ToNumber(objBase), ToNumber(objExp))
-            End If
+                Dim intSign As Integer = 1
+                While Peek() = "-" OrElse Peek() = "+"
+                    If Peek() = "-" Then intSign = -intSign
+                    mintPos += 1
+                End While
+                Dim objExp As Object = ParsePrimary(blnRun)
+                If blnRun Then objBase = Math.Pow(ToNumber(objBase), intSign * ToNumber(objExp))
+            End While
             Return objBase
         End Function
 
