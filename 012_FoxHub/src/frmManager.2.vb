@@ -170,7 +170,7 @@ MyErrorHandler:
         For Each objProcess As Process In processes
             ' Any other process named "FoxHub" counts as a running hub. Only the name is matched,
             ' and the Id test keeps this process from matching itself.
-            If objProcess.ProcessName = "FoxHub" AndAlso objProcess.Id <> CurrentProcess.Id Then
+            If GetProcessName(objProcess) = "FoxHub" AndAlso objProcess.Id <> CurrentProcess.Id Then
                 ' End stops the process at once. No FormClosing, Load or Dispose code runs, so
                 ' this second copy logs no history and leaves no session behind.
                 ShowFoxHub()

@@ -73,6 +73,18 @@ Partial Public Class frmManager
     End Sub
 
     ''' <summary>
+    ''' The process's name, or "" for one that ended meanwhile (reading its name would raise, and
+    ''' the constructor's Resume Next would then enter its "hub already running" branch).
+    ''' </summary>
+    Private Shared Function GetProcessName(ByVal objProcess As Process) As String
+        Try
+            Return objProcess.ProcessName
+        Catch ex As Exception
+            Return ""
+        End Try
+    End Function
+
+    ''' <summary>
     ''' The home screen's constants; the first commit gives it none to set.
     ''' </summary>
     Private Sub TMIS_Main_Constants()
