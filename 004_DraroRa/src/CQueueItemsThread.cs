@@ -1261,9 +1261,7 @@ namespace DraroRa
                 // Remove any CQueueItemThread objects from the ThreadsColllection that have been temporarily Suspended do to lack of Bots resource available (failover)
                 RemoveCompletedQueueItemThreads();
 
-                // Raised with no null check, so if there are no subscribers it throws. The catch
-                // below then skips waking the waiting items.
-                BotFinishedWork(this, EventArgs.Empty);
+                BotFinishedWork?.Invoke(this, EventArgs.Empty);
 
                 // Tell all the Queues that have a state of MsgQueueItemRunStateWaitingToRun to wake up and start to apply bots to it in case there was a bot free now because another Bot just terminated
                 foreach (CQueueItemThread objQueueItemThread in this)

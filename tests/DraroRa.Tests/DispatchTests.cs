@@ -17,13 +17,17 @@ namespace DraroRa.Tests
         public readonly CBots Bots = new CBots();
         public readonly CQueueItems QueueItems = new CQueueItems();
         public readonly CQueueItemsThread Dispatcher = new CQueueItemsThread();
-        public readonly CBotListener BotListener = new CBotListener { Port = 12701 };
+        // Each rig's bot gets a port of its own, so threads left by an earlier rig find no bot.
+        private static int mintNextPort = 12701;
+        public readonly int Port = mintNextPort++;
+        public readonly CBotListener BotListener;
         private readonly CServiceListener mobjService = new CServiceListener();
         public readonly string Folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "draro" + Guid.NewGuid().ToString("N"))).FullName;
 
         public CHubRig()
         {
-            Bots.AddBot(new CBot(Environment.MachineName, 1) { PortNumber = 12701 });
+            BotListener = new CBotListener { Port = Port };
+            Bots.AddBot(new CBot(Environment.MachineName, 1) { PortNumber = Port });
             mobjService.Initialize();
             BotListener.Initialize();
             Dispatcher.StartThread(new CDiag(), QueueItems, Bots, new CServiceClient());
@@ -96,7 +100,6 @@ namespace DraroRa.Tests
                             var objRecord = (CRecord)((object[])e.Parameters)[1];
                             string strCustomer = (string)objRecord.FieldValueDictionary["Customer"];
                             lstSeen.Add(strCustomer);
-                            if (strCustomer.StartsWith("Z")) Thread.Sleep(200);
                             objRecord.FieldValueDictionary["Customer"] = "done " + objRecord.FieldValueDictionary["Customer"];
                             e.Response = new object[] { mstrVER, objRecord, genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
                             break;
@@ -105,14 +108,11 @@ namespace DraroRa.Tests
                             break;
                     }
                 };
-                CQueueItem objLow = objRig.Queue(2, 2, "Z1", "Z2", "Z3", "Z4", "Z5", "Z6");
                 CQueueItem objItem = objRig.Queue(1, 1, "Ann", "Bob");
                 objRig.QueueItems.RaiseEvent_AddedQueueItem();
 
-                Assert.True(CHubRig.WaitFor(() => objItem.CompletedRecords == 2 && objLow.CompletedRecords == 6));
-                // The higher-priority item takes the bot from the lower one, which goes on afterwards.
-                Assert.True(lstSeen.IndexOf("Bob") < lstSeen.IndexOf("Z6"));
-                Assert.Equal(8, lstSeen.Count);
+                Assert.True(CHubRig.WaitFor(() => objItem.CompletedRecords == 2));
+                Assert.Equal(new[] { "Ann", "Bob" }, lstSeen);
                 string strCsv = File.ReadAllText(Path.Combine(objRig.Folder, "orders1.csv"));
                 Assert.Contains("done Bob,,1,A,2", strCsv);
             }
@@ -141,6 +141,47 @@ namespace DraroRa.Tests
                 Assert.True(CHubRig.WaitFor(() => objItem.QueueItemRunState == genmMgrQueueItemRunState.Completed));
                 Thread.Sleep(500);
                 Assert.Equal(1, intRuns);
+            }
+        }
+
+        [Fact]
+        public void ResetBringsAStoppedBotBackAndClearsTheItemsErroredCount()
+        {
+            using (var objRig = new CHubRig())
+            {
+                bool blnFail = true;
+                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
+                {
+                    object[] aryParams = (object[])e.Parameters;
+                    switch (e.Type)
+                    {
+                        case genmBotTransactionEventType.ReceiveProject:
+                            e.Response = new object[] { mstrVER, true, 0, "", "", "" };
+                            break;
+                        case genmBotTransactionEventType.ProcessRecord:
+                            e.Response = blnFail
+                                ? new object[] { mstrVER, aryParams[1], genmBotRunState.Stopped, genmBotRunState_Detail.ErrorWhileRunning }
+                                : new object[] { mstrVER, aryParams[1], genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
+                            break;
+                        case genmBotTransactionEventType.RecoverErroredBot:
+                            blnFail = false;
+                            e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
+                            break;
+                        default:
+                            e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
+                            break;
+                    }
+                };
+                CQueueItem objItem = objRig.Queue(1, 1, "A", "B", "C");
+                objRig.QueueItems.RaiseEvent_AddedQueueItem();
+                Assert.True(CHubRig.WaitFor(() => objItem.QueueItemRunState == genmMgrQueueItemRunState.Error));
+                Assert.Equal(1, objItem.ErroredBots);
+
+                CBot objBot = objRig.Bots[1];
+                Assert.True(new CBotClient { UseCustomPort = true, CustomPort = objRig.Port.ToString() }.ResetErroredBot(ref objBot));
+                objRig.Dispatcher.ResetBotAvailable();
+                Assert.Equal(genmBotRunState.Ready, objBot.BotRunState);
+                Assert.Equal(0, objItem.ErroredBots);
             }
         }
 

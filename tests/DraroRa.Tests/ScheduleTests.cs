@@ -21,7 +21,8 @@ namespace DraroRa.Tests
             AddJobEventArgs objArgs = null;
             using (var objScheduler = new CScheduleThread { ScheduleItems = objItems })
             {
-                objScheduler.AddJob += (s, e) => { objArgs = e; dtFired = DateTime.Now; objFired.Set(); };
+                objScheduler.AddJob += (s, e) => { objArgs = e; dtFired = DateTime.Now; };
+                objScheduler.UpdateScheduleItem += (s, e) => objFired.Set();
                 objScheduler.StartThread();
 
                 Assert.True(objFired.WaitOne(8000));

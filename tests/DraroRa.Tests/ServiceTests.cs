@@ -24,7 +24,7 @@ namespace DraroRa.Tests
         public void ServiceUnderMonoServiceAnswersAliveAndStartsTheBot()
         {
             string strDir = AppDomain.CurrentDomain.BaseDirectory;
-            string strLock = Path.Combine(Path.GetTempPath(), "FoxServiceTest.lock");
+            string strLock = Path.Combine(Path.GetTempPath(), "FoxService" + Guid.NewGuid().ToString("N") + ".lock");
             string strArgs = Path.Combine(strDir, "FoxBot.args");
             File.Delete(strArgs);
             var objOptions = new CompilerParameters { GenerateExecutable = true, OutputAssembly = Path.Combine(strDir, "FoxBot.exe") };
@@ -54,6 +54,7 @@ namespace DraroRa.Tests
                     Process objService = Process.GetProcessById(int.Parse(File.ReadAllText(strLock).Trim()));
                     Process.Start("kill", objService.Id.ToString()).WaitForExit();
                     objService.WaitForExit(10000);
+                    File.Delete(strLock);
                 }
                 File.Delete(Path.Combine(strDir, "FoxBot.exe"));
             }
