@@ -118,6 +118,35 @@ namespace DraroRa.Tests
             }
         }
             [Fact]
+        public void TheHigherPriorityItemGetsTheBotBeforeTheLowerOneEnds()
+        {
+            using (var objRig = new CHubRig())
+            {
+                var lstSeen = new List<string>();
+                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
+                {
+                    if (e.Type == genmBotTransactionEventType.ReceiveProject)
+                        e.Response = new object[] { mstrVER, true, 0, "", "", "" };
+                    else if (e.Type == genmBotTransactionEventType.ProcessRecord)
+                    {
+                        var objRecord = (CRecord)((object[])e.Parameters)[1];
+                        lock (lstSeen) lstSeen.Add((string)objRecord.FieldValueDictionary["Customer"]);
+                        Thread.Sleep(200);
+                        e.Response = new object[] { mstrVER, objRecord, genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
+                    }
+                    else
+                        e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
+                };
+                CQueueItem objLow = objRig.Queue(2, 2, "Z1", "Z2", "Z3", "Z4", "Z5", "Z6");
+                CQueueItem objHigh = objRig.Queue(1, 1, "Ann", "Bob");
+                objRig.QueueItems.RaiseEvent_AddedQueueItem();
+
+                Assert.True(CHubRig.WaitFor(() => objHigh.CompletedRecords == 2));
+                lock (lstSeen) Assert.DoesNotContain("Z6", lstSeen);
+            }
+        }
+
+        [Fact]
         public void SoloJobRunsOnceAndCompletes()
         {
             using (var objRig = new CHubRig())
