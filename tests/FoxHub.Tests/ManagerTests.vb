@@ -61,8 +61,13 @@ Public Class ManagerTests
             SetMember(frm, "mobjAPIListener", New CHubAPIListener)
             Try
                 Using objClient As New FoxHubAPIClient
-                    Dim aryAnswer As Object() = CType(objClient.SendRequest(Environment.MachineName, genmFoxHubAPITransactionEventType.CheckHubManagerStatus, New Object() {"1.0.0.0"}), Object())
-                    Assert.True(CBool(aryAnswer(1)))
+                    ' The hub answers on the listener's thread and brings its window up through
+                    ' Invoke, so the request goes from a worker while this thread pumps messages.
+                    Dim objRequest As Task(Of Object) = Task.Run(Function() objClient.SendRequest(Environment.MachineName, genmFoxHubAPITransactionEventType.CheckHubManagerStatus, New Object() {"1.0.0.0"}))
+                    Do Until objRequest.IsCompleted
+                        Application.DoEvents()
+                    Loop
+                    Assert.True(CBool(CType(objRequest.Result, Object())(1)))
                 End Using
             Finally
                 CType(GetMember(frm, "mobjAPIListener"), CHubAPIListener).Dispose()
