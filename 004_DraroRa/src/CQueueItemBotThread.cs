@@ -1637,8 +1637,9 @@ namespace DraroRa
                     return;
                 }
 
-                //first stop the BotStop... 
+                //first stop the BotStop... a bot thread waiting in a pause is woken to see it
                 mblnStopBot = true;
+                WakeBotThread();
                 WaitToFinishWork();
 
                 // second allow our worker thread to end naturally to equipment our finally to handle ending the object ...

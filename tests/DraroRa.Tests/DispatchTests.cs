@@ -265,11 +265,17 @@ namespace DraroRa.Tests
                 Assert.Equal(genmBotRunState.Paused, objRig.Bots[1].BotRunState);
 
                 objRig.Dispatcher.ResumeQueueItemThread(1);
-                Assert.True(CHubRig.WaitFor(() => objItem.CompletedRecords == 6));
+                Assert.True(CHubRig.WaitFor(() => objItem.CompletedRecords >= intAtPause + 1));
                 Assert.NotEqual(genmMgrQueueItemRunState.Paused, objItem.QueueItemRunState);
 
+                // Stopped while paused again, the item ends at once and leaves its last records.
+                objRig.Dispatcher.PauseQueueItem(1);
+                Thread.Sleep(1000);
+                DateTime dtStop = DateTime.Now;
                 objRig.Dispatcher.StopQueueItem(1);
+                Assert.True(DateTime.Now - dtStop < TimeSpan.FromSeconds(10));
                 Assert.Equal(genmMgrQueueItemRunState.Stopped, objItem.QueueItemRunState);
+                Assert.True(objItem.CompletedRecords < 6);
             }
         }
     }
