@@ -189,6 +189,8 @@ namespace Foxtrot.Tests
                 var objSession = Session(frm);
                 Call(frm, "OpenData", strPath);
                 Assert.True(objSession.DataEng.IsOpen);
+                var objToolTip = (ToolTip)typeof(frmMain).GetProperty("ToolTip1", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(frm);
+                Assert.EndsWith("(2 records)", objToolTip.GetToolTip(Find<ucRunBar>(frm)));
                 Call(frm, "tbrMain_MenuItemClicked", "mnuDataTurnOnAllRecords", "", false);
                 Assert.Equal(2, objSession.DataEng.MarkedRecords());
                 Call(frm, "tbrMain_MenuItemClicked", "mnuDataTurnOffAllRecords", "", false);
