@@ -32,18 +32,25 @@ namespace DraroRa
         }
 
         /// <summary>
-        /// Asks an errored bot to return to Ready; its answer [version, state, detail] is set on
-        /// objBot. True when the bot answered with a state that is not an error.
+        /// Asks an errored bot to return to Ready; its answer is set on objBot. True when the bot
+        /// answered with a state that is not an error.
         /// </summary>
         public bool ResetErroredBot(ref CBot objBot)
         {
+            return AskState(objBot, genmBotTransactionEventType.RecoverErroredBot, new object[] { MgrExeVersion, objBot.BotRunState_Detail }) &&
+                objBot.BotRunState != genmBotRunState.Error && objBot.BotRunState != genmBotRunState.Bot_Error;
+        }
+
+        /// <summary>Sends a request the bot answers with [version, state, detail], and sets that state on objBot.</summary>
+        internal bool AskState(CBot objBot, genmBotTransactionEventType venmType, object[] aryParams)
+        {
             object objReturn = null;
-            if (!SendMsgToBot(objBot.BotComputerName, genmBotTransactionEventType.RecoverErroredBot, ref objReturn, new object[] { MgrExeVersion, objBot.BotRunState_Detail }))
+            if (!SendMsgToBot(objBot.BotComputerName, venmType, ref objReturn, aryParams))
                 return false;
             object[] aryReturn = objReturn as object[];
             if (aryReturn == null || aryReturn.Length < 3) return false;
             objBot.SetBotRunState((genmBotRunState)aryReturn[1], (genmBotRunState_Detail)aryReturn[2], true);
-            return objBot.BotRunState != genmBotRunState.Error && objBot.BotRunState != genmBotRunState.Bot_Error;
+            return true;
         }
 
         public void Dispose() { }

@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.Remoting.Channels;
 using FOXDiag;
 using FOXEnum;
 
@@ -20,8 +19,7 @@ namespace DraroRa
     /// </summary>
     public class CBotListener : IDisposable
     {
-        private IChannel mobjChannel;
-        private CRemoteEndpoint mobjEndpoint;
+        private IDisposable mobjListening;
 
         public CDiag Diag { get; set; }
         public int Port { get; set; } = CRemoting.BotPort;
@@ -30,8 +28,7 @@ namespace DraroRa
 
         public void Initialize()
         {
-            mobjEndpoint = new CRemoteEndpoint { Handler = HandleRequest };
-            mobjChannel = CRemoting.Listen(Port, CRemoting.BotUri, mobjEndpoint);
+            mobjListening = CRemoting.Listen(Port, CRemoting.BotUri, HandleRequest);
         }
 
         private object HandleRequest(int intType, object objParams)
@@ -43,9 +40,8 @@ namespace DraroRa
 
         public void Dispose()
         {
-            CRemoting.Close(mobjChannel, mobjEndpoint);
-            mobjChannel = null;
-            mobjEndpoint = null;
+            mobjListening?.Dispose();
+            mobjListening = null;
         }
     }
 }

@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.Remoting.Channels;
 using FOXDiag;
 using FOXEnum;
 
@@ -16,8 +15,7 @@ namespace DraroRa
     /// <summary>The hub's end towards its bots (in FoxHub), on TCP port 12650.</summary>
     public class CHubListener : IDisposable
     {
-        private IChannel mobjChannel;
-        private CRemoteEndpoint mobjEndpoint;
+        private IDisposable mobjListening;
 
         public CDiag Diag { get; set; }
 
@@ -25,8 +23,7 @@ namespace DraroRa
 
         public void Initialize()
         {
-            mobjEndpoint = new CRemoteEndpoint { Handler = HandleRequest };
-            mobjChannel = CRemoting.Listen(CRemoting.HubPort, CRemoting.HubUri, mobjEndpoint);
+            mobjListening = CRemoting.Listen(CRemoting.HubPort, CRemoting.HubUri, HandleRequest);
         }
 
         private object HandleRequest(int intType, object objParams)
@@ -38,9 +35,8 @@ namespace DraroRa
 
         public void Dispose()
         {
-            CRemoting.Close(mobjChannel, mobjEndpoint);
-            mobjChannel = null;
-            mobjEndpoint = null;
+            mobjListening?.Dispose();
+            mobjListening = null;
         }
     }
 

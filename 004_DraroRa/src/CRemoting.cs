@@ -40,21 +40,36 @@ namespace DraroRa
 
         internal static string Version => typeof(CRemoting).Assembly.GetName().Version.ToString();
 
-        /// <summary>Publishes objEndpoint as tcp://127.0.0.1:intPort/strUri; the channel is returned for Close.</summary>
-        internal static IChannel Listen(int intPort, string strUri, CRemoteEndpoint objEndpoint)
+        /// <summary>Publishes a handler as tcp://127.0.0.1:intPort/strUri until the returned object is disposed.</summary>
+        internal static IDisposable Listen(int intPort, string strUri, Func<int, object, object> fnHandler)
         {
+            var objEndpoint = new CRemoteEndpoint { Handler = fnHandler };
             var objServer = new BinaryServerFormatterSinkProvider { TypeFilterLevel = TypeFilterLevel.Full };
             IDictionary dicProps = new Hashtable { ["name"] = strUri + "_" + intPort, ["port"] = intPort, ["bindTo"] = "127.0.0.1" };
             var objChannel = new TcpChannel(dicProps, new BinaryClientFormatterSinkProvider(), objServer);
             ChannelServices.RegisterChannel(objChannel, false);
             RemotingServices.Marshal(objEndpoint, strUri);
-            return objChannel;
+            return new CListening(objChannel, objEndpoint);
         }
 
-        internal static void Close(IChannel objChannel, CRemoteEndpoint objEndpoint)
+        private sealed class CListening : IDisposable
         {
-            if (objEndpoint != null) RemotingServices.Disconnect(objEndpoint);
-            if (objChannel != null) ChannelServices.UnregisterChannel(objChannel);
+            private IChannel mobjChannel;
+            private CRemoteEndpoint mobjEndpoint;
+
+            internal CListening(IChannel objChannel, CRemoteEndpoint objEndpoint)
+            {
+                mobjChannel = objChannel;
+                mobjEndpoint = objEndpoint;
+            }
+
+            public void Dispose()
+            {
+                if (mobjEndpoint != null) RemotingServices.Disconnect(mobjEndpoint);
+                if (mobjChannel != null) ChannelServices.UnregisterChannel(mobjChannel);
+                mobjChannel = null;
+                mobjEndpoint = null;
+            }
         }
 
         /// <summary>This machine's name (or localhost) means 127.0.0.1.</summary>

@@ -38,13 +38,7 @@ namespace DraroRa
         private bool AskBot(CBot objBot, genmBotTransactionEventType venmType)
         {
             var objClient = new CBotClient { Diag = Diag, UseCustomPort = objBot.PortNumber != 0, CustomPort = objBot.PortNumber.ToString() };
-            object objReturn = null;
-            if (!objClient.SendMsgToBot(objBot.BotComputerName, venmType, ref objReturn, new object[] { CRemoting.Version }))
-                return false;
-            object[] aryReturn = objReturn as object[];
-            if (aryReturn == null || aryReturn.Length < 3) return false;
-            objBot.SetBotRunState((genmBotRunState)aryReturn[1], (genmBotRunState_Detail)aryReturn[2], true);
-            return true;
+            return objClient.AskState(objBot, venmType, new object[] { CRemoting.Version });
         }
     }
 }

@@ -2,7 +2,6 @@ using System;
 using System.Diagnostics;
 using System.IO;
 using System.Reflection;
-using System.Runtime.Remoting.Channels;
 using System.Threading;
 using FOXDiag;
 using FOXEnum;
@@ -19,8 +18,7 @@ namespace DraroRa
         private const string mstrBOT_EXE = "FoxBot.exe";
         private const int mintBOT_WAIT_SECONDS = 30;
 
-        private IChannel mobjChannel;
-        private CRemoteEndpoint mobjEndpoint;
+        private IDisposable mobjListening;
 
         public CDiag Diag { get; set; }
 
@@ -29,16 +27,14 @@ namespace DraroRa
 
         public void Initialize()
         {
-            mobjEndpoint = new CRemoteEndpoint { Handler = HandleRequest };
-            mobjChannel = CRemoting.Listen(CRemoting.ServicePort, CRemoting.ServiceUri, mobjEndpoint);
+            mobjListening = CRemoting.Listen(CRemoting.ServicePort, CRemoting.ServiceUri, HandleRequest);
             Notify(EventLogEntryType.Information, "Listening on port " + CRemoting.ServicePort + ".");
         }
 
         public void Dispose()
         {
-            CRemoting.Close(mobjChannel, mobjEndpoint);
-            mobjChannel = null;
-            mobjEndpoint = null;
+            mobjListening?.Dispose();
+            mobjListening = null;
         }
 
         private void Notify(EventLogEntryType venmType, string strText)
