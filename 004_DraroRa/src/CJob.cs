@@ -71,6 +71,8 @@ namespace DraroRa
             lock (mdicJobs) mdicJobs.Remove(strKey);
         }
 
+        public void Remove(string strKey) => RemoveByKey(strKey);
+
         public void Clear()
         {
             lock (mdicJobs) mdicJobs.Clear();

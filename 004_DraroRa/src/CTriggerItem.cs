@@ -21,6 +21,10 @@ namespace DraroRa
         public genmTriggerJobRunState TriggerJobRunState { get; set; }
         public bool Disabled { get; set; }
         public DateTime CreateTimeDate { get; set; } = DateTime.Now;
+        public string CreateDate => CreateTimeDate.ToShortDateString();
+        public string CreateTime => CreateTimeDate.ToShortTimeString();
+        /// <summary>The variable a file trigger hands the fired file's name to.</summary>
+        public string MappedVariable { get; set; } = "";
         public Dictionary<int, string> JobIDs { get; } = new Dictionary<int, string>();
 
         // File trigger
