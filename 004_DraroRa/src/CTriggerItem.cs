@@ -23,7 +23,6 @@ namespace DraroRa
         public DateTime CreateTimeDate { get; set; } = DateTime.Now;
         public string CreateDate => CreateTimeDate.ToShortDateString();
         public string CreateTime => CreateTimeDate.ToShortTimeString();
-        /// <summary>The variable a file trigger hands the fired file's name to.</summary>
         public string MappedVariable { get; set; } = "";
         public Dictionary<int, string> JobIDs { get; } = new Dictionary<int, string>();
 
