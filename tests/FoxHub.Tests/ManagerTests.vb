@@ -36,13 +36,49 @@ Public Class ManagerTests
         If objProperty IsNot Nothing Then objProperty.SetValue(frm, objValue) Else GetType(frmManager).GetField(strName, menmFLAGS).SetValue(frm, objValue)
     End Sub
 
+    Private Shared Function CallMember(ByVal frm As frmManager, ByVal strName As String, ParamArray aryArgs As Object()) As Object
+        Return GetType(frmManager).GetMethod(strName, menmFLAGS).Invoke(frm, aryArgs)
+    End Function
+
+    Private Shared Sub Pump()
+        For i As Integer = 1 To 20
+            Application.DoEvents()
+        Next
+    End Sub
+
     ''' <summary>Starts the hub as My.Application does and lets its start run up to the licence check.</summary>
     Private Shared Function StartHub() As frmManager
         Dim frm As New frmManager
         frm.Show()
-        For i As Integer = 1 To 20
-            Application.DoEvents()
+        Pump()
+        Return frm
+    End Function
+
+    ''' <summary>
+    ''' Does what the start does after its licence check: the session started, the hub's data read
+    ''' from FTManager.mdb, a signed-in user and the main screen built.
+    ''' </summary>
+    Private Shared Function StartHubBehindLicence() As frmManager
+        Dim frm As frmManager = StartHub()
+        Dim objStarter As Object = GetMember(frm, "mobjSessionStarter")
+        Dim strPath As String = objStarter.Workstation.ManagerConfigPath
+        objStarter.StartSessionHistoryRecord()
+        objStarter.StartSession()
+        CallMember(frm, "SetDefUser")
+        Dim objHistory As New CDataProjectHistory With {.ConfigPath = strPath}
+        SetMember(frm, "mobjDataProjectHistory", objHistory)
+        GetMember(frm, "ucRunningView_FTMgr1").History = objHistory
+        GetMember(frm, "ucHistoryView_FTMgr1").History = objHistory
+        SetMember(frm, "mobjDelegatedRecords", New CDelegatedRecords With {.ConfigPath = strPath})
+        GetMember(frm, "mobjMgrConfig").ConfigPath = strPath
+        GetMember(frm, "mobjMgrConfig").ReadEmailAccount()
+        For Each strLoad As String In {"LoadBots", "LoadPorts", "LoadJobsAsynch", "LoadQueueItems", "LoadTriggerItems", "LoadScheduleItems"}
+            CallMember(frm, strLoad)
         Next
+        objHistory.ReadHistory()
+        GetMember(frm, "mobjSession").CurrentUser = New FOXCore.CUser With {.UserName = "tester"}
+        CallMember(frm, "DoStartupStep_FinalStep")
+        Pump()
         Return frm
     End Function
 
@@ -72,6 +108,17 @@ Public Class ManagerTests
             Finally
                 CType(GetMember(frm, "mobjAPIListener"), CHubAPIListener).Dispose()
             End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NavBarSwitchesTheViewsTheLicenceLeaves()
+        Using frm As frmManager = StartHubBehindLicence()
+            For Each venmView As genmMgrView In {genmMgrView.BotScreen, genmMgrView.JobScreen, genmMgrView.CredentialScreen, genmMgrView.TrackingScreen, genmMgrView.RunningScreen}
+                CallMember(frm, "HandleMainNavBar_Click", venmView)
+                Pump()
+                Assert.Equal(venmView, CType(GetMember(frm, "mvenmCurrentMgrView"), genmMgrView))
+            Next
         End Using
     End Sub
 
