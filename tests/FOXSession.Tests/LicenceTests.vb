@@ -17,5 +17,19 @@ Public Class LicenceTests
             Assert.False(FOXClientLicense.modLicense.gblnLicensed)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub HubDoesNotListenForBotsWithoutALicence()
+        Dim objHub As New CMgrSession(New FOXDiag.CDiag)
+        Using objStarter As New CSessionStarter(objHub, New FOXDiag.CDiag, New FOXThemes.CTheme, New System.Windows.Forms.ImageList)
+            objStarter.BuildDef = New FOXCore.CBuildDef
+            objStarter.AppExeName = "FoxHub.exe"
+            objStarter.InitializePaths()
+            Assert.False(objStarter.StartSession())
+            Dim objPort As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 12650)
+            objPort.Start()
+            objPort.Stop()
+        End Using
+    End Sub
 End Class
 #End If

@@ -122,4 +122,44 @@ Public Class MgrConfigTests
         Assert.True(objConfig.SaveBotToBotsTableAndGetBotID("PC1", genmWindowsUser.SPECIFY_USER, "ann", intAgain, blnExists))
         Assert.False(blnExists)
     End Sub
+
+    <Fact>
+    Public Sub JobAndScheduleAreStoredEditedAndRemoved()
+        Dim objConfig As CMgrConfig = NewConfig()
+        Dim intJobID As Integer, blnExists As Boolean
+        Assert.True(objConfig.SaveJobToJobsTableAndGetJobID("Invoices", genmMgrJobType.DataJob, "/b/inv.fox", "/d/inv.mdb!T", intJobID, blnExists))
+        Assert.False(blnExists)
+        Dim objJob As New CJob("Invoices", intJobID, Nothing, Nothing, New List(Of Integer) From {2, 4}) With {
+            .JobType = genmMgrJobType.DataJob, .FullProjectPath = "/b/inv2.fox", .FullDatabasePath = "/d/inv.mdb!T", .Notes = "monthly", .StartupTaskID = 3}
+        Assert.True(objConfig.SaveEditedJobValues(objJob))
+        Dim objJobs As New CJobs
+        Assert.True(objConfig.ReadJobs(objJobs))
+        Dim objRead As CJob = objJobs.Job(intJobID.ToString)
+        Assert.Equal("/b/inv2.fox", objRead.FullProjectPath)
+        Assert.Equal({2, 4}, objRead.BotIDs)
+        Assert.Equal(3, objRead.StartupTaskID)
+        Assert.True(objConfig.SaveJobToJobsTableAndGetJobID("invoices ", genmMgrJobType.DataJob, "", "", intJobID, blnExists))
+        Assert.True(blnExists)
+
+        Dim objSchedule As New CScheduleItem With {.ScheduleItemName = "Nightly", .Monday = True, .StartDateTime = #2026-01-05 22:00#, .NumberOfRuns = "3"}
+        objSchedule.JobIDs.Add(intJobID, "Invoices")
+        Assert.True(objConfig.SaveScheduleItemToScheduleItemsTable(objSchedule))
+        objSchedule.Notes = "weekdays"
+        Assert.True(objConfig.UpdateScheduleItem(objSchedule))
+        Dim objSchedules As New CScheduleItems
+        Assert.True(objConfig.ReadScheduleItems(objSchedules))
+        With objSchedules.Schedule(objSchedule.ScheduleID)
+            Assert.Equal("weekdays", .Notes)
+            Assert.Equal(#2026-01-05 22:00#, .StartDateTime)
+            Assert.Equal("Invoices", .JobIDs(intJobID))
+        End With
+
+        Assert.True(objConfig.RemoveScheduleItem(objSchedule))
+        Assert.True(objConfig.RemoveJob(objJob))
+        objJobs = New CJobs
+        objSchedules = New CScheduleItems
+        Assert.True(objConfig.ReadJobs(objJobs) AndAlso objConfig.ReadScheduleItems(objSchedules))
+        Assert.Equal(0, objJobs.Count)
+        Assert.Equal(0, objSchedules.Count)
+    End Sub
 End Class
