@@ -122,4 +122,24 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>The alert account's test against the local mail servers: an SMTP send and an IMAP sign-in with its folders.</summary>
+    <Fact>
+    Public Sub AlertAccountTestSendsAndSignsIn()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objSession As Object = GetMember(frm, "mobjSession")
+            Using frmTest As New frmHubEmailAccountTest
+                frmTest.Session = objSession
+                frmTest.EmailAccountToTest = New FOXHubAlerts.CEmailAlert With {
+                    .Email = "foxmail@localhost", .Password = objSession.Core.Encryption.Encrypt("FoxMail-Pass1"),
+                    .Purpose = genmEmailAccountPurpose.SendAndReceive, .SMTPServer = "127.0.0.1", .SMTPPort = "25",
+                    .IMAPServer = "127.0.0.1", .IMAPPort = "143", .AlertsTo = "foxmail@localhost"}
+                GetType(frmHubEmailAccountTest).GetMethod("frmEmailAccountTest_Load", menmFLAGS).Invoke(frmTest, {frmTest, EventArgs.Empty})
+                For Each strTest As String In {"RunSendTest", "RunReceiveTest"}
+                    Dim aryArgs As Object() = {""}
+                    Assert.True(CBool(GetType(frmHubEmailAccountTest).GetMethod(strTest, menmFLAGS).Invoke(frmTest, aryArgs)), strTest & ": " & CStr(aryArgs(0)))
+                Next
+            End Using
+        End Using
+    End Sub
+
 End Class
