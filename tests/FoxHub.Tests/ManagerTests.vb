@@ -142,4 +142,29 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Schedule, Triggers and History are licence features: refused here, each shows the licence's message and the view stays.</summary>
+    <Fact>
+    Public Sub GatedViewsShowTheBlockedFeatureMessage()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim lstMessages As New List(Of String)
+            Using tmrClose As New Timer With {.Interval = 200}
+                AddHandler tmrClose.Tick, Sub()
+                                              For Each frmOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                                  If frmOpen IsNot frm Then
+                                                      lstMessages.Add(String.Join(" ", frmOpen.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+                                                      frmOpen.Close()
+                                                  End If
+                                              Next
+                                          End Sub
+                tmrClose.Start()
+                For Each venmView As genmMgrView In {genmMgrView.ScheduleScreen, genmMgrView.TriggerScreen, genmMgrView.HistoryScreen}
+                    CallMember(frm, "HandleMainNavBar_Click", venmView)
+                    Pump()
+                    Assert.Equal(genmMgrView.RunningView, CType(GetMember(frm, "mvenmCurrentMgrView"), genmMgrView))
+                Next
+            End Using
+            Assert.Equal(3, lstMessages.Count)
+        End Using
+    End Sub
+
 End Class
