@@ -167,4 +167,21 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>A bot added in the Bots view is listed and stored in FTManager.mdb.</summary>
+    <Fact>
+    Public Sub BotsViewAddsABotToTheStore()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strBot As String = "FOXBOT-" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper()
+            Dim objBotView As Object = GetMember(frm, "ucBotView_FTMgr1")
+            objBotView.DoCmd_AddBot(strBot, "test bot", "", genmWindowsUser.NONE, 0)
+            Pump()
+            Dim objBots As Object = GetMember(frm, "mobjSession").Bots
+            Assert.Contains(strBot, CType(objBots.Values, IEnumerable).Cast(Of Object).Select(Function(b) CStr(b.BotComputerName)))
+            Dim objStore As New FOXSession.CMgrConfig With {.Bots = New DraroRa.CBots}
+            objStore.ConfigPath = GetMember(frm, "mobjMgrConfig").ConfigPath
+            Assert.True(objStore.ReadBotsFromConfig())
+            Assert.Contains(strBot, objStore.Bots.Values.Select(Function(b) b.BotComputerName))
+        End Using
+    End Sub
+
 End Class
