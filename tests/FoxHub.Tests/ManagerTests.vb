@@ -184,4 +184,19 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>A job added in the Jobs view is listed and stored in FTManager.mdb.</summary>
+    <Fact>
+    Public Sub JobsViewAddsAJobToTheStore()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strJob As String = "Job " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, "/tmp/" & strJob & ".rpa", "", Nothing, Nothing, New List(Of Integer), genmMgrJobType.Bot, CType(0, genmDataSourceType), "notes", 0)
+            Pump()
+            Dim objJobs As Object = GetMember(frm, "mobjSession").Jobs
+            Assert.Contains(strJob, CType(objJobs.Values, IEnumerable).Cast(Of Object).Select(Function(j) CStr(j.JobName)))
+            Dim objStored As New DraroRa.CJobs
+            Assert.True(GetMember(frm, "mobjMgrConfig").ReadJobs(objStored))
+            Assert.Contains(strJob, objStored.Values.Select(Function(j) j.JobName))
+        End Using
+    End Sub
+
 End Class
