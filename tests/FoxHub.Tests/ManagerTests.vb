@@ -199,4 +199,32 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>The Credentials view lists the session's credentials.</summary>
+    <Fact>
+    Public Sub CredentialsViewListsTheSessionsCredentials()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objCredentials As Object = GetMember(frm, "mobjSession").Credentials
+            objCredentials.AddCredentialByObject(objCredentials.CreateNewCredentialObject("Hub mailbox " & Guid.NewGuid().ToString("N")))
+            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.CredentialScreen)
+            Pump()
+            Dim objView As Object = GetMember(frm, "ucCredentialView_FTMgr1")
+            Dim objGrid As Object = objView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objView)
+            Assert.Equal(CType(objCredentials, IEnumerable).Cast(Of Object).Count(), CInt(objGrid.RowCount))
+            Assert.True(CInt(objGrid.RowCount) > 0)
+        End Using
+    End Sub
+
+    ''' <summary>A job the hub cancels is written to the history in FTManager.mdb and read back from there.</summary>
+    <Fact>
+    Public Sub CancelledJobIsWrittenToTheHistory()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strJob As String = "Cancelled " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            CallMember(frm, "CreateCancelledHistoryEntry", New DraroRa.CJob(strJob, 1, Nothing, Nothing, New List(Of Integer)), genmMgrSourceType.Manually, Nothing)
+            Dim objStored As New CDataProjectHistory With {.ConfigPath = CType(GetMember(frm, "mobjDataProjectHistory"), CDataProjectHistory).ConfigPath}
+            objStored.ReadHistory()
+            Dim objEntry As CDataProjectHistory.CDataProjectHistoricalEntry = objStored.HistoryList.Single(Function(e) e.Name = strJob)
+            Assert.Equal(genmMgrQueueItemRunState.genmMgrQueueItemRunState_Cancelled, objEntry.RunState)
+        End Using
+    End Sub
+
 End Class
