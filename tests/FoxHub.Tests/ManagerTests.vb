@@ -142,28 +142,46 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Runs a call that opens modal windows; each window that opens is handed to objSeen, then closed.</summary>
+    Private Shared Sub WithModalsClosed(ByVal frm As frmManager, ByVal objCall As Action, ByVal objSeen As Action(Of Form))
+        Using tmrClose As New Timer With {.Interval = 200}
+            AddHandler tmrClose.Tick, Sub()
+                                          For Each frmOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                              If frmOpen IsNot frm Then
+                                                  objSeen(frmOpen)
+                                                  frmOpen.Close()
+                                              End If
+                                          Next
+                                      End Sub
+            tmrClose.Start()
+            objCall()
+        End Using
+    End Sub
+
     ''' <summary>Schedule, Triggers and History are licence features: refused here, each shows the licence's message and the view stays.</summary>
     <Fact>
     Public Sub GatedViewsShowTheBlockedFeatureMessage()
         Using frm As frmManager = StartHubBehindLicence()
-            Dim lstMessages As New List(Of String)
-            Using tmrClose As New Timer With {.Interval = 200}
-                AddHandler tmrClose.Tick, Sub()
-                                              For Each frmOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                                  If frmOpen IsNot frm Then
-                                                      lstMessages.Add(String.Join(" ", frmOpen.Controls.Cast(Of Control).Select(Function(c) c.Text)))
-                                                      frmOpen.Close()
-                                                  End If
-                                              Next
-                                          End Sub
-                tmrClose.Start()
-                For Each venmView As genmMgrView In {genmMgrView.ScheduleScreen, genmMgrView.TriggerScreen, genmMgrView.HistoryScreen}
-                    CallMember(frm, "HandleMainNavBar_Click", venmView)
-                    Pump()
-                    Assert.Equal(genmMgrView.RunningView, CType(GetMember(frm, "mvenmCurrentMgrView"), genmMgrView))
-                Next
-            End Using
-            Assert.Equal(3, lstMessages.Count)
+            Dim intMessages As Integer = 0
+            For Each venmView As genmMgrView In {genmMgrView.ScheduleScreen, genmMgrView.TriggerScreen, genmMgrView.HistoryScreen}
+                WithModalsClosed(frm, Sub()
+                                          CallMember(frm, "HandleMainNavBar_Click", venmView)
+                                          Pump()
+                                      End Sub, Sub(frmSeen) intMessages += 1)
+                Assert.Equal(genmMgrView.RunningView, CType(GetMember(frm, "mvenmCurrentMgrView"), genmMgrView))
+            Next
+            Assert.Equal(3, intMessages)
+        End Using
+    End Sub
+
+    ''' <summary>About shows the hub's version.</summary>
+    <Fact>
+    Public Sub AboutShowsTheHubsVersion()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strVersion As String = Nothing
+            WithModalsClosed(frm, Sub() CallMember(frm, "ShowAboutBox"),
+                             Sub(frmSeen) If TypeOf frmSeen Is frmAbout Then strVersion = CType(GetType(frmAbout).GetProperty("lblVersion", menmFLAGS).GetValue(frmSeen), Label).Text)
+            Assert.StartsWith("Version ", strVersion)
         End Using
     End Sub
 
