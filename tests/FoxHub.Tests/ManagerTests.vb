@@ -245,4 +245,21 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Lock hub in the account panel locks the hub behind the login panel.</summary>
+    <Fact>
+    Public Sub AccountPanelLocksTheHub()
+        Using frm As frmManager = StartHubBehindLicence()
+            CallMember(frm, "ShowAccountPanel")
+            Pump()
+            Assert.NotNull(Find(Of ucAccountPanel)(frm))
+            CallMember(frm, "mobjAccountPanel_lockHubClicked")
+            Pump()
+            Assert.True(CBool(GetMember(frm, "mblnHubLocked")))
+            Assert.Null(Find(Of ucAccountPanel)(frm))
+            Dim objLogin As ucStartupMsg_Login = Find(Of ucStartupMsg_Login)(frm)
+            Assert.NotNull(objLogin)
+            Assert.True(objLogin.LockHub)
+        End Using
+    End Sub
+
 End Class
