@@ -262,4 +262,18 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Ctrl+Shift+Alt+D shows the diagnostics toolbar and hides it again.</summary>
+    <Fact>
+    Public Sub HotkeyTogglesTheDiagnosticsToolbar()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objDiag As Object = GetMember(frm, "mobjDiag")
+            For Each venmExpected As genmDiagToolsMode In {genmDiagToolsMode.DiagToolsMode_CoreOnly, genmDiagToolsMode.DiagToolsMode_Off}
+                Assert.True(CBool(CallMember(frm, "ProcessCmdKey", New Message(), Keys.D Or Keys.Shift Or Keys.Control Or Keys.Alt)))
+                Pump()
+                Assert.Equal(venmExpected, CType(objDiag.DiagToolsMode, genmDiagToolsMode))
+                Assert.Equal(venmExpected <> genmDiagToolsMode.DiagToolsMode_Off, CType(GetMember(frm, "tbrDiag"), Control).Visible)
+            Next
+        End Using
+    End Sub
+
 End Class
