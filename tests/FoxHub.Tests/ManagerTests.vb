@@ -276,4 +276,25 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>A bot's details window lists its computer name.</summary>
+    <Fact>
+    Public Sub BotDetailsListTheBotsComputer()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strBot As String = "FOXBOT-" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper()
+            Dim objBotView As Object = GetMember(frm, "ucBotView_FTMgr1")
+            objBotView.DoCmd_AddBot(strBot, "", "", genmWindowsUser.NONE, 0)
+            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.BotScreen)
+            Pump()
+            Dim objGrid As Object = objBotView.GetType().GetProperty("UcGrid1", menmFLAGS).GetValue(objBotView)
+            Dim intRow As Integer = Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CStr(objGrid.GetRowTag(i).BotComputerName) = strBot)
+            objGrid.SetSelectedRow(intRow, False, True)
+            objBotView.DoCmd_ShowBotDetails()
+            Pump()
+            Using frmDetails As frmDiag_Details_FTMgr = Application.OpenForms.OfType(Of frmDiag_Details_FTMgr).Single()
+                Dim objDetails As Object = GetType(frmDiag_Details_FTMgr).GetProperty("grdMain", menmFLAGS).GetValue(frmDetails)
+                Assert.Contains(strBot, Enumerable.Range(1, CInt(objDetails.RowCount)).Select(Function(i) CStr(objDetails.GetCellText(i, 2))))
+            End Using
+        End Using
+    End Sub
+
 End Class
