@@ -22,6 +22,6 @@ namespace DraroRa
         public int QueueItemID { get; set; }
         public string ProjectID { get; set; } = "";
         public string JobID { get; set; } = "";
-        public Dictionary<string, object> FieldValueDictionary { get; } = new Dictionary<string, object>();
+        public Dictionary<string, object> FieldValueDictionary { get; set; } = new Dictionary<string, object>();
     }
 }

@@ -458,6 +458,7 @@ Partial Public Class CLicenseActivationHelper
                                             '-- Check if connection to License Activation Server is available.  If not...  TRUE.
                                             If (mobjLicenseActivation.IsActivationServerReachable() = False) Then
                                                 If (mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn) Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "IsActivationServerReachable() -> Returned FALSE. No Internet Connection OR Activation Server URL is NOT available.", 0, 0, False, FOXEnum.genmTraceLineColor.enmColorDefault, True, False, -1)
+                                                RaiseEvent ShowOfflineMsg()
 
                                                 'TFS 40011 (rel-27763)
                                                 mblnTrialMode = objPPLicHelper.TrialLicense
@@ -557,6 +558,7 @@ Partial Public Class CLicenseActivationHelper
                                                                         venmStartupStep = FOXEnum.menmStartupStep.enmStep_Exit
                                                                     Else
                                                                         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
+                                                                        RaiseEvent ShowUnauthorizedVersionMsg(objCurrentVerInfo, objLastSoftwareVerInfo)
 
                                                                         If (objLastSoftwareVerInfo Is Nothing = True) Then
                                                                             AppendMsg(strSplashScreenMessage, "Unauthorized Version." & vbNewLine & "This version was released after your Software Updates ended." & vbNewLine & vbNewLine & "Please uninstall then install an older version.")

@@ -16,6 +16,10 @@ Partial Public Class CLicenseActivationHelper
     Public Event DisplayReleaseUpdateNotificationBar As DisplayReleaseUpdateNotificationBarEventHandler
     Public Event HideReleaseUpdateNotificationBar As HideReleaseUpdateNotificationBarEventHandler
     Public Event AftObtainingEditionInfo As AftObtainingEditionInfoEventHandler
+    ''' <summary>The licence server cannot be reached; the licence is checked offline.</summary>
+    Public Event ShowOfflineMsg()
+    ''' <summary>This version was released after the key's software updates ended.</summary>
+    Public Event ShowUnauthorizedVersionMsg(ByRef objCurrentVersionInfo As CVersionInfo, ByRef objLastAllowedOfficialVersionInfo As CVersionInfo)
 #End Region
 
 #Region "Public Module level variables"

@@ -66,6 +66,53 @@ Public Class CBuildDef
         End Set
     End Property
 
+    ''' <summary>
+    ''' The licence and trial settings the starter copies into its globals. Read-only, so no setting
+    ''' eases a check: no auto trial, no distributor or demo licence file, and a pre-release build
+    ''' applies its expiry, whose date (none set) has passed.
+    ''' </summary>
+    Public ReadOnly Property ShowPreReleaseMsg As Boolean
+        Get
+            Return mblnPreRelease
+        End Get
+    End Property
+
+    Public ReadOnly Property ApplyHardExpirationDate As Boolean
+        Get
+            Return mblnPreRelease
+        End Get
+    End Property
+
+    Public ReadOnly Property HardExpirationDate As Date
+        Get
+            Return Date.MinValue
+        End Get
+    End Property
+
+    Public ReadOnly Property AllowAutoTrial As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public ReadOnly Property AutoTrialDays As Integer
+        Get
+            Return 0
+        End Get
+    End Property
+
+    Public ReadOnly Property DistributorMode As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public ReadOnly Property DemoMode As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
     Public Overrides Function ToString() As String
         Return "BuildType=" & menmBuildType.ToString & ", PreRelease=" & mblnPreRelease.ToString & ", SingleSeat=" & mblnSingleSeat.ToString
     End Function

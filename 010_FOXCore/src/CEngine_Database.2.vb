@@ -300,11 +300,11 @@ Partial Public Class CEngine_Database
     End Set
   End Property
 
-  Public Property RPABotRecord() As IDictionary(Of String, Object)
+  Public Property RPABotRecord() As Dictionary(Of String, Object)
     Get
       Return mobjRPABotRecord.Dictionary
     End Get
-    Set(ByVal value As IDictionary(Of String, Object))
+    Set(ByVal value As Dictionary(Of String, Object))
       ' The given dictionary is wrapped in a new ObservableDictionary, and the getter returns the
       ' wrapped dictionary.
       mobjRPABotRecord = New ObservableDictionary(Of String, Object)(value)

@@ -14,6 +14,7 @@ Public Class CLookupLists
     <NonSerialized> Private mobjDirty As CDirty
     <NonSerialized> Private mobjPublish As CPublish
     <NonSerialized> Private mobjDiag As FOXDiag.CDiag
+    <NonSerialized> Private mobjLanguage As FOXLanguage.CLanguage
 
     Public Event LookupListAdded(ByVal strLookupListName As String, ByVal strDescription As String, ByVal intEntries As Integer, ByVal venmListType As genmListType)
     Public Event LookupListDeleted(ByVal strLookupListName As String)
@@ -43,6 +44,21 @@ Public Class CLookupLists
         End Get
         Set(ByVal value As FOXDiag.CDiag)
             mobjDiag = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Handed on to every list, and to lists added later.
+    ''' </summary>
+    Public Property LanguageEngine As FOXLanguage.CLanguage
+        Get
+            Return mobjLanguage
+        End Get
+        Set(ByVal value As FOXLanguage.CLanguage)
+            mobjLanguage = value
+            For Each objList As CLookupList In mlstLists
+                objList.LanguageEngine = value
+            Next
         End Set
     End Property
 
@@ -84,6 +100,7 @@ Public Class CLookupLists
             If Not blnOverwrite Then Return False
             mlstLists.Remove(LookupList(objList.Name))
         End If
+        If mobjLanguage IsNot Nothing Then objList.LanguageEngine = mobjLanguage
         mlstLists.Add(objList)
         SetChanged()
         RaiseEvent LookupListAdded(objList.Name, objList.Description, objList.RowCount, objList.ListType)

@@ -8,6 +8,7 @@ Public Class CPublish
     Private mintCurrentBotflowID As Integer
     Private mstrHash As String = ""
     Private mstrProjectPath As String = ""
+    Private mblnPublishExists As Boolean
 
     Public Property RequiresPublishing As Boolean
         Get
@@ -33,6 +34,18 @@ Public Class CPublish
         End Get
         Set(ByVal value As Integer)
             mintCurrentBotflowID = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Set once the session has first compared the project with the licence's botflows.
+    ''' </summary>
+    Public Property PublishExists As Boolean
+        Get
+            Return mblnPublishExists
+        End Get
+        Set(ByVal value As Boolean)
+            mblnPublishExists = value
         End Set
     End Property
 

@@ -149,7 +149,7 @@ Public Class CError_Action
         End Set
     End Property
 
-    Public ReadOnly Property ErrorType As genmActionErrorType
+    Public ReadOnly Property ActionErrorType As genmActionErrorType
         Get
             Return menmErrorType
         End Get

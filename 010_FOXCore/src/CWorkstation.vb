@@ -52,10 +52,13 @@ Public Class CWorkstation
         End Get
     End Property
 
-    Public ReadOnly Property LicenseSvrPath As String
+    Public Property LicenseSvrPath As String
         Get
             Return mstrLicenseSvrPath
         End Get
+        Set(ByVal value As String)
+            mstrLicenseSvrPath = value
+        End Set
     End Property
 
     ''' <summary>

@@ -2935,5 +2935,16 @@ Err_:
         Resume Next
     End Sub
 
+    ''' <summary>
+    ''' Passes the helper's offline and unauthorized-version notices on to the host.
+    ''' </summary>
+    Private Sub mobjLicActivationHelper_ShowOfflineMsg() Handles mobjLicActivationHelper.ShowOfflineMsg
+        RaiseEvent ShowOfflineMsg()
+    End Sub
+
+    Private Sub mobjLicActivationHelper_ShowUnauthorizedVersionMsg(ByRef objCurrentVersionInfo As CVersionInfo, ByRef objLastAllowedOfficialVersionInfo As CVersionInfo) Handles mobjLicActivationHelper.ShowUnauthorizedVersionMsg
+        RaiseEvent ShowUnauthorizedVersionMsg(objCurrentVersionInfo, objLastAllowedOfficialVersionInfo)
+    End Sub
+
 #End Region
 End Class

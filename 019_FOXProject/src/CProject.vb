@@ -74,6 +74,18 @@ Public Class CProject
     Private mstrProjectName As String = ""
     Private mobjDirty As New CDirty
     Private mobjPublish As New CPublish
+    Private mobjVariables As New CVariables
+    Private mobjCredentials As New CCredentials
+    Private mobjLookupLists As New CLookupLists
+    Private mobjFileTemplates As New CFileTemplates
+    Private mobjEmailAccounts As New GalvaTor.CEmailAccounts
+    Private mobjEmulatorConnections As New FOXTechHllapi.CEmulatorConnections
+    Private mobjExcelConnections As New MibeVik.CExcelConnections
+    Private mobjFTPConnections As New FOXTechFTP.CFtpConnections
+    Private mobjPdfConnections As New FOXTechPDF.CPdfConnections
+    Private mobjSlackConnections As New FOXTechSlack.CSlackConnections
+    Private mobjSQLConnections As New LandeZa.CSQLConnections
+    Private mobjNWCConnections As New IxsaZo.CNWCConnections
     Private mobjSessionSettings As New CSessionSettings
     Private mobjLinkedProjects As CLinkedProjects
 
@@ -85,6 +97,19 @@ Public Class CProject
             objStack.Project = Me
             objStack.LoopTrackers = LoopTrackers
         Next
+        For Each objCollection As Object In {mobjVariables, mobjCredentials, mobjLookupLists, mobjFileTemplates, mobjEmailAccounts, mobjEmulatorConnections,
+                                             mobjExcelConnections, mobjFTPConnections, mobjPdfConnections, mobjSlackConnections, mobjSQLConnections, mobjNWCConnections}
+            ShareProjectFlags(objCollection)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A collection the project holds marks the project's Dirty and Publish when it changes.
+    ''' </summary>
+    Private Sub ShareProjectFlags(ByVal objCollection As Object)
+        If objCollection Is Nothing Then Exit Sub
+        objCollection.Dirty = mobjDirty
+        objCollection.Publish = mobjPublish
     End Sub
 
 #Region "Properties"
@@ -107,19 +132,115 @@ Public Class CProject
     Public Property AfterTaskTurnedOn As Boolean
     Public Property BeforeTaskTurnedOn As Boolean
 
-    Public Property Variables As New CVariables
-    Public Property Credentials As New CCredentials
-    Public Property LookupLists As New CLookupLists
-    Public Property FileTemplates As New CFileTemplates
-    Public Property EmailAccounts As New GalvaTor.CEmailAccounts
-    Public Property EmulatorConnections As New FOXTechHllapi.CEmulatorConnections
+    Public Property Variables As CVariables
+        Get
+            Return mobjVariables
+        End Get
+        Set(ByVal value As CVariables)
+            mobjVariables = value
+            ShareProjectFlags(value)
+        End Set
+    End Property
+    Public Property Credentials As CCredentials
+        Get
+            Return mobjCredentials
+        End Get
+        Set(ByVal value As CCredentials)
+            mobjCredentials = value
+            ShareProjectFlags(value)
+        End Set
+    End Property
+    Public Property LookupLists As CLookupLists
+        Get
+            Return mobjLookupLists
+        End Get
+        Set(ByVal value As CLookupLists)
+            mobjLookupLists = value
+            ShareProjectFlags(value)
+        End Set
+    End Property
+    Public Property FileTemplates As CFileTemplates
+        Get
+            Return mobjFileTemplates
+        End Get
+        Set(ByVal value As CFileTemplates)
+            mobjFileTemplates = value
+            ShareProjectFlags(value)
+        End Set
+    End Property
+    Public Property EmailAccounts As GalvaTor.CEmailAccounts
+        Get
+            Return mobjEmailAccounts
+        End Get
+        Set(ByVal value As GalvaTor.CEmailAccounts)
+            mobjEmailAccounts = value
+            ShareProjectFlags(value)
+        End Set
+    End Property
+    Public Property EmulatorConnections As FOXTechHllapi.CEmulatorConnections
+        Get
+            Return mobjEmulatorConnections
+        End Get
+        Set(ByVal value As FOXTechHllapi.CEmulatorConnections)
+            mobjEmulatorConnections = value
+            ShareProjectFlags(value)
+        End Set
+    End Property
     Public Property EmulatorDefs As FOXTechHllapi.CEmulatorDefs
-    Public Property ExcelConnections As New MibeVik.CExcelConnections
-    Public Property FTPConnections As New FOXTechFTP.CFtpConnections
-    Public Property PdfConnections As New FOXTechPDF.CPdfConnections
-    Public Property SlackConnections As New FOXTechSlack.CSlackConnections
-    Public Property SQLConnections As New LandeZa.CSQLConnections
-    Public Property NWCConnections As New IxsaZo.CNWCConnections
+    Public Property ExcelConnections As MibeVik.CExcelConnections
+        Get
+            Return mobjExcelConnections
+        End Get
+        Set(ByVal value As MibeVik.CExcelConnections)
+            mobjExcelConnections = value
+            ShareProjectFlags(value)
+        End Set
+    End Property
+    Public Property FTPConnections As FOXTechFTP.CFtpConnections
+        Get
+            Return mobjFTPConnections
+        End Get
+        Set(ByVal value As FOXTechFTP.CFtpConnections)
+            mobjFTPConnections = value
+            ShareProjectFlags(value)
+        End Set
+    End Property
+    Public Property PdfConnections As FOXTechPDF.CPdfConnections
+        Get
+            Return mobjPdfConnections
+        End Get
+        Set(ByVal value As FOXTechPDF.CPdfConnections)
+            mobjPdfConnections = value
+            ShareProjectFlags(value)
+        End Set
+    End Property
+    Public Property SlackConnections As FOXTechSlack.CSlackConnections
+        Get
+            Return mobjSlackConnections
+        End Get
+        Set(ByVal value As FOXTechSlack.CSlackConnections)
+            mobjSlackConnections = value
+            ShareProjectFlags(value)
+        End Set
+    End Property
+    Public Property SQLConnections As LandeZa.CSQLConnections
+        Get
+            Return mobjSQLConnections
+        End Get
+        Set(ByVal value As LandeZa.CSQLConnections)
+            mobjSQLConnections = value
+            ShareProjectFlags(value)
+        End Set
+    End Property
+    Public Property NWCConnections As IxsaZo.CNWCConnections
+        Get
+            Return mobjNWCConnections
+        End Get
+        Set(ByVal value As IxsaZo.CNWCConnections)
+            mobjNWCConnections = value
+            ShareProjectFlags(value)
+        End Set
+    End Property
 
     Public ReadOnly Property Command As CCommand
         Get

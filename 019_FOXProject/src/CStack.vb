@@ -35,6 +35,13 @@ Public Class CStack
         mlstItems.Clear()
     End Sub
 
+    ''' <summary>
+    ''' Puts a new level on top: task strTaskName, running next at line intLine.
+    ''' </summary>
+    Public Sub AddTopStackItem(ByVal strTaskName As String, ByVal intLine As Integer)
+        mlstItems.Add(New CStackItem With {.TaskName = strTaskName, .ActionPointer = intLine})
+    End Sub
+
     Public Sub ResetToTopOfStartupTask()
         ResetToStartupTask(1)
     End Sub

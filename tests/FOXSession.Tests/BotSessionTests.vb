@@ -1,6 +1,3 @@
-' Waits for FOXSession to compile CSession, CRun, CMgrSession (and DraroRa's CJob/CScheduleItem for the hub
-' store): the #If lines go then. Checked against a temporary full build of the part.
-#If SESSION_BUILDS Then
 Imports System.IO
 Imports DraroRa
 Imports FOXEnum
@@ -96,4 +93,3 @@ Public Class BotSessionTests
         End Using
     End Sub
 End Class
-#End If

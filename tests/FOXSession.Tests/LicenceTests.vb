@@ -1,6 +1,3 @@
-' Waits for FOXSession to compile CSession, CRun, CMgrSession (and DraroRa's CJob/CScheduleItem for the hub
-' store): the #If lines go then. Checked against a temporary full build of the part.
-#If SESSION_BUILDS Then
 Imports FOXSession
 
 Public Class LicenceTests
@@ -32,4 +29,3 @@ Public Class LicenceTests
         End Using
     End Sub
 End Class
-#End If

@@ -1,6 +1,3 @@
-' Waits for FOXSession to compile CSession, CRun, CMgrSession (and DraroRa's CJob/CScheduleItem for the hub
-' store): the #If lines go then. Checked against a temporary full build of the part.
-#If SESSION_BUILDS Then
 Imports System.IO
 Imports FOXEnum
 Imports FOXProject
@@ -77,4 +74,3 @@ Public Class SessionTests
         End Using
     End Sub
 End Class
-#End If
