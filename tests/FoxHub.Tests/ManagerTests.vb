@@ -297,4 +297,32 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Running a job from the Jobs view queues it: the queue item is listed and stored in FTManager.mdb.</summary>
+    <Fact>
+    Public Sub RunningAJobQueuesIt()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strJob As String = "Run " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim objProject As New FOXProject.CProject With {.FullPath = IO.Path.Combine(IO.Path.GetTempPath(), strJob & ".rpa")}
+            objProject.AddTask("Main", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
+            Assert.True(objProject.SaveProject())
+            Dim objJobView As Object = GetMember(frm, "ucJobView_FTMgr1")
+            objJobView.DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer), genmMgrJobType.Bot, CType(0, genmDataSourceType), "", 0)
+            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.JobScreen)
+            Pump()
+            Dim objGrid As Object = objJobView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objJobView)
+            objGrid.SetSelectedRow(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CStr(objGrid.GetRowTag(i).JobName) = strJob), False, True)
+            Dim objQueue As Object = GetMember(frm, "mobjQueueItems")
+            Dim intQueued As Integer = CInt(objQueue.Count)
+            objJobView.DoCmd_RunJob()
+            Dim dtmUntil As Date = Now.AddSeconds(20)
+            Do While CInt(objQueue.Count) = intQueued AndAlso Now < dtmUntil
+                Application.DoEvents()
+            Loop
+            Assert.Contains(strJob, CType(objQueue.Values, IEnumerable).Cast(Of Object).Select(Function(q) CStr(q.Nickname)))
+            Dim objStored As New DraroRa.CQueueItems
+            Assert.True(GetMember(frm, "mobjMgrConfig").ReadQueueItems(objStored, GetMember(frm, "mobjSession").Bots))
+            Assert.Contains(strJob, objStored.Values.Select(Function(q) q.Nickname))
+        End Using
+    End Sub
+
 End Class
