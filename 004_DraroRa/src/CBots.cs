@@ -56,22 +56,8 @@ namespace DraroRa
             BotRunStateChanged?.Invoke(sender, e);
         }
 
-        /// <summary>Computer name to (BotID to port) for the bots that have a port of their own.</summary>
-        public Dictionary<string, Dictionary<int, int>> Ports
-        {
-            get
-            {
-                var dicPorts = new Dictionary<string, Dictionary<int, int>>(StringComparer.OrdinalIgnoreCase);
-                foreach (CBot objBot in Values)
-                {
-                    if (objBot.PortNumber == 0) continue;
-                    if (!dicPorts.ContainsKey(objBot.BotComputerName))
-                        dicPorts[objBot.BotComputerName] = new Dictionary<int, int>();
-                    dicPorts[objBot.BotComputerName][objBot.BotID] = objBot.PortNumber;
-                }
-                return dicPorts;
-            }
-        }
+        /// <summary>Computer name to (BotID to port), as the hub reads them from its store (it clears and fills this).</summary>
+        public Dictionary<string, Dictionary<int, int>> Ports { get; } = new Dictionary<string, Dictionary<int, int>>(StringComparer.OrdinalIgnoreCase);
 
         /// <summary>True when the bot listens on a port of its own, given in intPort.</summary>
         public bool BotRequiresPort(int intBotID, out int intPort)
