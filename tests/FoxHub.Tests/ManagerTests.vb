@@ -297,31 +297,56 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Adds a job with a saved project, selects it in the Jobs view and runs it; returns the queue item it made.</summary>
+    Private Shared Function RunNewJob(ByVal frm As frmManager, ByVal strJob As String) As Object
+        Dim objProject As New FOXProject.CProject With {.FullPath = IO.Path.Combine(IO.Path.GetTempPath(), strJob & ".rpa")}
+        objProject.AddTask("Main", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
+        Assert.True(objProject.SaveProject())
+        Dim objJobView As Object = GetMember(frm, "ucJobView_FTMgr1")
+        objJobView.DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer), genmMgrJobType.Bot, CType(0, genmDataSourceType), "", 0)
+        CallMember(frm, "HandleMainNavBar_Click", genmMgrView.JobScreen)
+        Pump()
+        Dim objGrid As Object = objJobView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objJobView)
+        objGrid.SetSelectedRow(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CStr(objGrid.GetRowTag(i).JobName) = strJob), False, True)
+        objJobView.DoCmd_RunJob()
+        Dim objQueue As Object = GetMember(frm, "mobjQueueItems")
+        Dim dtmUntil As Date = Now.AddSeconds(20)
+        Do
+            Application.DoEvents()
+            For Each objItem As Object In CType(objQueue.Values, IEnumerable)
+                If CStr(objItem.Nickname) = strJob Then Return objItem
+            Next
+        Loop While Now < dtmUntil
+        Return Nothing
+    End Function
+
     ''' <summary>Running a job from the Jobs view queues it: the queue item is listed and stored in FTManager.mdb.</summary>
     <Fact>
     Public Sub RunningAJobQueuesIt()
         Using frm As frmManager = StartHubBehindLicence()
             Dim strJob As String = "Run " & Guid.NewGuid().ToString("N").Substring(0, 6)
-            Dim objProject As New FOXProject.CProject With {.FullPath = IO.Path.Combine(IO.Path.GetTempPath(), strJob & ".rpa")}
-            objProject.AddTask("Main", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
-            Assert.True(objProject.SaveProject())
-            Dim objJobView As Object = GetMember(frm, "ucJobView_FTMgr1")
-            objJobView.DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer), genmMgrJobType.Bot, CType(0, genmDataSourceType), "", 0)
-            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.JobScreen)
-            Pump()
-            Dim objGrid As Object = objJobView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objJobView)
-            objGrid.SetSelectedRow(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CStr(objGrid.GetRowTag(i).JobName) = strJob), False, True)
-            Dim objQueue As Object = GetMember(frm, "mobjQueueItems")
-            Dim intQueued As Integer = CInt(objQueue.Count)
-            objJobView.DoCmd_RunJob()
-            Dim dtmUntil As Date = Now.AddSeconds(20)
-            Do While CInt(objQueue.Count) = intQueued AndAlso Now < dtmUntil
-                Application.DoEvents()
-            Loop
-            Assert.Contains(strJob, CType(objQueue.Values, IEnumerable).Cast(Of Object).Select(Function(q) CStr(q.Nickname)))
+            Assert.NotNull(RunNewJob(frm, strJob))
             Dim objStored As New DraroRa.CQueueItems
             Assert.True(GetMember(frm, "mobjMgrConfig").ReadQueueItems(objStored, GetMember(frm, "mobjSession").Bots))
             Assert.Contains(strJob, objStored.Values.Select(Function(q) q.Nickname))
+        End Using
+    End Sub
+
+    ''' <summary>Double-clicking a queue item in the Running view shows that item's bots in the Bots view.</summary>
+    <Fact>
+    Public Sub QueueItemRowOpensItsBots()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objQueueItem As Object = RunNewJob(frm, "Bots of " & Guid.NewGuid().ToString("N").Substring(0, 6))
+            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.RunningScreen)
+            Pump()
+            Dim objRunningView As Object = GetMember(frm, "ucRunningView_FTMgr1")
+            objRunningView.RefreshView(False)
+            Dim objGrid As Object = objRunningView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objRunningView)
+            Dim intRow As Integer = Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) objGrid.GetRowTag(i) Is objQueueItem)
+            objRunningView.GetType().GetMethod("HandleRowDoubleClicked", menmFLAGS).Invoke(objRunningView, {intRow})
+            Pump()
+            Assert.Equal(genmMgrView.BotScreen, CType(GetMember(frm, "mvenmCurrentMgrView"), genmMgrView))
+            Assert.Equal(CInt(objQueueItem.QueueItemID), CInt(GetMember(frm, "ucBotView_FTMgr1").QueueItemID))
         End Using
     End Sub
 
