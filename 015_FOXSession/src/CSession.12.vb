@@ -42,7 +42,6 @@ Partial Public Class CSession
         Dim blnSignatureMatches As Boolean = False
         Dim intBotFlowPublishedInfoIndex As Integer = 0
         Dim intRegisteredBotflowID As Integer = 0
-        Dim intRegisteredProductKeyID As Integer = 0
         Dim strScaledRegisteredBotFlowSignature As String = String.Empty
         Dim blnIsBotflowRegistered As Boolean = False
         Dim intErrorNumber As Integer
@@ -202,7 +201,7 @@ Partial Public Class CSession
             ' decides whether the declare form or the update event follows.
             If BotflowExists(strProjectFullPath, mobjLicActivationHelper.GetDomainName(True, ""), mobjFTWin32.GetComputerName,
                                                   intRegisteredBotflowID, _
-                                                  intRegisteredProductKeyID, strScaledRegisteredBotFlowSignature,
+                                                  intEnumBotflowPublishErrorCode, strScaledRegisteredBotFlowSignature,
                                                   blnSignatureMatches) = False Then
 
                 blnIsBotflowRegistered = False
@@ -322,8 +321,9 @@ Partial Public Class CSession
                     End If
                 End If
 
-                ' The ID and error code are the ones BotflowExists returned, since this branch is
-                ' reached only after that call found the botflow.
+                ' The botflow ID and the product key ID are the ones BotflowExists returned (the
+                ' product key ID in intEnumBotflowPublishErrorCode), since this branch is reached
+                ' only after that call found the botflow.
                 RaiseEvent UpdatePublisheBotflow(intRegisteredBotflowID, intEnumBotflowPublishErrorCode)
 
                 If mobjDiag IsNot Nothing Then

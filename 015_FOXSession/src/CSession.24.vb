@@ -391,8 +391,9 @@ ErrHandler:
 				
 			Next lngIdx
 			
-			' The RPA2 files are the bot seats, one per FoxBot licence.
-			For lngIdx = 0 To .TotalFoxBotLicenses - 1
+			' The RPA2 files use the same index range as the FTES files, so the return value can
+			' be up to twice TotalSuiteLicenses.
+			For lngIdx = 0 To .TotalSuiteLicenses - 1
 				
 				strTestFile = mobjFTWin32.FinishPath((mobjWorkstation.LicenseSvrPath), "System\RPA2" & lngIdx.ToString("D3") & ".net")
 				

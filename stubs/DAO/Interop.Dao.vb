@@ -1141,7 +1141,8 @@ Namespace Microsoft.Office.Interop.Access.Dao
 
     Public Sub Edit()
       If Not Updatable Then Err.Raise(3027, "DAO.Recordset", "Cannot update. Database or object is read-only.")
-      If mblnDeleted OrElse mintPos < 0 OrElse mintPos >= mlstRows.Count Then NoCurrentRecord()
+      If mblnDeleted Then Err.Raise(3167, "DAO.Recordset", "Record is deleted.")
+      If mintPos < 0 OrElse mintPos >= mlstRows.Count Then NoCurrentRecord()
       mobjBuffer = CType(mlstRows(mintPos).Clone(), Object())
       mblnChanged = New Boolean(mlstColumns.Count - 1) {}
       mintEditMode = 1
