@@ -12,6 +12,7 @@ Imports FOXEnum
 ''' setting what the start would have set the way the start sets it.
 ''' </summary>
 Public Class ManagerTests
+    Implements IDisposable
 
     Private Const menmFLAGS As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
 
@@ -47,18 +48,28 @@ Public Class ManagerTests
     End Sub
 
     ''' <summary>Starts the hub as My.Application does and lets its start run up to the licence check.</summary>
-    Private Shared Function StartHub() As frmManager
+    Private Function StartHub() As frmManager
         Dim frm As New frmManager
         frm.Show()
         Pump()
+        mlstSessions.Add(GetMember(frm, "mobjSession"))
         Return frm
     End Function
+
+    Private ReadOnly mlstSessions As New List(Of Object)
+
+    ''' <summary>The sessions the hubs started stop listening and running, as when the hub exits.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each objSession As Object In mlstSessions
+            If objSession IsNot Nothing Then objSession.Dispose()
+        Next
+    End Sub
 
     ''' <summary>
     ''' Does what the start does after its licence check: the session started, the hub's data read
     ''' from FTManager.mdb, a signed-in user and the main screen built.
     ''' </summary>
-    Private Shared Function StartHubBehindLicence() As frmManager
+    Private Function StartHubBehindLicence() As frmManager
         Dim frm As frmManager = StartHub()
         Dim objStarter As Object = GetMember(frm, "mobjSessionStarter")
         Dim strPath As String = objStarter.Workstation.ManagerConfigPath
