@@ -361,4 +361,29 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>A bot asking the hub for its ID by computer name gets the ID of that bot.</summary>
+    <Fact>
+    Public Sub HubListenerGivesABotItsID()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strBot As String = "FOXBOT-" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper()
+            GetMember(frm, "ucBotView_FTMgr1").DoCmd_AddBot(strBot, "", "", genmWindowsUser.NONE, 0)
+            Dim objBot As Object = CType(GetMember(frm, "mobjSession").Bots.Values, IEnumerable).Cast(Of Object).Single(Function(b) CStr(b.BotComputerName) = strBot)
+            ' The session starts this listener when its StartSession succeeds; under the
+            ' refusing licence it returns False, so the test starts it.
+            Dim objListener As Object = GetMember(frm, "mobjHubListener")
+            objListener.Initialize()
+            Try
+                Dim objReply As Object = Nothing
+                Dim objRequest As Task(Of Boolean) = Task.Run(Function() New DraroRa.CHubClient().SendMsgToHub(Environment.MachineName, genmHubTransactionEventType.ServerRequest_GetBotRefIDByComputerName, objReply, New Object() {"1.0.0.0", strBot.ToLower()}))
+                Do Until objRequest.IsCompleted
+                    Application.DoEvents()
+                Loop
+                Assert.True(objRequest.Result)
+                Assert.Equal(CInt(objBot.BotID), CInt(CType(objReply, Object())(1)))
+            Finally
+                objListener.Dispose()
+            End Try
+        End Using
+    End Sub
+
 End Class
