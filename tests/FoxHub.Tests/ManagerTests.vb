@@ -4,6 +4,7 @@ Imports FoxHub
 Imports FoxHubAPI
 Imports FOXControls
 Imports FOXEnum
+Imports DAO = Microsoft.Office.Interop.Access.Dao
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -382,6 +383,41 @@ Public Class ManagerTests
                 Assert.Equal(CInt(objBot.BotID), CInt(CType(objReply, Object())(1)))
             Finally
                 objListener.Dispose()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>An application logs in to a locked hub through the API: a wrong password is refused, the user's own unlocks it.</summary>
+    <Fact>
+    Public Sub APILoginUnlocksTheLockedHub()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objSession As Object = GetMember(frm, "mobjSession")
+            Dim strConfig As String = IO.Path.Combine(CStr(GetMember(frm, "mobjSessionStarter").Workstation.UserCfgPath).Replace("\"c, "/"c), "FTConfiguration.mdb")
+            objSession.Core.AppSecurity.DatabasePath = strConfig
+            Dim strUser As String = "hubuser" & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim objDB As DAO.Database = New DAO.DBEngine().OpenDatabase(strConfig)
+            Dim rst As DAO.Recordset = objDB.OpenRecordset("Users", DAO.RecordsetTypeEnum.dbOpenTable)
+            Using objEncryption As New FOXEncryption.CAESEncryption
+                rst.AddNew() : rst.Fields("Username").Value = strUser : rst.Fields("ProfileType").Value = 1
+                rst.Fields("AccessCode").Value = objEncryption.Encrypt("s3cret") & "|2|{U}|{D}|0|0|0|0|0" : rst.Update()
+            End Using
+            rst.Close() : objDB.Close()
+            CallMember(frm, "DoCmd_LockHub")
+            Pump()
+            SetMember(frm, "mobjAPIListener", New CHubAPIListener)
+            Try
+                Using objClient As New FoxHubAPIClient
+                    For Each strPassword As String In {"wrong", "s3cret"}
+                        Dim objRequest As Task(Of Object) = Task.Run(Function() objClient.SendRequest(Environment.MachineName, genmFoxHubAPITransactionEventType.LoginUser, New Object() {"1.0.0.0", strUser, strPassword, ""}))
+                        Do Until objRequest.IsCompleted
+                            Application.DoEvents()
+                        Loop
+                        Assert.Equal(strPassword = "s3cret", CBool(CType(objRequest.Result, Object())(1)))
+                        Assert.Equal(strPassword <> "s3cret", CBool(GetMember(frm, "mblnHubLocked")))
+                    Next
+                End Using
+            Finally
+                CType(GetMember(frm, "mobjAPIListener"), CHubAPIListener).Dispose()
             End Try
         End Using
     End Sub
