@@ -13,6 +13,9 @@ namespace DraroRa
 
         public FOXDiag.CDiag Diag { get; set; }
 
+        /// <summary>The hub's configuration folder.</summary>
+        public string ConfigPath { get; set; } = "";
+
         public int Count
         {
             get { lock (mdicRecordBot) return mdicRecordBot.Count; }
@@ -28,9 +31,58 @@ namespace DraroRa
             lock (mdicRecordBot) mdicRecordBot.Remove(intRecordNumber);
         }
 
+        /// <summary>The record the bot holds now, or null.</summary>
+        public CAssignedRecord AssignedRecordByBotID(int intBotID)
+        {
+            lock (mdicRecordBot)
+                foreach (KeyValuePair<int, int> kvp in mdicRecordBot)
+                    if (kvp.Value == intBotID) return new CAssignedRecord { AssignedRecordNumber = kvp.Key, BotID = intBotID };
+            return null;
+        }
+
         public List<int> GetAssignedRecordIndexesAsList()
         {
             lock (mdicRecordBot) return mdicRecordBot.Keys.ToList();
+        }
+    }
+
+    /// <summary>One record handed to a bot.</summary>
+    public class CAssignedRecord
+    {
+        public int AssignedRecordNumber { get; set; }
+        public int BotID { get; set; }
+    }
+
+    /// <summary>
+    /// The assigned records of each Data queue item, by QueueItemID. They are kept while the hub
+    /// runs; none are stored, so ReadAssignedRecordsFromTable starts from none.
+    /// </summary>
+    public class CAssignedRecordsDictionary
+    {
+        private readonly Dictionary<int, CAssignedRecords> mdicItems = new Dictionary<int, CAssignedRecords>();
+
+        public string ConfigPath { get; set; } = "";
+
+        public bool ReadAssignedRecordsFromTable()
+        {
+            lock (mdicItems) mdicItems.Clear();
+            return true;
+        }
+
+        /// <summary>The item's assigned records, or null.</summary>
+        public CAssignedRecords AssignedRecords(int intQueueItemID)
+        {
+            lock (mdicItems) return mdicItems.TryGetValue(intQueueItemID, out CAssignedRecords objItem) ? objItem : null;
+        }
+
+        public void Add(int intQueueItemID, CAssignedRecords objAssignedRecords)
+        {
+            lock (mdicItems) mdicItems[intQueueItemID] = objAssignedRecords;
+        }
+
+        public void Remove(int intQueueItemID)
+        {
+            lock (mdicItems) mdicItems.Remove(intQueueItemID);
         }
     }
 }

@@ -7,7 +7,7 @@ namespace DraroRa
     /// One bot the hub knows: the computer it runs on, the Windows user it runs as, its port and
     /// its run state. OwnerQueueItem is the queue item that holds the bot right now.
     /// </summary>
-    public class CBot
+    public class CBot : IDisposable
     {
         private readonly object mobjLock = new object();
         private genmBotRunState mvenmBotRunState = genmBotRunState.None;
@@ -32,6 +32,8 @@ namespace DraroRa
         /// <summary>The bot's own listener port; 0 when it listens on the default one.</summary>
         public int PortNumber { get; set; }
         public string Notes { get; set; } = "";
+        public string FoxtrotUsername { get; set; } = "";
+        public string FoxtrotPassword { get; set; } = "";
         public FOXDiag.CDiag Diag { get; set; }
         public CQueueItem OwnerQueueItem { get; set; }
 
@@ -59,6 +61,12 @@ namespace DraroRa
             }
             if (blnChanged && blnRaiseEvent)
                 BotRunStateChanged?.Invoke(this, EventArgs.Empty);
+        }
+
+        public void Dispose()
+        {
+            OwnerQueueItem = null;
+            Diag = null;
         }
     }
 }

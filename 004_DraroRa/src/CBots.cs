@@ -5,13 +5,13 @@ namespace DraroRa
 {
     /// <summary>
     /// The hub's bots keyed by BotID. BotRunStateChanged passes on each bot's state change with
-    /// the bot as sender.
+    /// the bot as sender and its BotID.
     /// </summary>
     public class CBots
     {
         private readonly Dictionary<int, CBot> mdicBots = new Dictionary<int, CBot>();
 
-        public event EventHandler BotRunStateChanged;
+        public event EventHandler<int> BotRunStateChanged;
 
         public CBot this[int intBotID] => Bot(intBotID);
 
@@ -40,20 +40,23 @@ namespace DraroRa
         public void AddBot(CBot objBot)
         {
             lock (mdicBots) mdicBots[objBot.BotID] = objBot;
-            objBot.BotRunStateChanged += HandleBotRunStateChanged;
+            objBot.BotRunStateChanged += HandleBotStateChanged;
         }
 
         public void RemoveByKey(int intBotID)
         {
             CBot objBot = Bot(intBotID);
             if (objBot == null) return;
-            objBot.BotRunStateChanged -= HandleBotRunStateChanged;
+            objBot.BotRunStateChanged -= HandleBotStateChanged;
             lock (mdicBots) mdicBots.Remove(intBotID);
         }
 
-        public void HandleBotRunStateChanged(object sender, EventArgs e)
+        private void HandleBotStateChanged(object sender, EventArgs e) => HandleBotRunStateChanged(sender, ((CBot)sender).BotID);
+
+        /// <summary>Raises BotRunStateChanged for the bot (the hub calls it to redraw a bot).</summary>
+        public void HandleBotRunStateChanged(object sender, int intBotID)
         {
-            BotRunStateChanged?.Invoke(sender, e);
+            BotRunStateChanged?.Invoke(sender, intBotID);
         }
 
         /// <summary>Computer name to (BotID to port), as the hub reads them from its store (it clears and fills this).</summary>

@@ -36,12 +36,26 @@ namespace DraroRa
         public CProject Project { get; set; }
         public CEngine_Database DataEng { get; set; }
 
-        /// <summary>The project file is there.</summary>
-        public bool IsValidJobProject => !string.IsNullOrEmpty(FullProjectPath) && File.Exists(FullProjectPath);
+        /// <summary>The records of a Data job's database; 0 for other jobs.</summary>
+        public int TotalRecordsToProcess => DataEng == null ? 0 : DataEng.RecordCount;
 
-        /// <summary>A Data job's database file (before any "!table") is there; other jobs need none.</summary>
-        public bool IsValidDatabase => JobType != genmMgrJobType.Data ||
-            (!string.IsNullOrEmpty(FullDatabasePath) && (File.Exists(FullDatabasePath.Split('!')[0]) || Directory.Exists(FullDatabasePath.Split('!')[0])));
+        private bool? mblnValidJobProject;
+        private bool? mblnValidDatabase;
+
+        /// <summary>The project file is there (unless the hub set what it found).</summary>
+        public bool IsValidJobProject
+        {
+            get => mblnValidJobProject ?? (!string.IsNullOrEmpty(FullProjectPath) && File.Exists(FullProjectPath));
+            set => mblnValidJobProject = value;
+        }
+
+        /// <summary>A Data job's database file (before any "!table") is there; other jobs need none (unless the hub set what it found).</summary>
+        public bool IsValidDatabase
+        {
+            get => mblnValidDatabase ?? (JobType != genmMgrJobType.Data ||
+                (!string.IsNullOrEmpty(FullDatabasePath) && (File.Exists(FullDatabasePath.Split('!')[0]) || Directory.Exists(FullDatabasePath.Split('!')[0]))));
+            set => mblnValidDatabase = value;
+        }
 
         public void Dispose()
         {
@@ -51,7 +65,7 @@ namespace DraroRa
     }
 
     /// <summary>The hub's jobs keyed by JobID as text.</summary>
-    public class CJobs
+    public class CJobs : System.Collections.IEnumerable
     {
         private readonly Dictionary<string, CJob> mdicJobs = new Dictionary<string, CJob>();
 
@@ -64,6 +78,14 @@ namespace DraroRa
         public CJob Job(string strKey)
         {
             lock (mdicJobs) return strKey != null && mdicJobs.TryGetValue(strKey, out CJob objJob) ? objJob : null;
+        }
+
+        public CJob this[int intJobID] => Job(intJobID.ToString());
+
+        /// <summary>DictionaryEntry pairs of key and job.</summary>
+        public System.Collections.IEnumerator GetEnumerator()
+        {
+            lock (mdicJobs) return new List<System.Collections.DictionaryEntry>(System.Linq.Enumerable.Select(mdicJobs, p => new System.Collections.DictionaryEntry(p.Key, p.Value))).GetEnumerator();
         }
 
         public void RemoveByKey(string strKey)

@@ -1187,6 +1187,12 @@ namespace DraroRa
 
         }
 
+        public int GetProgress()
+        {
+            int intTotal = 0, intUnMarked = 0, intMarked = 0;
+            return GetProgress(ref intTotal, ref intUnMarked, ref intMarked);
+        }
+
         public int GetProgress(ref int intTotalRecords, ref int intUnMarkedRecords, ref int intMarkedRecords)
         {
 
@@ -1693,7 +1699,7 @@ namespace DraroRa
 
         }
         
-        public bool InitializeExistingQueueItem(string strDate, string strCreateDate,genmMgrQueueItemRunState venmQueueItemRunState, string strDeleteDate,string strCompletedDate)
+        public bool InitializeExistingQueueItem(string strDate, string strCreateDate,genmMgrQueueItemRunState venmQueueItemRunState, string strDeleteDate = "",string strCompletedDate = "")
         {
             try
             {

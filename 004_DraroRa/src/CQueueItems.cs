@@ -2,6 +2,9 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
+using FOXCore;
+using FOXEnum;
+using FOXProject;
 
 namespace DraroRa
 {
@@ -17,6 +20,13 @@ namespace DraroRa
         public event EventHandler AddedQueueItem;
         public event EventHandler<CQueueItem> QueueItemRunStateChanged;
         public event EventHandler<CQueueItem> QueueItemCompletedRecord;
+        public event EventHandler<CQueueItem> QueueItemRemoved;
+
+        /// <summary>The assigned records of each Data item, by QueueItemID.</summary>
+        public CAssignedRecordsDictionary AssignedRecordsDictionary { get; } = new CAssignedRecordsDictionary();
+
+        /// <summary>The hub's bots, for items made here (set when the queue thread starts).</summary>
+        public CBots Bots { get; set; }
 
         /// <summary>Adds the item; the caller hooks its run-state event and raises AddedQueueItem.</summary>
         public void Add(string strKey, CQueueItem objQueueItem)
@@ -37,6 +47,27 @@ namespace DraroRa
 
         public CQueueItem Item(string strKey) => QueueItem(strKey);
 
+        [System.Runtime.CompilerServices.IndexerName("QueueItemByKey")]
+        public CQueueItem this[string strKey] => QueueItem(strKey);
+
+        /// <summary>
+        /// Puts the item at a 0-based place in the queue's order, taking the priority of the item
+        /// it follows (or precedes, at the top) so it stays there.
+        /// </summary>
+        public void Insert(int intIndex, string strKey, CQueueItem objQueueItem)
+        {
+            lock (mlstItems)
+            {
+                List<KeyValuePair<string, CQueueItem>> lstOrdered = Ordered();
+                intIndex = Math.Max(0, Math.Min(intIndex, lstOrdered.Count));
+                if (lstOrdered.Count > 0)
+                    objQueueItem.Priority = lstOrdered[intIndex > 0 ? intIndex - 1 : 0].Value.Priority;
+                lstOrdered.Insert(intIndex, new KeyValuePair<string, CQueueItem>(strKey, objQueueItem));
+                mlstItems.Clear();
+                mlstItems.AddRange(lstOrdered);
+            }
+        }
+
         public bool Contains(string strKey) => QueueItem(strKey) != null;
 
         public void RemoveByKey(string strKey)
@@ -49,6 +80,64 @@ namespace DraroRa
         public int Count
         {
             get { lock (mlstItems) return mlstItems.Count; }
+        }
+
+        public void Clear()
+        {
+            lock (mlstItems) mlstItems.Clear();
+        }
+
+        /// <summary>
+        /// Removes the stopped or completed items whose deletion time has come, raising
+        /// QueueItemRemoved for each; True when one was removed.
+        /// </summary>
+        public bool RefreshQueueItems()
+        {
+            bool blnRemoved = false;
+            foreach (CQueueItem objQueueItem in Values)
+            {
+                genmMgrQueueItemRunState venmState = objQueueItem.QueueItemRunState;
+                if ((venmState != genmMgrQueueItemRunState.Completed && venmState != genmMgrQueueItemRunState.Stopped) ||
+                    !objQueueItem.DeletQueueItemAfterTimeSpan || !objQueueItem.DeleteQueueItem())
+                    continue;
+                RemoveByKey(objQueueItem.QueueItemID.ToString());
+                AssignedRecordsDictionary.Remove(objQueueItem.QueueItemID);
+                blnRemoved = true;
+                QueueItemRemoved?.Invoke(this, objQueueItem);
+            }
+            return blnRemoved;
+        }
+
+        /// <summary>
+        /// Queues a job sent through the hub's API: a new item (the next free QueueItemID) for
+        /// the job's project, database and bots, started at once.
+        /// </summary>
+        public bool AddItemToQueueFromAPI(CJob objJob)
+        {
+            if (objJob == null || objJob.Project == null || (objJob.JobType == genmMgrJobType.Data && objJob.DataEng == null)) return false;
+            CProject objProject = objJob.Project;
+            CEngine_Database objDataEng = objJob.DataEng;
+            var objQueueItem = new CQueueItem(objJob.JobName, ref objProject, ref objDataEng, objJob.BotIDs, Bots)
+            {
+                FullDataPath = objJob.FullDatabasePath,
+                ProjectPath = objJob.FullProjectPath,
+                JobType = objJob.JobType,
+                JobID = objJob.JobID.ToString(),
+                SourceType = genmMgrSourceType.API
+            };
+            lock (mlstItems) objQueueItem.QueueItemID = mlstItems.Select(p => p.Value.QueueItemID).DefaultIfEmpty(0).Max() + 1;
+            objQueueItem.QueueItemRunStateChanged += HandleQueueItemRunStateChanged;
+            if (objJob.JobType == genmMgrJobType.Data)
+            {
+                CAssignedRecords objAssigned = AssignedRecordsDictionary.AssignedRecords(objQueueItem.QueueItemID) ?? new CAssignedRecords { ConfigPath = AssignedRecordsDictionary.ConfigPath };
+                AssignedRecordsDictionary.Add(objQueueItem.QueueItemID, objAssigned);
+                objQueueItem.AssignedRecords = objAssigned;
+            }
+            objQueueItem.InitializeExistingQueueItem("", DateTime.Now.ToString(), genmMgrQueueItemRunState.Starting, "", "");
+            Add(objQueueItem.QueueItemID.ToString(), objQueueItem);
+            objQueueItem.InitializeRunningQueueItem(false, genmMgrSourceType.API);
+            RaiseEvent_AddedQueueItem();
+            return true;
         }
 
         private List<KeyValuePair<string, CQueueItem>> Ordered()

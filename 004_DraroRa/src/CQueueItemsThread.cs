@@ -758,6 +758,8 @@ namespace DraroRa
                 mobjQueueItems = objQueueItems;
                 mobjBots = objBots;
                 mobjServiceClient = objServiceClient;
+                if (objQueueItems != null) objQueueItems.Bots = objBots;
+                if (objServiceClient != null) objServiceClient.Bots = objBots;
 
                 // check for invalid incoming Params
                 if (objQueueItems == null || objBots == null || objServiceClient == null)

@@ -80,7 +80,7 @@ namespace DraroRa
                     else
                         objBot.SetBotRunState(genmBotRunState.Offline, genmBotRunState_Detail.ServiceConnectionFailed, true);
                 }
-                lock (mqueScans) mqueScans.Dequeue();
+                lock (mqueScans) if (mqueScans.Count > 0) mqueScans.Dequeue();
             }
             if (!mblnStop) ScansComplete?.Invoke(this, EventArgs.Empty);
         }

@@ -37,6 +37,39 @@ namespace DraroRa
         public bool Active { get; set; } = true;
         public DateTime LastRunDateTime { get; set; }
         public int RunsPerformed { get; set; }
+        public genmMgrSourceType Source { get; set; } = genmMgrSourceType.Schedule;
+
+        public string StartDate => StartDateTime.ToShortDateString();
+        public string StartTime => StartDateTime.ToShortTimeString();
+        public string EndDate => EndType == genmScheduleEndType.EndDate ? EndDateTime.ToShortDateString() : "";
+        public string EndTime => EndType == genmScheduleEndType.EndDate ? EndDateTime.ToShortTimeString() : "";
+        public string LastRunDate => LastRunDateTime == DateTime.MinValue ? "" : LastRunDateTime.ToShortDateString();
+        public string LastRunTime => LastRunDateTime == DateTime.MinValue ? "" : LastRunDateTime.ToShortTimeString();
+
+        /// <summary>Takes every setting, job and run count of objSource.</summary>
+        public void Copy(CScheduleItem objSource)
+        {
+            foreach (var objProp in typeof(CScheduleItem).GetProperties())
+                if (objProp.CanWrite) objProp.SetValue(this, objProp.GetValue(objSource));
+            JobIDs.Clear();
+            foreach (KeyValuePair<int, string> kvp in objSource.JobIDs) JobIDs.Add(kvp.Key, kvp.Value);
+        }
+
+        /// <summary>The runs that fall on dtDay's date, up to an end date.</summary>
+        public List<DateTime> GetListOfRecurringDatesForDay(DateTime dtDay)
+        {
+            var lstDates = new List<DateTime>();
+            DateTime dtFrom = dtDay.Date;
+            while (true)
+            {
+                DateTime dtRun = GetNextRecurringRunDate(dtFrom);
+                if (dtRun < dtFrom || dtRun.Date != dtDay.Date || (EndType == genmScheduleEndType.EndDate && dtRun > EndDateTime)) break;
+                lstDates.Add(dtRun);
+                if (ScheduleType == genmScheduleType.Once || RecurrenceRule == genmScheduleRecurrenceRule.NONE) break;
+                dtFrom = dtRun.AddTicks(1);
+            }
+            return lstDates;
+        }
 
         private static int Number(string strValue) => int.TryParse(strValue, out int intValue) && intValue > 0 ? intValue : 1;
 
@@ -112,14 +145,26 @@ namespace DraroRa
 
         public void Remove(int intScheduleID) => RemoveByKey(intScheduleID);
 
-        public void RemoveByKey(int intScheduleID)
+        public bool RemoveByKey(int intScheduleID)
         {
-            lock (mdicItems) mdicItems.Remove(intScheduleID);
+            lock (mdicItems) return mdicItems.Remove(intScheduleID);
         }
+
+        public CScheduleItem Item(int intScheduleID) => Schedule(intScheduleID);
 
         public int Count
         {
             get { lock (mdicItems) return mdicItems.Count; }
+        }
+
+        /// <summary>The schedules that start the job.</summary>
+        public List<CScheduleItem> GetConnectedScheduleItems(CJob objJob) => Values.FindAll(o => objJob != null && o.JobIDs.ContainsKey(objJob.JobID));
+
+        /// <summary>Gives the schedules that start the job its edited name.</summary>
+        public void UpdateJob(CJob objJob)
+        {
+            foreach (CScheduleItem objItem in GetConnectedScheduleItems(objJob))
+                lock (objItem.JobIDs) objItem.JobIDs[objJob.JobID] = objJob.JobName;
         }
 
         public List<CScheduleItem> Values

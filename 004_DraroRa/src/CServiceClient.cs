@@ -13,6 +13,58 @@ namespace DraroRa
     {
         public CDiag Diag { get; set; }
 
+        /// <summary>The hub's bots, for UpdateBotServiceStatus (set when the queue thread starts).</summary>
+        public CBots Bots { get; set; }
+
+        /// <summary>Set by StopScan: the running scan tries no more computers.</summary>
+        public bool StopTryingConnections { get; set; }
+
+        /// <summary>Raised by ScanDomain with the name of each computer whose service answers.</summary>
+        public event EventHandler<string> NotifyRPABotClientAdded;
+
+        /// <summary>The bot is Online when its computer's service answers, else Offline.</summary>
+        public void UpdateBotServiceStatus(int intBotID)
+        {
+            CBot objBot = Bots?.Bot(intBotID);
+            if (objBot == null) return;
+            if (IsServiceAlive(objBot.BotComputerName))
+                objBot.SetBotRunState(genmBotRunState.Online, genmBotRunState_Detail.None, true);
+            else
+                objBot.SetBotRunState(genmBotRunState.Offline, genmBotRunState_Detail.ServiceConnectionFailed, true);
+        }
+
+        private bool IsServiceAlive(string strComputerName)
+        {
+            object objAlive = null;
+            return SendMsgToSvc(strComputerName, genmServiceTransactionEventType.ClientRequest_CheckServiceAlive, ref objAlive, null) && Equals(objAlive, true);
+        }
+
+        /// <summary>
+        /// Looks for bot machines: this machine alone (the wire is 127.0.0.1). Raises
+        /// NotifyRPABotClientAdded when its service answers, then lets objScanBotsThread raise
+        /// ScansComplete. False when stopped (StopTryingConnections).
+        /// </summary>
+        public bool ScanDomain(CScanBotsThread objScanBotsThread, ref string strDomainName, ref int lngErrorNumber, object objComputerNames, bool blnScanForBots)
+        {
+            strDomainName = Environment.UserDomainName;
+            lngErrorNumber = 0;
+            if (StopTryingConnections) return false;
+            if (IsServiceAlive(Environment.MachineName) && !StopTryingConnections)
+                NotifyRPABotClientAdded?.Invoke(this, Environment.MachineName);
+            if (StopTryingConnections) return false;
+            objScanBotsThread?.Start(Diag, new CBots(), this);
+            return true;
+        }
+
+        public void StopScan() => StopTryingConnections = true;
+
+        /// <summary>
+        /// Whether the hub's user may see and use the bot. No bot has a users group here, so every
+        /// bot is Valid; Unknown without a bot.
+        /// </summary>
+        public genmBotStatusForSpecificUser TestBotUserIsValid(CBot objBot) =>
+            objBot == null ? genmBotStatusForSpecificUser.Unknown : genmBotStatusForSpecificUser.Valid;
+
         /// <summary>Sends a request to the service on strComputerName; False when it cannot be reached.</summary>
         public bool SendMsgToSvc(string strComputerName, genmServiceTransactionEventType venmType, ref object objReturn, object objParams)
         {
@@ -40,5 +92,10 @@ namespace DraroRa
             var objClient = new CBotClient { Diag = Diag, UseCustomPort = objBot.PortNumber != 0, CustomPort = objBot.PortNumber.ToString() };
             return objClient.AskState(objBot, venmType, new object[] { CRemoting.Version });
         }
+    }
+
+    /// <summary>A connection error the service client reports.</summary>
+    public class ConnectionEventArgs : EventArgs
+    {
     }
 }

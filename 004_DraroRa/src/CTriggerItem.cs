@@ -9,9 +9,11 @@ namespace DraroRa
     /// must be idle; the jobs it starts (JobIDs, job ID to name) and its run state. RunJobs asks the
     /// hub, through RunTriggerItemJobs, to queue those jobs.
     /// </summary>
-    public class CTriggerItem
+    public class CTriggerItem : IDisposable
     {
         public event EventHandler RunTriggerItemJobs;
+
+        public void Dispose() => RunTriggerItemJobs = null;
 
         public int TriggerItemID { get; set; }
         public string TriggerItemName { get; set; } = "";
@@ -24,7 +26,7 @@ namespace DraroRa
         public string CreateDate => CreateTimeDate.ToShortDateString();
         public string CreateTime => CreateTimeDate.ToShortTimeString();
         public string MappedVariable { get; set; } = "";
-        public Dictionary<int, string> JobIDs { get; } = new Dictionary<int, string>();
+        public Dictionary<int, string> JobIDs { get; set; } = new Dictionary<int, string>();
 
         // File trigger
         public string FolderToLookIn { get; set; } = "";

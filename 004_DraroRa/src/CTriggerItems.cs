@@ -24,6 +24,14 @@ namespace DraroRa
 
         public CTriggerItem Item(int intTriggerItemID) => TriggerItem(intTriggerItemID);
 
+        [System.Runtime.CompilerServices.IndexerName("TriggerItemByID")]
+        public CTriggerItem this[int intTriggerItemID] => TriggerItem(intTriggerItemID);
+
+        public void Add(int intTriggerItemID, CTriggerItem objTriggerItem)
+        {
+            lock (mdicItems) mdicItems[intTriggerItemID] = objTriggerItem;
+        }
+
         public bool ContainsKey(int intTriggerItemID)
         {
             lock (mdicItems) return mdicItems.ContainsKey(intTriggerItemID);
