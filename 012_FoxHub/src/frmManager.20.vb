@@ -246,7 +246,7 @@ Partial Public Class frmManager
 
                         ' Try to open it
                         Try
-                            If CBool(Me.Invoke(New OpenAProjectCallback(AddressOf objTempProject.OpenAProject))) = False Then
+                            If CBool(Me.Invoke(New OpenAProjectCallback(Function() objTempProject.OpenProject(strProjectFilepath, False)))) = False Then
                                 If mobjDiag IsNot Nothing Then
                                     If mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Project " & strProjectFilepath & " Failed to open.", Nothing, Nothing, True, Nothing, True, False, intThreadID)
                                 End If
@@ -361,7 +361,7 @@ Partial Public Class frmManager
                                         ' This is an Engine Database
                                         If blnSaveDatabaseInProject = True Then
                                             Try
-                                                objOriginalDatabase = Me.Invoke(New GetDatabaseForAPIHandler(AddressOf objTempProject.GetDatabaseWithProjectName))
+                                                objOriginalDatabase = Me.Invoke(New GetDatabaseForAPIHandler(Function() GetAPIJobDatabase(strDatabaseFilepath, genmDataSourceType.MSJetOLEDB)))
                                             Catch ex As Exception
                                                 intSubError = ex.HResult
                                                 strSubError = ex.Message
@@ -382,7 +382,7 @@ Partial Public Class frmManager
                                         Else
 
                                             Try
-                                                objOriginalDatabase = Me.Invoke(New GetDatabaseForAPINoProjectSaveHandler(AddressOf objTempProject.GetDatabaseNoProjectSave))
+                                                objOriginalDatabase = Me.Invoke(New GetDatabaseForAPINoProjectSaveHandler(Function() GetAPIJobDatabase(strDatabaseFilepath & "!" & IO.Path.GetFileNameWithoutExtension(strDatabaseFilepath), genmDataSourceType.MSJetOLEDB)))
                                             Catch ex As Exception
                                                 intSubError = ex.HResult
                                                 strSubError = ex.Message
@@ -405,7 +405,7 @@ Partial Public Class frmManager
                                     Case ".DBF"
 
                                         Try
-                                            objOriginalDatabase = Me.Invoke(New GetDatabaseForAPIWithoutProjectHandler(AddressOf objTempProject.GetDatabaseWithoutProject))
+                                            objOriginalDatabase = Me.Invoke(New GetDatabaseForAPIWithoutProjectHandler(Function() GetAPIJobDatabase(strDatabaseFilepath, genmDataSourceType.Foxpro)))
                                         Catch ex As Exception
                                             intSubError = ex.HResult
                                             strSubError = ex.Message
@@ -436,7 +436,7 @@ Partial Public Class frmManager
 
                                 ' Try to read in the Database Template (Current Settings)
                                 Try
-                                    If CBool(Me.Invoke(New ReadInTemplateHandler(AddressOf objTempProject.ReadInTemplate))) = False Then
+                                    If CBool(Me.Invoke(New ReadInTemplateHandler(Function() objImportTemplate.ReadTemplate(strImportTemplateFilepath)))) = False Then
                                         If mobjDiag IsNot Nothing Then
                                             If mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Failed to read in the read template -> " & strImportTemplateFilepath, Nothing, Nothing, False, Nothing, True, False, -1)
                                         End If
@@ -453,7 +453,7 @@ Partial Public Class frmManager
 
                                 ' Try to Set Database Settings
                                 Try
-                                    Me.Invoke(New SetDatabaseSettingsHandler(AddressOf objTempProject.SetDatabaseSettings), objImportTemplate.InputDatabaseType)
+                                    Me.Invoke(New SetDatabaseSettingsHandler(Sub(venmType) objImportTemplate.InputDatabaseType = venmType), objImportTemplate.InputDatabaseType)
                                 Catch ex As Exception
                                     intSubError = ex.HResult
                                     strSubError = ex.Message
@@ -463,7 +463,7 @@ Partial Public Class frmManager
 
                                 ' Try to Set Database Optional Settings
                                 Try
-                                    Me.Invoke(New SetDatabaseOptionalSettingsHandler(AddressOf objTempProject.SetDatabaseOptionalSettings))
+                                    Me.Invoke(New SetDatabaseOptionalSettingsHandler(Sub() SetAPIJobOutput(objImportTemplate)))
                                 Catch ex As Exception
                                     intSubError = ex.HResult
                                     strSubError = ex.Message
@@ -476,7 +476,7 @@ Partial Public Class frmManager
                                         ' Try to Parse Data for Variant Table 
 
                                         Try
-                                            If CBool(Me.Invoke(New ParseDataHandler(AddressOf objTempProject.ParseData))) = False Then
+                                            If CBool(Me.Invoke(New ParseDataHandler(Function() ParseAPIJobData(objImportTemplate)))) = False Then
                                                 If mobjDiag IsNot Nothing Then
                                                     If mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Failed to ParseData -> " & strImportTemplateFilepath, Nothing, Nothing, False, Nothing, True, False, -1)
                                                 End If
@@ -493,7 +493,7 @@ Partial Public Class frmManager
 
                                         ' Try to Build Variant Table 
                                         Try
-                                            Me.Invoke(New BuildVariantTableHandler(AddressOf objTempProject.BuildVariantTable))
+                                            Me.Invoke(New BuildVariantTableHandler(AddressOf objImportTemplate.BeginValidate))
                                         Catch ex As Exception
                                             intSubError = ex.HResult
                                             strSubError = ex.Message
@@ -514,7 +514,7 @@ Partial Public Class frmManager
 
                                         ' Try to Build Counter Table and the Key Constraints
                                         Try
-                                            Me.Invoke(New BuildCounterTableAndKeyConstraintsHandler(AddressOf objTempProject.BuildCounterTableAndKeyConstraints))
+                                            Me.Invoke(New BuildCounterTableAndKeyConstraintsHandler(Sub() If objImportTemplate.CreationDefinitions Is Nothing OrElse objImportTemplate.CreationDefinitions.Count = 0 Then objImportTemplate.GenerateCreationDefinitions()))
                                         Catch ex As Exception
                                             intSubError = ex.HResult
                                             strSubError = ex.Message
@@ -529,7 +529,7 @@ Partial Public Class frmManager
 
                                 Try
                                     ' Convert The Database
-                                    If CType(Me.Invoke(New ConvertDatabaseHandler(AddressOf objTempProject.ConvertDatabase)), genmConvertErrorCode) <> genmConvertErrorCode.NoError Then
+                                    If CType(Me.Invoke(New ConvertDatabaseHandler(Function() New CDataImport().Convert(objImportTemplate, True))), genmConvertErrorCode) <> genmConvertErrorCode.NoError Then
                                         If mobjDiag IsNot Nothing Then
                                             If mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Convert Database " & objImportTemplate.InputFile & " Failed.", Nothing, Nothing, True, Nothing, True, False, intThreadID)
                                         End If
@@ -556,7 +556,7 @@ Partial Public Class frmManager
 
                                         ' Try to get the Database
                                         Try
-                                            objOriginalDatabase = Me.Invoke(New GetDatabaseForAPINoProjectSaveHandler(AddressOf objTempProject.GetDatabaseNoProjectSave))
+                                            objOriginalDatabase = Me.Invoke(New GetDatabaseForAPINoProjectSaveHandler(AddressOf objImportTemplate.GetEngineDatabase))
                                         Catch ex As Exception
                                             intSubError = ex.HResult
                                             strSubError = ex.Message
@@ -814,7 +814,7 @@ Exit_QueueAJob:
                             ' Try to open it
                             ' Open that project
                             ' Make sure to use Invoke if API calls are asking for updates.
-                            If CBool(Me.Invoke(New OpenAProjectCallback(AddressOf objTempProject.OpenAProject))) = False Then
+                            If CBool(Me.Invoke(New OpenAProjectCallback(Function() objTempProject.OpenProject(strProjectFilepath, False)))) = False Then
 
                                 If mobjDiag IsNot Nothing Then
                                     If mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Project " & strProjectFilepath & " Failed to open.", Nothing, Nothing, True, Nothing, True, False, intThreadID)

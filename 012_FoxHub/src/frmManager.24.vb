@@ -90,4 +90,30 @@ Partial Public Class frmManager
     Private Sub TMIS_Main_Constants()
     End Sub
 
+    ''' <summary>
+    ''' The API's data job opens its database as the hub's own jobs do; Nothing when it won't open.
+    ''' </summary>
+    Private Function GetAPIJobDatabase(ByVal strPath As String, ByVal venmType As genmDataSourceType) As CEngine_Database
+        Dim objDataEng As New CEngine_Database
+        objDataEng.Diag = mobjDiag
+        objDataEng.SessionSettings = mobjSession.SessionSettings
+        objDataEng.GetDatabase(strPath, venmType, False, True, False)
+        If Not objDataEng.IsOpen Then Return Nothing
+        Return objDataEng
+    End Function
+
+    ''' <summary>
+    ''' A converted API data file becomes an engine database: the template's output file, else the
+    ''' data file's name with .mdb.
+    ''' </summary>
+    Private Sub SetAPIJobOutput(ByVal objImportTemplate As CImportTemplate)
+        objImportTemplate.OutputDatabaseType = genmOutputDatabaseType.ProjectDatabase
+        If objImportTemplate.DatabaseOutfile = "" Then objImportTemplate.DatabaseOutfile = IO.Path.ChangeExtension(objImportTemplate.InputFile, ".mdb")
+    End Sub
+
+    Private Function ParseAPIJobData(ByVal objImportTemplate As CImportTemplate) As Boolean
+        objImportTemplate.GetData(False)
+        Return objImportTemplate.ParseData(objImportTemplate.OutData)
+    End Function
+
 End Class
