@@ -103,11 +103,11 @@ Partial Public Class frmManager
     End Function
 
     ''' <summary>
-    ''' A converted API data file becomes an engine database: the template's output file, else the
-    ''' data file's name with .mdb.
+    ''' A converted API data file becomes an engine database (unless its template names another
+    ''' output): the template's output file, else the data file's name with .mdb.
     ''' </summary>
     Private Sub SetAPIJobOutput(ByVal objImportTemplate As CImportTemplate)
-        objImportTemplate.OutputDatabaseType = genmOutputDatabaseType.ProjectDatabase
+        If objImportTemplate.OutputDatabaseType = genmOutputDatabaseType.odtUnknown Then objImportTemplate.OutputDatabaseType = genmOutputDatabaseType.ProjectDatabase
         If objImportTemplate.DatabaseOutfile = "" Then objImportTemplate.DatabaseOutfile = IO.Path.ChangeExtension(objImportTemplate.InputFile, ".mdb")
     End Sub
 

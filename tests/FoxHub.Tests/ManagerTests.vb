@@ -422,4 +422,39 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' An application queues a data job through the API: the hub converts its CSV file by the
+    ''' template into an engine database and queues the job on it.
+    ''' </summary>
+    <Fact>
+    Public Sub APIQueuesADataJobOnItsConvertedFile()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strJob As String = "Data" & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim objProject As New FOXProject.CProject With {.FullPath = IO.Path.Combine(IO.Path.GetTempPath(), strJob & ".rpa")}
+            objProject.AddTask("Main", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
+            Assert.True(objProject.SaveProject())
+            Dim strTemplate As String = IO.Path.ChangeExtension(objProject.FullPath, ".fdt")
+            Dim objTemplate As New FOXCore.CImportTemplate With {.InputDatabaseType = genmDataSourceType.dstCSV, .Delimiter = ",", .FieldNamesProvided = True,
+                .InputFile = IO.Path.ChangeExtension(objProject.FullPath, ".csv"), .LanguageEngine = New FOXLanguage.CLanguage, .SessionSettings = New FOXCore.CSessionSettings}
+            IO.File.WriteAllText(objTemplate.InputFile, "Customer,Amount" & vbCrLf & "Ann,10" & vbCrLf & "Bobby,200" & vbCrLf)
+            objTemplate.GetData()
+            objTemplate.GenerateCreationDefinitions(objTemplate.RawData(0))
+            objTemplate.WriteTemplate(strTemplate)
+            SetMember(frm, "mobjAPIListener", New CHubAPIListener)
+            Try
+                Using objClient As New FoxHubAPIClient
+                    Dim objRequest As Task(Of Object) = Task.Run(Function() objClient.SendRequest(Environment.MachineName, genmFoxHubAPITransactionEventType.AddNewBotProjectAndQueueAJob,
+                        New Object() {"1.0.0.0", strJob, objProject.FullPath, New List(Of Integer), objTemplate.InputFile, strTemplate, False}))
+                    Do Until objRequest.IsCompleted
+                        Application.DoEvents()
+                    Loop
+                End Using
+            Finally
+                CType(GetMember(frm, "mobjAPIListener"), CHubAPIListener).Dispose()
+            End Try
+            Dim objItem As Object = CType(GetMember(frm, "mobjQueueItems").Values, IEnumerable).Cast(Of Object).Single(Function(q) CStr(q.Nickname) = strJob)
+            Assert.Equal(2, CInt(objItem.DataEng.RecordCount))
+        End Using
+    End Sub
+
 End Class
