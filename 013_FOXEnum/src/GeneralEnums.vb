@@ -2491,10 +2491,10 @@ Public Enum genmManagerStartupStep
     genmFTStartupGodzilla = 20
     FinalStep = 21
     Step800_Abort = 800
-    InitializeSplash = 801
+    InitializeSplash = Starting
     Startup_Embedded = 802
     sNone = STEP0_UNINITIALIZED
-    StartFoxManager = Starting
+    StartFoxManager = FinalStep
     Step1_Splash = Starting
     AuthenticateLicense = ActivatingLicense
     LockedHub_Startup = LockHub_Startup

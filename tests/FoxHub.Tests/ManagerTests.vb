@@ -100,6 +100,7 @@ Public Class ManagerTests
             Dim objMsg As ucStartupMsg_MsgWithClose = Find(Of ucStartupMsg_MsgWithClose)(frm)
             Assert.NotNull(objMsg)
             Assert.Contains("Invalid Licensing Library", objMsg.Message)
+            Assert.True(objMsg.Visible)
         End Using
     End Sub
 
