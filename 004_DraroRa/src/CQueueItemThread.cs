@@ -1897,6 +1897,8 @@ namespace DraroRa
                                                       0, 0, false, genmTraceLineColor.TraceLine_NA, true, false, intThreadID);
                             }
                         }
+                        else if (mobjQueueItem.QueueItemRunState == genmMgrQueueItemRunState.Running && !mobjQueueItem.HasRunningBots())
+                            mobjQueueItem.QueueItemRunState = genmMgrQueueItemRunState.WaitingToRun;
 
 
                         //'Update Diagnostics TraceWindow if enabled
@@ -2178,6 +2180,13 @@ namespace DraroRa
                                                                           0, 0, false, genmTraceLineColor.TraceLine_NA, true, false, intThreadID);
                                                 }
 
+                                                // Claims the bot unless another item took it since the check above.
+                                                lock (mobjBots.Bot(intBotID))
+                                                {
+                                                    CQueueItem objNowOwner = mobjBots.Bot(intBotID).OwnerQueueItem;
+                                                    if (objNowOwner != null && objNowOwner != objOwnerQueueItem) break;
+                                                    mobjBots.Bot(intBotID).OwnerQueueItem = mobjQueueItem;
+                                                }
                                                 //' V15.0.1 New Collections Class Type
                                                 var objNewQueueItemBotThread = new CQueueItemBotThread();
                                                 // These handlers are removed again in Dispose, which

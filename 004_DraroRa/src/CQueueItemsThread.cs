@@ -240,12 +240,17 @@ namespace DraroRa
                 {
                     mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod());
                 }
-                // Lets each queue item recount its errored bots, then runs the bot-finished path
+                // Lets each queue item forget the bots that are Ready again, recount its errored
+                // bots and wait for a bot again when it has none running, then runs the bot-finished path
                 // with a null sender. This skips the StartFailed handling, but it still removes
                 // completed threads and wakes waiting ones.
                 foreach (CQueueItem objQueueItem in QueueItems.Values)
                 {
+                    objQueueItem.FailedBotIDs?.RemoveAll(i => mobjBots.Bot(i)?.BotRunState == genmBotRunState.Ready);
                     objQueueItem.UpdateErroredBotCount();
+                    if ((objQueueItem.QueueItemRunState == genmMgrQueueItemRunState.Error || objQueueItem.QueueItemRunState == genmMgrQueueItemRunState.Running)
+                        && objQueueItem.ErroredBots < objQueueItem.BotIDs.Count && !objQueueItem.HasRunningBots())
+                        objQueueItem.QueueItemRunState = genmMgrQueueItemRunState.WaitingToRun;
                 }
                 HandleBotFinished(null, null);
             }

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Threading;
 using DraroRa;
 using FOXCore;
@@ -147,6 +148,68 @@ namespace DraroRa.Tests
         }
 
         [Fact]
+        public void TheLowerPriorityItemWaitsForTheBotAndRunsAfterTheHigherOne()
+        {
+            using (var objRig = new CHubRig())
+            {
+                var lstSeen = new List<string>();
+                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
+                {
+                    if (e.Type == genmBotTransactionEventType.ReceiveProject)
+                        e.Response = new object[] { mstrVER, true, 0, "", "", "" };
+                    else if (e.Type == genmBotTransactionEventType.ProcessRecord)
+                    {
+                        var objRecord = (CRecord)((object[])e.Parameters)[1];
+                        lock (lstSeen) lstSeen.Add((string)objRecord.FieldValueDictionary["Customer"]);
+                        Thread.Sleep(300);
+                        e.Response = new object[] { mstrVER, objRecord, genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
+                    }
+                    else
+                        e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
+                };
+                objRig.Queue(1, 1, "Ann", "Bob");
+                objRig.QueueItems.RaiseEvent_AddedQueueItem();
+                Assert.True(CHubRig.WaitFor(() => { lock (lstSeen) return lstSeen.Count > 0; }));
+                CQueueItem objLow = objRig.Queue(2, 2, "Zed");
+                objRig.QueueItems.RaiseEvent_AddedQueueItem();
+                Assert.True(CHubRig.WaitFor(() => objLow.QueueItemRunState == genmMgrQueueItemRunState.WaitingToRun, 5));
+
+                Assert.True(CHubRig.WaitFor(() => objLow.CompletedRecords == 1));
+                lock (lstSeen) Assert.Equal(new[] { "Ann", "Bob", "Zed" }, lstSeen);
+            }
+        }
+
+        [Fact]
+        public void TwoItemsNeverShareTheBot()
+        {
+            using (var objRig = new CHubRig())
+            {
+                var lstItemIDs = new List<int>();
+                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
+                {
+                    if (e.Type == genmBotTransactionEventType.ReceiveProject)
+                        e.Response = new object[] { mstrVER, true, 0, "", "", "" };
+                    else if (e.Type == genmBotTransactionEventType.ProcessRecord)
+                    {
+                        var objRecord = (CRecord)((object[])e.Parameters)[1];
+                        lock (lstItemIDs) lstItemIDs.Add(objRecord.QueueItemID);
+                        Thread.Sleep(100);
+                        e.Response = new object[] { mstrVER, objRecord, genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
+                    }
+                    else
+                        e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
+                };
+                CQueueItem objFirst = objRig.Queue(1, 1, "A1", "A2", "A3");
+                CQueueItem objSecond = objRig.Queue(2, 1, "B1", "B2", "B3");
+                objRig.QueueItems.RaiseEvent_AddedQueueItem();
+
+                Assert.True(CHubRig.WaitFor(() => objFirst.CompletedRecords + objSecond.CompletedRecords == 6));
+                // One item's records all come before the other's.
+                lock (lstItemIDs) Assert.Equal(1, lstItemIDs.Zip(lstItemIDs.Skip(1), (a, b) => a != b).Count(b => b));
+            }
+        }
+
+        [Fact]
         public void SoloJobRunsOnceAndCompletes()
         {
             using (var objRig = new CHubRig())
@@ -211,6 +274,39 @@ namespace DraroRa.Tests
                 objRig.Dispatcher.ResetBotAvailable();
                 Assert.Equal(genmBotRunState.Ready, objBot.BotRunState);
                 Assert.Equal(0, objItem.ErroredBots);
+                // The item waits for its bot again, which no longer counts as failed for it.
+                Assert.Equal(genmMgrQueueItemRunState.WaitingToRun, objItem.QueueItemRunState);
+            }
+        }
+
+        [Fact]
+        public void ResetGivesABotThatFailedTheItemBackToIt()
+        {
+            using (var objRig = new CHubRig())
+            {
+                bool blnFail = true;
+                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
+                {
+                    if (e.Type == genmBotTransactionEventType.ReceiveProject)
+                        e.Response = new object[] { mstrVER, !blnFail, 0, "", "", "" };
+                    else if (e.Type == genmBotTransactionEventType.ProcessRecord)
+                        e.Response = new object[] { mstrVER, ((object[])e.Parameters)[1], genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
+                    else if (e.Type == genmBotTransactionEventType.RecoverErroredBot)
+                    {
+                        blnFail = false;
+                        e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
+                    }
+                    else
+                        e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
+                };
+                CQueueItem objItem = objRig.Queue(1, 1, "A", "B");
+                objRig.QueueItems.RaiseEvent_AddedQueueItem();
+                Assert.True(CHubRig.WaitFor(() => objItem.FailedBotIDs.Contains(1)));
+
+                CBot objBot = objRig.Bots[1];
+                Assert.True(new CBotClient { UseCustomPort = true, CustomPort = objRig.Port.ToString() }.ResetErroredBot(ref objBot));
+                objRig.Dispatcher.ResetBotAvailable();
+                Assert.True(CHubRig.WaitFor(() => objItem.CompletedRecords == 2));
             }
         }
 
