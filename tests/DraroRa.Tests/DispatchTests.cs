@@ -210,6 +210,40 @@ namespace DraroRa.Tests
         }
 
         [Fact]
+        public void AJobFromTheAPIIsQueuedRunAndRemovedWhenItsTimeComes()
+        {
+            using (var objRig = new CHubRig())
+            {
+                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
+                {
+                    if (e.Type == genmBotTransactionEventType.ReceiveProject)
+                        e.Response = new object[] { mstrVER, true, 0, "", "", "" };
+                    else if (e.Type == genmBotTransactionEventType.RunSoloJob)
+                        e.Response = new object[] { mstrVER, genmBotRunState.Success, genmBotRunState_Detail.SoloJobFinished_Successfully };
+                    else
+                        e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
+                };
+                var objProject = new CProject();
+                objProject.AddTask("Main", genmTaskType.taskNormal, "", "", "", false, false, false, false, false);
+                Assert.True(objRig.QueueItems.AddItemToQueueFromAPI(new CJob("ApiJob", 9, objProject, null, new List<int> { 1 }) { JobType = genmMgrJobType.Solo }));
+
+                CQueueItem objItem = objRig.QueueItems.Values[0];
+                Assert.Equal(genmMgrSourceType.API, objItem.SourceType);
+                Assert.True(CHubRig.WaitFor(() => objItem.QueueItemRunState == genmMgrQueueItemRunState.Completed));
+
+                CQueueItem objRemoved = null;
+                objRig.QueueItems.QueueItemRemoved += (s, o) => objRemoved = o;
+                objItem.DeletQueueItemAfterTimeSpan = true;
+                objItem.CalculateDeleteDate(TimeSpan.FromDays(1), out string strDeleteDate);
+                Assert.False(objRig.QueueItems.RefreshQueueItems());
+                objItem.CalculateDeleteDate(TimeSpan.Zero, out strDeleteDate);
+                Assert.True(objRig.QueueItems.RefreshQueueItems());
+                Assert.Same(objItem, objRemoved);
+                Assert.Equal(0, objRig.QueueItems.Count);
+            }
+        }
+
+        [Fact]
         public void SoloJobRunsOnceAndCompletes()
         {
             using (var objRig = new CHubRig())

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Threading;
 using DraroRa;
 using FOXEnum;
@@ -40,6 +41,18 @@ namespace DraroRa.Tests
             Assert.Equal(new DateTime(2026, 1, 7, 10, 0, 0), objWeekdays.GetNextRecurringRunDate(new DateTime(2026, 1, 5, 11, 0, 0)));
             var objMinutes = new CScheduleItem { ScheduleType = genmScheduleType.Recurring, RecurrenceRule = genmScheduleRecurrenceRule.Minutes, NumberOfMinutes = "15", StartDateTime = new DateTime(2026, 1, 5, 10, 0, 0) };
             Assert.Equal(new DateTime(2026, 1, 5, 10, 30, 0), objMinutes.GetNextRecurringRunDate(new DateTime(2026, 1, 5, 10, 20, 0)));
+        }
+
+        [Fact]
+        public void TheCalendarListsADaysRunsUpToTheEndDate()
+        {
+            var objHourly = new CScheduleItem { ScheduleType = genmScheduleType.Recurring, RecurrenceRule = genmScheduleRecurrenceRule.Hours, NumberOfHours = "4", StartDateTime = new DateTime(2026, 1, 5, 9, 0, 0),
+                EndType = genmScheduleEndType.EndDate, EndDateTime = new DateTime(2026, 1, 6, 14, 0, 0) };
+            Assert.Equal(new[] { new DateTime(2026, 1, 5, 9, 0, 0), new DateTime(2026, 1, 5, 13, 0, 0), new DateTime(2026, 1, 5, 17, 0, 0), new DateTime(2026, 1, 5, 21, 0, 0) },
+                objHourly.GetListOfRecurringDatesForDay(new DateTime(2026, 1, 5)));
+            Assert.Equal(new[] { new DateTime(2026, 1, 6, 1, 0, 0), new DateTime(2026, 1, 6, 5, 0, 0), new DateTime(2026, 1, 6, 9, 0, 0), new DateTime(2026, 1, 6, 13, 0, 0) },
+                objHourly.GetListOfRecurringDatesForDay(new DateTime(2026, 1, 6)));
+            Assert.Empty(objHourly.GetListOfRecurringDatesForDay(new DateTime(2026, 1, 4)));
         }
     }
 }

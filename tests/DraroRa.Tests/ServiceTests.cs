@@ -59,5 +59,36 @@ namespace DraroRa.Tests
                 File.Delete(Path.Combine(strDir, "FoxBot.exe"));
             }
         }
+
+        [Fact]
+        public void TheHubSeesThisMachinesServiceAsOnlineAndFindsItInAScan()
+        {
+            var objBots = new CBots();
+            objBots.AddBot(new CBot(Environment.MachineName, 1));
+            var objClient = new CServiceClient { Bots = objBots };
+            objClient.UpdateBotServiceStatus(1);
+            Assert.Equal(genmBotRunState.Offline, objBots[1].BotRunState);
+
+            using (var objService = new CServiceListener())
+            {
+                objService.Initialize();
+                objClient.UpdateBotServiceStatus(1);
+                Assert.Equal(genmBotRunState.Online, objBots[1].BotRunState);
+
+                string strFound = null;
+                var objDone = new ManualResetEvent(false);
+                var objScan = new CScanBotsThread();
+                objScan.ScansComplete += (s, e) => objDone.Set();
+                objClient.NotifyRPABotClientAdded += (s, strName) => strFound = strName;
+                string strDomain = "";
+                int intError = 0;
+                Assert.True(objClient.ScanDomain(objScan, ref strDomain, ref intError, null, true));
+                Assert.Equal(Environment.MachineName, strFound);
+                Assert.True(objDone.WaitOne(5000));
+
+                objClient.StopScan();
+                Assert.False(objClient.ScanDomain(objScan, ref strDomain, ref intError, null, true));
+            }
+        }
     }
 }
