@@ -13,7 +13,7 @@ namespace DraroRa
     {
         public CDiag Diag { get; set; }
 
-        /// <summary>The hub's bots, for UpdateBotServiceStatus (set when the queue thread starts).</summary>
+        /// <summary>The hub's bots, for UpdateBotServiceStatus (set by the hub session).</summary>
         public CBots Bots { get; set; }
 
         /// <summary>Set by StopScan: the running scan tries no more computers.</summary>

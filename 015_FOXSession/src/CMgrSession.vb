@@ -35,6 +35,7 @@ Public Class CMgrSession
         mobjMgrConfig.EmailAccount = mobjEmailAccount
         mobjHubListener.Diag = objDiag
         mobjServiceClient.Diag = objDiag
+        mobjServiceClient.Bots = mobjBots
         MyBase.ServiceClient = mobjServiceClient
     End Sub
 
@@ -173,6 +174,7 @@ Public Class CMgrSession
         If Not mblnHubStarted Then
             mobjHubListener.Initialize()
             mobjQueueItemsThread.StartThread(Diag, mobjQueueItems, mobjBots, mobjServiceClient)
+            mobjTriggerItemsThread.Win32Helper = FTWin32Helper
             mobjTriggerItemsThread.StartThread(Diag, mobjTriggerItems, mobjServiceClient)
             mblnHubStarted = True
         End If

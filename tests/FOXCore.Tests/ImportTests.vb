@@ -60,6 +60,18 @@ Public Class ImportTests
     End Sub
 
     <Fact>
+    Public Sub ReopensAConvertedFileWhoseNameHasSpaces()
+        Dim objTemplate As CImportTemplate = NewTemplate(genmDataSourceType.dstCSV, "Customer,Amount" & vbCrLf & "Ann,10" & vbCrLf, ".csv")
+        objTemplate.Delimiter = ","
+        objTemplate.GetData()
+        objTemplate.GenerateCreationDefinitions(objTemplate.RawData(0))
+        objTemplate.DatabaseOutfile = Path.Combine(Path.GetTempPath(), "fox core " & Guid.NewGuid.ToString("N") & ".accdb")
+        objTemplate.OutputDatabaseType = genmOutputDatabaseType.odtAccess
+        Assert.Equal(genmConvertErrorCode.Success, New CDataImport().Convert(objTemplate, False))
+        Assert.NotNull(objTemplate.GetEngineDatabase())
+    End Sub
+
+    <Fact>
     Public Sub ImportsAFixedWidthFile()
         Dim objTemplate As CImportTemplate = NewTemplate(genmDataSourceType.dstSDF, "Name  City    " & vbCrLf & "Ann   Paris   " & vbCrLf & "Bob   Rome    " & vbCrLf, ".txt")
         objTemplate.GetData()

@@ -162,4 +162,12 @@ Public Class MgrConfigTests
         Assert.Equal(0, objJobs.Count)
         Assert.Equal(0, objSchedules.Count)
     End Sub
+
+    <Fact>
+    Public Sub HubSeesABotsServiceStatusBeforeItsQueueRuns()
+        Dim objHub As New CMgrSession(New FOXDiag.CDiag)
+        objHub.Bots.AddBot(New CBot(Environment.MachineName, 1))
+        objHub.ServiceClient.UpdateBotServiceStatus(1)
+        Assert.Equal(genmBotRunState.Offline, objHub.Bots(1).BotRunState)
+    End Sub
 End Class
