@@ -128,6 +128,7 @@ Public Class CProject
     Public Property BotMode As Boolean
     Public Property HasClipboard As Boolean
     Public Property OrignalBotflowID As Integer
+    Public Property RemoteProjectID As String
     Public Property SpecialItems As CSpecialItems
     Public Property AfterTaskTurnedOn As Boolean
     Public Property BeforeTaskTurnedOn As Boolean

@@ -20,4 +20,11 @@ Public Class CRemotableProjectCore
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Writes the project file it carries, for the bot to open.
+    ''' </summary>
+    Public Sub SaveToFile(ByVal strPath As String)
+        File.WriteAllBytes(strPath, maryProjectFile)
+    End Sub
+
 End Class
