@@ -458,4 +458,33 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Adds a job in the Jobs view and schedules it for tomorrow through the Schedule view's dialog; returns the job.</summary>
+    Private Shared Function ScheduleNewJob(ByVal frm As frmManager) As Object
+        Dim strJob As String = "Sched " & Guid.NewGuid().ToString("N").Substring(0, 6)
+        GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, "/tmp/" & strJob & ".rpa", "", Nothing, Nothing, New List(Of Integer), genmMgrJobType.Bot, CType(0, genmDataSourceType), "", 0)
+        Dim objJob As Object = CType(GetMember(frm, "mobjSession").Jobs.Values, IEnumerable).Cast(Of Object).Single(Function(j) CStr(j.JobName) = strJob)
+        WithModalsClosed(frm, Sub() GetMember(frm, "ucScheduleView_FTMgr1").DoCmd_AddScheduleItem(),
+                         Sub(frmSeen)
+                             If Not TypeOf frmSeen Is frmScheduleItemJob OrElse frmSeen.DialogResult = DialogResult.OK Then Exit Sub
+                             Dim objLayout As Object = GetType(frmScheduleItemJob).GetProperty("mobjFormLayoutEngine", menmFLAGS).GetValue(frmSeen)
+                             objLayout.Control("txtStartDate").Text = Now.AddDays(1).ToShortDateString()
+                             objLayout.Control("cboJobsToAdd").SelectItemByTag(CStr(objJob.JobID), True)
+                             GetType(frmScheduleItemJob).GetMethod("HandleOKClick", menmFLAGS).Invoke(frmSeen, Nothing)
+                         End Sub)
+        Return objJob
+    End Function
+
+    ''' <summary>A job scheduled in the Schedule view's dialog is listed and stored in FTManager.mdb.</summary>
+    <Fact>
+    Public Sub ScheduleViewStoresAScheduledJob()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objJob As Object = ScheduleNewJob(frm)
+            Dim objStored As New DraroRa.CScheduleItems
+            Assert.True(GetMember(frm, "mobjMgrConfig").ReadScheduleItems(objStored))
+            Dim objItem As DraroRa.CScheduleItem = objStored.Values.Single(Function(s) s.ScheduleItemName = CStr(objJob.JobName))
+            Assert.Equal(Now.Date.AddDays(1), objItem.StartDateTime.Date)
+            Assert.NotNull(GetMember(frm, "mobjSession").ScheduleItems.Schedule(objItem.ScheduleID))
+        End Using
+    End Sub
+
 End Class
