@@ -5,7 +5,7 @@ using FOXEnum;
 namespace DraroRa
 {
     /// <summary>
-    /// A schedule: the jobs it starts (JobIDs, job ID to name), its first run (StartDateTime) and,
+    /// A schedule: the jobs it starts (JobIDs: index to job ID, as the hub's dialog fills it), its first run (StartDateTime) and,
     /// for a recurring one, the rule: every NumberOfMinutes/Hours/Days/Weeks, or on the ticked
     /// weekdays at the start time; it ends by hand, at EndDateTime or after NumberOfRuns runs.
     /// </summary>

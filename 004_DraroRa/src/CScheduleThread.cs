@@ -50,8 +50,8 @@ namespace DraroRa
 
                     objItem.LastRunDateTime = dtRun;
                     objItem.RunsPerformed++;
-                    foreach (int intJobID in objItem.JobIDs.Keys)
-                        AddJob?.Invoke(this, new AddJobEventArgs { intJobID = intJobID, intScheduleID = objItem.ScheduleID });
+                    foreach (string strJobID in objItem.JobIDs.Values)
+                        AddJob?.Invoke(this, new AddJobEventArgs { intJobID = int.Parse(strJobID), intScheduleID = objItem.ScheduleID });
                     if (objItem.EndsAfter(dtRun))
                         objItem.Active = false;
                     UpdateScheduleItem?.Invoke(this, objItem);

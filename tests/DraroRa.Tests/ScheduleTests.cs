@@ -14,7 +14,7 @@ namespace DraroRa.Tests
         {
             DateTime dtAt = DateTime.Now.AddSeconds(2);
             var objItem = new CScheduleItem { ScheduleID = 4, ScheduleType = genmScheduleType.Once, StartDateTime = dtAt };
-            objItem.JobIDs.Add(7, "Job7");
+            objItem.JobIDs.Add(1, "7");
             var objItems = new CScheduleItems();
             objItems.Add(4, objItem);
             var objFired = new ManualResetEvent(false);

@@ -311,10 +311,15 @@ Public Class ManagerTests
     End Sub
 
     ''' <summary>Adds a job with a saved project, selects it in the Jobs view and runs it; returns the queue item it made.</summary>
-    Private Shared Function RunNewJob(ByVal frm As frmManager, ByVal strJob As String) As Object
+    Private Shared Function NewProject(ByVal strJob As String) As FOXProject.CProject
         Dim objProject As New FOXProject.CProject With {.FullPath = IO.Path.Combine(IO.Path.GetTempPath(), strJob & ".rpa")}
         objProject.AddTask("Main", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
         Assert.True(objProject.SaveProject())
+        Return objProject
+    End Function
+
+    Private Shared Function RunNewJob(ByVal frm As frmManager, ByVal strJob As String) As Object
+        Dim objProject As FOXProject.CProject = NewProject(strJob)
         Dim objJobView As Object = GetMember(frm, "ucJobView_FTMgr1")
         objJobView.DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer), genmMgrJobType.Bot, CType(0, genmDataSourceType), "", 0)
         CallMember(frm, "HandleMainNavBar_Click", genmMgrView.JobScreen)
@@ -461,7 +466,8 @@ Public Class ManagerTests
     ''' <summary>Adds a job in the Jobs view and schedules it for tomorrow through the Schedule view's dialog; returns the job.</summary>
     Private Shared Function ScheduleNewJob(ByVal frm As frmManager) As Object
         Dim strJob As String = "Sched " & Guid.NewGuid().ToString("N").Substring(0, 6)
-        GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, "/tmp/" & strJob & ".rpa", "", Nothing, Nothing, New List(Of Integer), genmMgrJobType.Bot, CType(0, genmDataSourceType), "", 0)
+        Dim objProject As FOXProject.CProject = NewProject(strJob)
+        GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer), genmMgrJobType.Bot, CType(0, genmDataSourceType), "", 0)
         Dim objJob As Object = CType(GetMember(frm, "mobjSession").Jobs.Values, IEnumerable).Cast(Of Object).Single(Function(j) CStr(j.JobName) = strJob)
         WithModalsClosed(frm, Sub() GetMember(frm, "ucScheduleView_FTMgr1").DoCmd_AddScheduleItem(),
                          Sub(frmSeen)
@@ -484,6 +490,25 @@ Public Class ManagerTests
             Dim objItem As DraroRa.CScheduleItem = objStored.Values.Single(Function(s) s.ScheduleItemName = CStr(objJob.JobName))
             Assert.Equal(Now.Date.AddDays(1), objItem.StartDateTime.Date)
             Assert.NotNull(GetMember(frm, "mobjSession").ScheduleItems.Schedule(objItem.ScheduleID))
+        End Using
+    End Sub
+
+    ''' <summary>The scheduler starts a scheduled job at its time: the job is queued from the schedule.</summary>
+    <Fact>
+    Public Sub SchedulerQueuesTheJobAtItsTime()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objJob As Object = ScheduleNewJob(frm)
+            Dim objItems As DraroRa.CScheduleItems = GetMember(frm, "mobjSession").ScheduleItems
+            Dim objItem As DraroRa.CScheduleItem = objItems.Values.Single(Function(s) s.ScheduleItemName = CStr(objJob.JobName))
+            ' Tomorrow's start brought to two seconds from now, so the test need not wait a day.
+            objItem.StartDateTime = Now.AddSeconds(2)
+            Dim objQueue As Object = GetMember(frm, "mobjQueueItems")
+            Dim dtmUntil As Date = Now.AddSeconds(15)
+            Do Until Now > dtmUntil OrElse CType(objQueue.Values, IEnumerable).Cast(Of Object).Any(Function(q) CStr(q.Nickname) = CStr(objJob.JobName))
+                Application.DoEvents()
+            Loop
+            Dim objQueued As Object = CType(objQueue.Values, IEnumerable).Cast(Of Object).Single(Function(q) CStr(q.Nickname) = CStr(objJob.JobName))
+            Assert.Equal(genmMgrSourceType.Schedule, CType(objQueued.SourceType, genmMgrSourceType))
         End Using
     End Sub
 
