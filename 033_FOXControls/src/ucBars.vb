@@ -13,10 +13,38 @@ Public Class ucHomeScreen
 
     Public Property BotMode As Boolean
 
+    Private mlstRecent As ListBox
+
     Public Sub New()
         AddButton("New", 12, 12, Sub(s, e) RaiseEvent NewProjectButtonClicked())
         AddButton("Open", 132, 12, Sub(s, e) RaiseEvent OpenProjectButtonClicked())
         AddButton("Help", 252, 12, Sub(s, e) RaiseEvent HelpButtonClicked())
+        mlstRecent = New ListBox With {.Name = "lstRecent", .Left = 12, .Top = 48, .Width = 360, .Height = 120}
+        AddHandler mlstRecent.DoubleClick, Sub(s, e) If mlstRecent.SelectedItem IsNot Nothing Then RaiseEvent OpenProject(CStr(mlstRecent.SelectedItem))
+        AddHandler mlstRecent.MouseUp, AddressOf mlstRecent_MouseUp
+        Me.Controls.Add(mlstRecent)
+    End Sub
+
+    ''' <summary>The recent projects' paths, newest first.</summary>
+    Public Property RecentProjects As List(Of String)
+        Get
+            Return mlstRecent.Items.Cast(Of String).ToList
+        End Get
+        Set(value As List(Of String))
+            mlstRecent.Items.Clear()
+            mlstRecent.Items.AddRange(value.ToArray)
+        End Set
+    End Property
+
+    Private Sub mlstRecent_MouseUp(sender As Object, e As MouseEventArgs)
+        If e.Button <> MouseButtons.Right Then Exit Sub
+        Dim intIndex As Integer = mlstRecent.IndexFromPoint(e.Location)
+        Dim ptScreen As Point = mlstRecent.PointToScreen(e.Location)
+        If intIndex = ListBox.NoMatches Then
+            RaiseEvent ShowRecentListMenu(ptScreen)
+        Else
+            RaiseEvent ShowRecentItemMenu(CStr(mlstRecent.Items(intIndex)), ptScreen)
+        End If
     End Sub
 End Class
 
@@ -85,6 +113,8 @@ Public Class ucTaskEditor
     Public Property ShowingTaskRecording As Boolean
     ''' <summary>The task shown (FOXProject's CTask), late-bound.</summary>
     Public Property TaskToDisplay As Object
+    ''' <summary>The selected actions' indexes in TaskToDisplay (from 1), for the Edit menu.</summary>
+    Public Property SelectedActionsIndexes As New List(Of Integer)
 End Class
 
 ''' <summary>The items view of a project (tasks, credentials, connections...).</summary>
@@ -113,6 +143,10 @@ Public Class ucItemsView
     Public Property Project As Object
     Public Property ProjectBar As ucProjectBar
     Public Property ShowMenuButton As Boolean
+    ''' <summary>The item selected in the view (a task, credential, connection...), for its popups.</summary>
+    Public Property SelectedItem As Object
+    ''' <summary>The view shown, the project bar's view number.</summary>
+    Public Property View As Integer
 End Class
 
 ''' <summary>A bar across the top with a message, a "more info" link and a close button.</summary>

@@ -110,6 +110,67 @@ namespace Foxtrot.Tests
             File.Delete(strPath);
         }
 
+        /// <summary>Edit menu on the task editor's selection: disable and paste go through the project's commands and undo.</summary>
+        [Fact]
+        public void EditMenuDisablesAndPastesTheSelectedActionsWithUndo()
+        {
+            string strPath = Path.Combine(Path.GetTempPath(), "FoxtrotEdit_" + Guid.NewGuid().ToString("N") + ".fsp");
+            using (var frm = NewFormWithSession())
+            {
+                Assert.True((bool)Call(frm, "NewProject", strPath));
+                CTask objTask = Session(frm).Project.CurrentTask;
+                objTask.AddAction(new CAction(), 0, false);
+                objTask.AddAction(new CAction(), 0, false);
+                Find<ucTaskEditor>(frm).SelectedActionsIndexes = new System.Collections.Generic.List<int> { 1, 2 };
+                Call(frm, "tbrMain_MenuItemClicked", "mnuEditDisable", "", false);
+                Assert.True(objTask.get_Action(1).Disabled && objTask.get_Action(2).Disabled);
+                Call(frm, "tbrMain_ItemClicked", ccToolbar.genmToolbarItemType.Button, "btnUndo", default(System.Drawing.Rectangle));
+                Assert.False(objTask.get_Action(1).Disabled);
+                Call(frm, "tbrMain_MenuItemClicked", "mnuEditCopy", "", false);
+                Call(frm, "tbrMain_MenuItemClicked", "mnuEditPaste", "", false);
+                Assert.Equal(4, objTask.ActionCount);
+                Call(frm, "tbrMain_ItemClicked", ccToolbar.genmToolbarItemType.Button, "btnUndo", default(System.Drawing.Rectangle));
+                Assert.Equal(2, objTask.ActionCount);
+            }
+            File.Delete(strPath);
+        }
+
+        /// <summary>The tasks popup acts on the items view's selected task, not the task being edited.</summary>
+        [Fact]
+        public void TasksPopupActsOnTheItemsViewsSelectedTask()
+        {
+            string strPath = Path.Combine(Path.GetTempPath(), "FoxtrotItems_" + Guid.NewGuid().ToString("N") + ".fsp");
+            using (var frm = NewFormWithSession())
+            {
+                Assert.True((bool)Call(frm, "NewProject", strPath));
+                CProject objProject = Session(frm).Project;
+                var objSecond = new CTask { TaskName = "Second" };
+                Assert.True(objProject.AddTaskObj(objSecond, "", false, "", false));
+                Find<ucItemsView>(frm).SelectedItem = objSecond;
+                Call(frm, "tbrMain_MenuItemClicked", "mnuPopupTasksRunOnError", "", false);
+                Assert.True(objSecond.IsErrorTask);
+                Assert.False(objProject.CurrentTask.IsErrorTask);
+            }
+            File.Delete(strPath);
+        }
+
+        /// <summary>The home screen's recent list shows a saved project and a double click opens it.</summary>
+        [Fact]
+        public void HomeScreenRecentListOpensTheProject()
+        {
+            string strPath = Path.Combine(Path.GetTempPath(), "FoxtrotRecent_" + Guid.NewGuid().ToString("N") + ".fsp");
+            using (var frm = NewFormWithSession())
+            {
+                Assert.True((bool)Call(frm, "NewProject", strPath));
+                Call(frm, "CloseProject", true);
+                var lstRecent = Find<ListBox>(Find<ucHomeScreen>(frm), o => o.Name == "lstRecent");
+                lstRecent.SelectedItem = strPath;
+                typeof(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(lstRecent, new object[] { EventArgs.Empty });
+                Assert.StartsWith(Path.GetFileNameWithoutExtension(strPath), frm.Text);
+            }
+            File.Delete(strPath);
+        }
+
         /// <summary>The form behind the licence check: its handle, a session of its own with a signed-in user, and its menus.</summary>
         private static frmMain NewFormWithSession()
         {
