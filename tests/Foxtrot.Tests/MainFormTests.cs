@@ -135,6 +135,27 @@ namespace Foxtrot.Tests
             File.Delete(strPath);
         }
 
+        /// <summary>Quick edit moves the selected SQL action to the connection the entry names, and undo moves it back.</summary>
+        [Fact]
+        public void QuickEditMovesTheSelectedActionToAnotherConnectionWithUndo()
+        {
+            string strPath = Path.Combine(Path.GetTempPath(), "FoxtrotQuick_" + Guid.NewGuid().ToString("N") + ".fsp");
+            using (var frm = NewFormWithSession())
+            {
+                Assert.True((bool)Call(frm, "NewProject", strPath));
+                CTask objTask = Session(frm).Project.CurrentTask;
+                var objAction = new CAction { TargetTechnology = genmTechnology.gentSQL };
+                objAction.ExtProp.SetValue("SQL_LETTER", "A", true);
+                objTask.AddAction(objAction, 0, false);
+                Find<ucTaskEditor>(frm).SelectedActionsIndexes = new System.Collections.Generic.List<int> { 1 };
+                Call(frm, "tbrMain_MenuItemClicked", "mnuEditQuickEditSQLConnection", "B", false);
+                Assert.Equal("B", objAction.ExtProp.Value("SQL_LETTER"));
+                Call(frm, "tbrMain_ItemClicked", ccToolbar.genmToolbarItemType.Button, "btnUndo", default(System.Drawing.Rectangle));
+                Assert.Equal("A", objAction.ExtProp.Value("SQL_LETTER"));
+            }
+            File.Delete(strPath);
+        }
+
         /// <summary>The tasks popup acts on the items view's selected task, not the task being edited.</summary>
         [Fact]
         public void TasksPopupActsOnTheItemsViewsSelectedTask()
