@@ -158,13 +158,13 @@ namespace DraroRa
         }
 
         /// <summary>The schedules that start the job.</summary>
-        public List<CScheduleItem> GetConnectedScheduleItems(CJob objJob) => Values.FindAll(o => objJob != null && o.JobIDs.ContainsKey(objJob.JobID));
+        public List<CScheduleItem> GetConnectedScheduleItems(CJob objJob) => Values.FindAll(o => objJob != null && o.JobIDs.ContainsValue(objJob.JobID.ToString()));
 
-        /// <summary>Gives the schedules that start the job its edited name.</summary>
+        /// <summary>Gives the schedules that start the job its edited name (their JobIDs keep its ID).</summary>
         public void UpdateJob(CJob objJob)
         {
             foreach (CScheduleItem objItem in GetConnectedScheduleItems(objJob))
-                lock (objItem.JobIDs) objItem.JobIDs[objJob.JobID] = objJob.JobName;
+                objItem.ScheduleItemName = objJob.JobName;
         }
 
         public List<CScheduleItem> Values

@@ -54,5 +54,19 @@ namespace DraroRa.Tests
                 objHourly.GetListOfRecurringDatesForDay(new DateTime(2026, 1, 6)));
             Assert.Empty(objHourly.GetListOfRecurringDatesForDay(new DateTime(2026, 1, 4)));
         }
+
+        /// <summary>A schedule's JobIDs run from position to job ID: it belongs to job 7, not job 1, and keeps job 7 after the job's edit.</summary>
+        [Fact]
+        public void SchedulesOfAJobAreFoundAndRenamedByItsID()
+        {
+            var objItem = new CScheduleItem { ScheduleID = 3, ScheduleItemName = "Old" };
+            objItem.JobIDs.Add(1, "7");
+            var objItems = new CScheduleItems();
+            objItems.Add(3, objItem);
+            Assert.Empty(objItems.GetConnectedScheduleItems(new CJob("Other", 1, null, null, new List<int>())));
+            objItems.UpdateJob(new CJob("Renamed", 7, null, null, new List<int>()));
+            Assert.Equal("Renamed", objItem.ScheduleItemName);
+            Assert.Equal(new Dictionary<int, string> { { 1, "7" } }, objItem.JobIDs);
+        }
     }
 }
