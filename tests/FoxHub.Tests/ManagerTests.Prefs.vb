@@ -1,0 +1,102 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports FoxHub
+Imports FOXControls
+Imports FOXEnum
+Imports DAO = Microsoft.Office.Interop.Access.Dao
+
+Partial Public Class ManagerTests
+
+    ''' <summary>Adds a user with this password to FTConfiguration.mdb; returns the user's name.</summary>
+    Private Shared Function AddUser(ByVal frm As frmManager, ByVal strPassword As String) As String
+        Dim objSession As Object = GetMember(frm, "mobjSession")
+        Dim strConfig As String = IO.Path.Combine(CStr(GetMember(frm, "mobjSessionStarter").Workstation.UserCfgPath).Replace("\"c, "/"c), "FTConfiguration.mdb")
+        objSession.Core.AppSecurity.DatabasePath = strConfig
+        Dim strUser As String = "hubuser" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim objDB As DAO.Database = New DAO.DBEngine().OpenDatabase(strConfig)
+        Dim rst As DAO.Recordset = objDB.OpenRecordset("Users", DAO.RecordsetTypeEnum.dbOpenTable)
+        Using objEncryption As New FOXEncryption.CAESEncryption
+            rst.AddNew() : rst.Fields("Username").Value = strUser : rst.Fields("ProfileType").Value = 1
+            rst.Fields("AccessCode").Value = objEncryption.Encrypt(strPassword) & "|2|{U}|{D}|0|0|0|0|0" : rst.Update()
+        End Using
+        rst.Close() : objDB.Close()
+        Return strUser
+    End Function
+
+    ''' <summary>Adds a user and signs the hub in as that user, as the login does.</summary>
+    Private Shared Function SignInNewUser(ByVal frm As frmManager, ByVal strPassword As String) As FOXCore.CUser
+        Dim objSecurity As Object = GetMember(frm, "mobjSession").Core.AppSecurity
+        Dim strUser As String = AddUser(frm, strPassword)
+        Dim objUsers As Object = GetMember(frm, "mobjUsers")
+        Assert.True(CBool(objUsers.ReadUser(CInt(objSecurity.GetProfileIDFromUsername(objSecurity.DatabasePath, strUser)))))
+        GetMember(frm, "mobjSession").CurrentUser = objUsers.CurrentUser
+        Return objUsers.CurrentUser
+    End Function
+
+    ''' <summary>Preferences' Running page: auto-archive and its time are saved to the user's prefs in FTConfiguration.mdb.</summary>
+    <Fact>
+    Public Sub PreferencesSaveTheAutoArchiveTime()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objUser As FOXCore.CUser = SignInNewUser(frm, "pw")
+            WithModalsClosed(frm, Sub() CallMember(frm, "mobjAccountPanel_showManagerPrefs"),
+                             Sub(frmSeen)
+                                 If Not TypeOf frmSeen Is frmManagerPreferences OrElse frmSeen.DialogResult = DialogResult.OK Then Exit Sub
+                                 Dim objLayout As Object = GetType(frmManagerPreferences).GetProperty("mobjFormLayoutEngine", menmFLAGS).GetValue(frmSeen)
+                                 objLayout.Control("chkAutoArch").Checked = True
+                                 objLayout.Control("txtValue").Text = "3"
+                                 objLayout.Control("cboTime").SelectItemByTag(CInt(genmMgrTimeUnit.defMgrTimeUnit_Hours), True)
+                                 GetType(frmManagerPreferences).GetMethod("btnOK_Click", menmFLAGS).Invoke(frmSeen, {Nothing, EventArgs.Empty})
+                             End Sub)
+            Dim objStored As New FOXCore.CUser With {.FTConfigFile_FullPath = objUser.FTConfigFile_FullPath, .ProfileID = objUser.ProfileID}
+            objStored.FTOPrefs.ReadAllPrefs()
+            Assert.Equal("True", CStr(objStored.FTOPrefVal(genmFTO.defPref_FH_RUNNING_AUTOARCH)))
+            Assert.Equal("3", CStr(objStored.FTOPrefVal(genmFTO.defPref_FH_RUNNING_AUTOARCHTIMER)))
+            Assert.Equal(CInt(genmMgrTimeUnit.defMgrTimeUnit_Hours), CInt(objStored.FTOPrefVal(genmFTO.defPref_FH_RUNNING_AUTOARCHTIMERUNIT)))
+        End Using
+    End Sub
+
+    ''' <summary>Change password in the account panel stores the new password in FTConfiguration.mdb.</summary>
+    <Fact>
+    Public Sub AccountPanelChangesThePassword()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objUser As FOXCore.CUser = SignInNewUser(frm, "old-pw")
+            CallMember(frm, "ShowAccountPanel")
+            Pump()
+            ' The two prompts (new password, confirmation) each get the new password and OK.
+            WithModalsClosed(frm, Sub() CallMember(frm, "mobjAccountPanel_ChangePassword"),
+                             Sub(frmSeen)
+                                 Find(Of TextBox)(frmSeen).Text = "new-pw"
+                                 frmSeen.AcceptButton.PerformClick()
+                             End Sub)
+            Dim objUsers As Object = GetMember(frm, "mobjUsers")
+            Assert.True(CBool(objUsers.ReadUser(objUser.ProfileID)))
+            Assert.Equal("new-pw", CStr(objUsers.CurrentUser.Password))
+        End Using
+    End Sub
+
+    ''' <summary>Sign out in the account panel shows the login; the next user signing in gets the hub back, on the Running view.</summary>
+    <Fact>
+    Public Sub SignOutShowsTheLoginForTheNextUser()
+        Using frm As frmManager = StartHubBehindLicence()
+            SignInNewUser(frm, "pw1")
+            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.JobScreen)
+            CallMember(frm, "ShowAccountPanel")
+            Pump()
+            CallMember(frm, "mobjAccountPanel_SignOutClicked")
+            Pump()
+            Dim objLogin As ucStartupMsg_Login = Find(Of ucStartupMsg_Login)(frm)
+            Assert.NotNull(objLogin)
+            Assert.False(objLogin.LockHub)
+            Dim strNext As String = AddUser(frm, "pw2")
+            CType(GetType(ucStartupMsg_Login).GetField("txtUserName", menmFLAGS).GetValue(objLogin), Control).Text = strNext
+            CType(GetType(ucStartupMsg_Login).GetField("txtPassword", menmFLAGS).GetValue(objLogin), Control).Text = "pw2"
+            CType(GetType(ucStartupMsg_Login).GetField("btnOk", menmFLAGS).GetValue(objLogin), IButtonControl).PerformClick()
+            Pump()
+            Assert.Null(Find(Of ucStartupMsg_Login)(frm))
+            Assert.Equal(strNext, CStr(GetMember(frm, "mobjSession").CurrentUser.UserName))
+            Assert.Equal(genmMgrView.RunningView, CType(GetMember(frm, "mvenmCurrentMgrView"), genmMgrView))
+            Assert.False(CType(GetMember(frm, "pnlSplash"), Control).Visible)
+        End Using
+    End Sub
+
+End Class
