@@ -64,6 +64,46 @@ Public Class CGeneric_CollectionTests
         Assert.Equal({"b", "c", "m", "z"}, colItems.ToList())
     End Sub
 
+    Private Class CLetterItem
+        Public Property Letter As String
+    End Class
+
+    ' Records each SetChanged call's publishing flag.
+    Private Class CLetterItems
+        Inherits CLetterConnections(Of CLetterItem)
+        Public ReadOnly Changes As New List(Of Boolean)
+        Public Sub New()
+            MyBase.New(Function(o) o.Letter, Sub(o, s) o.Letter = s)
+        End Sub
+        Public Function AddItem(ByVal strLetter As String) As Boolean
+            Return AddConnection(New CLetterItem With {.Letter = strLetter})
+        End Function
+        Public Function Move(ByVal strOld As String, ByVal strNew As String) As Boolean
+            Return UpdateConnection(strOld, strNew, Sub(o) Exit Sub, False)
+        End Function
+        Protected Overrides Sub SetChanged(ByVal blnRequiresPublishing As Boolean)
+            Changes.Add(blnRequiresPublishing)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub ConnectionsTakeOneFreeLetterAToZAndANewLetterRequiresPublishing()
+        Dim colItems As New CLetterItems
+        Assert.True(colItems.AddItem(" a "))
+        Assert.True(colItems.AddItem("B"))
+        Assert.False(colItems.AddItem("b"))
+        Assert.False(colItems.AddItem("AB"))
+        Dim strLetter As String = ""
+        Assert.True(colItems.GetNextAvailableLetter(strLetter, "c"))
+        Assert.Equal("D", strLetter)
+
+        Assert.False(colItems.Move("A", "B"))
+        Assert.True(colItems.Move("a", " c"))
+        Assert.Equal("C", CType(colItems.ItemByKey("C"), CLetterItem).Letter)
+        Assert.False(colItems.Move("C", "C"))
+        Assert.Equal({True, True, True, False}, colItems.Changes)
+    End Sub
+
     <Fact>
     Public Sub ObservableDictionaryWritesThroughAndReportsAddOrReplace()
         Dim dicRecord As New Dictionary(Of String, Object) From {{"Name", "x"}}

@@ -3,15 +3,15 @@ Imports FOXTechSlack
 Public Class CSlackConnectionsTests
 
     <Fact>
-    Public Sub PastedConnectionsTakeTheNextFreeLetter()
+    Public Sub AddedConnectionIsEditedUnderItsLetter()
         Dim objConnections As New CSlackConnections With {.Dirty = New FOXCore.CDirty}
-        objConnections.AddSlackConnection("A", "team", "http://127.0.0.1/hook", "")
-        Dim objPasted As New CSlackConnection With {.Letter = "A", .SlackName = "ops"}
+        objConnections.AddSlackConnection("a", "team", "http://127.0.0.1/hook", "")
 
-        Assert.True(objConnections.GetNextAvailableLetter(objPasted.Letter, "B"))
-        Assert.True(objConnections.AddSlackConnectionByObject(objPasted))
-        Assert.Equal("ops", objConnections.SlackConnection("C").SlackName)
-        Assert.False(objConnections.AddSlackConnection("C", "dup", "", ""))
+        objConnections.UpdateSlackConnection("A", "B", "ops", "http://127.0.0.1/ops", "note")
+        With objConnections.SlackConnection("B")
+            Assert.Equal({"ops", "http://127.0.0.1/ops", "note"}, {.SlackName, .WebhookURL, .Note})
+        End With
+        Assert.True(objConnections.Dirty.Dirty)
     End Sub
 
 End Class
