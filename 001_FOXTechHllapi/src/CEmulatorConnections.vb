@@ -1,7 +1,6 @@
 Option Strict On
 Option Explicit On
 
-Imports System.Reflection
 Imports FOXCollection
 Imports FOXCore
 Imports FOXDiag
@@ -12,13 +11,17 @@ Imports FOXEnum
 ''' deleting one marks the project dirty and in need of publishing.
 ''' </summary>
 Public Class CEmulatorConnections
-    Inherits CGeneric_Collection
+    Inherits CLetterConnections(Of CEmulatorConnection)
 
     Private mobjDiag As CDiag
 
     Public Property Dirty As CDirty
     Public Property Publish As CPublish
     Public Property EmulatorDefs As CEmulatorDefs
+
+    Public Sub New()
+        MyBase.New(Function(o) o.Letter, Sub(o, s) o.Letter = s)
+    End Sub
 
     Public Property Diag As CDiag
         Get
@@ -63,86 +66,34 @@ Public Class CEmulatorConnections
     ''' already taken returns False.
     ''' </summary>
     Public Function AddEmulatorConnectionByObject(ByVal objConnection As CEmulatorConnection) As Boolean
-        On Error GoTo ErrorHandler
-
-        AddEmulatorConnectionByObject = False
-        If objConnection Is Nothing Then Exit Function
-
-        objConnection.Letter = UCase(Trim(objConnection.Letter))
-        If objConnection.Letter.Length <> 1 OrElse objConnection.Letter < "A" OrElse objConnection.Letter > "Z" Then Exit Function
-        If Not LetterIsAvailable(objConnection.Letter) Then Exit Function
-
-        Add(objConnection, objConnection.Letter)
-        SetChanged(True)
-
-        AddEmulatorConnectionByObject = True
-        Exit Function
-
-ErrorHandler:
-        If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodInfo.GetCurrentMethod(), Err.Number, Err.Description)
-        MyPrintErr(MethodInfo.GetCurrentMethod(), Err.Number, Err.Description)
-        AddEmulatorConnectionByObject = False
+        Return AddConnection(objConnection)
     End Function
 
     Public Sub DeleteEmulatorConnection(ByVal strLetter As String)
-        If Not ItemExists(strLetter) Then Exit Sub
-        Remove(strLetter)
-        SetChanged(True)
+        DeleteConnection(strLetter)
     End Sub
 
     ''' <summary>
-    ''' Changes the connection under strOldLetter; a new letter must be free. Only a change of
-    ''' letter, emulator or host requires publishing.
+    ''' Only a change of letter, emulator or host requires publishing.
     ''' </summary>
     Public Sub UpdateEmulatorConnection(ByVal strOldLetter As String, ByVal strNewLetter As String, ByVal venmEmulatorType As genmEmulatorType,
                                         ByVal venmHostType As genmHostType, ByVal strShortName As String, ByVal strNote As String,
                                         Optional ByVal blnUpdateNote As Boolean = True)
         Dim objConnection As CEmulatorConnection = EmulatorConnection(strOldLetter)
-        If objConnection Is Nothing Then Exit Sub
-
-        strNewLetter = UCase(Trim(strNewLetter))
-        Dim blnLetterChanged As Boolean = Not String.Equals(objConnection.Letter, strNewLetter, StringComparison.OrdinalIgnoreCase)
-        If blnLetterChanged AndAlso Not LetterIsAvailable(strNewLetter) Then Exit Sub
-
-        Dim blnPublish As Boolean = blnLetterChanged OrElse objConnection.EmulatorType <> venmEmulatorType OrElse objConnection.HostType <> venmHostType
-        With objConnection
-            .EmulatorType = venmEmulatorType
-            .HostType = venmHostType
-            .ShortName = strShortName
-            If blnUpdateNote Then .Note = strNote
-        End With
-
-        If blnLetterChanged Then
-            Remove(strOldLetter)
-            objConnection.Letter = strNewLetter
-            Add(objConnection, strNewLetter)
-        End If
-        SetChanged(blnPublish)
+        Dim blnPublish As Boolean = objConnection IsNot Nothing AndAlso (objConnection.EmulatorType <> venmEmulatorType OrElse objConnection.HostType <> venmHostType)
+        UpdateConnection(strOldLetter, strNewLetter, Sub(o)
+                                                         o.EmulatorType = venmEmulatorType
+                                                         o.HostType = venmHostType
+                                                         o.ShortName = strShortName
+                                                         If blnUpdateNote Then o.Note = strNote
+                                                     End Sub, blnPublish)
     End Sub
-
-    ''' <summary>
-    ''' The first letter A-Z that no connection uses goes into strLetter; False when all are used.
-    ''' </summary>
-    Public Function GetNextAvailableLetter(ByRef strLetter As String) As Boolean
-        For intAscii As Integer = Asc("A") To Asc("Z")
-            If LetterIsAvailable(Chr(intAscii)) Then
-                strLetter = Chr(intAscii)
-                Return True
-            End If
-        Next
-        Return False
-    End Function
-
-    Public Function LetterIsAvailable(ByVal strLetter As String) As Boolean
-        strLetter = UCase(Trim(strLetter))
-        Return strLetter <> "" AndAlso Not ItemExists(strLetter)
-    End Function
 
     Public Shadows Function ToList() As List(Of CEmulatorConnection)
         Return CType(MyBase.BaseGetAllValues(GetType(CEmulatorConnection)), CEmulatorConnection()).ToList
     End Function
 
-    Private Sub SetChanged(ByVal blnRequiresPublishing As Boolean)
+    Protected Overrides Sub SetChanged(ByVal blnRequiresPublishing As Boolean)
         If Dirty IsNot Nothing Then Dirty.Dirty = True
         If blnRequiresPublishing AndAlso Publish IsNot Nothing Then Publish.RequiresPublishing = True
     End Sub

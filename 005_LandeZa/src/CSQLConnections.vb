@@ -8,17 +8,19 @@ Imports FOXCollection
 ''' and RunSettings set here are handed to every connection in the collection and to each one added.
 ''' </summary>
 Public Class CSQLConnections
-    Inherits CGeneric_Collection
+    Inherits CLetterConnections(Of CSQLConnection)
 
     Private mobjDiag As CDiag
-    Private mobjDirty As CDirty
-    Private mobjPublish As CPublish
     Private mobjCredentials As CCredentials
     Private mobjDLLChecker As CDLLChecker
     Private mobjRunSettings As CRunSettings
 
     Public Event SQLConnectionAdded(ByVal objSQLConnection As CSQLConnection)
     Public Event UpdateSQLConnectionLetterInAllActionsEvent(ByVal strOldLetter As String, ByVal strNewLetter As String)
+
+    Public Sub New()
+        MyBase.New(Function(o) o.Letter, Sub(o, s) o.Letter = s)
+    End Sub
 
 #Region " Properties "
 
@@ -47,13 +49,6 @@ Public Class CSQLConnections
     End Property
 
     Public Property Dirty As CDirty
-        Get
-            Return mobjDirty
-        End Get
-        Set(value As CDirty)
-            mobjDirty = value
-        End Set
-    End Property
 
     Public Property DLLChecker As CDLLChecker
         Get
@@ -68,13 +63,6 @@ Public Class CSQLConnections
     End Property
 
     Public Property Publish As CPublish
-        Get
-            Return mobjPublish
-        End Get
-        Set(value As CPublish)
-            mobjPublish = value
-        End Set
-    End Property
 
     Public Property RunSettings As CRunSettings
         Get
@@ -138,9 +126,8 @@ Public Class CSQLConnections
                 .DLLChecker = mobjDLLChecker
                 .RunSettings = mobjRunSettings
             End With
-            MyBase.Add(objSQLConnection, objSQLConnection.Letter)
+            AddConnection(objSQLConnection)
             RaiseEvent SQLConnectionAdded(objSQLConnection)
-            SetChanged()
             Return True
         Catch ex As Exception
             MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, Err.Number, ex.Message)
@@ -149,34 +136,8 @@ Public Class CSQLConnections
     End Function
 
     Public Sub DeleteSQLConnection(ByVal strLetter As String)
-        Try
-            If Not MyBase.ItemExists(strLetter) Then Exit Sub
-            MyBase.Remove(strLetter)
-            SetChanged()
-        Catch ex As Exception
-            MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, Err.Number, ex.Message)
-        End Try
+        DeleteConnection(strLetter)
     End Sub
-
-    ''' <summary>
-    ''' Gives the first free letter from A to Z that is not in strExcludedLetters; False when none is free.
-    ''' </summary>
-    Public Function GetNextAvailableLetter(ByRef strLetter As String, Optional ByVal strExcludedLetters As String = "") As Boolean
-        For intChar As Integer = Asc("A") To Asc("Z")
-            If LetterIsAvailable(Chr(intChar)) AndAlso InStr(strExcludedLetters.ToUpper, Chr(intChar)) = 0 Then
-                strLetter = Chr(intChar)
-                Return True
-            End If
-        Next
-        Return False
-    End Function
-
-    Public Function LetterIsAvailable(ByVal strLetter As String) As Boolean
-        If strLetter Is Nothing Then Return False
-        strLetter = strLetter.Trim.ToUpper
-        If strLetter.Length <> 1 OrElse strLetter < "A" OrElse strLetter > "Z" Then Return False
-        Return Not MyBase.ItemExists(strLetter)
-    End Function
 
     ''' <summary>
     ''' Changes the connection under strOrigLetter and moves it to strNewLetter when that differs
@@ -189,36 +150,26 @@ Public Class CSQLConnections
                                    ByVal strDatabase As String, ByVal strNote As String, ByVal strTimeout As String,
                                    Optional ByVal blnUpdateNote As Boolean = True)
         Try
-            Dim objSQLConnection As CSQLConnection = SQLConnection(strOrigLetter)
-            If objSQLConnection Is Nothing Then Exit Sub
-            strNewLetter = strNewLetter.Trim.ToUpper
-            Dim blnNewLetter As Boolean = Not String.Equals(objSQLConnection.Letter, strNewLetter, StringComparison.OrdinalIgnoreCase)
-            If blnNewLetter AndAlso Not LetterIsAvailable(strNewLetter) Then Exit Sub
-            With objSQLConnection
-                .Server = strServer
-                .ServerType = venmServerType
-                .Port = strPort
-                .AuthType = venmAuthType
-                .CredentialGUID = strCredentialGUID
-                .Database = strDatabase
-                .Timeout = strTimeout
-                If blnUpdateNote Then .Note = strNote
-            End With
-            If blnNewLetter Then
-                MyBase.Remove(strOrigLetter)
-                objSQLConnection.Letter = strNewLetter
-                MyBase.Add(objSQLConnection, strNewLetter)
-                RaiseEvent UpdateSQLConnectionLetterInAllActionsEvent(strOrigLetter, strNewLetter)
+            If UpdateConnection(strOrigLetter, strNewLetter, Sub(o)
+                                                                 o.Server = strServer
+                                                                 o.ServerType = venmServerType
+                                                                 o.Port = strPort
+                                                                 o.AuthType = venmAuthType
+                                                                 o.CredentialGUID = strCredentialGUID
+                                                                 o.Database = strDatabase
+                                                                 o.Timeout = strTimeout
+                                                                 If blnUpdateNote Then o.Note = strNote
+                                                             End Sub) Then
+                RaiseEvent UpdateSQLConnectionLetterInAllActionsEvent(strOrigLetter, strNewLetter.Trim.ToUpper)
             End If
-            SetChanged()
         Catch ex As Exception
             MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, Err.Number, ex.Message)
         End Try
     End Sub
 
-    Private Sub SetChanged()
-        If mobjDirty IsNot Nothing Then mobjDirty.Dirty = True
-        If mobjPublish IsNot Nothing Then mobjPublish.RequiresPublishing = True
+    Protected Overrides Sub SetChanged(ByVal blnRequiresPublishing As Boolean)
+        If Dirty IsNot Nothing Then Dirty.Dirty = True
+        If blnRequiresPublishing AndAlso Publish IsNot Nothing Then Publish.RequiresPublishing = True
     End Sub
 
 #End Region
