@@ -1,0 +1,142 @@
+Imports System.Windows.Forms
+Imports FoxHub
+Imports FOXEnum
+
+Partial Public Class ManagerTests
+
+    ''' <summary>Adds a bot in the Bots view, shows the view and selects the bot's row; returns the bot.</summary>
+    Private Shared Function SelectNewBot(ByVal frm As frmManager) As Object
+        Dim strBot As String = "FOXBOT-" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper()
+        Dim objBotView As Object = GetMember(frm, "ucBotView_FTMgr1")
+        objBotView.DoCmd_AddBot(strBot, "", "", genmWindowsUser.NONE, 0)
+        CallMember(frm, "HandleMainNavBar_Click", genmMgrView.BotScreen)
+        Pump()
+        Dim objGrid As Object = objBotView.GetType().GetProperty("UcGrid1", menmFLAGS).GetValue(objBotView)
+        objGrid.SetSelectedRow(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CStr(objGrid.GetRowTag(i).BotComputerName) = strBot), False, True)
+        Return CType(GetMember(frm, "mobjSession").Bots.Values, IEnumerable).Cast(Of Object).Single(Function(b) CStr(b.BotComputerName) = strBot)
+    End Function
+
+    ''' <summary>A popup menu item of the hub's current view, as the toolbar raises it.</summary>
+    Private Shared Sub ClickPopup(ByVal frm As frmManager, ByVal strKey As String)
+        CallMember(frm, "tbrMain_MenuItemClicked", strKey, "", False)
+        Pump()
+    End Sub
+
+    ''' <summary>Answers Yes to the message boxes a call asks.</summary>
+    Private Shared Sub AnswerYes(ByVal frmSeen As Form)
+        If frmSeen.DialogResult = DialogResult.None Then frmSeen.DialogResult = DialogResult.Yes
+    End Sub
+
+    Private Shared Function StoredBots(ByVal frm As frmManager) As IEnumerable(Of DraroRa.CBot)
+        Dim objStore As New FOXSession.CMgrConfig With {.Bots = New DraroRa.CBots}
+        objStore.ConfigPath = GetMember(frm, "mobjMgrConfig").ConfigPath
+        Assert.True(objStore.ReadBotsFromConfig())
+        Return objStore.Bots.Values
+    End Function
+
+    ''' <summary>Edit in the Bots view's popup: the notes given in frmBot are kept in FTManager.mdb.</summary>
+    <Fact>
+    Public Sub BotsViewEditIsStored()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objBot As Object = SelectNewBot(frm)
+            WithModalsClosed(frm, Sub() ClickPopup(frm, "mnuPopupBotsEdit"),
+                             Sub(frmSeen)
+                                 If Not TypeOf frmSeen Is frmBot OrElse frmSeen.DialogResult = DialogResult.OK Then Exit Sub
+                                 GetType(frmBot).GetProperty("mobjFormLayoutEngine", menmFLAGS).GetValue(frmSeen).NotesText = "edited notes"
+                                 GetType(frmBot).GetMethod("HandleOKClick", menmFLAGS).Invoke(frmSeen, Nothing)
+                             End Sub)
+            Assert.Equal("edited notes", StoredBots(frm).Single(Function(b) b.BotID = CInt(objBot.BotID)).Notes)
+        End Using
+    End Sub
+
+    ''' <summary>Delete in the Bots view's popup, confirmed: the bot leaves the session and FTManager.mdb.</summary>
+    <Fact>
+    Public Sub BotsViewDeleteRemovesTheBot()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim intBotID As Integer = SelectNewBot(frm).BotID
+            WithModalsClosed(frm, Sub() ClickPopup(frm, "mnuPopupBotsDelete"), AddressOf AnswerYes)
+            Assert.False(CBool(GetMember(frm, "mobjSession").Bots.ContainsKey(intBotID)))
+            Assert.DoesNotContain(intBotID, StoredBots(frm).Select(Function(b) b.BotID))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Find in the Bots view's popup: frmScan's scan finds this machine's service (started here as the
+    ''' service does), its completion fills the list, and the found bot checked and taken with OK is stored.
+    ''' </summary>
+    <Fact>
+    Public Sub BotsViewScanFindsAndAddsThisMachine()
+        Using frm As frmManager = StartHubBehindLicence(), objService As New DraroRa.CServiceListener
+            objService.Initialize()
+            Dim objBots As Object = GetMember(frm, "mobjSession").Bots
+            For Each objOld As Object In CType(objBots.Values, IEnumerable).Cast(Of Object).Where(Function(b) String.Equals(CStr(b.BotComputerName), Environment.MachineName, StringComparison.OrdinalIgnoreCase)).ToList()
+                GetMember(frm, "mobjMgrConfig").RemoveBot(objOld)
+                objBots.RemoveByKey(CInt(objOld.BotID))
+            Next
+            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.BotScreen)
+            Pump()
+            Dim strCompleted As String = Nothing
+            WithModalsClosed(frm, Sub() ClickPopup(frm, "mnuPopupBotsFind"),
+                             Sub(frmSeen)
+                                 If Not TypeOf frmSeen Is frmScan OrElse frmSeen.DialogResult = DialogResult.OK Then Exit Sub
+                                 Dim dtmUntil As Date = Now.AddSeconds(15)
+                                 Do Until frmSeen.Text <> "Scanning..." AndAlso frmSeen.Text <> "Scan" OrElse Now > dtmUntil
+                                     Application.DoEvents()
+                                 Loop
+                                 strCompleted = frmSeen.Text
+                                 Dim objGrid As Object = GetType(frmScan).GetProperty("grdBots", menmFLAGS).GetValue(frmSeen)
+                                 objGrid.RowChecked(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CStr(objGrid.GetCellText(i, 1)) = Environment.MachineName) - 1) = True
+                                 GetType(frmScan).GetMethod("HandleButtonBarOK_Clicked", menmFLAGS).Invoke(frmSeen, Nothing)
+                             End Sub)
+            Assert.Equal("Scan completed", strCompleted)
+            Assert.Contains(StoredBots(frm), Function(b) b.BotComputerName = Environment.MachineName AndAlso b.WindowsUser = genmWindowsUser.CORP_Service)
+        End Using
+    End Sub
+
+    ''' <summary>Shows the Jobs view and selects the job's row.</summary>
+    Private Shared Sub SelectJob(ByVal frm As frmManager, ByVal strJob As String)
+        CallMember(frm, "HandleMainNavBar_Click", genmMgrView.JobScreen)
+        Pump()
+        Dim objJobView As Object = GetMember(frm, "ucJobView_FTMgr1")
+        Dim objGrid As Object = objJobView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objJobView)
+        objGrid.SetSelectedRow(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CStr(objGrid.GetRowTag(i).JobName) = strJob), False, True)
+    End Sub
+
+    ''' <summary>Edit in the Jobs view's popup: a solo job's notes given in frmSoloJob are kept in FTManager.mdb.</summary>
+    <Fact>
+    Public Sub JobsViewEditIsStored()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strJob As String = "Edit " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim objProject As FOXProject.CProject = NewProject(strJob)
+            GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer), genmMgrJobType.Solo, CType(0, genmDataSourceType), "", 0)
+            SelectJob(frm, strJob)
+            WithModalsClosed(frm, Sub() ClickPopup(frm, "mnuPopupJobsEdit"),
+                             Sub(frmSeen)
+                                 If Not TypeOf frmSeen Is frmSoloJob OrElse frmSeen.DialogResult = DialogResult.OK Then Exit Sub
+                                 GetType(frmSoloJob).GetProperty("mobjFormLayoutEngine", menmFLAGS).GetValue(frmSeen).NotesText = "edited notes"
+                                 GetType(frmSoloJob).GetMethod("HandleOKClick", menmFLAGS).Invoke(frmSeen, Nothing)
+                             End Sub)
+            Dim objStored As New DraroRa.CJobs
+            Assert.True(GetMember(frm, "mobjMgrConfig").ReadJobs(objStored))
+            Assert.Equal("edited notes", objStored.Values.Single(Function(j) j.JobName = strJob).Notes)
+        End Using
+    End Sub
+
+    ''' <summary>Delete in the Jobs view's popup, confirmed: the job and the schedule that runs it leave the session and FTManager.mdb.</summary>
+    <Fact>
+    Public Sub JobsViewDeleteRemovesItsSchedules()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strJob As String = CStr(ScheduleNewJob(frm).JobName)
+            SelectJob(frm, strJob)
+            WithModalsClosed(frm, Sub() ClickPopup(frm, "mnuPopupJobsDelete"), AddressOf AnswerYes)
+            Dim objJobs As New DraroRa.CJobs
+            Assert.True(GetMember(frm, "mobjMgrConfig").ReadJobs(objJobs))
+            Assert.DoesNotContain(strJob, objJobs.Values.Select(Function(j) j.JobName))
+            Dim objSchedules As New DraroRa.CScheduleItems
+            Assert.True(GetMember(frm, "mobjMgrConfig").ReadScheduleItems(objSchedules))
+            Assert.DoesNotContain(strJob, objSchedules.Values.Select(Function(s) s.ScheduleItemName))
+            Assert.DoesNotContain(strJob, CType(GetMember(frm, "mobjSession").ScheduleItems, DraroRa.CScheduleItems).Values.Select(Function(s) s.ScheduleItemName))
+        End Using
+    End Sub
+
+End Class
