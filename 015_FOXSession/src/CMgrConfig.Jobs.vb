@@ -129,6 +129,7 @@ Partial Public Class CMgrConfig
             rs.Fields("NumberOfWeeks").Value = CStr(.NumberOfWeeks)
             rs.Fields("NumberOfRuns").Value = CStr(.NumberOfRuns)
             rs.Fields("Notes").Value = If(.Notes, "")
+            rs.Fields("Active").Value = .Active
         End With
     End Sub
 
@@ -192,6 +193,7 @@ Partial Public Class CMgrConfig
                         .NumberOfWeeks = FieldVal(rsItems, "NumberOfWeeks", "")
                         .NumberOfRuns = FieldVal(rsItems, "NumberOfRuns", "")
                         .Notes = CStr(FieldVal(rsItems, "Notes", ""))
+                        .Active = CBool(FieldVal(rsItems, "Active", True))
                     End With
                     ReadJobNames(db, "tblScheduleItemJobs", "ScheduleID", objItem.ScheduleID, objItem.JobIDs)
                     objScheduleItems.Add(objItem.ScheduleID, objItem)

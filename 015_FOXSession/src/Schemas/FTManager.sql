@@ -25,7 +25,7 @@ CREATE TABLE tblScheduleItems (
   RecurrenceRule LONG, EndType LONG, StartDateTime DATETIME, EndDateTime DATETIME,
   Sunday BIT, Monday BIT, Tuesday BIT, Wednesday BIT, Thursday BIT, Friday BIT, Saturday BIT,
   NumberOfMinutes TEXT(50), NumberOfHours TEXT(50), NumberOfDays TEXT(50), NumberOfWeeks TEXT(50),
-  NumberOfRuns TEXT(50), Notes MEMO);
+  NumberOfRuns TEXT(50), Notes MEMO, Active BIT);
 CREATE TABLE tblScheduleItemJobs (
   ScheduleItemJobID INTEGER PRIMARY KEY AUTOINCREMENT, ScheduleID LONG, JobID LONG, JobName TEXT(255));
 CREATE TABLE tblTriggers (
