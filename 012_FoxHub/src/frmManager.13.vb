@@ -145,6 +145,7 @@ Partial Public Class frmManager
                 .AddMenuItem(mstrPOPUPMENU_TRIGGERITEMS_DELETE, ccToolbar.genmMenuItemType.cctlMenuItemButton, "Delete", , , , New KeyEventArgs(Keys.Delete))
                 .AddMenuItem(mstrPOPUPMENU_TRIGGERITEMS_DETAILSDIV, ccToolbar.genmMenuItemType.cctlMenuItemDivider)
                 .AddMenuItem(mstrPOPUPMENU_TRIGGERITEMS_DISABLE, ccToolbar.genmMenuItemType.cctlMenuItemButton, "Disable", , , , New KeyEventArgs(Keys.F9))
+                .AddMenuItem(mstrPOPUPMENU_TRIGGERITEMS_ENABLE, ccToolbar.genmMenuItemType.cctlMenuItemButton, "Enable")
             End With
         End With
 

@@ -131,9 +131,10 @@ Partial Public Class frmManager
                     Case genmMgrView.TriggersView
                         Select Case strKey
 
-                            Case mstrPOPUPMENU_TRIGGERITEMS_ADD : ucTriggerView_FTMgr1.ShowRichMenu()
+                            Case mstrPOPUPMENU_TRIGGERITEMS_ADD : ucTriggerView_FTMgr1.DoCmd_AddTriggerByType()
                             Case mstrPOPUPMENU_TRIGGERITEMS_DELETE : ucTriggerView_FTMgr1.DoCmd_DeleteTrigger()
                             Case mstrPOPUPMENU_TRIGGERITEMS_EDIT : ucTriggerView_FTMgr1.DoCmd_EditTrigger()
+                            Case mstrPOPUPMENU_TRIGGERITEMS_ENABLE : ucTriggerView_FTMgr1.DoCmd_SetTriggerStatus(False)
                             Case mstrPOPUPMENU_TRIGGERITEMS_DISABLE
                                 ' The menu item's Checked state is the source of truth for the
                                 ' toggle. It is flipped first, and the new value is passed on. For

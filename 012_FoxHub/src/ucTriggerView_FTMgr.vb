@@ -1200,7 +1200,9 @@ ErrorHandler:
             .ShowDialog(Me)
             If Not .DialogResult = Windows.Forms.DialogResult.OK Then GoTo ExitHere
 
-            Call DoCmd_AddTrigger(.TriggerType, intTRACE_INDENT)
+            ' The chosen type passes the rich menu's licence check and limit, as its menu item would.
+            Dim venmFeatureID As genmFeatureID = If(.TriggerType = genmMgrTriggerType.Idle_Trigger, genmFeatureID.Idle_Triggers, genmFeatureID.File_Triggers)
+            Call mobjRichMenu_ActionSelected(.TriggerType, mobjSession.LicenseActivationHelper.Edition.Features.ItemByFeatureID(venmFeatureID).Value, venmFeatureID)
         End With
 
 ExitHere:
@@ -1293,6 +1295,8 @@ ErrorHandler:
         If objTriggerItem Is Nothing Then Exit Sub
 
         RaiseEvent RunTriggerJobs(objTriggerItem)
+        ' The jobs the trigger queued show in the manager's Running view, refreshed on its thread.
+        If Me.InvokeRequired Then Me.BeginInvoke(New Action(Of genmMgrView)(AddressOf RaiseRefreshManagerView), genmMgrView.RunningView) Else RaiseRefreshManagerView(genmMgrView.RunningView)
         On Error Resume Next
         objSyncObj = Nothing
         Exit Sub
@@ -1305,6 +1309,10 @@ ErrorHandler:
         End If
         Resume Next
 
+    End Sub
+
+    Private Sub RaiseRefreshManagerView(ByVal venmMgrView As genmMgrView)
+        RaiseEvent RefreshManagerView(venmMgrView)
     End Sub
 
     ''' <summary>

@@ -1,0 +1,150 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports FoxHub
+Imports FOXEnum
+
+Partial Public Class ManagerTests
+
+    ''' <summary>
+    ''' Adds a job of the type the trigger dialogs list (the file dialog Job, the idle dialog Fusion)
+    ''' and a trigger for it through the Triggers view's add command and its dialog, whose fields
+    ''' are filled so its validation passes; returns the stored trigger.
+    ''' </summary>
+    Private Shared Function AddTriggerThroughTheDialog(ByVal frm As frmManager, ByVal venmType As genmMgrTriggerType, ByVal strFolder As String) As DraroRa.CTriggerItem
+        Dim strName As String = "Trig " & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim objProject As FOXProject.CProject = NewProject(strName)
+        Dim objJobView As Object = GetMember(frm, "ucJobView_FTMgr1")
+        objJobView.DoCmd_AddJob(strName, objProject.FullPath, "", Nothing, objProject, New List(Of Integer),
+                                If(venmType = genmMgrTriggerType.File_Trigger, genmMgrJobType.Job, genmMgrJobType.Fusion), CType(0, genmDataSourceType), "", 0)
+        Dim objJob As Object = CType(GetMember(frm, "mobjSession").Jobs.Values, IEnumerable).Cast(Of Object).Single(Function(j) CStr(j.JobName) = strName)
+        Dim objView As Object = GetMember(frm, "ucTriggerView_FTMgr1")
+        ' The view the nav bar would show (the licence leaves it blocked).
+        objView.CurrentMgrView = genmMgrView.TriggerScreen
+        Dim blnFilled As Boolean = False
+        WithModalsClosed(frm, Sub() objView.DoCmd_AddTrigger(venmType, 1),
+                         Sub(frmSeen)
+                             If blnFilled OrElse Not (TypeOf frmSeen Is frmTrigger_File OrElse TypeOf frmSeen Is frmTrigger_Idle) Then Exit Sub
+                             blnFilled = True
+                             Dim objLayout As Object = frmSeen.GetType().GetProperty("mobjFormLayoutEngine", menmFLAGS).GetValue(frmSeen)
+                             objLayout.Control("txtName").Text = strName
+                             objLayout.Control("txtJob").SelectItemByTag(CStr(objJob.JobID), True)
+                             If venmType = genmMgrTriggerType.File_Trigger Then
+                                 objLayout.Control("txtFile").Text = "*.txt"
+                                 objLayout.Control("txtLookIn").Text = strFolder
+                                 objLayout.Control("txtMoveTo").Text = IO.Path.Combine(strFolder, "done")
+                             Else
+                                 objLayout.Control("txtIdleTime").Text = "1"
+                                 objLayout.Control("cboIdleTime").SelectItemByTag(CStr(genmIdleTriggerTimeType.SECONDS), True)
+                             End If
+                             frmSeen.GetType().GetMethod("HandleOKClick", menmFLAGS).Invoke(frmSeen, Nothing)
+                         End Sub)
+        Dim objStored As New DraroRa.CTriggerItems
+        Assert.True(GetMember(frm, "mobjMgrConfig").ReadTriggerItems(objStored))
+        Dim objTrigger As DraroRa.CTriggerItem = objStored.Values.Single(Function(t) t.TriggerItemName = strName)
+        Assert.Equal(CStr(objJob.JobName), objTrigger.JobIDs(CInt(objJob.JobID)))
+        Return objTrigger
+    End Function
+
+    ''' <summary>Starts the session's trigger thread, as the session's start does past the licence check, and runs the call.</summary>
+    Private Shared Sub WithTriggerThread(ByVal frm As frmManager, ByVal objCall As Action)
+        Dim objSession As Object = GetMember(frm, "mobjSession")
+        objSession.TriggerItemsThread.Win32Helper = objSession.FTWin32Helper
+        objSession.TriggerItemsThread.StartThread(objSession.Diag, objSession.TriggerItems, objSession.ServiceClient)
+        Try
+            objCall()
+        Finally
+            objSession.TriggerItemsThread.StopThread()
+        End Try
+    End Sub
+
+    ''' <summary>Waits for the job of the trigger to be queued by it; returns the queue item or Nothing.</summary>
+    Private Shared Function WaitForTriggerQueueItem(ByVal frm As frmManager, ByVal objTrigger As DraroRa.CTriggerItem, ByVal intSeconds As Integer) As Object
+        Dim objQueue As Object = GetMember(frm, "mobjQueueItems")
+        Dim dtmUntil As Date = Now.AddSeconds(intSeconds)
+        Do
+            Application.DoEvents()
+            For Each objItem As Object In CType(objQueue.Values, IEnumerable)
+                If CInt(objItem.TriggerItemID) = objTrigger.TriggerItemID Then Return objItem
+            Next
+            Threading.Thread.Sleep(50)
+        Loop While Now < dtmUntil
+        Return Nothing
+    End Function
+
+    ''' <summary>A file trigger added through the Triggers view's dialog is listed and stored in FTManager.mdb.</summary>
+    <Fact>
+    Public Sub FileTriggerAddedThroughTheDialogIsStored()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strFolder As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "trig" & Guid.NewGuid().ToString("N"))).FullName
+            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger, strFolder)
+            Assert.Equal(genmMgrTriggerType.File_Trigger, objTrigger.TriggerType)
+            Assert.Equal(strFolder, objTrigger.FolderToLookIn)
+            Assert.Equal({"*.txt"}, objTrigger.FilesToLookFor.ToArray())
+            Assert.False(objTrigger.Disabled)
+            Assert.NotNull(GetMember(frm, "mobjSession").TriggerItems.TriggerItem(objTrigger.TriggerItemID))
+        End Using
+    End Sub
+
+    ''' <summary>The popup's Disable (F9) and Enable switch the selected trigger off and on in FTManager.mdb.</summary>
+    <Fact>
+    Public Sub TriggerPopupDisablesAndEnablesTheStoredTrigger()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger, IO.Path.GetTempPath())
+            SetMember(frm, "mvenmCurrentMgrView", genmMgrView.TriggersView)
+            Dim objView As Object = GetMember(frm, "ucTriggerView_FTMgr1")
+            Dim objGrid As Object = objView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objView)
+            objGrid.SetSelectedRow(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CInt(objGrid.GetRowTag(i).TriggerItemID) = objTrigger.TriggerItemID), False, True)
+            For Each strItem As String In {"mnuPopupTriggerItemsDisable", "mnuPopupTriggerItemsEnable"}
+                CallMember(frm, "tbrMain_MenuItemClicked", strItem, "", False)
+                Dim objStored As New DraroRa.CTriggerItems
+                GetMember(frm, "mobjMgrConfig").ReadTriggerItems(objStored)
+                Assert.Equal(strItem.EndsWith("Disable"), objStored.TriggerItem(objTrigger.TriggerItemID).Disabled)
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>The popup's Add... opens the trigger type dialog; the licence, refusing both trigger types, shows its message and nothing is added.</summary>
+    <Fact>
+    Public Sub TriggerTypeDialogKeepsTheLicenceCheck()
+        Using frm As frmManager = StartHubBehindLicence()
+            SetMember(frm, "mvenmCurrentMgrView", genmMgrView.TriggersView)
+            Dim intTriggers As Integer = GetMember(frm, "mobjSession").TriggerItems.Count
+            Dim lstSeen As New List(Of String)
+            WithModalsClosed(frm, Sub() CallMember(frm, "tbrMain_MenuItemClicked", "mnuPopupTriggerItemsAdd", "", False),
+                             Sub(frmSeen)
+                                 lstSeen.Add(frmSeen.GetType().Name)
+                                 If TypeOf frmSeen Is frmTriggerType Then frmSeen.GetType().GetMethod("HandleOKClick", menmFLAGS).Invoke(frmSeen, Nothing)
+                             End Sub)
+            Assert.Equal(GetType(frmTriggerType).Name, lstSeen.First())
+            Assert.Equal(2, lstSeen.Count)
+            Assert.Equal(intTriggers, CInt(GetMember(frm, "mobjSession").TriggerItems.Count))
+        End Using
+    End Sub
+
+    ''' <summary>A file dropped in a file trigger's folder is moved on and the trigger's job is queued.</summary>
+    <Fact>
+    Public Sub FileDroppedInTheFolderQueuesTheTriggersJob()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strFolder As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "trig" & Guid.NewGuid().ToString("N"))).FullName
+            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger, strFolder)
+            WithTriggerThread(frm, Sub()
+                                       IO.File.WriteAllText(IO.Path.Combine(strFolder, "orders.txt"), "1")
+                                       Dim objQueued As Object = WaitForTriggerQueueItem(frm, objTrigger, 20)
+                                       Assert.NotNull(objQueued)
+                                       Assert.Equal(genmMgrSourceType.Trigger, CType(objQueued.SourceType, genmMgrSourceType))
+                                   End Sub)
+            Assert.True(IO.File.Exists(IO.Path.Combine(strFolder, "done", "orders.txt")))
+        End Using
+    End Sub
+
+    ''' <summary>An idle trigger with the dialog's shortest idle time queues its job once the machine has been idle that long.</summary>
+    <Fact>
+    Public Sub IdleTriggerQueuesItsJobAfterItsIdleTime()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.Idle_Trigger, "")
+            Assert.Equal(1, objTrigger.IdleTriggerTime)
+            WithTriggerThread(frm, Sub() Assert.NotNull(WaitForTriggerQueueItem(frm, objTrigger, 20)))
+        End Using
+    End Sub
+
+End Class
