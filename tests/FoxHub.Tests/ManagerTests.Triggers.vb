@@ -71,6 +71,14 @@ Partial Public Class ManagerTests
         Return Nothing
     End Function
 
+    ''' <summary>Selects the trigger's row in the Triggers view, the view the hub shows.</summary>
+    Private Shared Sub SelectTrigger(ByVal frm As frmManager, ByVal objTrigger As DraroRa.CTriggerItem)
+        SetMember(frm, "mvenmCurrentMgrView", genmMgrView.TriggersView)
+        Dim objView As Object = GetMember(frm, "ucTriggerView_FTMgr1")
+        Dim objGrid As Object = objView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objView)
+        objGrid.SetSelectedRow(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CInt(objGrid.GetRowTag(i).TriggerItemID) = objTrigger.TriggerItemID), False, True)
+    End Sub
+
     ''' <summary>A file trigger added through the Triggers view's dialog is listed and stored in FTManager.mdb.</summary>
     <Fact>
     Public Sub FileTriggerAddedThroughTheDialogIsStored()
@@ -90,10 +98,7 @@ Partial Public Class ManagerTests
     Public Sub TriggerPopupDisablesAndEnablesTheStoredTrigger()
         Using frm As frmManager = StartHubBehindLicence()
             Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger, IO.Path.GetTempPath())
-            SetMember(frm, "mvenmCurrentMgrView", genmMgrView.TriggersView)
-            Dim objView As Object = GetMember(frm, "ucTriggerView_FTMgr1")
-            Dim objGrid As Object = objView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objView)
-            objGrid.SetSelectedRow(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CInt(objGrid.GetRowTag(i).TriggerItemID) = objTrigger.TriggerItemID), False, True)
+            SelectTrigger(frm, objTrigger)
             For Each strItem As String In {"mnuPopupTriggerItemsDisable", "mnuPopupTriggerItemsEnable"}
                 CallMember(frm, "tbrMain_MenuItemClicked", strItem, "", False)
                 Dim objStored As New DraroRa.CTriggerItems
@@ -102,6 +107,48 @@ Partial Public Class ManagerTests
             Next
         End Using
     End Sub
+
+    ''' <summary>The popup's Edit... opens the trigger's dialog; its changed folder is stored.</summary>
+    <Fact>
+    Public Sub TriggerPopupEditStoresTheChangedFolder()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger, IO.Path.GetTempPath())
+            SelectTrigger(frm, objTrigger)
+            Dim strFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "edited")
+            WithModalsClosed(frm, Sub() CallMember(frm, "tbrMain_MenuItemClicked", "mnuPopupTriggerItemsEdit", "", False),
+                             Sub(frmSeen)
+                                 If Not TypeOf frmSeen Is frmTrigger_File OrElse frmSeen.DialogResult = DialogResult.OK Then Exit Sub
+                                 GetType(frmTrigger_File).GetProperty("mobjFormLayoutEngine", menmFLAGS).GetValue(frmSeen).Control("txtLookIn").Text = strFolder
+                                 GetType(frmTrigger_File).GetMethod("HandleOKClick", menmFLAGS).Invoke(frmSeen, Nothing)
+                             End Sub)
+            Dim objStored As New DraroRa.CTriggerItems
+            GetMember(frm, "mobjMgrConfig").ReadTriggerItems(objStored)
+            Assert.Equal(strFolder, objStored.TriggerItem(objTrigger.TriggerItemID).FolderToLookIn)
+            Assert.Equal(objTrigger.TriggerItemName, objStored.TriggerItem(objTrigger.TriggerItemID).TriggerItemName)
+        End Using
+    End Sub
+
+    ''' <summary>The popup's Delete, confirmed, removes the trigger from the view and FTManager.mdb.</summary>
+    <Fact>
+    Public Sub TriggerPopupDeleteRemovesTheStoredTrigger()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger, IO.Path.GetTempPath())
+            SelectTrigger(frm, objTrigger)
+            WithModalsClosed(frm, Sub() CallMember(frm, "tbrMain_MenuItemClicked", "mnuPopupTriggerItemsDelete", "", False),
+                             Sub(frmSeen)
+                                 Dim btnYes As Button = FindAll(Of Button)(frmSeen).FirstOrDefault(Function(b) b.DialogResult = DialogResult.Yes OrElse b.Text.Replace("&", "") = "Yes")
+                                 If btnYes IsNot Nothing Then btnYes.PerformClick()
+                             End Sub)
+            Dim objStored As New DraroRa.CTriggerItems
+            GetMember(frm, "mobjMgrConfig").ReadTriggerItems(objStored)
+            Assert.Null(objStored.TriggerItem(objTrigger.TriggerItemID))
+            Assert.Null(GetMember(frm, "mobjSession").TriggerItems.TriggerItem(objTrigger.TriggerItemID))
+        End Using
+    End Sub
+
+    Private Shared Function FindAll(Of T As Control)(ByVal ctlParent As Control) As IEnumerable(Of T)
+        Return ctlParent.Controls.Cast(Of Control).SelectMany(Function(c) If(TypeOf c Is T, {DirectCast(c, T)}, Enumerable.Empty(Of T)).Concat(FindAll(Of T)(c)))
+    End Function
 
     ''' <summary>The popup's Add... opens the trigger type dialog; the licence, refusing both trigger types, shows its message and nothing is added.</summary>
     <Fact>
