@@ -147,6 +147,40 @@ Public Class ucItemsView
     Public Property SelectedItem As Object
     ''' <summary>The view shown, the project bar's view number.</summary>
     Public Property View As Integer
+
+    Private mlstImport As CheckedListBox
+    Private mobjImportInfo As Dictionary(Of genmViewCenterView, Tuple(Of List(Of Object), List(Of Boolean)))
+
+    ''' <summary>
+    ''' The items a project import offers, by view, each with whether it is picked (as FOXProject's
+    ''' CProjectImport takes them): set, they are listed to tick; read, the ticks are handed back.
+    ''' </summary>
+    Public Property ImportInfo As Dictionary(Of genmViewCenterView, Tuple(Of List(Of Object), List(Of Boolean)))
+        Get
+            Dim intRow As Integer = 0
+            If mobjImportInfo Is Nothing Then Return Nothing
+            For Each objEntry In mobjImportInfo
+                For intItem As Integer = 0 To objEntry.Value.Item1.Count - 1
+                    objEntry.Value.Item2(intItem) = mlstImport.GetItemChecked(intRow)
+                    intRow += 1
+                Next
+            Next
+            Return mobjImportInfo
+        End Get
+        Set(value As Dictionary(Of genmViewCenterView, Tuple(Of List(Of Object), List(Of Boolean))))
+            mobjImportInfo = value
+            If mlstImport Is Nothing Then
+                mlstImport = New CheckedListBox With {.Name = "lstImport", .Dock = DockStyle.Fill, .CheckOnClick = True}
+                Me.Controls.Add(mlstImport)
+            End If
+            mlstImport.Items.Clear()
+            For Each objEntry In value
+                For intItem As Integer = 0 To objEntry.Value.Item1.Count - 1
+                    mlstImport.Items.Add(objEntry.Key.ToString & ": " & CStr(objEntry.Value.Item1(intItem)), objEntry.Value.Item2(intItem))
+                Next
+            Next
+        End Set
+    End Property
 End Class
 
 ''' <summary>A bar across the top with a message, a "more info" link and a close button.</summary>

@@ -16,7 +16,7 @@ using Xunit;
 
 namespace Foxtrot.Tests
 {
-    public class MainFormTests
+    public partial class MainFormTests
     {
         private static T Find<T>(Control ctlParent, Func<T, bool> fnMatch = null) where T : Control
         {
