@@ -5,8 +5,8 @@ Partial Public Class ucJobView_FTMgr
 
     ''' <summary>
     ''' The run thread: queues each job of mlstJobsToBeRun on the control's thread, in the order
-    ''' DoCmd_RunJob gave them (also those added while it runs). A job whose project is missing is
-    ''' reported through InvalidJobProject instead. Ends with LoadingQueueItems(False).
+    ''' DoCmd_RunJob gave them (also those added while it runs). A job whose project file is missing
+    ''' (or does not open) is reported through InvalidJobProject instead. Ends with LoadingQueueItems(False).
     ''' </summary>
     Private Sub ThreadWroker_RunJobs()
         Dim objJob As CJob
@@ -19,6 +19,12 @@ Partial Public Class ucJobView_FTMgr
                 End SyncLock
                 Dim objQueuedJob As CJob = objJob
                 Me.Invoke(Sub()
+                              ' A job read from FTManager.mdb has no project open yet: its botflow is opened from its file.
+                              If objQueuedJob.Project Is Nothing AndAlso IO.File.Exists(objQueuedJob.FullProjectPath) Then
+                                  Dim objProject As New FOXProject.CProject With {.SessionSettings = mobjSession.SessionSettings}
+                                  If objProject.OpenProject(objQueuedJob.FullProjectPath, False) Then objQueuedJob.Project = objProject
+                                  If objQueuedJob.JobType = FOXEnum.genmMgrJobType.Data AndAlso objQueuedJob.DataEng Is Nothing Then objQueuedJob.DataEng = GetDatabase(objQueuedJob.FullDatabasePath, objQueuedJob.SourceDatabaseType)
+                              End If
                               If objQueuedJob.Project Is Nothing OrElse Not IO.File.Exists(objQueuedJob.FullProjectPath) Then
                                   RaiseEvent InvalidJobProject(objQueuedJob)
                               Else

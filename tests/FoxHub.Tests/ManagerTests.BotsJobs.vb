@@ -27,6 +27,11 @@ Partial Public Class ManagerTests
         If frmSeen.DialogResult = DialogResult.None Then frmSeen.DialogResult = DialogResult.Yes
     End Sub
 
+    ''' <summary>The text of a message box (Mono's MessageBox form keeps it in msgbox_text).</summary>
+    Private Shared Function MessageText(ByVal frmSeen As Form) As String
+        Return CStr(frmSeen.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(frmSeen))
+    End Function
+
     Private Shared Function StoredBots(ByVal frm As frmManager) As IEnumerable(Of DraroRa.CBot)
         Dim objStore As New FOXSession.CMgrConfig With {.Bots = New DraroRa.CBots}
         objStore.ConfigPath = GetMember(frm, "mobjMgrConfig").ConfigPath
@@ -136,6 +141,50 @@ Partial Public Class ManagerTests
             Assert.True(GetMember(frm, "mobjMgrConfig").ReadScheduleItems(objSchedules))
             Assert.DoesNotContain(strJob, objSchedules.Values.Select(Function(s) s.ScheduleItemName))
             Assert.DoesNotContain(strJob, CType(GetMember(frm, "mobjSession").ScheduleItems, DraroRa.CScheduleItems).Values.Select(Function(s) s.ScheduleItemName))
+        End Using
+    End Sub
+
+    ''' <summary>Run in the Jobs view's popup on a job whose botflow file is gone: the hub warns with the job's name and queues nothing.</summary>
+    <Fact>
+    Public Sub RunningAJobWithoutItsProjectWarns()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strJob As String = "Missing " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, IO.Path.Combine(IO.Path.GetTempPath(), strJob & ".rpa"), "", Nothing, Nothing, New List(Of Integer), genmMgrJobType.Solo, CType(0, genmDataSourceType), "", 0)
+            SelectJob(frm, strJob)
+            Dim strWarning As String = Nothing
+            WithModalsClosed(frm, Sub()
+                                      ClickPopup(frm, "mnuPopupJobsRun")
+                                      Dim dtmUntil As Date = Now.AddSeconds(10)
+                                      Do Until strWarning IsNot Nothing OrElse Now > dtmUntil
+                                          Application.DoEvents()
+                                      Loop
+                                  End Sub,
+                             Sub(frmSeen)
+                                 strWarning = MessageText(frmSeen)
+                             End Sub)
+            Assert.Contains(strJob, strWarning)
+            Assert.DoesNotContain(strJob, CType(GetMember(frm, "mobjQueueItems").Values, IEnumerable).Cast(Of Object).Select(Function(q) CStr(q.Nickname)))
+        End Using
+    End Sub
+
+    ''' <summary>A job the hub read from FTManager.mdb (its botflow not open yet) runs from the Jobs view: its botflow is opened and it is queued.</summary>
+    <Fact>
+    Public Sub StoredJobRunsFromTheJobsView()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strJob As String = "Stored " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim objProject As FOXProject.CProject = NewProject(strJob)
+            GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer), genmMgrJobType.Solo, CType(0, genmDataSourceType), "", 0)
+            CallMember(frm, "LoadJobsAsynch")
+            SelectJob(frm, strJob)
+            Dim objQueue As Object = GetMember(frm, "mobjQueueItems")
+            WithModalsClosed(frm, Sub()
+                                      ClickPopup(frm, "mnuPopupJobsRun")
+                                      Dim dtmUntil As Date = Now.AddSeconds(10)
+                                      Do Until CType(objQueue.Values, IEnumerable).Cast(Of Object).Any(Function(q) CStr(q.Nickname) = strJob) OrElse Now > dtmUntil
+                                          Application.DoEvents()
+                                      Loop
+                                  End Sub, Sub(frmSeen) Assert.Null(MessageText(frmSeen)))
+            Assert.Contains(strJob, CType(objQueue.Values, IEnumerable).Cast(Of Object).Select(Function(q) CStr(q.Nickname)))
         End Using
     End Sub
 
