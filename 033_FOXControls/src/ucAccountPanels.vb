@@ -90,7 +90,8 @@ End Class
 
 ''' <summary>
 ''' The list beside the account panel for one menu: languages (sets the language), experience
-''' levels (raises ExperienceLevelChanged) or themes (switches the theme).
+''' levels (raises ExperienceLevelChanged) or themes (switches the theme). A language is set through
+''' the control core, which keeps it as the user's preference.
 ''' </summary>
 Public Class ucAccountSubPanel
     Inherits ucThemed
@@ -145,7 +146,7 @@ Public Class ucAccountSubPanel
                         If Not objDef.Enabled OrElse lstSeen.Contains(objDef) Then Continue For
                         lstSeen.Add(objDef)
                         Dim enmThis As genmLanguage = enmLanguage
-                        lstItems.Add(New KeyValuePair(Of String, Action)(objLang.GetLanguageName(enmThis), Sub() objLang.SetLanguage(enmThis)))
+                        lstItems.Add(New KeyValuePair(Of String, Action)(objLang.GetLanguageName(enmThis), Sub() ControlCore.SetLanguage(enmThis)))
                     Next
                 End If
         End Select

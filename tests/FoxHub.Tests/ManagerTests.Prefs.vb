@@ -99,4 +99,42 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Shows the account panel's sub-panel of this menu and clicks its item.</summary>
+    Private Shared Sub ClickAccountSubPanelItem(ByVal frm As frmManager, ByVal venmMenu As genmAccountPanelMenuType, ByVal strItem As String)
+        CallMember(frm, "ShowAccountPanel")
+        Pump()
+        CallMember(frm, "mobjAccountPanel_MenuHovered", venmMenu)
+        Pump()
+        Dim objSubPanel As Control = GetMember(frm, If(venmMenu = genmAccountPanelMenuType.eTheme, "mobjThemePanel", "mobjLanguagePanel"))
+        GetType(Control).GetMethod("OnClick", menmFLAGS).Invoke(objSubPanel.Controls("item" & strItem), {EventArgs.Empty})
+        Pump()
+    End Sub
+
+    ''' <summary>The theme chosen in the account panel recolours the hub and is kept in the user's prefs in FTConfiguration.mdb.</summary>
+    <Fact>
+    Public Sub AccountPanelSwitchesTheTheme()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objUser As FOXCore.CUser = SignInNewUser(frm, "pw")
+            ClickAccountSubPanelItem(frm, genmAccountPanelMenuType.eTheme, "Dark")
+            Dim objTheme As FOXThemes.CTheme = GetMember(frm, "mobjTheme")
+            Assert.True(objTheme.IsThemeDark)
+            Assert.Equal(objTheme.TextboxBackcolor_Enabled, CType(GetMember(frm, "pnlMaster"), Control).BackColor)
+            Dim objStored As New FOXCore.CUser With {.FTConfigFile_FullPath = objUser.FTConfigFile_FullPath, .ProfileID = objUser.ProfileID}
+            objStored.FTOPrefs.ReadAllPrefs()
+            Assert.Equal(CInt(genmAppThemes.Dark), CInt(objStored.FTOPrefVal(genmFTO.SelectedTheme)))
+        End Using
+    End Sub
+
+    ''' <summary>The language chosen in the account panel becomes the hub's language and the user's preference.</summary>
+    <Fact>
+    Public Sub AccountPanelSwitchesTheLanguage()
+        Using frm As frmManager = StartHubBehindLicence()
+            SignInNewUser(frm, "pw")
+            ClickAccountSubPanelItem(frm, genmAccountPanelMenuType.eLanguage, "English (Canada)")
+            Dim objSession As Object = GetMember(frm, "mobjSession")
+            Assert.Equal(genmLanguage.English_Canada, CType(objSession.LanguageEngine.CurrentLanguage, genmLanguage))
+            Assert.Equal(CInt(genmLanguage.English_Canada), CInt(objSession.CurrentUser.FTOPrefVal(genmFTO.LanguageEnum)))
+        End Using
+    End Sub
+
 End Class
