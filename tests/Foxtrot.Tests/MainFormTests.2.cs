@@ -219,5 +219,86 @@ namespace Foxtrot.Tests
             }
             File.Delete(strPath);
         }
+        private static T Settings<T>(Form frmDialog)
+        {
+            return (T)((PropertyGrid)frmDialog.Controls.Find("grdSettings", true)[0]).SelectedObject;
+        }
+
+        /// <summary>The tasks popup renames the selected task and duplicates it.</summary>
+        [Fact]
+        public void TasksPopupEditsAndDuplicatesTheSelectedTask()
+        {
+            string strPath = TempProject("FoxtrotTaskEdit");
+            using (var frm = NewFormWithSession())
+            {
+                CTask objTask = NewTask(frm, strPath, 1);
+                CProject objProject = Session(frm).Project;
+                Find<ucItemsView>(frm).SelectedItem = objTask;
+                AnswerDialog(frmPrompt => frmPrompt.Controls.Find("txtValue", true)[0].Text = "Orders");
+                Menu(frm, "mnuPopupTasksEdit");
+                Assert.True(objProject.TaskExists("Orders"));
+                Menu(frm, "mnuPopupTasksDuplicate");
+                FOXProject.CTaskGroup objGroup = null;
+                Assert.Equal(1, objProject.Task("Orders Copy", ref objGroup).ActionCount);
+            }
+            File.Delete(strPath);
+        }
+
+        /// <summary>The variables popup sets the selected variable's value and deletes it.</summary>
+        [Fact]
+        public void VariablesPopupEditsAndDeletesTheSelectedVariable()
+        {
+            string strPath = TempProject("FoxtrotVariable");
+            using (var frm = NewFormWithSession())
+            {
+                NewTask(frm, strPath, 0);
+                CProject objProject = Session(frm).Project;
+                objProject.Variables.AddVariableByName("Total", genmVariableDataType.gintVTypeText, genmLanguage.English);
+                Find<ucItemsView>(frm).SelectedItem = objProject.Variables.get_VariableByName("Total");
+                AnswerDialog(frmPrompt => frmPrompt.Controls.Find("txtValue", true)[0].Text = "42");
+                Menu(frm, "mnuPopupVariablesEdit");
+                Assert.Equal("42", objProject.Variables.get_VariableByName("Total").Value(true).ToString());
+                Menu(frm, "mnuPopupVariablesDelete");
+                Assert.False(objProject.Variables.get_VariableExists("Total"));
+            }
+            File.Delete(strPath);
+        }
+
+        /// <summary>The credentials popup adds a credential through its settings and deletes it.</summary>
+        [Fact]
+        public void CredentialsPopupAddsAndDeletesACredential()
+        {
+            string strPath = TempProject("FoxtrotCredential");
+            using (var frm = NewFormWithSession())
+            {
+                NewTask(frm, strPath, 0);
+                CProject objProject = Session(frm).Project;
+                AnswerDialog(frmDialog => Settings<FOXCore.CCredential>(frmDialog).Name = "Portal");
+                Menu(frm, "mnuPopupPasswordsAdd");
+                Find<ucItemsView>(frm).SelectedItem = objProject.Credentials.CredentialByName("Portal");
+                Assert.NotNull(Find<ucItemsView>(frm).SelectedItem);
+                Menu(frm, "mnuPopupPasswordsDelete");
+                Assert.Null(objProject.Credentials.CredentialByName("Portal"));
+            }
+            File.Delete(strPath);
+        }
+
+        /// <summary>The lists popup adds a list through its settings and duplicates it.</summary>
+        [Fact]
+        public void ListsPopupAddsAndDuplicatesAList()
+        {
+            string strPath = TempProject("FoxtrotList");
+            using (var frm = NewFormWithSession())
+            {
+                NewTask(frm, strPath, 0);
+                CProject objProject = Session(frm).Project;
+                AnswerDialog(frmDialog => Settings<FOXCore.CLookupList>(frmDialog).Name = "Codes");
+                Menu(frm, "mnuPopupListsAdd");
+                Find<ucItemsView>(frm).SelectedItem = objProject.LookupLists.LookupList("Codes");
+                Menu(frm, "mnuPopupListsDuplicate");
+                Assert.True(objProject.LookupLists.ItemExists("Codes Copy"));
+            }
+            File.Delete(strPath);
+        }
     }
 }
