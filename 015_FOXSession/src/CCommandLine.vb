@@ -7,8 +7,8 @@ Imports FOXProject
 
 ''' <summary>
 ''' The session's command-line channel: holds what a command needs (run stack, run settings,
-''' project, database) and tells the session through its events to run the project, change the run
-''' mode, end the session, or show a message.
+''' project, database) and tells the session through its events to open or run the project, change
+''' the run mode, end the session, or show a message.
 ''' </summary>
 Public Class CCommandLine
     Implements IDisposable
@@ -20,6 +20,7 @@ Public Class CCommandLine
     Public Event TerminateSession(ByVal blnPromptForDirtySave As Boolean, ByVal blnAutoSave As Boolean)
     Public Event UpdateRunMode()
     Public Event RunScriptProject(ByVal blnShowFinishedMessage As Boolean, ByVal blnAutoSave As Boolean)
+    Public Event OpenProjectLocation(ByVal strProjectLocation As String)
 
     Private mobjDiag As CDiag
     Private mobjLanguage As CLanguage
@@ -101,6 +102,35 @@ Public Class CCommandLine
             mobjDataEng = value
         End Set
     End Property
+
+    ''' <summary>
+    ''' Carries out the program's command line, switch by switch in its order. A switch is a
+    ''' genmCommandLineType name (/Open="file", /Run, /Exit, ...); a bare file is /Open. Each switch
+    ''' is announced by CommandEvent first; /Open opens the project, /Run runs it and /Exit ends the
+    ''' session through the session's handlers, the others are left to CommandEvent's handler.
+    ''' Other arguments (the program's own, as /PORT=n) are passed over.
+    ''' </summary>
+    Public Sub ProcessCommandLine(ByVal strCommandLine As String)
+        For Each objMatch As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(If(strCommandLine, ""), "(?:""[^""]*""|[^\s""])+")
+            Dim strArg As String = objMatch.Value
+            Dim strName As String = "Open", strValue As String = strArg
+            Dim venmCommand As genmCommandLineType
+            If strArg.StartsWith("/") Then
+                strName = strArg.Substring(1).Split("="c)(0)
+                strValue = If(strArg.Contains("="), strArg.Substring(strArg.IndexOf("="c) + 1), "")
+            End If
+            If Not [Enum].TryParse("enm" & strName, True, venmCommand) Then Continue For
+            RaiseEvent CommandEvent(strArg)
+            Select Case venmCommand
+                Case genmCommandLineType.enmOpen
+                    RaiseEvent OpenProjectLocation(strValue.Trim(""""c))
+                Case genmCommandLineType.enmRun
+                    RaiseEvent RunScriptProject(False, False)
+                Case genmCommandLineType.enmExit
+                    RaiseEvent TerminateSession(False, False)
+            End Select
+        Next
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         mobjRunStack = Nothing

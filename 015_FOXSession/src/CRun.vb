@@ -5,8 +5,9 @@ Imports FOXTarget
 ''' loop trackers and abort flag that the session hands to its engines, and the run state. It also
 ''' runs the project: the before task (when turned on), the running task, then the after task
 ''' (when turned on). Each action is carried out by the target member Execute_Name, where Name is
-''' the action type's name. A Call Task action runs the task that it names. After an action error
-''' the error task runs, when the project has one.
+''' the action type's name. A Call Task action runs the task that it names on a new stack level;
+''' If/Else/End If and Loop/End Loop choose the next line. After an action error the error task
+''' runs, when the project has one.
 ''' </summary>
 Public Class CRun
     Implements IDisposable
@@ -52,7 +53,16 @@ Public Class CRun
     Private ReadOnly mobjAbort As New CAbort
     Private mblnScriptIsRunning As Boolean
     Private mintActionsRun As Integer
+    Private ReadOnly mlstLevels As New List(Of CStackItem)   ' mobjStack's levels, bottom first (CStack shows its top only)
     Private Shared mdicExecuteMembers As Dictionary(Of String, Tuple(Of PropertyInfo, MethodInfo))
+    Private Shared mdicActionMembers As Dictionary(Of genmAction, Tuple(Of PropertyInfo, MethodInfo))
+    ' Execute_ members whose own code takes several action types, by those types.
+    Private Shared ReadOnly mdicSharedMembers As New Dictionary(Of genmAction, String) From {
+        {genmAction.genmActionMute, "MuteUnmute"}, {genmAction.genmActionUnmute, "MuteUnmute"}, {genmAction.genmActionToggleMuteUnmute, "MuteUnmute"},
+        {genmAction.genmActionCloseApp, "VariousShutdownRoutines"}, {genmAction.genmActionLogoff, "VariousShutdownRoutines"},
+        {genmAction.genmActionReboot, "VariousShutdownRoutines"}, {genmAction.genmActionShutdown, "VariousShutdownRoutines"},
+        {genmAction.actionPRINT_REPORT_PARAMETERS, "PrintReport"}, {genmAction.actionPRINT_REPORT_LATEST_RESULT, "PrintReport"},
+        {genmAction.actionPRINT_REPORT_ACTIVITY_LOG, "PrintReport"}, {genmAction.genmActionUnLockWorkstation, "Unlock"}}
 #End Region
 
 #Region "Properties"
@@ -258,7 +268,8 @@ Public Class CRun
     ''' <summary>
     ''' Runs the project from the running task's current line (the top of the startup task when
     ''' nothing runs) until the task list ends, an abort or pause stops it, or an action fails. The
-    ''' outcome stays readable in Abort.AbortCondition and RunSettings.Error_Action.
+    ''' outcome stays readable in Abort.AbortCondition and RunSettings.Error_Action. A pause keeps
+    ''' the stack, called tasks included, so the next run goes on where this one stopped.
     ''' </summary>
     Public Sub RunScriptProject(Optional ByVal blnShowFinishedMessage As Boolean = False, Optional ByVal blnAutoSave As Boolean = False)
         Dim objProject As CProject
@@ -274,28 +285,44 @@ Public Class CRun
             mobjRunSettings.BreakButtonClicked = False
             mobjStack.Project = objProject
             If mobjStack.GetTopStackItem Is Nothing Then mobjStack.ResetToTopOfStartupTask()
+            ' A stack set from outside (reset, or a new running task) has one level.
+            If mlstLevels.Count = 0 OrElse mlstLevels(mlstLevels.Count - 1) IsNot mobjStack.GetTopStackItem Then
+                mlstLevels.Clear()
+                mlstLevels.Add(mobjStack.GetTopStackItem)
+            End If
+            Dim strBottomTask As String = mlstLevels(0).TaskName
             mintActionsRun = 0
             RunState = genmRunState.Running
 
             blnFinished = True
-            If objProject.BeforeTaskTurnedOn AndAlso objProject.BeforeTask IsNot Nothing AndAlso mobjStack.GetTopStackItem.ActionPointer = 1 Then
-                blnFinished = RunTask(objProject, New CStackItem With {.TaskName = objProject.BeforeTask.TaskName})
+            If objProject.BeforeTaskTurnedOn AndAlso objProject.BeforeTask IsNot Nothing AndAlso mlstLevels.Count = 1 AndAlso mlstLevels(0).ActionPointer = 1 Then
+                PushLevel(objProject.BeforeTask.TaskName)
+                blnFinished = RunLevels(objProject, 1)
             End If
-            If blnFinished Then blnFinished = RunTask(objProject, mobjStack.GetTopStackItem)
-            If blnFinished AndAlso objProject.AfterTaskTurnedOn AndAlso objProject.AfterTask IsNot Nothing Then
-                blnFinished = RunTask(objProject, New CStackItem With {.TaskName = objProject.AfterTask.TaskName})
+            If blnFinished Then blnFinished = RunLevels(objProject, 0)
+            If blnFinished AndAlso objProject.AfterTaskTurnedOn AndAlso objProject.AfterTask IsNot Nothing AndAlso strBottomTask <> objProject.AfterTask.TaskName Then
+                PushLevel(objProject.AfterTask.TaskName)
+                blnFinished = RunLevels(objProject, 0)
             End If
             If Not blnFinished AndAlso mobjRunSettings.Error_Action.ErrorOccurred AndAlso UseErrorTask() AndAlso StackType <> genmStackType.ErrorTaskStack Then
                 SetStackType(genmStackType.ErrorTaskStack, "")
                 ' The error task handles the error: its own actions run with the error cleared.
                 mobjRunSettings.Error_Action.ClearError()
-                RunTask(objProject, New CStackItem With {.TaskName = objProject.ErrorTask.TaskName})
+                Dim intLevels As Integer = mlstLevels.Count
+                PushLevel(objProject.ErrorTask.TaskName)
+                RunLevels(objProject, intLevels)
                 SetStackType(genmStackType.TaskListStack, "")
             ElseIf Not blnFinished AndAlso mobjRunSettings.Error_Action.ErrorOccurred Then
                 Dim strMsg As String = mobjRunSettings.Error_Action.ErrorDesc, strTitle As String = "Error"
                 RaiseEvent FTError(strMsg, strTitle, mobjRunSettings.Error_Action.ErrorNum, MsgBoxStyle.Exclamation)
             End If
-            If blnFinished OrElse Not mobjAbort.AbortCondition = genmAbortCondition.AbortFromPauseButton Then mobjStack.ClearStack()
+            If blnFinished OrElse Not mobjAbort.AbortCondition = genmAbortCondition.AbortFromPauseButton Then
+                mobjStack.ClearStack()
+                mlstLevels.Clear()
+                For Each objTracker As CLoopTracker In mobjLoopTrackers.Cast(Of CLoopTracker).ToList
+                    mobjLoopTrackers.DeleteAllLoopTrackersForLoopGUID(objTracker.GUID)
+                Next
+            End If
 
             RaiseEvent UpdateStatTimeElapsed((Now - datStart).ToString("hh\:mm\:ss"))
             RaiseEvent UpdateStatPerMinute(CInt(mintActionsRun / Math.Max((Now - datStart).TotalMinutes, 1 / 60)).ToString)
@@ -315,14 +342,40 @@ Public Class CRun
     End Sub
 
     ''' <summary>
-    ''' Runs objItem's task from its line on. True when the task ran to its end; False when an
-    ''' abort, a pause, a breakpoint or an action error stopped it (objItem then names the next line).
+    ''' Puts the task strTaskName on the stack as its new top level, from its first line.
     ''' </summary>
-    Private Function RunTask(ByVal objProject As CProject, ByVal objItem As CStackItem) As Boolean
-        Dim objTask As CTask = objProject.Task(objItem.TaskName, Nothing)
-        If objTask Is Nothing Then Return True
-        If objItem.ActionPointer < 1 Then objItem.ActionPointer = 1
-        Do While objItem.ActionPointer <= objTask.ActionCount
+    Private Sub PushLevel(ByVal strTaskName As String)
+        mobjStack.AddTopStackItem(strTaskName, 1)
+        mlstLevels.Add(mobjStack.GetTopStackItem)
+    End Sub
+
+    ''' <summary>
+    ''' Takes the top level off the stack (CStack is rebuilt from the levels below it).
+    ''' </summary>
+    Private Sub PopLevel()
+        Dim lstBelow As New List(Of CStackItem)(mlstLevels.Take(mlstLevels.Count - 1))
+        mobjStack.ClearStack()
+        mlstLevels.Clear()
+        For Each objLevel As CStackItem In lstBelow
+            PushLevel(objLevel.TaskName)
+            mobjStack.GetTopStackItem.ActionPointer = objLevel.ActionPointer
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Runs the top level's task from its line on; when a task ends its level is taken off and the
+    ''' level below goes on. True once only intFloor levels are left; False when an abort, a pause,
+    ''' a breakpoint or an action error stopped it (each level then names its next line).
+    ''' </summary>
+    Private Function RunLevels(ByVal objProject As CProject, ByVal intFloor As Integer) As Boolean
+        Do While mlstLevels.Count > intFloor
+            Dim objItem As CStackItem = mlstLevels(mlstLevels.Count - 1)
+            Dim objTask As CTask = objProject.Task(objItem.TaskName, Nothing)
+            If objItem.ActionPointer < 1 Then objItem.ActionPointer = 1
+            If objTask Is Nothing OrElse objItem.ActionPointer > objTask.ActionCount Then
+                PopLevel()
+                Continue Do
+            End If
             Dim objAction As CAction = objTask.Action(objItem.ActionPointer)
             RaiseEvent UpdateExecutionPointer()
             If objAction.Breakpoint AndAlso mintActionsRun > 0 AndAlso Not mobjRunSettings.IgnoreBreakpoints Then
@@ -333,12 +386,16 @@ Public Class CRun
             If Not objAction.Disabled Then
                 mintActionsRun += 1
                 RaiseEvent ProcessSingleAction()
-                If objAction.ActionType = genmAction.actCallTask Then
-                    Dim objCalled As CTask = objProject.TaskByGUID(CStr(objAction.ExtProp.Value("SEQGUID")), Nothing)
-                    If objCalled IsNot Nothing AndAlso Not RunTask(objProject, New CStackItem With {.TaskName = objCalled.TaskName}) Then Return False
-                Else
-                    ExecuteAction(objAction)
-                End If
+                Select Case objAction.ActionType
+                    Case genmAction.actCallTask
+                        Dim objCalled As CTask = objProject.TaskByGUID(CStr(objAction.ExtProp.Value("SEQGUID")), Nothing)
+                        If objCalled IsNot Nothing Then PushLevel(objCalled.TaskName)
+                    Case genmAction.actIf, genmAction.actElse, genmAction.actLoop, genmAction.actEnd_Loop, genmAction.actBreak_Loop_Certain
+                        RunBlockAction(objTask, objItem, objAction)
+                    Case genmAction.None, genmAction.ceActionComment, genmAction.actEnd_Of_If
+                    Case Else
+                        ExecuteAction(objAction)
+                End Select
                 If mobjRunSettings.Error_Action.ErrorOccurred Then Return False
             End If
             If mobjAbort.IsAborted OrElse mobjRunSettings.BreakButtonClicked Then Return False
@@ -347,26 +404,108 @@ Public Class CRun
     End Function
 
     ''' <summary>
-    ''' Carries out one action through the target member named after its action type. Comments and
-    ''' block markers do nothing here.
+    ''' Moves objItem to the line after a block action. An If whose IFCONDITION is false goes on
+    ''' after its Else or End If (an If with no End If skips the next line only); an Else reached
+    ''' from the If's lines goes on after the End If. A Loop runs LOOPCOUNT times, counted by its
+    ''' loop tracker, then goes on after its End Loop; an End Loop goes back to its Loop; a Break
+    ''' Loop leaves the loop.
+    ''' </summary>
+    Private Sub RunBlockAction(ByVal objTask As CTask, ByVal objItem As CStackItem, ByVal objAction As CAction)
+        Dim intLine As Integer = objItem.ActionPointer - 1
+        Dim strIfGUID As String = CStr(objAction.ExtProp.Value("IFGUID"))
+        Dim strLoopGUID As String = CStr(objAction.ExtProp.Value("LOOPGUID"))
+        Dim intEnd As Integer
+        Select Case objAction.ActionType
+            Case genmAction.actIf
+                Dim blnHolds As Boolean
+                If Not EvaluateCondition(objAction, blnHolds) OrElse blnHolds Then Exit Sub
+                intEnd = FindLine(objTask, genmAction.actEnd_Of_If, "IFGUID", strIfGUID, intLine, 1)
+                Dim intElse As Integer = FindLine(objTask, genmAction.actElse, "IFGUID", strIfGUID, intLine, 1)
+                If intEnd = 0 Then
+                    objItem.ActionPointer = intLine + 2
+                ElseIf intElse > 0 AndAlso intElse < intEnd Then
+                    objItem.ActionPointer = intElse + 1
+                Else
+                    objItem.ActionPointer = intEnd + 1
+                End If
+            Case genmAction.actElse
+                intEnd = FindLine(objTask, genmAction.actEnd_Of_If, "IFGUID", strIfGUID, intLine, 1)
+                If intEnd > 0 Then objItem.ActionPointer = intEnd + 1
+            Case genmAction.actLoop
+                Dim blnTracked As Boolean = mobjLoopTrackers.ItemExists(strLoopGUID)
+                Dim objTracker As CLoopTracker = mobjLoopTrackers.AddLoopTracker(objAction, Not blnTracked, mlstLevels.Count, False)
+                If Not blnTracked Then
+                    Dim strCount As String = CStr(objAction.ExtProp.Value("LOOPCOUNT"))
+                    If mobjSession IsNot Nothing Then strCount = mobjSession.Engine_Tokens.TranslateEntireString(strCount)
+                    objTracker.TotalIterations = CInt(Val(strCount))
+                End If
+                If objTracker.Iteration < objTracker.TotalIterations Then
+                    objTracker.Iteration += 1
+                    Exit Sub
+                End If
+                mobjLoopTrackers.DeleteAllLoopTrackersForLoopGUID(strLoopGUID)
+                intEnd = FindLine(objTask, genmAction.actEnd_Loop, "LOOPGUID", strLoopGUID, intLine, 1)
+                If intEnd > 0 Then objItem.ActionPointer = intEnd + 1
+            Case genmAction.actEnd_Loop
+                Dim intLoop As Integer = FindLine(objTask, genmAction.actLoop, "LOOPGUID", strLoopGUID, intLine, -1)
+                If intLoop > 0 Then objItem.ActionPointer = intLoop
+            Case genmAction.actBreak_Loop_Certain
+                mobjLoopTrackers.DeleteAllLoopTrackersForLoopGUID(strLoopGUID)
+                intEnd = FindLine(objTask, genmAction.actEnd_Loop, "LOOPGUID", strLoopGUID, intLine, 1)
+                If intEnd > 0 Then objItem.ActionPointer = intEnd + 1
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' The first line from intFrom on (intStep 1) or back (intStep -1) holding an action of
+    ''' venmType whose strKey is strGUID; 0 when there is none.
+    ''' </summary>
+    Private Shared Function FindLine(ByVal objTask As CTask, ByVal venmType As genmAction, ByVal strKey As String, ByVal strGUID As String, ByVal intFrom As Integer, ByVal intStep As Integer) As Integer
+        For intLine As Integer = intFrom To If(intStep > 0, objTask.ActionCount, 1) Step intStep
+            Dim objAction As CAction = objTask.Action(intLine)
+            If objAction.ActionType = venmType AndAlso String.Equals(CStr(objAction.ExtProp.Value(strKey)), strGUID, StringComparison.OrdinalIgnoreCase) Then Return intLine
+        Next
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' The If's IFCONDITION, its tokens translated as for a formula, evaluated as a VBScript
+    ''' expression. False (and an action error) when it cannot be evaluated.
+    ''' </summary>
+    Private Function EvaluateCondition(ByVal objAction As CAction, ByRef blnHolds As Boolean) As Boolean
+        Dim strCondition As String = CStr(objAction.ExtProp.Value("IFCONDITION"))
+        Dim varResult As Object = Nothing
+        Try
+            strCondition = mobjSession.Engine_Tokens.TranslateEntireString(strCondition, True)
+            mobjSession.Engine_ScriptControl.Language = "VBScript"
+            If mobjSession.Engine_ScriptControl.Evaluate(strCondition, varResult) Then
+                blnHolds = CBool(varResult)
+                Return True
+            End If
+        Catch ex As Exception
+        End Try
+        mobjRunSettings.Error_Action.SetError(genmActionErrorType.genmActionErrorTypeInvalidParameter, MethodBase.GetCurrentMethod, "The If condition """ & strCondition & """ could not be evaluated.")
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Carries out one action through the target member that runs its type (Execute_UnknownAction
+    ''' when no member does).
     ''' </summary>
     Private Sub ExecuteAction(ByVal objAction As CAction)
         Dim objTarget As CTarget = mobjTarget
-        Dim strName As String = [Enum].GetName(GetType(genmAction), objAction.ActionType)
         Dim objMember As Tuple(Of PropertyInfo, MethodInfo) = Nothing
 
-        If objTarget Is Nothing OrElse strName Is Nothing Then Exit Sub
-        Select Case objAction.ActionType
-            Case genmAction.ceActionComment, genmAction.actIf, genmAction.actElse, genmAction.actEnd_Of_If, genmAction.actLoop, genmAction.actEnd_Loop
-                Exit Sub
-        End Select
-        mobjRunSettings.UpdateExecutionStatus(strName)
-        RaiseEvent UpdateExecutionStatusEvent(strName)
-        If Not ExecuteMembers().TryGetValue(NormalizedName(strName), objMember) Then
+        If objTarget Is Nothing Then Exit Sub
+        If Not ActionMembers().TryGetValue(objAction.ActionType, objMember) Then
             objMember = ExecuteMembers()(NormalizedName("UnknownAction"))
         End If
+        Dim strName As String = objMember.Item2.Name.Substring(8)
+        mobjRunSettings.UpdateExecutionStatus(strName)
+        RaiseEvent UpdateExecutionStatusEvent(strName)
         Dim objSubTarget As Object = objMember.Item1.GetValue(objTarget, Nothing)
-        Dim objArgs As Object() = If(objMember.Item2.GetParameters.Length = 0, New Object() {}, New Object() {objAction})
+        ' A second parameter is the member's error text (ByRef); the member records the action error itself.
+        Dim objArgs As Object() = objMember.Item2.GetParameters.Select(Function(p, i) If(i = 0, CObj(objAction), CObj(String.Empty))).ToArray
         Try
             objMember.Item2.Invoke(objSubTarget, objArgs)
         Catch ex As TargetInvocationException
@@ -386,6 +525,7 @@ Public Class CRun
 
     ''' <summary>
     ''' Execute_ members of CTarget's sub-targets by normalized action name (the first found wins).
+    ''' A member takes the action, and may take an error text after it.
     ''' </summary>
     Private Shared Function ExecuteMembers() As Dictionary(Of String, Tuple(Of PropertyInfo, MethodInfo))
         If mdicExecuteMembers IsNot Nothing Then Return mdicExecuteMembers
@@ -393,13 +533,34 @@ Public Class CRun
         For Each objProperty As PropertyInfo In GetType(CTarget).GetProperties()
             If objProperty.GetIndexParameters.Length > 0 Then Continue For
             For Each objMethod As MethodInfo In objProperty.PropertyType.GetMethods(BindingFlags.Public Or BindingFlags.Instance)
-                If objMethod.Name.StartsWith("Execute_") AndAlso objMethod.GetParameters.Length <= 1 Then
-                    Dim strKey As String = NormalizedName(objMethod.Name.Substring(8))
-                    If Not dicMembers.ContainsKey(strKey) Then dicMembers.Add(strKey, Tuple.Create(objProperty, objMethod))
-                End If
+                Dim arrParams As ParameterInfo() = objMethod.GetParameters
+                If Not objMethod.Name.StartsWith("Execute_") OrElse arrParams.Length > 2 Then Continue For
+                If arrParams.Length > 0 AndAlso arrParams(0).ParameterType.GetElementType IsNot GetType(CAction) AndAlso arrParams(0).ParameterType IsNot GetType(CAction) Then Continue For
+                If arrParams.Length = 2 AndAlso arrParams(1).ParameterType.GetElementType IsNot GetType(String) Then Continue For
+                Dim strKey As String = NormalizedName(objMethod.Name.Substring(8))
+                If Not dicMembers.ContainsKey(strKey) Then dicMembers.Add(strKey, Tuple.Create(objProperty, objMethod))
             Next
         Next
         mdicExecuteMembers = dicMembers
+        Return dicMembers
+    End Function
+
+    ''' <summary>
+    ''' The Execute_ member of each action type: the member named like one of the type's names,
+    ''' or the member whose own code takes several types (mdicSharedMembers).
+    ''' </summary>
+    Private Shared Function ActionMembers() As Dictionary(Of genmAction, Tuple(Of PropertyInfo, MethodInfo))
+        If mdicActionMembers IsNot Nothing Then Return mdicActionMembers
+        Dim dicMembers As New Dictionary(Of genmAction, Tuple(Of PropertyInfo, MethodInfo))
+        Dim objMember As Tuple(Of PropertyInfo, MethodInfo) = Nothing
+        For Each objEntry As KeyValuePair(Of genmAction, String) In mdicSharedMembers
+            dicMembers(objEntry.Key) = ExecuteMembers()(NormalizedName(objEntry.Value))
+        Next
+        For Each strName As String In [Enum].GetNames(GetType(genmAction))
+            Dim venmAction As genmAction = CType([Enum].Parse(GetType(genmAction), strName), genmAction)
+            If Not dicMembers.ContainsKey(venmAction) AndAlso ExecuteMembers().TryGetValue(NormalizedName(strName), objMember) Then dicMembers.Add(venmAction, objMember)
+        Next
+        mdicActionMembers = dicMembers
         Return dicMembers
     End Function
 

@@ -607,6 +607,13 @@ ErrorHandler:
     End Sub
 
     ''' <summary>
+    ''' A project the command line names is opened by the interface on its own thread.
+    ''' </summary>
+    Private Sub mobjCommandLine_OpenProjectLocation(ByVal strProjectLocation As String) Handles mobjCommandLine.OpenProjectLocation
+        RaiseEvent OpenProjectLocationOnMainThread("", strProjectLocation)
+    End Sub
+
+    ''' <summary>
     ''' The message, title, number and flags go to SessionError unchanged, so command-line errors
     ''' are reported the same way as session errors.
     ''' </summary>

@@ -1,0 +1,101 @@
+Imports System.IO
+Imports FOXEnum
+Imports FOXProject
+Imports FOXSession
+
+Public Class RunTests
+    Private Shared Function NewSession() As CSession
+        Dim objSession As New CSession With {.SessionSettings = New FOXCore.CSessionSettings}
+        With objSession.Project
+            .AddTask("Main", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
+            .AddTask("Sub", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
+            .Variables.AddVariableByName("Count", genmVariableDataType.gintVTypeText, genmLanguage.English, "0", "", False)
+            For Each strName As String In {"A", "B", "C"}
+                .Variables.AddVariableByName(strName, genmVariableDataType.BOOLEAN, genmLanguage.English, "False", "", False)
+            Next
+        End With
+        Return objSession
+    End Function
+
+    Private Shared Sub Add(ByVal objSession As CSession, ByVal strTask As String, ByVal venmType As genmAction, ParamArray arrNameValues() As String)
+        Dim objAction As New CAction With {.ActionType = venmType}
+        For intCnt As Integer = 0 To arrNameValues.Length - 2 Step 2
+            objAction.ExtProp.SetValue(arrNameValues(intCnt), arrNameValues(intCnt + 1))
+        Next
+        Dim objTask As CTask = objSession.Project.Task(strTask, Nothing)
+        objTask.AddAction(objAction, objTask.ActionCount + 1, False)
+    End Sub
+
+    Private Shared Function Value(ByVal objSession As CSession, ByVal strName As String) As String
+        Return objSession.Project.Variables.VariableByName(strName).Value(False).ToString
+    End Function
+
+    <Fact>
+    Public Sub IfRunsItsLinesOnlyWhenItsConditionHolds()
+        Using objSession As CSession = NewSession()
+            Add(objSession, "Main", genmAction.actIf, "IFGUID", "I1", "IFCONDITION", "[%Count] > 2")
+            Add(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "A")
+            Add(objSession, "Main", genmAction.actElse, "IFGUID", "I1")
+            Add(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "B")
+            Add(objSession, "Main", genmAction.actEnd_Of_If, "IFGUID", "I1")
+            Add(objSession, "Main", genmAction.actIf, "IFGUID", "I2", "IFCONDITION", "[%Count] = 0")
+            Add(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "C")
+            objSession.Run.RunScriptProject()
+            Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
+            Assert.Equal({"False", "True", "True"}, {Value(objSession, "A"), Value(objSession, "B"), Value(objSession, "C")})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoopRunsItsLinesTheSetNumberOfTimes()
+        Using objSession As CSession = NewSession()
+            Add(objSession, "Main", genmAction.actLoop, "LOOPGUID", "L1", "LOOPCOUNT", "3")
+            Add(objSession, "Main", genmAction.Calculate, "CALCULATEDESTINATION", "[%Count]", "CALCULATEEQUATION", "[%Count] + 1")
+            Add(objSession, "Main", genmAction.actEnd_Loop, "LOOPGUID", "L1")
+            Add(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "A")
+            objSession.Run.RunScriptProject()
+            Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
+            Assert.Equal("3", Value(objSession, "Count"))
+            Assert.Equal("True", Value(objSession, "A"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PauseInACalledTaskResumesThere()
+        Using objSession As CSession = NewSession()
+            Add(objSession, "Main", genmAction.actCallTask, "SEQGUID", objSession.Project.Task("Sub", Nothing).TaskGUID)
+            Add(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "C")
+            Add(objSession, "Sub", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "A")
+            Add(objSession, "Sub", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "B")
+            objSession.Project.Task("Sub", Nothing).Action(2).Breakpoint = True
+            objSession.Run.RunScriptProject()
+            Assert.Equal(genmRunState.Paused, objSession.Run.RunState)
+            Assert.Equal("Sub", objSession.Run.Stack.GetTopStackItem.TaskName)
+            Assert.Equal({"True", "False", "False"}, {Value(objSession, "A"), Value(objSession, "B"), Value(objSession, "C")})
+            objSession.Run.RunScriptProject()
+            Assert.Equal({"True", "True", "True"}, {Value(objSession, "A"), Value(objSession, "B"), Value(objSession, "C")})
+            Assert.Null(objSession.Run.Stack.GetTopStackItem)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CommandLineOpensRunsAndEndsTheSession()
+        Dim strPath As String = Path.Combine(Path.GetTempPath(), "foxrun-" & Guid.NewGuid.ToString("N") & FOXConstants.modConstants_ProductInfo.gstrPROJECT_FILE_EXT_NEW)
+        Using objSource As CSession = NewSession()
+            Add(objSource, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "A")
+            objSource.Project.FullPath = strPath
+            Assert.True(objSource.Project.SaveProject())
+        End Using
+        Using objSession As New CSession With {.SessionSettings = New FOXCore.CSessionSettings}
+            Dim lstCommands As New List(Of String)
+            Dim blnTerminated As Boolean
+            AddHandler objSession.CommandEvent, Sub(strCommand) lstCommands.Add(strCommand)
+            AddHandler objSession.OpenProjectLocationOnMainThread, Sub(strID, strLocation) objSession.Project.OpenProject(IntPtr.Zero, strLocation)
+            AddHandler objSession.SessionTerminate, Sub(blnPrompt, blnSave) blnTerminated = True
+            objSession.CommandLine.ProcessCommandLine("/PORT=5 /Open=""" & strPath & """ /Run /Exit")
+            Assert.Equal({"/Open=""" & strPath & """", "/Run", "/Exit"}, lstCommands)
+            Assert.Equal("True", Value(objSession, "A"))
+            Assert.True(blnTerminated)
+        End Using
+    End Sub
+End Class
