@@ -3613,8 +3613,8 @@ Public Enum genmTriggerItemRunState
     Disabled = 3
     TriggerItemCompleted = 4
     Stopped = ITRS_NotStarted
-    TriggerItemNotExecuted = ITRS_NotStarted
-    TriggerItemRunStatePending = ITRS_NotStarted
+    TriggerItemNotExecuted = Armed
+    TriggerItemRunStatePending = Armed
     ITRS_Started = Armed
     Started = Armed
 End Enum

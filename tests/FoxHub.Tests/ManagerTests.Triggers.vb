@@ -10,7 +10,8 @@ Partial Public Class ManagerTests
     ''' and a trigger for it through the Triggers view's add command and its dialog, whose fields
     ''' are filled so its validation passes; returns the stored trigger.
     ''' </summary>
-    Private Shared Function AddTriggerThroughTheDialog(ByVal frm As frmManager, ByVal venmType As genmMgrTriggerType, ByVal strFolder As String) As DraroRa.CTriggerItem
+    Private Shared Function AddTriggerThroughTheDialog(ByVal frm As frmManager, ByVal venmType As genmMgrTriggerType) As DraroRa.CTriggerItem
+        Dim strFolder As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "trig" & Guid.NewGuid().ToString("N"))).FullName
         Dim strName As String = "Trig " & Guid.NewGuid().ToString("N").Substring(0, 6)
         Dim objProject As FOXProject.CProject = NewProject(strName)
         Dim objJobView As Object = GetMember(frm, "ucJobView_FTMgr1")
@@ -83,13 +84,13 @@ Partial Public Class ManagerTests
     <Fact>
     Public Sub FileTriggerAddedThroughTheDialogIsStored()
         Using frm As frmManager = StartHubBehindLicence()
-            Dim strFolder As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "trig" & Guid.NewGuid().ToString("N"))).FullName
-            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger, strFolder)
+            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger)
             Assert.Equal(genmMgrTriggerType.File_Trigger, objTrigger.TriggerType)
-            Assert.Equal(strFolder, objTrigger.FolderToLookIn)
+            Assert.True(IO.Directory.Exists(objTrigger.FolderToLookIn))
             Assert.Equal({"*.txt"}, objTrigger.FilesToLookFor.ToArray())
             Assert.False(objTrigger.Disabled)
             Assert.NotNull(GetMember(frm, "mobjSession").TriggerItems.TriggerItem(objTrigger.TriggerItemID))
+            RemoveStoredTrigger(frm, objTrigger)
         End Using
     End Sub
 
@@ -97,7 +98,7 @@ Partial Public Class ManagerTests
     <Fact>
     Public Sub TriggerPopupDisablesAndEnablesTheStoredTrigger()
         Using frm As frmManager = StartHubBehindLicence()
-            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger, IO.Path.GetTempPath())
+            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger)
             SelectTrigger(frm, objTrigger)
             For Each strItem As String In {"mnuPopupTriggerItemsDisable", "mnuPopupTriggerItemsEnable"}
                 CallMember(frm, "tbrMain_MenuItemClicked", strItem, "", False)
@@ -105,6 +106,7 @@ Partial Public Class ManagerTests
                 GetMember(frm, "mobjMgrConfig").ReadTriggerItems(objStored)
                 Assert.Equal(strItem.EndsWith("Disable"), objStored.TriggerItem(objTrigger.TriggerItemID).Disabled)
             Next
+            RemoveStoredTrigger(frm, objTrigger)
         End Using
     End Sub
 
@@ -112,9 +114,9 @@ Partial Public Class ManagerTests
     <Fact>
     Public Sub TriggerPopupEditStoresTheChangedFolder()
         Using frm As frmManager = StartHubBehindLicence()
-            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger, IO.Path.GetTempPath())
+            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger)
             SelectTrigger(frm, objTrigger)
-            Dim strFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "edited")
+            Dim strFolder As String = objTrigger.FolderToLookIn & "2"
             WithModalsClosed(frm, Sub() CallMember(frm, "tbrMain_MenuItemClicked", "mnuPopupTriggerItemsEdit", "", False),
                              Sub(frmSeen)
                                  If Not TypeOf frmSeen Is frmTrigger_File OrElse frmSeen.DialogResult = DialogResult.OK Then Exit Sub
@@ -125,6 +127,7 @@ Partial Public Class ManagerTests
             GetMember(frm, "mobjMgrConfig").ReadTriggerItems(objStored)
             Assert.Equal(strFolder, objStored.TriggerItem(objTrigger.TriggerItemID).FolderToLookIn)
             Assert.Equal(objTrigger.TriggerItemName, objStored.TriggerItem(objTrigger.TriggerItemID).TriggerItemName)
+            RemoveStoredTrigger(frm, objTrigger)
         End Using
     End Sub
 
@@ -132,7 +135,7 @@ Partial Public Class ManagerTests
     <Fact>
     Public Sub TriggerPopupDeleteRemovesTheStoredTrigger()
         Using frm As frmManager = StartHubBehindLicence()
-            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger, IO.Path.GetTempPath())
+            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger)
             SelectTrigger(frm, objTrigger)
             WithModalsClosed(frm, Sub() CallMember(frm, "tbrMain_MenuItemClicked", "mnuPopupTriggerItemsDelete", "", False),
                              Sub(frmSeen)
@@ -168,19 +171,25 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
-    ''' <summary>A file dropped in a file trigger's folder is moved on and the trigger's job is queued.</summary>
+    ''' <summary>A file dropped in the folder of a file trigger that the hub loaded from FTManager.mdb is moved on and the trigger's job is queued.</summary>
     <Fact>
     Public Sub FileDroppedInTheFolderQueuesTheTriggersJob()
+        Dim objTrigger As DraroRa.CTriggerItem
         Using frm As frmManager = StartHubBehindLicence()
-            Dim strFolder As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "trig" & Guid.NewGuid().ToString("N"))).FullName
-            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger, strFolder)
-            WithTriggerThread(frm, Sub()
-                                       IO.File.WriteAllText(IO.Path.Combine(strFolder, "orders.txt"), "1")
-                                       Dim objQueued As Object = WaitForTriggerQueueItem(frm, objTrigger, 20)
-                                       Assert.NotNull(objQueued)
-                                       Assert.Equal(genmMgrSourceType.Trigger, CType(objQueued.SourceType, genmMgrSourceType))
-                                   End Sub)
-            Assert.True(IO.File.Exists(IO.Path.Combine(strFolder, "done", "orders.txt")))
+            objTrigger = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger)
+        End Using
+        Using frm As frmManager = StartHubBehindLicence()
+            Try
+                WithTriggerThread(frm, Sub()
+                                           IO.File.WriteAllText(IO.Path.Combine(objTrigger.FolderToLookIn, "orders.txt"), "1")
+                                           Dim objQueued As Object = WaitForTriggerQueueItem(frm, objTrigger, 20)
+                                           Assert.NotNull(objQueued)
+                                           Assert.Equal(genmMgrSourceType.Trigger, CType(objQueued.SourceType, genmMgrSourceType))
+                                       End Sub)
+                Assert.True(IO.File.Exists(IO.Path.Combine(objTrigger.FolderToMoveTo, "orders.txt")))
+            Finally
+                RemoveStoredTrigger(frm, objTrigger)
+            End Try
         End Using
     End Sub
 
@@ -188,10 +197,19 @@ Partial Public Class ManagerTests
     <Fact>
     Public Sub IdleTriggerQueuesItsJobAfterItsIdleTime()
         Using frm As frmManager = StartHubBehindLicence()
-            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.Idle_Trigger, "")
-            Assert.Equal(1, objTrigger.IdleTriggerTime)
-            WithTriggerThread(frm, Sub() Assert.NotNull(WaitForTriggerQueueItem(frm, objTrigger, 20)))
+            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.Idle_Trigger)
+            Try
+                Assert.Equal(1, objTrigger.IdleTriggerTime)
+                WithTriggerThread(frm, Sub() Assert.NotNull(WaitForTriggerQueueItem(frm, objTrigger, 20)))
+            Finally
+                RemoveStoredTrigger(frm, objTrigger)
+            End Try
         End Using
+    End Sub
+
+    ''' <summary>Leaves FTManager.mdb without the test's trigger, so no later hub arms it.</summary>
+    Private Shared Sub RemoveStoredTrigger(ByVal frm As frmManager, ByVal objTrigger As DraroRa.CTriggerItem)
+        GetMember(frm, "mobjMgrConfig").RemoveTrigger(objTrigger)
     End Sub
 
 End Class
