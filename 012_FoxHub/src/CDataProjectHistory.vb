@@ -162,6 +162,7 @@ Error_Handler:
 
       ' Read the new ID.
       intHistoryItemID = ReadNewHistoryItemID(dbManager)
+      objEntry.HistoryItemID = intHistoryItemID
 
       ' Add the bots.
       If AddHistoryBots(dbManager, objEntry.BotNames, intHistoryItemID) = False Then

@@ -188,4 +188,38 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    Private Shared Function StoredHistory(ByVal frm As frmManager) As List(Of String)
+        Dim objStored As New CDataProjectHistory With {.ConfigPath = CType(GetMember(frm, "mobjDataProjectHistory"), CDataProjectHistory).ConfigPath}
+        objStored.ReadHistory()
+        Return objStored.HistoryList.Select(Function(e) e.Name).ToList()
+    End Function
+
+    ''' <summary>
+    ''' History view: Delete in its popup removes the selected run from FTManager.mdb and keeps the
+    ''' others; its Clear button, confirmed twice, removes them all.
+    ''' </summary>
+    <Fact>
+    Public Sub HistoryViewDeletesAndClears()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strKept As String = "Kept " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim strDeleted As String = "Deleted " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            For Each strJob As String In {strKept, strDeleted}
+                CallMember(frm, "CreateCancelledHistoryEntry", New DraroRa.CJob(strJob, 1, Nothing, Nothing, New List(Of Integer)), genmMgrSourceType.Manually, Nothing)
+            Next
+            ' The view the nav bar would show and enable (the licence leaves it blocked).
+            SetMember(frm, "mvenmCurrentMgrView", genmMgrView.HistoryView)
+            Dim objView As Object = GetMember(frm, "ucHistoryView_FTMgr1")
+            objView.Enabled = True
+            objView.UpdateHistoryView()
+            Dim objGrid As Object = objView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objView)
+            objGrid.SetSelectedRow(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CStr(objGrid.GetRowTag(i).Name) = strDeleted), False, True)
+            WithModalsClosed(frm, Sub() ClickPopup(frm, "mnuPopupHistoryDelete"), AddressOf AnswerYes)
+            Assert.DoesNotContain(strDeleted, StoredHistory(frm))
+            Assert.Contains(strKept, StoredHistory(frm))
+            WithModalsClosed(frm, Sub() objView.GetType().GetMethod("HandleClearButton_Clicked", menmFLAGS).Invoke(objView, Nothing), AddressOf AnswerYes)
+            Assert.Empty(StoredHistory(frm))
+            Assert.Equal(0, CInt(objGrid.RowCount))
+        End Using
+    End Sub
+
 End Class
