@@ -195,6 +195,31 @@ namespace Foxtrot.Tests
             File.Delete(strPath);
         }
 
+        /// <summary>Editing a linked project ticks the library's task in; deleting the link takes it out again.</summary>
+        [Fact]
+        public void LinkedProjectsPopupImportsTheTickedItemsAndDeleteRemovesThem()
+        {
+            string strFrom = TempProject("FoxtrotLinked"), strPath = TempProject("FoxtrotLinking");
+            var objLibrary = new CProject { FullPath = strFrom };
+            objLibrary.AddTask("Shared", genmTaskType.taskNormal, "", "", "", false, false, false, false, false);
+            Assert.True(objLibrary.SaveProject());
+            using (var frm = NewFormWithSession())
+            {
+                NewTask(frm, strPath, 0);
+                CProject objProject = Session(frm).Project;
+                Assert.True(objProject.LinkedProjects.AddLinkedProjectByName("Lib", strFrom, new Dictionary<genmViewCenterView, Tuple<List<object>, List<bool>>>()));
+                Find<ucItemsView>(frm).SelectedItem = objProject.LinkedProjects["Lib"];
+                AnswerDialog(frmDialog => ((CheckedListBox)frmDialog.Controls.Find("lstImport", true)[0]).SetItemChecked(0, true));
+                Menu(frm, "mnuPopupLinkedProjectsEdit");
+                Assert.True(objProject.TaskExists("Shared"));
+                Find<ucItemsView>(frm).SelectedItem = objProject.LinkedProjects["Lib"];
+                Menu(frm, "mnuPopupLinkedProjectsDelete");
+                Assert.False(objProject.TaskExists("Shared"));
+            }
+            File.Delete(strFrom);
+            File.Delete(strPath);
+        }
+
         /// <summary>A copied mouse move is pasted with a copy of its mouse sequence task.</summary>
         [Fact]
         public void PastedMouseMoveGetsItsOwnSequenceTask()
