@@ -1800,6 +1800,7 @@ Public Enum genmAction
     WaitForService = 912
     WriteLog = 913
     Zip = 914
+    CollectGarbage = 915
     CreateVariable = genmActionType.aCREATEVARIABLE
     CredentialExists = genmActionType.aCREDENTIALEXISTS
     CreateCredential = genmActionType.CREATECREDENTIAL
