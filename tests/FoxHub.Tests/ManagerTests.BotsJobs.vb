@@ -222,4 +222,32 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Save in a details window (here a bot's) writes its property/value list to the file chosen in the save dialog.</summary>
+    <Fact>
+    Public Sub DetailsWindowSavesItsList()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strBot As String = CStr(SelectNewBot(frm).BotComputerName)
+            GetMember(frm, "ucBotView_FTMgr1").DoCmd_ShowBotDetails()
+            Pump()
+            Dim strFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "details" & Guid.NewGuid().ToString("N").Substring(0, 6) & ".txt")
+            Using frmDetails As frmDiag_Details_FTMgr = Application.OpenForms.OfType(Of frmDiag_Details_FTMgr).Single(), tmrSave As New Timer With {.Interval = 200}
+                ' Mono's save dialog: the file name typed in its empty combo, then its Save button.
+                AddHandler tmrSave.Tick, Sub()
+                                             For Each frmSave As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Text = "Save Details").ToList()
+                                                 Dim stkControls As New Stack(Of Control)(frmSave.Controls.Cast(Of Control))
+                                                 Do While stkControls.Count > 0
+                                                     Dim ctl As Control = stkControls.Pop()
+                                                     If TypeOf ctl Is ComboBox AndAlso ctl.Text = "" Then ctl.Text = strFile
+                                                     For Each ctlChild As Control In ctl.Controls : stkControls.Push(ctlChild) : Next
+                                                 Loop
+                                                 frmSave.Controls.OfType(Of Button).Single(Function(b) b.Text = "Save").PerformClick()
+                                             Next
+                                         End Sub
+                tmrSave.Start()
+                GetType(frmDiag_Details_FTMgr).GetMethod("tbrMain_MenuItemClicked", menmFLAGS).Invoke(frmDetails, {"mnuDetailsSave", "", False})
+            End Using
+            Assert.Matches("\[Computer Name *\]\[" & strBot & " *\]", IO.File.ReadAllText(strFile))
+        End Using
+    End Sub
+
 End Class
