@@ -220,6 +220,48 @@ namespace Foxtrot.Tests
             File.Delete(strPath);
         }
 
+        /// <summary>The data popup edits and clears the selected field of the current record.</summary>
+        [Fact]
+        public void DataPopupEditsAndClearsTheSelectedField()
+        {
+            string strFolder = Path.Combine(Path.GetTempPath(), "FoxtrotDataEdit_" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(strFolder);
+            string strPath = Path.Combine(strFolder, "people.csv");
+            File.WriteAllText(strPath, "NAME,CITY\r\nAnn,Oslo\r\n");
+            using (var frm = NewFormWithSession())
+            {
+                Call(frm, "OpenData", strPath);
+                Find<ucItemsView>(frm).SelectedItem = "CITY";
+                AnswerDialog(frmPrompt => frmPrompt.Controls.Find("txtValue", true)[0].Text = "Paris");
+                Menu(frm, "mnuPopupDataEdit");
+                Assert.Equal("Paris", Session(frm).DataEng.FieldVal("CITY").ToString());
+                Menu(frm, "mnuPopupDataClear");
+                Assert.Equal("", Session(frm).DataEng.FieldVal("CITY", true).ToString());
+            }
+            Directory.Delete(strFolder, true);
+        }
+
+        /// <summary>The buttons popup adds a deployment button through its settings and edits its text.</summary>
+        [Fact]
+        public void ButtonsPopupAddsAndEditsADeploymentButton()
+        {
+            string strPath = TempProject("FoxtrotButton");
+            using (var frm = NewFormWithSession())
+            {
+                NewTask(frm, strPath, 0);
+                CPackage_Buttons colButtons = Session(frm).Project.IntegrationPackage.PackageButtons;
+                AnswerDialog(frmDialog => Settings<CPackage_Button>(frmDialog).ButtonText = "Start");
+                Menu(frm, "mnuPopupButtonsAdd");
+                CPackage_Button objButton = colButtons.Cast<CPackage_Button>().Single();
+                Assert.Equal("Start", objButton.ButtonText);
+                Find<ucItemsView>(frm).SelectedItem = objButton;
+                AnswerDialog(frmDialog => Settings<CPackage_Button>(frmDialog).ButtonText = "Go");
+                Menu(frm, "mnuPopupButtonsEdit");
+                Assert.Equal("Go", colButtons.ItemByGUID(objButton.GUID).ButtonText);
+            }
+            File.Delete(strPath);
+        }
+
         /// <summary>A copied mouse move is pasted with a copy of its mouse sequence task.</summary>
         [Fact]
         public void PastedMouseMoveGetsItsOwnSequenceTask()
