@@ -80,6 +80,22 @@ namespace Foxtrot.Tests
             File.Delete(strPath);
         }
 
+        /// <summary>Details shows the selected action's settings in a message under its action type.</summary>
+        [Fact]
+        public void EditDetailsShowsTheSelectedAction()
+        {
+            string strPath = TempProject("FoxtrotDetails");
+            using (var frm = NewFormWithSession())
+            {
+                CTask objTask = NewTask(frm, strPath, 1, 1);
+                string strCaption = null;
+                AnswerDialog(frmMsg => strCaption = frmMsg.Text);
+                Menu(frm, "mnuEditDetails");
+                Assert.Equal(objTask.get_Action(1).ActionType.ToString(), strCaption);
+            }
+            File.Delete(strPath);
+        }
+
         /// <summary>Go Here points the run at the selected action.</summary>
         [Fact]
         public void GoHereSetsTheRunsNextAction()
