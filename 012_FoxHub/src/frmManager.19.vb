@@ -89,7 +89,7 @@ PROC_ERROR:
         For Each objTrigger As DraroRa.CTriggerItemThread In Me.mobjSession.TriggerItemsThread
             intPosition += 1
 
-            For Each obj As DraroRa.CTriggerItem In objTrigger.TriggerItems.Values
+            For Each obj As DraroRa.CTriggerItem In {objTrigger.TriggerItem}
                 If obj.TriggerItemID = objSelectedTrigger.TriggerItemID Then
                     ' The handler is removed before the thread is disposed, so this item stops
                     ' raising RunTriggerItemJobs into the trigger view.

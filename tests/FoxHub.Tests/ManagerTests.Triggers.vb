@@ -207,6 +207,33 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Disabling a trigger stops only its own thread: the other trigger still fires, and the disabled one fires again once enabled.</summary>
+    <Fact>
+    Public Sub DisablingATriggerLeavesTheOthersRunning()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objFirst As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger)
+            Dim objSecond As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger)
+            Try
+                WithTriggerThread(frm, Sub()
+                                           Dim dtmUntil As Date = Now.AddSeconds(10)
+                                           Do Until CInt(GetMember(frm, "mobjSession").TriggerItemsThread.Count) = 2 OrElse Now > dtmUntil
+                                               Threading.Thread.Sleep(50)
+                                           Loop
+                                           SelectTrigger(frm, objSecond)
+                                           CallMember(frm, "tbrMain_MenuItemClicked", "mnuPopupTriggerItemsDisable", "", False)
+                                           IO.File.WriteAllText(IO.Path.Combine(objFirst.FolderToLookIn, "a.txt"), "1")
+                                           Assert.NotNull(WaitForTriggerQueueItem(frm, objFirst, 20))
+                                           CallMember(frm, "tbrMain_MenuItemClicked", "mnuPopupTriggerItemsEnable", "", False)
+                                           IO.File.WriteAllText(IO.Path.Combine(objSecond.FolderToLookIn, "b.txt"), "1")
+                                           Assert.NotNull(WaitForTriggerQueueItem(frm, objSecond, 20))
+                                       End Sub)
+            Finally
+                RemoveStoredTrigger(frm, objFirst)
+                RemoveStoredTrigger(frm, objSecond)
+            End Try
+        End Using
+    End Sub
+
     ''' <summary>Leaves FTManager.mdb without the test's trigger, so no later hub arms it.</summary>
     Private Shared Sub RemoveStoredTrigger(ByVal frm As frmManager, ByVal objTrigger As DraroRa.CTriggerItem)
         GetMember(frm, "mobjMgrConfig").RemoveTrigger(objTrigger)
