@@ -2416,6 +2416,8 @@ Public Enum genmHistoryEventID
     meBotflowRemoved = 12
     HistoryEventID_2029_ForceUnConnectionOfWebsite = 2029
     Agent_Start_Time = 2030
+    HistoryEventID_4002_UserSignedOut = 4002
+    HistoryEventID_5003_AppClosed = 5003
     heFoxtrotSessionStarted = GENM_HISTORYEVENTID_SESSIONSTART
 End Enum
 
@@ -2766,7 +2768,7 @@ Public Enum genmMgrQueueItemRunState
     Failed = [Error]
     genmMgrQueueItemRunStateFailed = [Error]
     mgrQueueItemRunState_PartialError = [Error]
-    MgrQueueItemRunStateStartFailed = [Error]
+    MgrQueueItemRunStateStartFailed = 22
     QueueItemRunState_Error = [Error]
     StoppedWithErrors = [Error]
     mgrQueueItemRunState_NonRecoverableError = NonRecoverable

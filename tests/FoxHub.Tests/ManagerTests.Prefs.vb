@@ -137,4 +137,37 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Clicks the button of a message box that gives this answer.</summary>
+    Private Shared Sub Answer(ByVal frmMsg As Form, ByVal venmAnswer As DialogResult)
+        frmMsg.Controls.OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = venmAnswer.ToString()).PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' Exit in the tray menu, once confirmed, closes the hub: the user's prefs are saved and the exit is
+    ''' logged in the history (4002 the user's, 5003 the hub's).
+    ''' </summary>
+    <Fact>
+    Public Sub TrayExitSavesThePrefsAndLogsTheExit()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objUser As FOXCore.CUser = SignInNewUser(frm, "pw")
+            objUser.FTOPref(genmFTO.QueueDetails).SetValue(True)
+            Dim objLogger As FOXCore.CHistoryLogger = GetMember(frm, "mobjSessionStarter").HistoryLogger
+            WithModalsClosed(frm, Sub() CallMember(frm, "tbrMain_MenuItemClicked", "mnuPopupSysTrayExit", "", False), Sub(frmSeen) Answer(frmSeen, DialogResult.Yes))
+            Assert.True(frm.IsDisposed)
+            Dim objStored As New FOXCore.CUser With {.FTConfigFile_FullPath = objUser.FTConfigFile_FullPath, .ProfileID = objUser.ProfileID}
+            objStored.FTOPrefs.ReadAllPrefs()
+            Assert.Equal("True", CStr(objStored.FTOPrefVal(genmFTO.QueueDetails)))
+            Dim lstEvents As New List(Of Integer)
+            Dim objDB As DAO.Database = New DAO.DBEngine().OpenDatabase(objLogger.HistoryLogPath)
+            Dim rst As DAO.Recordset = objDB.OpenRecordset("History", DAO.RecordsetTypeEnum.dbOpenTable)
+            Do Until rst.EOF
+                If CInt(rst.Fields("SessionHistoryID").Value) = objLogger.SessionHistoryID Then lstEvents.Add(CInt(rst.Fields("EventID").Value))
+                rst.MoveNext()
+            Loop
+            rst.Close() : objDB.Close()
+            Assert.Contains(4002, lstEvents)
+            Assert.Contains(5003, lstEvents)
+        End Using
+    End Sub
+
 End Class
