@@ -186,6 +186,21 @@ namespace Foxtrot.Tests
             File.Delete(strPath);
         }
 
+        /// <summary>A session that asks for a project item to be added gets the Add of that item's popup.</summary>
+        [Fact]
+        public void SessionsPromptToAddAnItemRunsThePopupsAdd()
+        {
+            string strPath = TempProject("FoxtrotPromptAdd");
+            using (var frm = NewFormWithSession())
+            {
+                NewTask(frm, strPath, 0);
+                AnswerDialog(frmDialog => Settings<FOXTechSlack.CSlackConnection>(frmDialog).SlackName = "team");
+                Session(frm).PromptUserToAddProjectItem(genmViewCenterView.genmvwSlackConnections);
+                Assert.Equal("team", Session(frm).Project.SlackConnections.get_SlackConnection("A").SlackName);
+            }
+            File.Delete(strPath);
+        }
+
         /// <summary>Import lists the other project's items in an items view; the ticked task is copied in.</summary>
         [Fact]
         public void ImportCopiesTheTickedTaskFromAnotherProject()
