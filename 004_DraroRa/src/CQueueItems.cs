@@ -5,6 +5,7 @@ using System.Linq;
 using FOXCore;
 using FOXEnum;
 using FOXProject;
+using Dao = Microsoft.Office.Interop.Access.Dao;
 
 namespace DraroRa
 {
@@ -109,8 +110,11 @@ namespace DraroRa
         }
 
         /// <summary>
-        /// Queues a job sent through the hub's API: a new item (the next free QueueItemID) for
-        /// the job's project, database and bots, started at once.
+        /// Queues a job sent through the hub's API: a new item for the job's project, database and
+        /// bots, started at once. As the hub's own Run does, the item and its bots are written to
+        /// FTManager.mdb (under AssignedRecordsDictionary.ConfigPath, the hub's configuration
+        /// folder), which gives its QueueItemID; False when that write fails. Without a
+        /// configuration folder the item takes the next free ID.
         /// </summary>
         public bool AddItemToQueueFromAPI(CJob objJob)
         {
@@ -125,7 +129,11 @@ namespace DraroRa
                 JobID = objJob.JobID.ToString(),
                 SourceType = genmMgrSourceType.API
             };
-            lock (mlstItems) objQueueItem.QueueItemID = mlstItems.Select(p => p.Value.QueueItemID).DefaultIfEmpty(0).Max() + 1;
+            DateTime dtmCreate = DateTime.Now;
+            if (string.IsNullOrEmpty(AssignedRecordsDictionary.ConfigPath))
+                lock (mlstItems) objQueueItem.QueueItemID = mlstItems.Select(p => p.Value.QueueItemID).DefaultIfEmpty(0).Max() + 1;
+            else if (!StoreQueueItem(objQueueItem, dtmCreate))
+                return false;
             objQueueItem.QueueItemRunStateChanged += HandleQueueItemRunStateChanged;
             if (objJob.JobType == genmMgrJobType.Data)
             {
@@ -133,11 +141,46 @@ namespace DraroRa
                 AssignedRecordsDictionary.Add(objQueueItem.QueueItemID, objAssigned);
                 objQueueItem.AssignedRecords = objAssigned;
             }
-            objQueueItem.InitializeExistingQueueItem("", DateTime.Now.ToString(), genmMgrQueueItemRunState.Starting, "", "");
+            objQueueItem.InitializeExistingQueueItem("", dtmCreate.ToString(), genmMgrQueueItemRunState.Starting, "", "");
             Add(objQueueItem.QueueItemID.ToString(), objQueueItem);
             objQueueItem.InitializeRunningQueueItem(false, genmMgrSourceType.API);
             RaiseEvent_AddedQueueItem();
             return true;
+        }
+
+        /// <summary>Writes the new item's row to tblQueueItems and its bots to tblQueueItemBots; the row's ID becomes its QueueItemID.</summary>
+        private bool StoreQueueItem(CQueueItem objQueueItem, DateTime dtmCreate)
+        {
+            return CAssignedRecords.WithStore(AssignedRecordsDictionary.ConfigPath, db =>
+            {
+                Dao.Recordset rs = db.OpenRecordset("tblQueueItems", Dao.RecordsetTypeEnum.dbOpenDynaset);
+                rs.AddNew();
+                rs.Fields["Nickname"].Value = objQueueItem.Nickname ?? "";
+                rs.Fields["JobID"].Value = objQueueItem.JobID ?? "";
+                rs.Fields["JobType"].Value = (int)objQueueItem.JobType;
+                rs.Fields["ProjectPath"].Value = objQueueItem.ProjectPath ?? "";
+                rs.Fields["DataPath"].Value = objQueueItem.FullDataPath ?? "";
+                rs.Fields["RunAfterTask"].Value = objQueueItem.RunAfterTask;
+                rs.Fields["SourceType"].Value = (int)objQueueItem.SourceType;
+                rs.Fields["TriggerItemID"].Value = objQueueItem.TriggerItemID;
+                rs.Fields["ScheduleItemID"].Value = objQueueItem.ScheduleItemID;
+                rs.Fields["TriggerFilepath"].Value = objQueueItem.TriggerFilepath ?? "";
+                rs.Fields["CreateDate"].Value = dtmCreate.ToString();
+                rs.Fields["RunState"].Value = (int)objQueueItem.QueueItemRunState;
+                rs.Update();
+                rs.MoveLast();
+                objQueueItem.QueueItemID = Convert.ToInt32(rs.Fields["QueueItemID"].Value);
+                rs.Close();
+                rs = db.OpenRecordset("tblQueueItemBots", Dao.RecordsetTypeEnum.dbOpenDynaset);
+                foreach (int intBotID in objQueueItem.BotIDs ?? new List<int>())
+                {
+                    rs.AddNew();
+                    rs.Fields["QueueItemID"].Value = objQueueItem.QueueItemID;
+                    rs.Fields["BotID"].Value = intBotID;
+                    rs.Update();
+                }
+                rs.Close();
+            });
         }
 
         private List<KeyValuePair<string, CQueueItem>> Ordered()

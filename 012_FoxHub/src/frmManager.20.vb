@@ -633,6 +633,7 @@ Partial Public Class frmManager
                                         mobjSession.SuppressMessages = False
                                         GoTo Exit_QueueAJob
                                     End If
+                                    lngQueueItemID = mobjQueueItems.Values.First(Function(q) q.Project Is objTempJob.Project).QueueItemID
                                 Catch ex As Exception
                                     intSubError = ex.HResult
                                     strSubError = ex.Message
@@ -889,6 +890,7 @@ Exit_QueueAJob:
                                     mobjSession.SuppressMessages = False
                                     GoTo Exit_AddNewJob
                                 End If
+                                lngQueueItemID = mobjQueueItems.Values.First(Function(q) q.Project Is objTempJob.Project).QueueItemID
                             Catch ex As Exception
                                 intSubError = ex.HResult
                                 strSubError = ex.Message

@@ -299,6 +299,7 @@ Partial Public Class CMgrConfig
             Function(db)
                 DeleteRows(db, "tblQueueItems", "QueueItemID", objQueueItem.QueueItemID)
                 DeleteRows(db, "tblQueueItemBots", "QueueItemID", objQueueItem.QueueItemID)
+                DeleteRows(db, "tblAssignedRecords", "QueueItemID", objQueueItem.QueueItemID)
                 Return True
             End Function)
     End Function

@@ -19,6 +19,8 @@ CREATE TABLE tblQueueItems (
   RetValue BIT, ErrorCode TEXT(50), ErrorText MEMO);
 CREATE TABLE tblQueueItemBots (
   QueueItemBotID INTEGER PRIMARY KEY AUTOINCREMENT, QueueItemID LONG, BotID LONG);
+CREATE TABLE tblAssignedRecords (
+  AssignedRecordID INTEGER PRIMARY KEY AUTOINCREMENT, QueueItemID LONG, RecordNumber LONG, BotID LONG);
 CREATE TABLE tblScheduleItems (
   ScheduleID INTEGER PRIMARY KEY AUTOINCREMENT,
   ScheduleItemName TEXT(255), ScheduleType LONG, ScheduleItemType LONG, ScheduledTriggerType LONG,

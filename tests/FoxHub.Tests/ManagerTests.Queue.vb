@@ -1,0 +1,151 @@
+Imports System.Windows.Forms
+Imports FoxHubAPI
+Imports FOXEnum
+
+Partial Public Class ManagerTests
+
+    ''' <summary>Sends an API request from a worker while this thread pumps messages (the hub answers through Invoke); returns the reply.</summary>
+    Private Shared Function SendAPIRequest(ByVal venmType As genmFoxHubAPITransactionEventType, ByVal aryParams As Object()) As Object()
+        Using objClient As New FoxHubAPIClient
+            Dim objRequest As Task(Of Object) = Task.Run(Function() objClient.SendRequest(Environment.MachineName, venmType, aryParams))
+            Do Until objRequest.IsCompleted
+                Application.DoEvents()
+            Loop
+            Return CType(objRequest.Result, Object())
+        End Using
+    End Function
+
+    ''' <summary>What the start does behind the licence for the queue: its assigned records read from FTManager.mdb's folder.</summary>
+    Private Shared Function QueueBehindLicence(ByVal frm As frmManager) As DraroRa.CQueueItems
+        Dim objQueue As DraroRa.CQueueItems = GetMember(frm, "mobjQueueItems")
+        objQueue.AssignedRecordsDictionary.ConfigPath = GetMember(frm, "mobjMgrConfig").ConfigPath
+        objQueue.AssignedRecordsDictionary.ReadAssignedRecordsFromTable()
+        Return objQueue
+    End Function
+
+    ''' <summary>A job queued through the API is stored in FTManager.mdb; the reply's ID is the stored item's, and CheckQueueItemStatus finds it by that ID.</summary>
+    <Fact>
+    Public Sub APIQueuedJobIsStoredUnderTheRepliedID()
+        Using frm As frmManager = StartHubBehindLicence()
+            QueueBehindLicence(frm)
+            Dim strJob As String = "API " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim objProject As FOXProject.CProject = NewProject(strJob)
+            SetMember(frm, "mobjAPIListener", New CHubAPIListener)
+            Try
+                Dim intID As Integer = CInt(SendAPIRequest(genmFoxHubAPITransactionEventType.AddNewJobToQueue, New Object() {"1.0.0.0", strJob, objProject.FullPath, New List(Of Integer)})(1))
+                Assert.True(intID > 0)
+                Dim objStored As New DraroRa.CQueueItems
+                Assert.True(GetMember(frm, "mobjMgrConfig").ReadQueueItems(objStored, GetMember(frm, "mobjSession").Bots))
+                Assert.Equal(strJob, objStored.QueueItem(CStr(intID)).Nickname)
+                Assert.True(CBool(SendAPIRequest(genmFoxHubAPITransactionEventType.CheckQueueItemStatus, New Object() {"1.0.0.0", intID})(1)))
+            Finally
+                CType(GetMember(frm, "mobjAPIListener"), CHubAPIListener).Dispose()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>The records a queue item hands to its bots are stored: the start's re-read finds those still out, not those returned.</summary>
+    <Fact>
+    Public Sub AssignedRecordsSurviveARead()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objQueue As DraroRa.CQueueItems = QueueBehindLicence(frm)
+            Dim intQueueItemID As Integer = New Random().Next(100000, Integer.MaxValue)
+            Dim objRecords As New DraroRa.CAssignedRecords With {.ConfigPath = objQueue.AssignedRecordsDictionary.ConfigPath}
+            objRecords.AssignRecordToBot(intQueueItemID, 7, 1)
+            objRecords.AssignRecordToBot(intQueueItemID, 8, 2)
+            objRecords.RemoveAssignedRecord(intQueueItemID, 8)
+            QueueBehindLicence(frm)
+            Dim objRead As DraroRa.CAssignedRecords = objQueue.AssignedRecordsDictionary.AssignedRecords(intQueueItemID)
+            Assert.Equal({7}, objRead.GetAssignedRecordIndexesAsList())
+            Assert.Equal(7, objRead.AssignedRecordByBotID(1).AssignedRecordNumber)
+        End Using
+    End Sub
+
+    ''' <summary>Adds the bot "localhost" (no service runs there) and a job on it in their views, and runs the job from the Jobs view; returns its queue item.</summary>
+    Private Shared Function RunNewJobOnABot(ByVal frm As frmManager, ByVal strJob As String) As Object
+        GetMember(frm, "ucBotView_FTMgr1").DoCmd_AddBot("localhost", "", "", genmWindowsUser.NONE, 0)
+        Dim intBotID As Integer = CType(GetMember(frm, "mobjSession").Bots.Values, IEnumerable).Cast(Of Object).First(Function(b) CStr(b.BotComputerName) = "localhost").BotID
+        Dim objProject As FOXProject.CProject = NewProject(strJob)
+        Dim objJobView As Object = GetMember(frm, "ucJobView_FTMgr1")
+        objJobView.DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer) From {intBotID}, genmMgrJobType.Bot, CType(0, genmDataSourceType), "", 0)
+        CallMember(frm, "HandleMainNavBar_Click", genmMgrView.JobScreen)
+        Pump()
+        Dim objGrid As Object = objJobView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objJobView)
+        objGrid.SetSelectedRow(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CStr(objGrid.GetRowTag(i).JobName) = strJob), False, True)
+        objJobView.DoCmd_RunJob()
+        Pump()
+        Return CType(GetMember(frm, "mobjQueueItems"), DraroRa.CQueueItems).Values.Single(Function(q) q.Nickname = strJob)
+    End Function
+
+    ''' <summary>Two jobs run from the Jobs view, listed in the Running view with its grid; returns the view.</summary>
+    Private Shared Function RunningViewWith(ByVal frm As frmManager, ByRef objFirst As Object, ByRef objSecond As Object) As Object
+        objFirst = RunNewJob(frm, "First " & Guid.NewGuid().ToString("N").Substring(0, 6))
+        objSecond = RunNewJob(frm, "Second " & Guid.NewGuid().ToString("N").Substring(0, 6))
+        CallMember(frm, "HandleMainNavBar_Click", genmMgrView.RunningScreen)
+        Pump()
+        Dim objView As Object = GetMember(frm, "ucRunningView_FTMgr1")
+        objView.RefreshView(False)
+        Return objView
+    End Function
+
+    Private Shared Function RowOf(ByVal objView As Object, ByVal objItem As Object) As Integer
+        Dim objGrid As Object = objView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objView)
+        Return Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) objGrid.GetRowTag(i) Is objItem)
+    End Function
+
+    Private Shared Sub SelectRow(ByVal objView As Object, ByVal objItem As Object)
+        Dim objGrid As Object = objView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objView)
+        objGrid.SetSelectedRow(RowOf(objView, objItem), False, True)
+    End Sub
+
+    ''' <summary>The Running view's move buttons put the selected item above or below its neighbour.</summary>
+    <Fact>
+    Public Sub RunningViewMovesTheSelectedItemUpAndDown()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objFirst As Object = Nothing, objSecond As Object = Nothing
+            Dim objView As Object = RunningViewWith(frm, objFirst, objSecond)
+            Dim objQueue As DraroRa.CQueueItems = GetMember(frm, "mobjQueueItems")
+            Dim intFirst As Integer = CInt(objFirst.QueueItemID), intSecond As Integer = CInt(objSecond.QueueItemID)
+            Dim fnOrder As Func(Of Integer) = Function() objQueue.Values.FindIndex(Function(q) q.QueueItemID = intSecond) - objQueue.Values.FindIndex(Function(q) q.QueueItemID = intFirst)
+            Assert.True(fnOrder() > 0)
+            SelectRow(objView, objQueue.QueueItem(CStr(intSecond)))
+            objView.GetType().GetMethod("HandleMoveSelectedQueueItemUp", menmFLAGS).Invoke(objView, Nothing)
+            Assert.True(fnOrder() < 0)
+            SelectRow(objView, objQueue.QueueItem(CStr(intSecond)))
+            objView.GetType().GetMethod("HandleMoveSelectedQueueItemDown", menmFLAGS).Invoke(objView, Nothing)
+            Assert.True(fnOrder() > 0)
+        End Using
+    End Sub
+
+    ''' <summary>A queue item stopped and then deleted through the Running view's popup is gone from the queue and from FTManager.mdb.</summary>
+    <Fact>
+    Public Sub RunningViewStopsAndDeletesAQueueItem()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objSecond As Object = RunNewJobOnABot(frm, "Stop " & Guid.NewGuid().ToString("N").Substring(0, 6))
+            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.RunningScreen)
+            Pump()
+            Dim objView As Object = GetMember(frm, "ucRunningView_FTMgr1")
+            objView.RefreshView(False)
+            Dim intID As Integer = CInt(objSecond.QueueItemID)
+            ' The queue thread the session starts behind the licence check.
+            Dim objSession As Object = GetMember(frm, "mobjSession")
+            objSession.QueueItemsThread.StartThread(objSession.Diag, objSession.QueueItems, objSession.Bots, objSession.ServiceClient)
+            Try
+                SelectRow(objView, objSecond)
+                objView.DoCmd_StopSelectedQueueItem(Nothing, True)
+                Dim dtmUntil As Date = Now.AddSeconds(10)
+                Do Until CType(objSecond.QueueItemRunState, genmMgrQueueItemRunState) = genmMgrQueueItemRunState.Stopped OrElse Now > dtmUntil
+                    Application.DoEvents()
+                Loop
+            Finally
+                objSession.QueueItemsThread.StopThread()
+            End Try
+            Assert.Equal(genmMgrQueueItemRunState.Stopped, CType(objSecond.QueueItemRunState, genmMgrQueueItemRunState))
+            SelectRow(objView, objSecond)
+            CallMember(frm, "tbrMain_MenuItemClicked", GetType(frmManager).GetField("mstrPOPUPMENU_QUEUE_DELETE", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), "", False)
+            Assert.False(CType(GetMember(frm, "mobjQueueItems"), DraroRa.CQueueItems).Contains(CStr(intID)))
+            Assert.False(GetMember(frm, "mobjMgrConfig").QueueItemIDExists(intID))
+        End Using
+    End Sub
+
+End Class
