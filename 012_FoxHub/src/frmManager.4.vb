@@ -573,21 +573,21 @@ ErrorHandler:
         'the proper place to make 2 digit the new 'strTimeSpan'
         Select Case venmTimeUnit
 
-            ' Each unit puts the stored number into a different field of a colon-separated string.
-            ' An interval of 5 gives "5:0:0:0" for hours, "0:5:0:0" for minutes and "0:0:5:0" for
+            ' Each unit puts the stored number into its field of d:h:m:s. An interval of 5 gives
+            ' "5:0:0:0" for days, "0:5:0:0" for hours, "0:0:5:0" for minutes and "0:0:0:5" for
             ' seconds. A unit not listed leaves the bare number, which TimeSpan.Parse reads as a
             ' count of days.
             Case genmMgrTimeUnit.genmMgrTimeUnit_Hours
-                strTimeSpan += ":0:0:0"
-
-            Case genmMgrTimeUnit.genmMgrTimeUnit_Minutes
                 strTimeSpan = "0:" & strTimeSpan & ":0:0"
 
-            Case genmMgrTimeUnit.genmMgrTimeUnit_Seconds
+            Case genmMgrTimeUnit.genmMgrTimeUnit_Minutes
                 strTimeSpan = "0:0:" & strTimeSpan & ":0"
 
+            Case genmMgrTimeUnit.genmMgrTimeUnit_Seconds
+                strTimeSpan = "0:0:0:" & strTimeSpan
+
             Case genmMgrTimeUnit.genmMgrTimeUnit_Days
-                strTimeSpan = "0:0:0:0"
+                strTimeSpan += ":0:0:0"
 
         End Select
 

@@ -61,13 +61,13 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
-    ''' <summary>Adds the bot "localhost" (no service runs there) and a job on it in their views, and runs the job from the Jobs view; returns its queue item.</summary>
+    ''' <summary>Adds the bot "localhost" (no service runs there) and a solo job on it in their views, and runs the job from the Jobs view; returns its queue item.</summary>
     Private Shared Function RunNewJobOnABot(ByVal frm As frmManager, ByVal strJob As String) As Object
         GetMember(frm, "ucBotView_FTMgr1").DoCmd_AddBot("localhost", "", "", genmWindowsUser.NONE, 0)
         Dim intBotID As Integer = CType(GetMember(frm, "mobjSession").Bots.Values, IEnumerable).Cast(Of Object).First(Function(b) CStr(b.BotComputerName) = "localhost").BotID
         Dim objProject As FOXProject.CProject = NewProject(strJob)
         Dim objJobView As Object = GetMember(frm, "ucJobView_FTMgr1")
-        objJobView.DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer) From {intBotID}, genmMgrJobType.Bot, CType(0, genmDataSourceType), "", 0)
+        objJobView.DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer) From {intBotID}, genmMgrJobType.Solo, CType(0, genmDataSourceType), "", 0)
         CallMember(frm, "HandleMainNavBar_Click", genmMgrView.JobScreen)
         Pump()
         Dim objGrid As Object = objJobView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objJobView)
@@ -145,6 +145,35 @@ Partial Public Class ManagerTests
             CallMember(frm, "tbrMain_MenuItemClicked", GetType(frmManager).GetField("mstrPOPUPMENU_QUEUE_DELETE", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), "", False)
             Assert.False(CType(GetMember(frm, "mobjQueueItems"), DraroRa.CQueueItems).Contains(CStr(intID)))
             Assert.False(GetMember(frm, "mobjMgrConfig").QueueItemIDExists(intID))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A solo job its bot finished is written to the history as completed and, with the user's
+    ''' auto-archive on, gets its delete date in FTManager.mdb.
+    ''' </summary>
+    <Fact>
+    Public Sub CompletedJobGoesToTheHistoryWithItsDeleteDate()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objUser As FOXCore.CUser = GetMember(frm, "mobjSession").CurrentUser
+            objUser.FTOPref(genmFTO.defPref_FH_RUNNING_AUTOARCH).SetValue(True)
+            objUser.FTOPref(genmFTO.defPref_FH_RUNNING_AUTOARCHTIMER).SetValue("1")
+            objUser.FTOPref(genmFTO.defPref_FH_RUNNING_AUTOARCHTIMERUNIT).SetValue(CInt(genmMgrTimeUnit.genmMgrTimeUnit_Days))
+            Dim objItem As DraroRa.CQueueItem = RunNewJobOnABot(frm, "Done " & Guid.NewGuid().ToString("N").Substring(0, 6))
+            ' What the bot thread does when the bot reports the solo run finished.
+            objItem.QueueItemRunState = genmMgrQueueItemRunState.Success
+            CType(GetMember(frm, "mobjQueueItems"), DraroRa.CQueueItems).RaiseEvent_QueueItemCompletedRecord(objItem)
+            Pump()
+            Dim objStored As New CDataProjectHistory With {.ConfigPath = CType(GetMember(frm, "mobjDataProjectHistory"), CDataProjectHistory).ConfigPath}
+            objStored.ReadHistory()
+            Assert.Equal(genmMgrQueueItemRunState.Completed, objStored.HistoryList.Single(Function(e) e.Name = objItem.Nickname).RunState)
+            Dim objDB As Microsoft.Office.Interop.Access.Dao.Database = New Microsoft.Office.Interop.Access.Dao.DBEngine().OpenDatabase(GetMember(frm, "mobjMgrConfig").DatabasePath)
+            Dim rst As Microsoft.Office.Interop.Access.Dao.Recordset = objDB.OpenRecordset("tblQueueItems", Microsoft.Office.Interop.Access.Dao.RecordsetTypeEnum.dbOpenDynaset)
+            Do Until CInt(rst.Fields("QueueItemID").Value) = objItem.QueueItemID
+                rst.MoveNext()
+            Loop
+            Assert.Equal(Now.Date.AddDays(1), CDate(rst.Fields("DeleteDate").Value).Date)
+            rst.Close() : objDB.Close()
         End Using
     End Sub
 
