@@ -177,4 +177,31 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Pause in the Running view holds the selected item; its status button then resumes it.</summary>
+    <Fact>
+    Public Sub RunningViewPausesAndResumesAQueueItem()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objItem As DraroRa.CQueueItem = RunNewJobOnABot(frm, "Pause " & Guid.NewGuid().ToString("N").Substring(0, 6))
+            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.RunningScreen)
+            Pump()
+            Dim objView As Object = GetMember(frm, "ucRunningView_FTMgr1")
+            objView.RefreshView(False)
+            Dim objSession As Object = GetMember(frm, "mobjSession")
+            objSession.QueueItemsThread.StartThread(objSession.Diag, objSession.QueueItems, objSession.Bots, objSession.ServiceClient)
+            Try
+                SelectRow(objView, objItem)
+                objView.DoCmd_PauseSelectedQueueItem(Nothing, True)
+                Dim dtmUntil As Date = Now.AddSeconds(10)
+                Do Until objItem.QueueItemRunState = genmMgrQueueItemRunState.Paused OrElse Now > dtmUntil
+                    Application.DoEvents()
+                Loop
+                Assert.Equal(genmMgrQueueItemRunState.Paused, objItem.QueueItemRunState)
+                objView.GetType().GetMethod("ucGrid1_InfoButtonClicked", menmFLAGS).Invoke(objView, {Nothing, EventArgs.Empty, RowOf(objView, objItem), 1})
+                Assert.NotEqual(genmMgrQueueItemRunState.Paused, objItem.QueueItemRunState)
+            Finally
+                objSession.QueueItemsThread.StopThread()
+            End Try
+        End Using
+    End Sub
+
 End Class
