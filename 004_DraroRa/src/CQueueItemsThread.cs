@@ -699,10 +699,13 @@ namespace DraroRa
                     mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), "Resume running QueueItem(" + intQueueItemID + ")", 0, genmTraceLineColor.Black, intManagedThreadId);
                 }
 
-                // A paused item is marked for resuming, so its thread wakes its paused bot threads.
+                // A paused item is marked for resuming, so its thread wakes its paused bot threads;
+                // an item the views started (Loaded) waits to run, so the scan gives it a thread.
                 CQueueItem objQueueItem = mobjQueueItems.QueueItem(intQueueItemID.ToString());
                 if (objQueueItem != null && objQueueItem.QueueItemRunState == genmMgrQueueItemRunState.Paused)
                     objQueueItem.QueueItemRunState = genmMgrQueueItemRunState.QueueItemRunState_Resume;
+                else if (objQueueItem != null && objQueueItem.QueueItemRunState == genmMgrQueueItemRunState.Loaded)
+                    objQueueItem.QueueItemRunState = genmMgrQueueItemRunState.WaitingToRun;
 
                 // Start that QueueItem (so that new Bots will be launched to process it)
                 foreach (CQueueItemThread objQueueItemThreadToStop in this)

@@ -61,10 +61,15 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
-    ''' <summary>Adds the bot "localhost" (no service runs there) and a solo job on it in their views, and runs the job from the Jobs view; returns its queue item.</summary>
-    Private Shared Function RunNewJobOnABot(ByVal frm As frmManager, ByVal strJob As String) As Object
+    ''' <summary>The ID of the bot "localhost" (no service runs there), added in the Bots view.</summary>
+    Private Shared Function LocalhostBotID(ByVal frm As frmManager) As Integer
         GetMember(frm, "ucBotView_FTMgr1").DoCmd_AddBot("localhost", "", "", genmWindowsUser.NONE, 0)
-        Dim intBotID As Integer = CType(GetMember(frm, "mobjSession").Bots.Values, IEnumerable).Cast(Of Object).First(Function(b) CStr(b.BotComputerName) = "localhost").BotID
+        Return CType(GetMember(frm, "mobjSession").Bots.Values, IEnumerable).Cast(Of Object).First(Function(b) CStr(b.BotComputerName) = "localhost").BotID
+    End Function
+
+    ''' <summary>Adds a solo job on the bot "localhost" in the Jobs view, and runs the job from the Jobs view; returns its queue item.</summary>
+    Private Shared Function RunNewJobOnABot(ByVal frm As frmManager, ByVal strJob As String) As Object
+        Dim intBotID As Integer = LocalhostBotID(frm)
         Dim objProject As FOXProject.CProject = NewProject(strJob)
         Dim objJobView As Object = GetMember(frm, "ucJobView_FTMgr1")
         objJobView.DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer) From {intBotID}, genmMgrJobType.Solo, CType(0, genmDataSourceType), "", 0)
@@ -199,6 +204,32 @@ Partial Public Class ManagerTests
                 objView.GetType().GetMethod("ucGrid1_InfoButtonClicked", menmFLAGS).Invoke(objView, {Nothing, EventArgs.Empty, RowOf(objView, objItem), 1})
                 Assert.NotEqual(genmMgrQueueItemRunState.Paused, objItem.QueueItemRunState)
             Finally
+                objSession.QueueItemsThread.StopThread()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>An application requeues its stopped queue item through the API: the item runs again.</summary>
+    <Fact>
+    Public Sub APIRequeuesAStoppedItem()
+        Using frm As frmManager = StartHubBehindLicence()
+            QueueBehindLicence(frm)
+            Dim strJob As String = "Requeue " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim objProject As FOXProject.CProject = NewProject(strJob)
+            Dim objSession As Object = GetMember(frm, "mobjSession")
+            objSession.QueueItemsThread.StartThread(objSession.Diag, objSession.QueueItems, objSession.Bots, objSession.ServiceClient)
+            SetMember(frm, "mobjAPIListener", New CHubAPIListener)
+            Try
+                Dim intID As Integer = CInt(SendAPIRequest(genmFoxHubAPITransactionEventType.AddNewJobToQueue, New Object() {"1.0.0.0", strJob, objProject.FullPath, New List(Of Integer) From {LocalhostBotID(frm)}})(1))
+                Dim objItem As DraroRa.CQueueItem = CType(GetMember(frm, "mobjQueueItems"), DraroRa.CQueueItems).QueueItem(CStr(intID))
+                objSession.QueueItemsThread.StopQueueItem(intID)
+                Assert.Equal(genmMgrQueueItemRunState.Stopped, objItem.QueueItemRunState)
+                Assert.True(CBool(SendAPIRequest(genmFoxHubAPITransactionEventType.RequeueQueueItem, New Object() {"1.0.0.0", intID})(1)))
+                ' Its thread takes it up again (here its bot, with no service, fails it), where a start
+                ' once left it Loaded.
+                Assert.DoesNotContain(objItem.QueueItemRunState, {genmMgrQueueItemRunState.Stopped, genmMgrQueueItemRunState.Loaded})
+            Finally
+                CType(GetMember(frm, "mobjAPIListener"), CHubAPIListener).Dispose()
                 objSession.QueueItemsThread.StopThread()
             End Try
         End Using
