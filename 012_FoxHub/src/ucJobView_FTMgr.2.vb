@@ -19,16 +19,14 @@ Partial Public Class ucJobView_FTMgr
                 End SyncLock
                 Dim objQueuedJob As CJob = objJob
                 Me.Invoke(Sub()
-                              ' A job read from FTManager.mdb has no project open yet: its botflow is opened from its file.
-                              If objQueuedJob.Project Is Nothing AndAlso IO.File.Exists(objQueuedJob.FullProjectPath) Then
-                                  Dim objProject As New FOXProject.CProject With {.SessionSettings = mobjSession.SessionSettings}
-                                  If objProject.OpenProject(objQueuedJob.FullProjectPath, False) Then objQueuedJob.Project = objProject
-                                  If objQueuedJob.JobType = FOXEnum.genmMgrJobType.Data AndAlso objQueuedJob.DataEng Is Nothing Then objQueuedJob.DataEng = GetDatabase(objQueuedJob.FullDatabasePath, objQueuedJob.SourceDatabaseType)
-                              End If
-                              If objQueuedJob.Project Is Nothing OrElse Not IO.File.Exists(objQueuedJob.FullProjectPath) Then
+                              ' Each run gets its own botflow, opened from the job's file as the scheduler and
+                              ' the triggers do (a job read from FTManager.mdb has none, a dialog's is closed).
+                              Dim objProject As New FOXProject.CProject With {.SessionSettings = mobjSession.SessionSettings}
+                              If Not IO.File.Exists(objQueuedJob.FullProjectPath) OrElse Not objProject.OpenProject(objQueuedJob.FullProjectPath, False) Then
                                   RaiseEvent InvalidJobProject(objQueuedJob)
                               Else
-                                  AddQueueItem(objQueuedJob, objQueuedJob.DataEng, objQueuedJob.Project)
+                                  If objQueuedJob.JobType = FOXEnum.genmMgrJobType.Data AndAlso objQueuedJob.DataEng Is Nothing Then objQueuedJob.DataEng = GetDatabase(objQueuedJob.FullDatabasePath, objQueuedJob.SourceDatabaseType)
+                                  AddQueueItem(objQueuedJob, objQueuedJob.DataEng, objProject)
                               End If
                               If mlstQueueItemsLoading IsNot Nothing Then mlstQueueItemsLoading.Remove(objQueuedJob.JobName)
                           End Sub)

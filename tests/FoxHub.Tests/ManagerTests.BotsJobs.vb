@@ -167,7 +167,7 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
-    ''' <summary>A job the hub read from FTManager.mdb (its botflow not open yet) runs from the Jobs view: its botflow is opened and it is queued.</summary>
+    ''' <summary>A job the hub read from FTManager.mdb (no botflow open) runs from the Jobs view: it is queued with the botflow opened from its file.</summary>
     <Fact>
     Public Sub StoredJobRunsFromTheJobsView()
         Using frm As frmManager = StartHubBehindLicence()
@@ -184,7 +184,8 @@ Partial Public Class ManagerTests
                                           Application.DoEvents()
                                       Loop
                                   End Sub, Sub(frmSeen) Assert.Null(MessageText(frmSeen)))
-            Assert.Contains(strJob, CType(objQueue.Values, IEnumerable).Cast(Of Object).Select(Function(q) CStr(q.Nickname)))
+            Dim objQueued As Object = CType(objQueue.Values, IEnumerable).Cast(Of Object).Single(Function(q) CStr(q.Nickname) = strJob)
+            Assert.Equal(objProject.FullPath, CStr(objQueued.Project.FullPath))
         End Using
     End Sub
 
