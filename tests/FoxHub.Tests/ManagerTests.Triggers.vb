@@ -6,8 +6,7 @@ Imports FOXEnum
 Partial Public Class ManagerTests
 
     ''' <summary>
-    ''' Adds a job of the type the trigger dialogs list (the file dialog Job, the idle dialog Fusion)
-    ''' and a trigger for it through the Triggers view's add command and its dialog, whose fields
+    ''' Adds a solo job (the type the trigger dialogs list) and a trigger for it through the Triggers view's add command and its dialog, whose fields
     ''' are filled so its validation passes; returns the stored trigger.
     ''' </summary>
     Private Shared Function AddTriggerThroughTheDialog(ByVal frm As frmManager, ByVal venmType As genmMgrTriggerType) As DraroRa.CTriggerItem
@@ -16,7 +15,7 @@ Partial Public Class ManagerTests
         Dim objProject As FOXProject.CProject = NewProject(strName)
         Dim objJobView As Object = GetMember(frm, "ucJobView_FTMgr1")
         objJobView.DoCmd_AddJob(strName, objProject.FullPath, "", Nothing, objProject, New List(Of Integer),
-                                If(venmType = genmMgrTriggerType.File_Trigger, genmMgrJobType.Job, genmMgrJobType.Fusion), CType(0, genmDataSourceType), "", 0)
+                                genmMgrJobType.Solo, CType(0, genmDataSourceType), "", 0)
         Dim objJob As Object = CType(GetMember(frm, "mobjSession").Jobs.Values, IEnumerable).Cast(Of Object).Single(Function(j) CStr(j.JobName) = strName)
         Dim objView As Object = GetMember(frm, "ucTriggerView_FTMgr1")
         ' The view the nav bar would show (the licence leaves it blocked).
