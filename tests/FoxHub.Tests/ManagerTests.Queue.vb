@@ -235,4 +235,23 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Details in the Running view's popup opens the selected item's workspace.</summary>
+    <Fact>
+    Public Sub RunningViewPopupDetailsOpensTheItemsWorkspace()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objItem As DraroRa.CQueueItem = RunNewJobOnABot(frm, "Details " & Guid.NewGuid().ToString("N").Substring(0, 6))
+            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.RunningScreen)
+            Pump()
+            Dim objView As Object = GetMember(frm, "ucRunningView_FTMgr1")
+            objView.RefreshView(False)
+            SelectRow(objView, objItem)
+            CallMember(frm, "tbrMain_MenuItemClicked", GetType(frmManager).GetField("mstrPOPUPMENU_QUEUE_DETAILS", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), "", False)
+            Pump()
+            Assert.Equal(genmMgrView.Queue_Item_Workspace, CType(GetMember(frm, "mvenmCurrentMgrView"), genmMgrView))
+            Dim objWorkspace As Object = GetMember(frm, "ucQueueItemView_FTMgr1")
+            Assert.Same(objItem, objWorkspace.QueueItem)
+            Assert.True(CBool(objWorkspace.Visible))
+        End Using
+    End Sub
+
 End Class
