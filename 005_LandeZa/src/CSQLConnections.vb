@@ -119,14 +119,13 @@ Public Class CSQLConnections
     ''' </summary>
     Public Function AddSQLConnectionByObject(ByVal objSQLConnection As CSQLConnection) As Boolean
         Try
-            If Not LetterIsAvailable(objSQLConnection.Letter) Then Return False
             With objSQLConnection
                 .Diag = mobjDiag
                 .Credentials = mobjCredentials
                 .DLLChecker = mobjDLLChecker
                 .RunSettings = mobjRunSettings
             End With
-            AddConnection(objSQLConnection)
+            If Not AddConnection(objSQLConnection) Then Return False
             RaiseEvent SQLConnectionAdded(objSQLConnection)
             Return True
         Catch ex As Exception

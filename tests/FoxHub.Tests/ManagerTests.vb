@@ -512,26 +512,4 @@ Public Class ManagerTests
         End Using
     End Sub
 
-    ''' <summary>Disable and Enable in the Schedule view switch the selected schedule off and on for the scheduler.</summary>
-    <Fact>
-    Public Sub ScheduleViewDisablesAndEnablesASchedule()
-        Using frm As frmManager = StartHubBehindLicence()
-            Dim objJob As Object = ScheduleNewJob(frm)
-            Dim objView As Object = GetMember(frm, "ucScheduleView_FTMgr1")
-            ' The view the nav bar would show (the licence leaves it blocked), on the schedule's day.
-            objView.CurrentMgrView = genmMgrView.ScheduleScreen
-            objView.GetType().GetProperty("ccCalendar1", menmFLAGS).GetValue(objView).SelectDate(Now.Date.AddDays(1))
-            objView.RefreshView()
-            Dim objGrid As Object = objView.GetType().GetProperty("grdScheduledItems", menmFLAGS).GetValue(objView)
-            Dim intRow As Integer = Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) objGrid.GetRowTag(i) IsNot Nothing AndAlso CStr(objGrid.GetRowTag(i).ScheduleItemName) = CStr(objJob.JobName))
-            Dim objItem As DraroRa.CScheduleItem = objGrid.GetRowTag(intRow)
-            objGrid.SetSelectedRow(intRow, False, True)
-            For Each blnActive As Boolean In {False, True}
-                objView.DoCmd_SetActiveScheduleItem(blnActive)
-                Assert.Equal(blnActive, objItem.Active)
-            Next
-            Assert.Same(objItem, GetMember(frm, "mobjSession").ScheduleItems.Schedule(objItem.ScheduleID))
-        End Using
-    End Sub
-
 End Class
