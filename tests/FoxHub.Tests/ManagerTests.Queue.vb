@@ -254,4 +254,23 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Add bot in a queue item's workspace gives the item the bot picked in its dialog.</summary>
+    <Fact>
+    Public Sub WorkspaceAddsABotToTheQueueItem()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objItem As DraroRa.CQueueItem = RunNewJobOnABot(frm, "AddBot " & Guid.NewGuid().ToString("N").Substring(0, 6))
+            GetMember(frm, "ucBotView_FTMgr1").DoCmd_AddBot("127.0.0.1", "", "", genmWindowsUser.NONE, 0)
+            Dim intBotID As Integer = CType(GetMember(frm, "mobjSession").Bots.Values, IEnumerable).Cast(Of Object).First(Function(b) CStr(b.BotComputerName) = "127.0.0.1").BotID
+            CallMember(frm, "SwitchView", genmMgrView.Queue_Item_Workspace, objItem)
+            WithModalsClosed(frm, Sub() CallMember(frm, "ucQueueItemView1_QueueItemAddBot", objItem, Nothing),
+                             Sub(frmSeen)
+                                 If Not TypeOf frmSeen Is frmAddBot OrElse frmSeen.DialogResult = DialogResult.OK Then Exit Sub
+                                 Dim objLayout As Object = GetType(frmAddBot).GetProperty("mobjFormLayoutEngine", menmFLAGS).GetValue(frmSeen)
+                                 objLayout.Control("cboAddBot").SelectItemByTag(intBotID, True)
+                                 GetType(frmAddBot).GetMethod("HandleOKClick", menmFLAGS).Invoke(frmSeen, Nothing)
+                             End Sub)
+            Assert.Contains(intBotID, objItem.BotIDs)
+        End Using
+    End Sub
+
 End Class
