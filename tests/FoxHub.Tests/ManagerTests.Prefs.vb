@@ -170,4 +170,67 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Clicks an item of the diagnostics toolbar's menus.</summary>
+    Private Shared Sub ClickDiagMenu(ByVal frm As frmManager, ByVal strKey As String)
+        CallMember(frm, "tbrDiag_MenuItemClicked", strKey, "", False)
+        Pump()
+    End Sub
+
+    ''' <summary>The diagnostics toolbar's log: Start, then Stop shows the log viewer with the lines traced meanwhile.</summary>
+    <Fact>
+    Public Sub DiagToolbarLogShowsTheTrace()
+        Using frm As frmManager = StartHubBehindLicence()
+            CallMember(frm, "tbrDiag_ItemClicked", ValleMex.ccToolbar.genmToolbarItemType.mtbrTypeButton, "START", Rectangle.Empty)
+            GetMember(frm, "ucBotView_FTMgr1").DoCmd_AddBot("FOXBOT-" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper(), "", "", genmWindowsUser.NONE, 0)
+            Dim lstProcedures As New List(Of String)
+            WithModalsClosed(frm, Sub() CallMember(frm, "tbrDiag_ItemClicked", ValleMex.ccToolbar.genmToolbarItemType.mtbrTypeButton, "START", Rectangle.Empty),
+                             Sub(frmSeen)
+                                 If TypeOf frmSeen Is FOXDiag.frmDiag_LogViewer Then lstProcedures.AddRange(frmSeen.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(4).Text))
+                             End Sub)
+            Assert.Contains("DoCmd_AddBot", lstProcedures)
+            Assert.False(CBool(GetMember(frm, "mobjDiag").IsTraceOn))
+        End Using
+    End Sub
+
+    ''' <summary>Diag View 1: its log shows the hub's trace lines live.</summary>
+    <Fact>
+    Public Sub DiagView1ShowsTheLiveTrace()
+        Using frm As frmManager = StartHubBehindLicence()
+            ClickDiagMenu(frm, "mnuToolsDiagView1")
+            Dim frmDiag As frmFoxBot_Diag = Application.OpenForms.OfType(Of frmFoxBot_Diag).Single()
+            GetType(frmFoxBot_Diag).GetMethod("btnLog_Click", menmFLAGS).Invoke(frmDiag, {Nothing, EventArgs.Empty})
+            GetMember(frm, "ucBotView_FTMgr1").DoCmd_AddBot("FOXBOT-" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper(), "", "", genmWindowsUser.NONE, 0)
+            Dim txtLive As Control = GetType(frmFoxBot_Diag).GetProperty("txtRunningBotDetails", menmFLAGS).GetValue(frmDiag)
+            Dim dtmUntil As Date = Now.AddSeconds(5)
+            Do Until txtLive.Text.Contains("(DoCmd_AddBot)") OrElse Now > dtmUntil
+                Application.DoEvents()
+            Loop
+            Assert.Contains("(DoCmd_AddBot)", txtLive.Text)
+        End Using
+    End Sub
+
+    ''' <summary>Diag View 2 lists the hub's queue items (the Running view keeps the same window).</summary>
+    <Fact>
+    Public Sub DiagView2ListsTheQueueItems()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objQueueItem As Object = RunNewJob(frm, "Diag " & Guid.NewGuid().ToString("N").Substring(0, 6))
+            ClickDiagMenu(frm, "mnuToolsDiagView2")
+            Dim frmViewer As FOXControls.frmDiag_FoxBotViewer = Application.OpenForms.OfType(Of FOXControls.frmDiag_FoxBotViewer).Single()
+            Assert.Same(frmViewer, GetMember(frm, "ucRunningView_FTMgr1").DiagForm)
+            Assert.Contains(CStr(objQueueItem.Nickname), frmViewer.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text))
+        End Using
+    End Sub
+
+    ''' <summary>Clear Experience Level in the diagnostics tools stores the user's level as Inactive in FTConfiguration.mdb.</summary>
+    <Fact>
+    Public Sub DiagToolsClearTheExperienceLevel()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objUser As FOXCore.CUser = SignInNewUser(frm, "pw")
+            ClickDiagMenu(frm, "mnuToolsClearExperienceLevel")
+            Dim objStored As New FOXCore.CUser With {.FTConfigFile_FullPath = objUser.FTConfigFile_FullPath, .ProfileID = objUser.ProfileID}
+            objStored.FTOPrefs.ReadAllPrefs()
+            Assert.Equal(CInt(genmExperienceLevel.Inactive), CInt(objStored.FTOPrefVal(genmFTO.ExperienceLevel)))
+        End Using
+    End Sub
+
 End Class
