@@ -233,4 +233,19 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Five clicks on About's version switch the diagnostic tools on: the diagnostics toolbar shows.</summary>
+    <Fact>
+    Public Sub AboutVersionClicksShowTheDiagnosticsToolbar()
+        Using frm As frmManager = StartHubBehindLicence()
+            WithModalsClosed(frm, Sub() CallMember(frm, "tbrMain_MenuItemClicked", "mnuHelpAbout", "", False),
+                             Sub(frmSeen)
+                                 For i As Integer = 1 To 5
+                                     GetType(frmAbout).GetMethod("lblVersion_Click", menmFLAGS).Invoke(frmSeen, {Nothing, EventArgs.Empty})
+                                 Next
+                             End Sub)
+            Assert.Equal(genmDiagToolsMode.DevMode, CType(GetMember(frm, "mobjDiag").DiagToolsMode, genmDiagToolsMode))
+            Assert.True(CType(GetMember(frm, "tbrDiag"), Control).Visible)
+        End Using
+    End Sub
+
 End Class
