@@ -63,10 +63,12 @@ namespace DraroRa
                 BotRunStateChanged?.Invoke(this, EventArgs.Empty);
         }
 
+        /// <summary>
+        /// A bot holds nothing to release. The hub disposes bots it still lists (after a look-up, an
+        /// edit form, a pause), so the bot keeps its queue item and trace.
+        /// </summary>
         public void Dispose()
         {
-            OwnerQueueItem = null;
-            Diag = null;
         }
     }
 }

@@ -251,4 +251,23 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Pause and then Resume in the Bots view's popup, confirmed, on a bot that a queue item holds:
+    ''' the bot is still held by that item when Resume looks for the item's bot thread to wake.
+    ''' </summary>
+    <Fact>
+    Public Sub BotsViewPauseAndResumeKeepTheBotsQueueItem()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objItem As Object = RunNewJob(frm, "Held " & Guid.NewGuid().ToString("N").Substring(0, 6))
+            Dim objBot As Object = SelectNewBot(frm)
+            ' As the item's bot thread does when it takes the bot and runs it.
+            objBot.OwnerQueueItem = objItem
+            objBot.BotRunState = genmBotRunState.Running
+            For Each strKey As String In {"mnuPopupBotsPause", "mnuPopupBotsResume"}
+                WithModalsClosed(frm, Sub() ClickPopup(frm, strKey), AddressOf AnswerYes)
+                Assert.Same(objItem, objBot.OwnerQueueItem)
+            Next
+        End Using
+    End Sub
+
 End Class
