@@ -2613,7 +2613,7 @@ Public Enum genmManagerStartupStep
     ActivatingLicense = 5
     Startup_Step_ShowMsgBoxBlkFeat = 6
     LockHub_Startup = 7
-    UnLockedHub_Startup = 8
+    UnLockedHub_Startup = FinalStep
     GetLoginInfo = 9
     CurrentUserCheck = 10
     ExperienceLevel = 11

@@ -27,6 +27,12 @@ Public Class CMgrSession
     Private mobjSchedulerThread As CScheduleThread
     Private mblnSuppressMessages As Boolean
 
+    ''' <summary>The hub's help articles are in the help file the hub sets as MgrHelpFilePath.</summary>
+    Public Shadows Sub ShowHelp(ByVal strArticleName As String)
+        HelpFilePath = gstrMgrHelpFilePath
+        MyBase.ShowHelp(strArticleName)
+    End Sub
+
     Public Sub New(ByVal objDiag As CDiag)
         MyBase.New()
         Me.Diag = objDiag
