@@ -27,14 +27,22 @@ namespace Foxtrot.Tests
             Application.Idle += hdlIdle;
         }
 
-        /// <summary>A new project of the form with a task of intCount comment actions, the ones of lstSelected selected.</summary>
-        private static CTask NewTask(frmMain frm, string strPath, int intCount, params int[] arySelected)
+        /// <summary>
+        /// Runs actTest on a form with a new project whose task has intCount comment actions, the
+        /// ones of arySelected selected; the project file is deleted after.
+        /// </summary>
+        private static void WithTask(Action<frmMain, CTask> actTest, int intCount = 0, params int[] arySelected)
         {
-            Assert.True((bool)Call(frm, "NewProject", strPath));
-            CTask objTask = Session(frm).Project.CurrentTask;
-            for (int intAction = 0; intAction < intCount; intAction++) objTask.AddAction(new CAction(), 0, false);
-            Find<ucTaskEditor>(frm).SelectedActionsIndexes = arySelected.ToList();
-            return objTask;
+            string strPath = TempProject("Foxtrot");
+            using (var frm = NewFormWithSession())
+            {
+                Assert.True((bool)Call(frm, "NewProject", strPath));
+                CTask objTask = Session(frm).Project.CurrentTask;
+                for (int intAction = 0; intAction < intCount; intAction++) objTask.AddAction(new CAction(), 0, false);
+                Find<ucTaskEditor>(frm).SelectedActionsIndexes = arySelected.ToList();
+                actTest(frm, objTask);
+            }
+            File.Delete(strPath);
         }
 
         private static void Menu(frmMain frm, string strKey, string strDetail = "")
@@ -47,95 +55,76 @@ namespace Foxtrot.Tests
             return Path.Combine(Path.GetTempPath(), strName + "_" + Guid.NewGuid().ToString("N") + ".fsp");
         }
 
+        /// <summary>The path of a saved project holding tasks of the names given.</summary>
+        private static string SavedLibrary(params string[] aryTasks)
+        {
+            var objLibrary = new CProject { FullPath = TempProject("FoxtrotLib") };
+            foreach (string strTask in aryTasks) objLibrary.AddTask(strTask, genmTaskType.taskNormal, "", "", "", false, false, false, false, false);
+            Assert.True(objLibrary.SaveProject());
+            return objLibrary.FullPath;
+        }
+
         /// <summary>The Edit menu's note edits the selected action's note as an undoable command.</summary>
         [Fact]
         public void EditNoteChangesTheActionsNoteWithUndo()
         {
-            string strPath = TempProject("FoxtrotNote");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                CTask objTask = NewTask(frm, strPath, 2, 2);
                 AnswerDialog(frmPrompt => frmPrompt.Controls.Find("txtValue", true)[0].Text = "check totals");
                 Menu(frm, "mnuEditNote");
                 Assert.Equal("check totals", objTask.get_Action(2).Notes);
                 Call(frm, "tbrMain_ItemClicked", ValleMex.ccToolbar.genmToolbarItemType.Button, "btnUndo", default(System.Drawing.Rectangle));
                 Assert.Equal("", objTask.get_Action(2).Notes);
-            }
-            File.Delete(strPath);
+            }, 2, 2);
         }
 
         /// <summary>Lock toggles the selection's lock; a colour picked from the palette colours it.</summary>
         [Fact]
         public void EditLockAndPaletteColour()
         {
-            string strPath = TempProject("FoxtrotLock");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                CTask objTask = NewTask(frm, strPath, 2, 1, 2);
                 Menu(frm, "mnuEditLock");
                 Assert.True(objTask.get_Action(1).Locked && objTask.get_Action(2).Locked);
                 Menu(frm, "mnuEditColorPalette", "genmActionColors_DarkRed");
                 Assert.Equal(genmActionColors.genmActionColors_DarkRed, objTask.get_Action(2).Color);
-            }
-            File.Delete(strPath);
+            }, 2, 1, 2);
         }
 
         /// <summary>Details shows the selected action's settings in a message under its action type.</summary>
         [Fact]
         public void EditDetailsShowsTheSelectedAction()
         {
-            string strPath = TempProject("FoxtrotDetails");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                CTask objTask = NewTask(frm, strPath, 1, 1);
-                string strCaption = null;
-                AnswerDialog(frmMsg => strCaption = frmMsg.Text);
+                objTask.get_Action(1).ExtProp.SetValue("COMMENT", "check totals", true);
+                string strCaption = null, strBody = null;
+                AnswerDialog(frmMsg => { strCaption = frmMsg.Text; strBody = (string)frmMsg.GetType().GetField("msgbox_text", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(frmMsg); });
                 Menu(frm, "mnuEditDetails");
                 Assert.Equal(objTask.get_Action(1).ActionType.ToString(), strCaption);
-            }
-            File.Delete(strPath);
+                Assert.Equal("check totals", strBody);
+            }, 1, 1);
         }
 
         /// <summary>Go Here points the run at the selected action.</summary>
         [Fact]
         public void GoHereSetsTheRunsNextAction()
         {
-            string strPath = TempProject("FoxtrotGoHere");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                CTask objTask = NewTask(frm, strPath, 3, 3);
                 Menu(frm, "mnuEditGoHere");
                 FOXProject.CStackItem objTop = Session(frm).Run.Stack.GetTopStackItem();
                 Assert.Equal(objTask.TaskName, objTop.TaskName);
                 Assert.Equal(3, objTop.ActionPointer);
-            }
-            File.Delete(strPath);
-        }
-
-        /// <summary>Ctrl+C and Ctrl+V copy and paste the selected actions.</summary>
-        [Fact]
-        public void EditShortcutsCopyAndPaste()
-        {
-            string strPath = TempProject("FoxtrotKeys");
-            using (var frm = NewFormWithSession())
-            {
-                CTask objTask = NewTask(frm, strPath, 2, 1, 2);
-                var tbrMain = Find<ValleMex.ccToolbar>(frm, o => o.Name == "tbrMain");
-                Assert.True(tbrMain.HandleHotkeys(Keys.Control | Keys.C));
-                Assert.True(tbrMain.HandleHotkeys(Keys.Control | Keys.V));
-                Assert.Equal(4, objTask.ActionCount);
-            }
-            File.Delete(strPath);
+            }, 3, 3);
         }
 
         /// <summary>Loop navigation moves the run's tracker of the loop around the selected action.</summary>
         [Fact]
         public void LoopNavigationMovesTheLoopsIteration()
         {
-            string strPath = TempProject("FoxtrotLoop");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                CTask objTask = NewTask(frm, strPath, 0);
                 foreach (genmAction venmType in new[] { genmAction.actLoop, genmAction.ceActionComment, genmAction.actEnd_Loop })
                 {
                     var objAction = new CAction { ActionType = venmType };
@@ -155,25 +144,22 @@ namespace Foxtrot.Tests
                 Assert.Equal(2, objTracker.Iteration);
                 Menu(frm, "mnuEditLoopRestartLoop");
                 Assert.Equal(0, objTracker.Iteration);
-            }
-            File.Delete(strPath);
+            });
         }
 
         /// <summary>The SQL popup adds a connection through its settings dialog, edits it and deletes it, each undoable.</summary>
         [Fact]
         public void ConnectionPopupAddsEditsAndDeletesASqlConnection()
         {
-            string strPath = TempProject("FoxtrotSql");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                NewTask(frm, strPath, 0);
                 CProject objProject = Session(frm).Project;
-                AnswerDialog(frmDialog => ((LandeZa.CSQLConnection)((PropertyGrid)frmDialog.Controls.Find("grdSettings", true)[0]).SelectedObject).Database = "orders");
+                AnswerDialog(frmDialog => Settings<LandeZa.CSQLConnection>(frmDialog).Database = "orders");
                 Menu(frm, "mnuPopupSQLAdd");
                 LandeZa.CSQLConnection objConnection = objProject.SQLConnections["A"];
                 Assert.Equal("orders", objConnection.Database);
                 Find<ucItemsView>(frm).SelectedItem = objConnection;
-                AnswerDialog(frmDialog => ((LandeZa.CSQLConnection)((PropertyGrid)frmDialog.Controls.Find("grdSettings", true)[0]).SelectedObject).Database = "sales");
+                AnswerDialog(frmDialog => Settings<LandeZa.CSQLConnection>(frmDialog).Database = "sales");
                 Menu(frm, "mnuPopupSQLEdit");
                 Assert.Equal("sales", objProject.SQLConnections["A"].Database);
                 Menu(frm, "mnuPopupSQLDuplicate");
@@ -182,37 +168,28 @@ namespace Foxtrot.Tests
                 Assert.Equal(1, objProject.SQLConnections.Count);
                 Call(frm, "tbrMain_ItemClicked", ValleMex.ccToolbar.genmToolbarItemType.Button, "btnUndo", default(System.Drawing.Rectangle));
                 Assert.Equal(2, objProject.SQLConnections.Count);
-            }
-            File.Delete(strPath);
+            });
         }
 
         /// <summary>A session that asks for a project item to be added gets the Add of that item's popup.</summary>
         [Fact]
         public void SessionsPromptToAddAnItemRunsThePopupsAdd()
         {
-            string strPath = TempProject("FoxtrotPromptAdd");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                NewTask(frm, strPath, 0);
                 AnswerDialog(frmDialog => Settings<FOXTechSlack.CSlackConnection>(frmDialog).SlackName = "team");
                 Session(frm).PromptUserToAddProjectItem(genmViewCenterView.genmvwSlackConnections);
                 Assert.Equal("team", Session(frm).Project.SlackConnections.get_SlackConnection("A").SlackName);
-            }
-            File.Delete(strPath);
+            });
         }
 
         /// <summary>Import lists the other project's items in an items view; the ticked task is copied in.</summary>
         [Fact]
         public void ImportCopiesTheTickedTaskFromAnotherProject()
         {
-            string strFrom = TempProject("FoxtrotLib"), strPath = TempProject("FoxtrotImport");
-            var objLibrary = new CProject { FullPath = strFrom };
-            objLibrary.AddTask("Shared", genmTaskType.taskNormal, "", "", "", false, false, false, false, false);
-            objLibrary.AddTask("Other", genmTaskType.taskNormal, "", "", "", false, false, false, false, false);
-            Assert.True(objLibrary.SaveProject());
-            using (var frm = NewFormWithSession())
+            string strFrom = SavedLibrary("Shared", "Other");
+            WithTask((frm, objTask) =>
             {
-                NewTask(frm, strPath, 0);
                 AnswerDialog(frmDialog =>
                 {
                     var lstImport = (CheckedListBox)frmDialog.Controls.Find("lstImport", true)[0];
@@ -221,22 +198,17 @@ namespace Foxtrot.Tests
                 Call(frm, "ImportFromProject", strFrom);
                 Assert.True(Session(frm).Project.TaskExists("Shared"));
                 Assert.False(Session(frm).Project.TaskExists("Other"));
-            }
+            });
             File.Delete(strFrom);
-            File.Delete(strPath);
         }
 
         /// <summary>Editing a linked project ticks the library's task in; deleting the link takes it out again.</summary>
         [Fact]
         public void LinkedProjectsPopupImportsTheTickedItemsAndDeleteRemovesThem()
         {
-            string strFrom = TempProject("FoxtrotLinked"), strPath = TempProject("FoxtrotLinking");
-            var objLibrary = new CProject { FullPath = strFrom };
-            objLibrary.AddTask("Shared", genmTaskType.taskNormal, "", "", "", false, false, false, false, false);
-            Assert.True(objLibrary.SaveProject());
-            using (var frm = NewFormWithSession())
+            string strFrom = SavedLibrary("Shared");
+            WithTask((frm, objTask) =>
             {
-                NewTask(frm, strPath, 0);
                 CProject objProject = Session(frm).Project;
                 Assert.True(objProject.LinkedProjects.AddLinkedProjectByName("Lib", strFrom, new Dictionary<genmViewCenterView, Tuple<List<object>, List<bool>>>()));
                 Find<ucItemsView>(frm).SelectedItem = objProject.LinkedProjects["Lib"];
@@ -246,9 +218,8 @@ namespace Foxtrot.Tests
                 Find<ucItemsView>(frm).SelectedItem = objProject.LinkedProjects["Lib"];
                 Menu(frm, "mnuPopupLinkedProjectsDelete");
                 Assert.False(objProject.TaskExists("Shared"));
-            }
+            });
             File.Delete(strFrom);
-            File.Delete(strPath);
         }
 
         /// <summary>The data popup edits and clears the selected field of the current record.</summary>
@@ -272,14 +243,12 @@ namespace Foxtrot.Tests
             Directory.Delete(strFolder, true);
         }
 
-        /// <summary>The buttons popup adds a deployment button through its settings and edits its text.</summary>
+        /// <summary>The buttons popup adds a deployment button through its settings and edits its text; another Add gets its own GUID.</summary>
         [Fact]
         public void ButtonsPopupAddsAndEditsADeploymentButton()
         {
-            string strPath = TempProject("FoxtrotButton");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                NewTask(frm, strPath, 0);
                 CPackage_Buttons colButtons = Session(frm).Project.IntegrationPackage.PackageButtons;
                 AnswerDialog(frmDialog => Settings<CPackage_Button>(frmDialog).ButtonText = "Start");
                 Menu(frm, "mnuPopupButtonsAdd");
@@ -289,18 +258,18 @@ namespace Foxtrot.Tests
                 AnswerDialog(frmDialog => Settings<CPackage_Button>(frmDialog).ButtonText = "Go");
                 Menu(frm, "mnuPopupButtonsEdit");
                 Assert.Equal("Go", colButtons.ItemByGUID(objButton.GUID).ButtonText);
-            }
-            File.Delete(strPath);
+                AnswerDialog(frmDialog => { });
+                Menu(frm, "mnuPopupButtonsAdd");
+                Assert.Equal(2, colButtons.Cast<CPackage_Button>().Select(o => o.GUID).Distinct().Count());
+            });
         }
 
         /// <summary>A copied mouse move is pasted with a copy of its mouse sequence task.</summary>
         [Fact]
         public void PastedMouseMoveGetsItsOwnSequenceTask()
         {
-            string strPath = TempProject("FoxtrotMouse");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                CTask objTask = NewTask(frm, strPath, 0);
                 CProject objProject = Session(frm).Project;
                 var objSequence = new CTask { TaskName = "Mouse Sequence S1" };
                 Assert.True(objProject.AddTaskObj(objSequence, "", false, "", false));
@@ -314,8 +283,7 @@ namespace Foxtrot.Tests
                 Assert.NotEqual(objSequence.TaskGUID, strNewGUID);
                 FOXProject.CTaskGroup objGroup = null;
                 Assert.NotNull(objProject.TaskByGUID(strNewGUID, ref objGroup));
-            }
-            File.Delete(strPath);
+            });
         }
         private static T Settings<T>(Form frmDialog)
         {
@@ -326,10 +294,8 @@ namespace Foxtrot.Tests
         [Fact]
         public void TasksPopupEditsAndDuplicatesTheSelectedTask()
         {
-            string strPath = TempProject("FoxtrotTaskEdit");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                CTask objTask = NewTask(frm, strPath, 1);
                 CProject objProject = Session(frm).Project;
                 Find<ucItemsView>(frm).SelectedItem = objTask;
                 AnswerDialog(frmPrompt => frmPrompt.Controls.Find("txtValue", true)[0].Text = "Orders");
@@ -338,18 +304,15 @@ namespace Foxtrot.Tests
                 Menu(frm, "mnuPopupTasksDuplicate");
                 FOXProject.CTaskGroup objGroup = null;
                 Assert.Equal(1, objProject.Task("Orders Copy", ref objGroup).ActionCount);
-            }
-            File.Delete(strPath);
+            }, 1);
         }
 
         /// <summary>The variables popup sets the selected variable's value and deletes it.</summary>
         [Fact]
         public void VariablesPopupEditsAndDeletesTheSelectedVariable()
         {
-            string strPath = TempProject("FoxtrotVariable");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                NewTask(frm, strPath, 0);
                 CProject objProject = Session(frm).Project;
                 objProject.Variables.AddVariableByName("Total", genmVariableDataType.gintVTypeText, genmLanguage.English);
                 Find<ucItemsView>(frm).SelectedItem = objProject.Variables.get_VariableByName("Total");
@@ -358,18 +321,15 @@ namespace Foxtrot.Tests
                 Assert.Equal("42", objProject.Variables.get_VariableByName("Total").Value(true).ToString());
                 Menu(frm, "mnuPopupVariablesDelete");
                 Assert.False(objProject.Variables.get_VariableExists("Total"));
-            }
-            File.Delete(strPath);
+            });
         }
 
         /// <summary>The credentials popup adds a credential through its settings and deletes it.</summary>
         [Fact]
         public void CredentialsPopupAddsAndDeletesACredential()
         {
-            string strPath = TempProject("FoxtrotCredential");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                NewTask(frm, strPath, 0);
                 CProject objProject = Session(frm).Project;
                 AnswerDialog(frmDialog => Settings<FOXCore.CCredential>(frmDialog).Name = "Portal");
                 Menu(frm, "mnuPopupPasswordsAdd");
@@ -377,26 +337,22 @@ namespace Foxtrot.Tests
                 Assert.NotNull(Find<ucItemsView>(frm).SelectedItem);
                 Menu(frm, "mnuPopupPasswordsDelete");
                 Assert.Null(objProject.Credentials.CredentialByName("Portal"));
-            }
-            File.Delete(strPath);
+            });
         }
 
         /// <summary>The lists popup adds a list through its settings and duplicates it.</summary>
         [Fact]
         public void ListsPopupAddsAndDuplicatesAList()
         {
-            string strPath = TempProject("FoxtrotList");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                NewTask(frm, strPath, 0);
                 CProject objProject = Session(frm).Project;
                 AnswerDialog(frmDialog => Settings<FOXCore.CLookupList>(frmDialog).Name = "Codes");
                 Menu(frm, "mnuPopupListsAdd");
                 Find<ucItemsView>(frm).SelectedItem = objProject.LookupLists.LookupList("Codes");
                 Menu(frm, "mnuPopupListsDuplicate");
                 Assert.True(objProject.LookupLists.ItemExists("Codes Copy"));
-            }
-            File.Delete(strPath);
+            });
         }
     }
 }

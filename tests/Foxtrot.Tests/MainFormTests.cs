@@ -114,14 +114,8 @@ namespace Foxtrot.Tests
         [Fact]
         public void EditMenuDisablesAndPastesTheSelectedActionsWithUndo()
         {
-            string strPath = Path.Combine(Path.GetTempPath(), "FoxtrotEdit_" + Guid.NewGuid().ToString("N") + ".fsp");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                Assert.True((bool)Call(frm, "NewProject", strPath));
-                CTask objTask = Session(frm).Project.CurrentTask;
-                objTask.AddAction(new CAction(), 0, false);
-                objTask.AddAction(new CAction(), 0, false);
-                Find<ucTaskEditor>(frm).SelectedActionsIndexes = new System.Collections.Generic.List<int> { 1, 2 };
                 Call(frm, "tbrMain_MenuItemClicked", "mnuEditDisable", "", false);
                 Assert.True(objTask.get_Action(1).Disabled && objTask.get_Action(2).Disabled);
                 Call(frm, "tbrMain_ItemClicked", ccToolbar.genmToolbarItemType.Button, "btnUndo", default(System.Drawing.Rectangle));
@@ -131,39 +125,32 @@ namespace Foxtrot.Tests
                 Assert.Equal(4, objTask.ActionCount);
                 Call(frm, "tbrMain_ItemClicked", ccToolbar.genmToolbarItemType.Button, "btnUndo", default(System.Drawing.Rectangle));
                 Assert.Equal(2, objTask.ActionCount);
-            }
-            File.Delete(strPath);
+            }, 2, 1, 2);
         }
 
-        /// <summary>Quick edit moves the selected SQL action to the connection the entry names, and undo moves it back.</summary>
+        /// <summary>Quick edit moves the selected SQL action to the connection letter the user gives, and undo moves it back.</summary>
         [Fact]
         public void QuickEditMovesTheSelectedActionToAnotherConnectionWithUndo()
         {
-            string strPath = Path.Combine(Path.GetTempPath(), "FoxtrotQuick_" + Guid.NewGuid().ToString("N") + ".fsp");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                Assert.True((bool)Call(frm, "NewProject", strPath));
-                CTask objTask = Session(frm).Project.CurrentTask;
-                var objAction = new CAction { TargetTechnology = genmTechnology.gentSQL };
+                CAction objAction = objTask.get_Action(1);
+                objAction.TargetTechnology = genmTechnology.gentSQL;
                 objAction.ExtProp.SetValue("SQL_LETTER", "A", true);
-                objTask.AddAction(objAction, 0, false);
-                Find<ucTaskEditor>(frm).SelectedActionsIndexes = new System.Collections.Generic.List<int> { 1 };
-                Call(frm, "tbrMain_MenuItemClicked", "mnuEditQuickEditSQLConnection", "B", false);
+                AnswerDialog(frmPrompt => frmPrompt.Controls.Find("txtValue", true)[0].Text = "B");
+                Call(frm, "tbrMain_MenuItemClicked", "mnuEditQuickEditSQLConnection", "", false);
                 Assert.Equal("B", objAction.ExtProp.Value("SQL_LETTER"));
                 Call(frm, "tbrMain_ItemClicked", ccToolbar.genmToolbarItemType.Button, "btnUndo", default(System.Drawing.Rectangle));
                 Assert.Equal("A", objAction.ExtProp.Value("SQL_LETTER"));
-            }
-            File.Delete(strPath);
+            }, 1, 1);
         }
 
         /// <summary>The tasks popup acts on the items view's selected task, not the task being edited.</summary>
         [Fact]
         public void TasksPopupActsOnTheItemsViewsSelectedTask()
         {
-            string strPath = Path.Combine(Path.GetTempPath(), "FoxtrotItems_" + Guid.NewGuid().ToString("N") + ".fsp");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                Assert.True((bool)Call(frm, "NewProject", strPath));
                 CProject objProject = Session(frm).Project;
                 var objSecond = new CTask { TaskName = "Second" };
                 Assert.True(objProject.AddTaskObj(objSecond, "", false, "", false));
@@ -171,8 +158,7 @@ namespace Foxtrot.Tests
                 Call(frm, "tbrMain_MenuItemClicked", "mnuPopupTasksRunOnError", "", false);
                 Assert.True(objSecond.IsErrorTask);
                 Assert.False(objProject.CurrentTask.IsErrorTask);
-            }
-            File.Delete(strPath);
+            });
         }
 
         /// <summary>The home screen's recent list shows a saved project and a double click opens it.</summary>
@@ -373,15 +359,12 @@ namespace Foxtrot.Tests
         [Fact]
         public void RunHotkeyRunsTheProjectAndShowsItsStatistics()
         {
-            string strPath = Path.Combine(Path.GetTempPath(), "FoxtrotRun_" + Guid.NewGuid().ToString("N") + ".fsp");
-            using (var frm = NewFormWithSession())
+            WithTask((frm, objTask) =>
             {
-                Assert.True((bool)Call(frm, "NewProject", strPath));
                 Assert.True(Find<ccToolbar>(frm, o => o.Name == "tbrMain").HandleHotkeys(Keys.F5));
                 Assert.Matches(@"^\d\d:\d\d:\d\d$", Find<ccInfoPanel>(frm).TimeElapsed);
                 Assert.Equal(genmRunState.Stopped, Session(frm).Run.RunState);
-            }
-            File.Delete(strPath);
+            });
         }
 
         /// <summary>Sign out from the account panel closes the project and asks for a login again.</summary>
