@@ -232,7 +232,7 @@ Public Class CFTOPrefs
         objDB = New DAO.DBEngine().OpenDatabase(mobjUser.FTConfigFile_FullPath)
         rst = objDB.OpenRecordset("UserPrefs", DAO.RecordsetTypeEnum.dbOpenTable)
         Do While Not rst.EOF
-            If CInt(rst.Fields("ProfileID").Value) = mobjUser.ProfileID Then PrefByType(CType(CInt(rst.Fields("PrefID").Value), genmFTO)).SetValue(rst.Fields("PrefValue").Value, CType(CInt(rst.Fields("PrefDataType").Value), genmPrefDataType))
+            If CInt(rst.Fields("ProfileID").Value) = mobjUser.ProfileID Then PrefByType(CType(CInt(rst.Fields("PrefID").Value), genmFTO)).SetValue(PrefFromText(rst.Fields("PrefValue").Value), CType(CInt(rst.Fields("PrefDataType").Value), genmPrefDataType))
             rst.MoveNext()
         Loop
 PROC_EXIT:
@@ -244,6 +244,14 @@ PROC_ERR:
         FOXDiag.modDiag.MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, Err.Number, Err.Description)
         Resume PROC_EXIT
     End Sub
+
+    ''' <summary>A stored preference's text read back as the Boolean or whole number it was written from.</summary>
+    Private Shared Function PrefFromText(ByVal objText As Object) As Object
+        Dim blnValue As Boolean, intValue As Integer
+        If Boolean.TryParse(CStr(objText), blnValue) Then Return blnValue
+        If Integer.TryParse(CStr(objText), intValue) Then Return intValue
+        Return objText
+    End Function
 
     ''' <summary>
     ''' Stores every preference of the user back into UserPrefs. The flags are accepted for the

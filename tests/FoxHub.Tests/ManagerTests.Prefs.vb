@@ -49,9 +49,10 @@ Partial Public Class ManagerTests
                              End Sub)
             Dim objStored As New FOXCore.CUser With {.FTConfigFile_FullPath = objUser.FTConfigFile_FullPath, .ProfileID = objUser.ProfileID}
             objStored.FTOPrefs.ReadAllPrefs()
-            Assert.Equal("True", CStr(objStored.FTOPrefVal(genmFTO.defPref_FH_RUNNING_AUTOARCH)))
+            ' Read back as the hub reads them (GetDeleteQueueItemTimeSpan): a Boolean, a number, a time unit.
+            Assert.Equal(True, objStored.FTOPrefVal(genmFTO.defPref_FH_RUNNING_AUTOARCH))
             Assert.Equal("3", CStr(objStored.FTOPrefVal(genmFTO.defPref_FH_RUNNING_AUTOARCHTIMER)))
-            Assert.Equal(CInt(genmMgrTimeUnit.defMgrTimeUnit_Hours), CInt(objStored.FTOPrefVal(genmFTO.defPref_FH_RUNNING_AUTOARCHTIMERUNIT)))
+            Assert.Equal(genmMgrTimeUnit.defMgrTimeUnit_Hours, DirectCast(objStored.FTOPrefVal(genmFTO.defPref_FH_RUNNING_AUTOARCHTIMERUNIT), genmMgrTimeUnit))
         End Using
     End Sub
 
