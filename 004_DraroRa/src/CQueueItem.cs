@@ -2302,8 +2302,8 @@ namespace DraroRa
                     case genmMgrQueueItemRunState.None:
                         this.mobjHighPerformanceTimer.StopTimer();
                         this.mblnTimerStarted = false;
-                        // None and any unlisted state become Stopped. The field is written
-                        // directly, so no change event is raised.
+                        // None becomes Stopped. The field is written directly, so no change
+                        // event is raised.
                         this.mvenmMgrQueueItemRunState = genmMgrQueueItemRunState.Stopped;
                         break;
                     // Loaded is left untouched here, unlike InitializeExistingQueueItem, so a job
@@ -2311,10 +2311,11 @@ namespace DraroRa
                     case genmMgrQueueItemRunState.Loaded:
                         break;
 
+                    // This runs on every change of a live item: a paused, waiting or resuming
+                    // item keeps its state (only a restored item is made Stopped).
                     default:
                         this.mobjHighPerformanceTimer.StopTimer();
                         this.mblnTimerStarted = false;
-                        this.mvenmMgrQueueItemRunState = genmMgrQueueItemRunState.Stopped;
                         break;
                 }
 

@@ -1,3 +1,4 @@
+Imports System.Threading
 Imports System.Windows.Forms
 Imports FoxHubAPI
 Imports FOXEnum
@@ -200,6 +201,8 @@ Partial Public Class ManagerTests
                 Do Until objItem.QueueItemRunState = genmMgrQueueItemRunState.Paused OrElse Now > dtmUntil
                     Application.DoEvents()
                 Loop
+                Thread.Sleep(500)
+                Pump()
                 Assert.Equal(genmMgrQueueItemRunState.Paused, objItem.QueueItemRunState)
                 objView.GetType().GetMethod("ucGrid1_InfoButtonClicked", menmFLAGS).Invoke(objView, {Nothing, EventArgs.Empty, RowOf(objView, objItem), 1})
                 Assert.NotEqual(genmMgrQueueItemRunState.Paused, objItem.QueueItemRunState)
