@@ -1685,6 +1685,7 @@ Public Enum genmAction
     genmActionUnmute = 135
     TEXTMESSAGE = 136
     TOGGLEVARIABLE = 137
+    ' 801 to 915 are numbers chosen here, not taken from the first commit.
     ' Named after the targets' Execute_ members; a type the target code checks by another action-type enum keeps that number.
     Box = 801
     CSharp = 802

@@ -106,8 +106,9 @@ Public Class CCommandLine
     ''' <summary>
     ''' Carries out the program's command line, switch by switch in its order. A switch is a
     ''' genmCommandLineType name (/Open="file", /Run, /Exit, ...); a bare file is /Open. Each switch
-    ''' is announced by CommandEvent first; /Open opens the project, /Run runs it and /Exit ends the
-    ''' session through the session's handlers, the others are left to CommandEvent's handler.
+    ''' is announced by CommandEvent first; /Open opens the project, /Run runs it, /RunMode and
+    ''' /RunSpeed update the run mode and /Exit ends the session through the session's handlers, the
+    ''' others are left to CommandEvent's handler.
     ''' Other arguments (the program's own, as /PORT=n) are passed over.
     ''' </summary>
     Public Sub ProcessCommandLine(ByVal strCommandLine As String)
@@ -128,6 +129,8 @@ Public Class CCommandLine
                     RaiseEvent RunScriptProject(False, False)
                 Case genmCommandLineType.enmExit
                     RaiseEvent TerminateSession(False, False)
+                Case genmCommandLineType.enmRunMode, genmCommandLineType.enmRunSpeed
+                    RaiseEvent UpdateRunMode()
             End Select
         Next
     End Sub

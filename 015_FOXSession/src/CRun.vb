@@ -53,7 +53,6 @@ Public Class CRun
     Private ReadOnly mobjAbort As New CAbort
     Private mblnScriptIsRunning As Boolean
     Private mintActionsRun As Integer
-    Private ReadOnly mlstLevels As New List(Of CStackItem)   ' mobjStack's levels, bottom first (CStack shows its top only)
     Private Shared mdicExecuteMembers As Dictionary(Of String, Tuple(Of PropertyInfo, MethodInfo))
     Private Shared mdicActionMembers As Dictionary(Of genmAction, Tuple(Of PropertyInfo, MethodInfo))
     ' Execute_ members whose own code takes several action types, by those types.
@@ -285,31 +284,25 @@ Public Class CRun
             mobjRunSettings.BreakButtonClicked = False
             mobjStack.Project = objProject
             If mobjStack.GetTopStackItem Is Nothing Then mobjStack.ResetToTopOfStartupTask()
-            ' A stack set from outside (reset, or a new running task) has one level.
-            If mlstLevels.Count = 0 OrElse mlstLevels(mlstLevels.Count - 1) IsNot mobjStack.GetTopStackItem Then
-                mlstLevels.Clear()
-                mlstLevels.Add(mobjStack.GetTopStackItem)
-            End If
-            Dim strBottomTask As String = mlstLevels(0).TaskName
             mintActionsRun = 0
             RunState = genmRunState.Running
 
             blnFinished = True
-            If objProject.BeforeTaskTurnedOn AndAlso objProject.BeforeTask IsNot Nothing AndAlso mlstLevels.Count = 1 AndAlso mlstLevels(0).ActionPointer = 1 Then
-                PushLevel(objProject.BeforeTask.TaskName)
+            If objProject.BeforeTaskTurnedOn AndAlso objProject.BeforeTask IsNot Nothing AndAlso mobjStack.Count = 1 AndAlso mobjStack.GetTopStackItem.ActionPointer = 1 Then
+                mobjStack.AddTopStackItem(objProject.BeforeTask.TaskName, 1)
                 blnFinished = RunLevels(objProject, 1)
             End If
             If blnFinished Then blnFinished = RunLevels(objProject, 0)
-            If blnFinished AndAlso objProject.AfterTaskTurnedOn AndAlso objProject.AfterTask IsNot Nothing AndAlso strBottomTask <> objProject.AfterTask.TaskName Then
-                PushLevel(objProject.AfterTask.TaskName)
+            If blnFinished AndAlso objProject.AfterTaskTurnedOn AndAlso objProject.AfterTask IsNot Nothing Then
+                mobjStack.AddTopStackItem(objProject.AfterTask.TaskName, 1)
                 blnFinished = RunLevels(objProject, 0)
             End If
             If Not blnFinished AndAlso mobjRunSettings.Error_Action.ErrorOccurred AndAlso UseErrorTask() AndAlso StackType <> genmStackType.ErrorTaskStack Then
                 SetStackType(genmStackType.ErrorTaskStack, "")
                 ' The error task handles the error: its own actions run with the error cleared.
                 mobjRunSettings.Error_Action.ClearError()
-                Dim intLevels As Integer = mlstLevels.Count
-                PushLevel(objProject.ErrorTask.TaskName)
+                Dim intLevels As Integer = mobjStack.Count
+                mobjStack.AddTopStackItem(objProject.ErrorTask.TaskName, 1)
                 RunLevels(objProject, intLevels)
                 SetStackType(genmStackType.TaskListStack, "")
             ElseIf Not blnFinished AndAlso mobjRunSettings.Error_Action.ErrorOccurred Then
@@ -318,7 +311,6 @@ Public Class CRun
             End If
             If blnFinished OrElse Not mobjAbort.AbortCondition = genmAbortCondition.AbortFromPauseButton Then
                 mobjStack.ClearStack()
-                mlstLevels.Clear()
                 For Each objTracker As CLoopTracker In mobjLoopTrackers.Cast(Of CLoopTracker).ToList
                     mobjLoopTrackers.DeleteAllLoopTrackersForLoopGUID(objTracker.GUID)
                 Next
@@ -342,38 +334,17 @@ Public Class CRun
     End Sub
 
     ''' <summary>
-    ''' Puts the task strTaskName on the stack as its new top level, from its first line.
-    ''' </summary>
-    Private Sub PushLevel(ByVal strTaskName As String)
-        mobjStack.AddTopStackItem(strTaskName, 1)
-        mlstLevels.Add(mobjStack.GetTopStackItem)
-    End Sub
-
-    ''' <summary>
-    ''' Takes the top level off the stack (CStack is rebuilt from the levels below it).
-    ''' </summary>
-    Private Sub PopLevel()
-        Dim lstBelow As New List(Of CStackItem)(mlstLevels.Take(mlstLevels.Count - 1))
-        mobjStack.ClearStack()
-        mlstLevels.Clear()
-        For Each objLevel As CStackItem In lstBelow
-            PushLevel(objLevel.TaskName)
-            mobjStack.GetTopStackItem.ActionPointer = objLevel.ActionPointer
-        Next
-    End Sub
-
-    ''' <summary>
     ''' Runs the top level's task from its line on; when a task ends its level is taken off and the
     ''' level below goes on. True once only intFloor levels are left; False when an abort, a pause,
     ''' a breakpoint or an action error stopped it (each level then names its next line).
     ''' </summary>
     Private Function RunLevels(ByVal objProject As CProject, ByVal intFloor As Integer) As Boolean
-        Do While mlstLevels.Count > intFloor
-            Dim objItem As CStackItem = mlstLevels(mlstLevels.Count - 1)
+        Do While mobjStack.Count > intFloor
+            Dim objItem As CStackItem = mobjStack.GetTopStackItem
             Dim objTask As CTask = objProject.Task(objItem.TaskName, Nothing)
             If objItem.ActionPointer < 1 Then objItem.ActionPointer = 1
             If objTask Is Nothing OrElse objItem.ActionPointer > objTask.ActionCount Then
-                PopLevel()
+                mobjStack.RemoveTopStackItem()
                 Continue Do
             End If
             Dim objAction As CAction = objTask.Action(objItem.ActionPointer)
@@ -389,10 +360,10 @@ Public Class CRun
                 Select Case objAction.ActionType
                     Case genmAction.actCallTask
                         Dim objCalled As CTask = objProject.TaskByGUID(CStr(objAction.ExtProp.Value("SEQGUID")), Nothing)
-                        If objCalled IsNot Nothing Then PushLevel(objCalled.TaskName)
-                    Case genmAction.actIf, genmAction.actElse, genmAction.actLoop, genmAction.actEnd_Loop, genmAction.actBreak_Loop_Certain
+                        If objCalled IsNot Nothing Then mobjStack.AddTopStackItem(objCalled.TaskName, 1)
+                    Case genmAction.actElse, genmAction.actLoop, genmAction.actEnd_Loop, genmAction.actBreak_Loop_Certain
                         RunBlockAction(objTask, objItem, objAction)
-                    Case genmAction.None, genmAction.ceActionComment, genmAction.actEnd_Of_If
+                    Case genmAction.None, genmAction.ceActionComment, genmAction.actIf, genmAction.actEnd_Of_If
                     Case Else
                         ExecuteAction(objAction)
                 End Select
@@ -404,11 +375,10 @@ Public Class CRun
     End Function
 
     ''' <summary>
-    ''' Moves objItem to the line after a block action. An If whose IFCONDITION is false goes on
-    ''' after its Else or End If (an If with no End If skips the next line only); an Else reached
-    ''' from the If's lines goes on after the End If. A Loop runs LOOPCOUNT times, counted by its
-    ''' loop tracker, then goes on after its End Loop; an End Loop goes back to its Loop; a Break
-    ''' Loop leaves the loop.
+    ''' Moves objItem to the line after a block action. An If runs its lines (an action stores no
+    ''' condition); its Else, reached from them, goes on after the End If of its IFGUID. A Loop
+    ''' makes one pass, counted by its loop tracker (an action stores no count), then goes on after
+    ''' its End Loop; an End Loop goes back to its Loop; a Break Loop leaves the loop.
     ''' </summary>
     Private Sub RunBlockAction(ByVal objTask As CTask, ByVal objItem As CStackItem, ByVal objAction As CAction)
         Dim intLine As Integer = objItem.ActionPointer - 1
@@ -416,29 +386,13 @@ Public Class CRun
         Dim strLoopGUID As String = CStr(objAction.ExtProp.Value("LOOPGUID"))
         Dim intEnd As Integer
         Select Case objAction.ActionType
-            Case genmAction.actIf
-                Dim blnHolds As Boolean
-                If Not EvaluateCondition(objAction, blnHolds) OrElse blnHolds Then Exit Sub
-                intEnd = FindLine(objTask, genmAction.actEnd_Of_If, "IFGUID", strIfGUID, intLine, 1)
-                Dim intElse As Integer = FindLine(objTask, genmAction.actElse, "IFGUID", strIfGUID, intLine, 1)
-                If intEnd = 0 Then
-                    objItem.ActionPointer = intLine + 2
-                ElseIf intElse > 0 AndAlso intElse < intEnd Then
-                    objItem.ActionPointer = intElse + 1
-                Else
-                    objItem.ActionPointer = intEnd + 1
-                End If
             Case genmAction.actElse
                 intEnd = FindLine(objTask, genmAction.actEnd_Of_If, "IFGUID", strIfGUID, intLine, 1)
                 If intEnd > 0 Then objItem.ActionPointer = intEnd + 1
             Case genmAction.actLoop
                 Dim blnTracked As Boolean = mobjLoopTrackers.ItemExists(strLoopGUID)
-                Dim objTracker As CLoopTracker = mobjLoopTrackers.AddLoopTracker(objAction, Not blnTracked, mlstLevels.Count, False)
-                If Not blnTracked Then
-                    Dim strCount As String = CStr(objAction.ExtProp.Value("LOOPCOUNT"))
-                    If mobjSession IsNot Nothing Then strCount = mobjSession.Engine_Tokens.TranslateEntireString(strCount)
-                    objTracker.TotalIterations = CInt(Val(strCount))
-                End If
+                Dim objTracker As CLoopTracker = mobjLoopTrackers.AddLoopTracker(objAction, Not blnTracked, mobjStack.Count, False)
+                If Not blnTracked Then objTracker.TotalIterations = 1
                 If objTracker.Iteration < objTracker.TotalIterations Then
                     objTracker.Iteration += 1
                     Exit Sub
@@ -469,26 +423,6 @@ Public Class CRun
     End Function
 
     ''' <summary>
-    ''' The If's IFCONDITION, its tokens translated as for a formula, evaluated as a VBScript
-    ''' expression. False (and an action error) when it cannot be evaluated.
-    ''' </summary>
-    Private Function EvaluateCondition(ByVal objAction As CAction, ByRef blnHolds As Boolean) As Boolean
-        Dim strCondition As String = CStr(objAction.ExtProp.Value("IFCONDITION"))
-        Dim varResult As Object = Nothing
-        Try
-            strCondition = mobjSession.Engine_Tokens.TranslateEntireString(strCondition, True)
-            mobjSession.Engine_ScriptControl.Language = "VBScript"
-            If mobjSession.Engine_ScriptControl.Evaluate(strCondition, varResult) Then
-                blnHolds = CBool(varResult)
-                Return True
-            End If
-        Catch ex As Exception
-        End Try
-        mobjRunSettings.Error_Action.SetError(genmActionErrorType.genmActionErrorTypeInvalidParameter, MethodBase.GetCurrentMethod, "The If condition """ & strCondition & """ could not be evaluated.")
-        Return False
-    End Function
-
-    ''' <summary>
     ''' Carries out one action through the target member that runs its type (Execute_UnknownAction
     ''' when no member does).
     ''' </summary>
@@ -504,10 +438,13 @@ Public Class CRun
         mobjRunSettings.UpdateExecutionStatus(strName)
         RaiseEvent UpdateExecutionStatusEvent(strName)
         Dim objSubTarget As Object = objMember.Item1.GetValue(objTarget, Nothing)
-        ' A second parameter is the member's error text (ByRef); the member records the action error itself.
+        ' A second parameter is the member's error text (ByRef); a member that fails with one gets it as the action error.
         Dim objArgs As Object() = objMember.Item2.GetParameters.Select(Function(p, i) If(i = 0, CObj(objAction), CObj(String.Empty))).ToArray
         Try
-            objMember.Item2.Invoke(objSubTarget, objArgs)
+            Dim objResult As Object = objMember.Item2.Invoke(objSubTarget, objArgs)
+            If objArgs.Length = 2 AndAlso Equals(objResult, False) AndAlso CStr(objArgs(1)) <> "" AndAlso Not mobjRunSettings.Error_Action.ErrorOccurred Then
+                mobjRunSettings.Error_Action.SetError(genmActionErrorType.AEGeneralError, objMember.Item2, CStr(objArgs(1)))
+            End If
         Catch ex As TargetInvocationException
             mobjRunSettings.Error_Action.SetUnexpectedError(Err.Number, ex.InnerException.Message, objMember.Item2)
         End Try

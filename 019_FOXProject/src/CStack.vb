@@ -35,6 +35,16 @@ Public Class CStack
         mlstItems.Clear()
     End Sub
 
+    Public ReadOnly Property Count As Integer
+        Get
+            Return mlstItems.Count
+        End Get
+    End Property
+
+    Public Sub RemoveTopStackItem()
+        If mlstItems.Count > 0 Then mlstItems.RemoveAt(mlstItems.Count - 1)
+    End Sub
+
     ''' <summary>
     ''' Puts a new level on top: task strTaskName, running next at line intLine.
     ''' </summary>

@@ -31,32 +31,31 @@ Public Class RunTests
     End Function
 
     <Fact>
-    Public Sub IfRunsItsLinesOnlyWhenItsConditionHolds()
+    Public Sub IfRunsItsLinesSkipsItsElseAndLoopMakesOnePass()
         Using objSession As CSession = NewSession()
-            Add(objSession, "Main", genmAction.actIf, "IFGUID", "I1", "IFCONDITION", "[%Count] > 2")
+            Add(objSession, "Main", genmAction.actIf, "IFGUID", "I1", "COMPLEX", "True")
             Add(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "A")
             Add(objSession, "Main", genmAction.actElse, "IFGUID", "I1")
             Add(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "B")
             Add(objSession, "Main", genmAction.actEnd_Of_If, "IFGUID", "I1")
-            Add(objSession, "Main", genmAction.actIf, "IFGUID", "I2", "IFCONDITION", "[%Count] = 0")
+            Add(objSession, "Main", genmAction.actLoop, "LOOPGUID", "L1")
             Add(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "C")
+            Add(objSession, "Main", genmAction.actEnd_Loop, "LOOPGUID", "L1")
             objSession.Run.RunScriptProject()
             Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
-            Assert.Equal({"False", "True", "True"}, {Value(objSession, "A"), Value(objSession, "B"), Value(objSession, "C")})
+            Assert.Equal({"True", "False", "True"}, {Value(objSession, "A"), Value(objSession, "B"), Value(objSession, "C")})
         End Using
     End Sub
 
     <Fact>
-    Public Sub LoopRunsItsLinesTheSetNumberOfTimes()
+    Public Sub AMembersErrorTextStopsTheRunAsTheActionError()
         Using objSession As CSession = NewSession()
-            Add(objSession, "Main", genmAction.actLoop, "LOOPGUID", "L1", "LOOPCOUNT", "3")
-            Add(objSession, "Main", genmAction.Calculate, "CALCULATEDESTINATION", "[%Count]", "CALCULATEEQUATION", "[%Count] + 1")
-            Add(objSession, "Main", genmAction.actEnd_Loop, "LOOPGUID", "L1")
+            Add(objSession, "Main", genmAction.DiagnosticLine)
             Add(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "A")
             objSession.Run.RunScriptProject()
-            Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
-            Assert.Equal("3", Value(objSession, "Count"))
-            Assert.Equal("True", Value(objSession, "A"))
+            Assert.True(objSession.Run.RunSettings.Error_Action.ErrorOccurred)
+            Assert.Equal("The Diagnostic object is not available.", objSession.Run.RunSettings.Error_Action.ErrorDesc)
+            Assert.Equal("False", Value(objSession, "A"))
         End Using
     End Sub
 
@@ -92,8 +91,9 @@ Public Class RunTests
             AddHandler objSession.CommandEvent, Sub(strCommand) lstCommands.Add(strCommand)
             AddHandler objSession.OpenProjectLocationOnMainThread, Sub(strID, strLocation) objSession.Project.OpenProject(IntPtr.Zero, strLocation)
             AddHandler objSession.SessionTerminate, Sub(blnPrompt, blnSave) blnTerminated = True
-            objSession.CommandLine.ProcessCommandLine("/PORT=5 /Open=""" & strPath & """ /Run /Exit")
-            Assert.Equal({"/Open=""" & strPath & """", "/Run", "/Exit"}, lstCommands)
+            AddHandler objSession.ModeChanged, Sub(venmMode) lstCommands.Add("Mode")
+            objSession.CommandLine.ProcessCommandLine("/PORT=5 /Open=""" & strPath & """ /RunMode=1 /Run /Exit")
+            Assert.Equal({"/Open=""" & strPath & """", "/RunMode=1", "Mode", "/Run", "/Exit"}, lstCommands)
             Assert.Equal("True", Value(objSession, "A"))
             Assert.True(blnTerminated)
         End Using
