@@ -840,9 +840,10 @@ ErrorHandler:
 			GoTo ExitFunction
 		End If
 
-		' Even with a recognised type, the file must exist on disk, or the check fails.
+		' Even with a recognised type, the file must exist on disk, or the check fails. An Access
+		' table's "!table" is not part of the file.
 		With mobjSession.FTWin32Helper
-			.GetPathElements(strText, strDrive, strPath, strFile, strExt, False)
+			.GetPathElements(Split(strText, "!")(0), strDrive, strPath, strFile, strExt, False)
 
 			If Not .FileExists(strDrive & strPath & strFile, True, False) Then
 				GoTo ExitFunction
