@@ -59,6 +59,7 @@ Partial Public Class ManagerTests
             Dim objRead As DraroRa.CAssignedRecords = objQueue.AssignedRecordsDictionary.AssignedRecords(intQueueItemID)
             Assert.Equal({7}, objRead.GetAssignedRecordIndexesAsList())
             Assert.Equal(7, objRead.AssignedRecordByBotID(1).AssignedRecordNumber)
+            objRecords.RemoveAssignedRecord(intQueueItemID, 7)
         End Using
     End Sub
 
