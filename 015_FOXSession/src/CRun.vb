@@ -53,6 +53,7 @@ Public Class CRun
     Private ReadOnly mobjAbort As New CAbort
     Private mblnScriptIsRunning As Boolean
     Private mintActionsRun As Integer
+    Private mblnSingleStep As Boolean
     Private Shared mdicExecuteMembers As Dictionary(Of String, Tuple(Of PropertyInfo, MethodInfo))
     Private Shared mdicActionMembers As Dictionary(Of genmAction, Tuple(Of PropertyInfo, MethodInfo))
     ' Execute_ members whose own code takes several action types, by those types.
@@ -264,6 +265,16 @@ Public Class CRun
         End Select
     End Function
 
+    ''' <summary>Runs the next action only and pauses there, as a breakpoint would (the Execute Step hotkey).</summary>
+    Public Sub RunSingleStep()
+        mblnSingleStep = True
+        Try
+            RunScriptProject()
+        Finally
+            mblnSingleStep = False
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Runs the project from the running task's current line (the top of the startup task when
     ''' nothing runs) until the task list ends, an abort or pause stops it, or an action fails. The
@@ -369,6 +380,7 @@ Public Class CRun
                 End Select
                 If mobjRunSettings.Error_Action.ErrorOccurred Then Return False
             End If
+            If mblnSingleStep Then mobjAbort.AbortScript(genmAbortCondition.AbortFromPauseButton, False)
             If mobjAbort.IsAborted OrElse mobjRunSettings.BreakButtonClicked Then Return False
         Loop
         Return True

@@ -367,6 +367,21 @@ namespace Foxtrot.Tests
             });
         }
 
+        /// <summary>The step hotkey runs the next action only and pauses before the one after it.</summary>
+        [Fact]
+        public void StepHotkeyRunsOneActionAndPauses()
+        {
+            WithTask((frm, objTask) =>
+            {
+                var objToolbar = Find<ccToolbar>(frm, o => o.Name == "tbrMain");
+                for (int intNext = 2; intNext <= 3; intNext++)
+                {
+                    Assert.True(objToolbar.HandleHotkeys(Keys.F8));
+                    Assert.Equal(intNext, Session(frm).Run.Stack.GetTopStackItem().ActionPointer);
+                }
+            }, 3);
+        }
+
         /// <summary>Sign out from the account panel closes the project and asks for a login again.</summary>
         [Fact]
         public void AccountPanelSignOutShowsTheLogin()
