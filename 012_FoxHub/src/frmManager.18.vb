@@ -131,7 +131,7 @@ Partial Public Class frmManager
                     Case genmMgrView.TriggersView
                         Select Case strKey
 
-                            Case mstrPOPUPMENU_TRIGGERITEMS_ADD : ucTriggerView_FTMgr1.DoCmd_AddTriggerByType()
+                            Case mstrPOPUPMENU_TRIGGERITEMS_ADD : ucTriggerView_FTMgr1.ShowRichMenu()
                             Case mstrPOPUPMENU_TRIGGERITEMS_DELETE : ucTriggerView_FTMgr1.DoCmd_DeleteTrigger()
                             Case mstrPOPUPMENU_TRIGGERITEMS_EDIT : ucTriggerView_FTMgr1.DoCmd_EditTrigger()
                             Case mstrPOPUPMENU_TRIGGERITEMS_ENABLE : ucTriggerView_FTMgr1.DoCmd_SetTriggerStatus(False)

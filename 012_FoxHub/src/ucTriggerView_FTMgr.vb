@@ -1200,9 +1200,7 @@ ErrorHandler:
             .ShowDialog(Me)
             If Not .DialogResult = Windows.Forms.DialogResult.OK Then GoTo ExitHere
 
-            ' The chosen type passes the rich menu's licence check and limit, as its menu item would.
-            Dim venmFeatureID As genmFeatureID = If(.TriggerType = genmMgrTriggerType.Idle_Trigger, genmFeatureID.Idle_Triggers, genmFeatureID.File_Triggers)
-            Call mobjRichMenu_ActionSelected(.TriggerType, mobjSession.LicenseActivationHelper.Edition.Features.ItemByFeatureID(venmFeatureID).Value, venmFeatureID)
+            Call DoCmd_AddTrigger(.TriggerType, intTRACE_INDENT)
         End With
 
 ExitHere:

@@ -2673,9 +2673,9 @@ Public Enum genmMgrJobType
     Solo = 2
     Trigger_Project = Data
     AssignedRecords = 4
-    BOT = 5
+    BOT = Data
     BotRunner = 6
-    ConvertFile = 7
+    ConvertFile = Solo
     FoxBot = 8
     Fusion = Solo
     Import = 10
