@@ -308,8 +308,10 @@ namespace DraroRa.Tests
                 objRig.Dispatcher.ResetBotAvailable();
                 Assert.Equal(genmBotRunState.Ready, objBot.BotRunState);
                 Assert.Equal(0, objItem.ErroredBots);
-                // The item waits for its bot again, which no longer counts as failed for it.
+                // The item waits for its bot again, which no longer counts as failed for it, and (errored,
+                // not failed to start) still has its thread and project to process all its records.
                 Assert.Equal(genmMgrQueueItemRunState.WaitingToRun, objItem.QueueItemRunState);
+                Assert.True(CHubRig.WaitFor(() => objItem.CompletedRecords == 3));
             }
         }
 

@@ -74,7 +74,8 @@ Partial Public Class ManagerTests
         Using frm As frmManager = StartHubBehindLicence(), objService As New DraroRa.CServiceListener
             objService.Initialize()
             Dim objBots As Object = GetMember(frm, "mobjSession").Bots
-            For Each objOld As Object In CType(objBots.Values, IEnumerable).Cast(Of Object).Where(Function(b) String.Equals(CStr(b.BotComputerName), Environment.MachineName, StringComparison.OrdinalIgnoreCase)).ToList()
+            ' Only a stored bot of this machine added as the scan adds it would make the add a duplicate.
+            For Each objOld As Object In CType(objBots.Values, IEnumerable).Cast(Of Object).Where(Function(b) String.Equals(CStr(b.BotComputerName), Environment.MachineName, StringComparison.OrdinalIgnoreCase) AndAlso b.WindowsUser = genmWindowsUser.CORP_Service).ToList()
                 GetMember(frm, "mobjMgrConfig").RemoveBot(objOld)
                 objBots.RemoveByKey(CInt(objOld.BotID))
             Next
@@ -93,8 +94,10 @@ Partial Public Class ManagerTests
                                  objGrid.RowChecked(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CStr(objGrid.GetCellText(i, 1)) = Environment.MachineName) - 1) = True
                                  GetType(frmScan).GetMethod("HandleButtonBarOK_Clicked", menmFLAGS).Invoke(frmSeen, Nothing)
                              End Sub)
+            Dim objAdded As DraroRa.CBot = StoredBots(frm).SingleOrDefault(Function(b) b.BotComputerName = Environment.MachineName AndAlso b.WindowsUser = genmWindowsUser.CORP_Service)
+            If objAdded IsNot Nothing Then GetMember(frm, "mobjMgrConfig").RemoveBot(objAdded)
             Assert.Equal("Scan completed", strCompleted)
-            Assert.Contains(StoredBots(frm), Function(b) b.BotComputerName = Environment.MachineName AndAlso b.WindowsUser = genmWindowsUser.CORP_Service)
+            Assert.NotNull(objAdded)
         End Using
     End Sub
 
@@ -202,6 +205,8 @@ Partial Public Class ManagerTests
     <Fact>
     Public Sub HistoryViewDeletesAndClears()
         Using frm As frmManager = StartHubBehindLicence()
+            Dim objBefore As New CDataProjectHistory With {.ConfigPath = CType(GetMember(frm, "mobjDataProjectHistory"), CDataProjectHistory).ConfigPath}
+            objBefore.ReadHistory()
             Dim strKept As String = "Kept " & Guid.NewGuid().ToString("N").Substring(0, 6)
             Dim strDeleted As String = "Deleted " & Guid.NewGuid().ToString("N").Substring(0, 6)
             For Each strJob As String In {strKept, strDeleted}
@@ -219,6 +224,8 @@ Partial Public Class ManagerTests
             Assert.Contains(strKept, StoredHistory(frm))
             WithModalsClosed(frm, Sub() objView.GetType().GetMethod("HandleClearButton_Clicked", menmFLAGS).Invoke(objView, Nothing), AddressOf AnswerYes)
             Assert.Empty(StoredHistory(frm))
+            ' The runs stored before the test are stored again.
+            For Each objEntry As CDataProjectHistory.CDataProjectHistoricalEntry In objBefore.HistoryList.ToList() : objBefore.AddHistoryEntry(objEntry) : Next
             Assert.Equal(0, CInt(objGrid.RowCount))
         End Using
     End Sub

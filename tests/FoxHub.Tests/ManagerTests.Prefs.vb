@@ -33,6 +33,13 @@ Partial Public Class ManagerTests
         Return objUsers.CurrentUser
     End Function
 
+    ''' <summary>The user's prefs as FTConfiguration.mdb holds them.</summary>
+    Private Shared Function StoredPrefs(ByVal objUser As FOXCore.CUser) As FOXCore.CUser
+        Dim objStored As New FOXCore.CUser With {.FTConfigFile_FullPath = objUser.FTConfigFile_FullPath, .ProfileID = objUser.ProfileID}
+        objStored.FTOPrefs.ReadAllPrefs()
+        Return objStored
+    End Function
+
     ''' <summary>Preferences' Running page: auto-archive and its time are saved to the user's prefs in FTConfiguration.mdb.</summary>
     <Fact>
     Public Sub PreferencesSaveTheAutoArchiveTime()
@@ -47,8 +54,7 @@ Partial Public Class ManagerTests
                                  objLayout.Control("cboTime").SelectItemByTag(CInt(genmMgrTimeUnit.defMgrTimeUnit_Hours), True)
                                  GetType(frmManagerPreferences).GetMethod("btnOK_Click", menmFLAGS).Invoke(frmSeen, {Nothing, EventArgs.Empty})
                              End Sub)
-            Dim objStored As New FOXCore.CUser With {.FTConfigFile_FullPath = objUser.FTConfigFile_FullPath, .ProfileID = objUser.ProfileID}
-            objStored.FTOPrefs.ReadAllPrefs()
+            Dim objStored As FOXCore.CUser = StoredPrefs(objUser)
             ' Read back as the hub reads them (GetDeleteQueueItemTimeSpan): a Boolean, a number, a time unit.
             Assert.Equal(True, objStored.FTOPrefVal(genmFTO.defPref_FH_RUNNING_AUTOARCH))
             Assert.Equal("3", CStr(objStored.FTOPrefVal(genmFTO.defPref_FH_RUNNING_AUTOARCHTIMER)))
@@ -120,8 +126,7 @@ Partial Public Class ManagerTests
             Dim objTheme As FOXThemes.CTheme = GetMember(frm, "mobjTheme")
             Assert.True(objTheme.IsThemeDark)
             Assert.Equal(objTheme.TextboxBackcolor_Enabled, CType(GetMember(frm, "pnlMaster"), Control).BackColor)
-            Dim objStored As New FOXCore.CUser With {.FTConfigFile_FullPath = objUser.FTConfigFile_FullPath, .ProfileID = objUser.ProfileID}
-            objStored.FTOPrefs.ReadAllPrefs()
+            Dim objStored As FOXCore.CUser = StoredPrefs(objUser)
             Assert.Equal(CInt(genmAppThemes.Dark), CInt(objStored.FTOPrefVal(genmFTO.SelectedTheme)))
         End Using
     End Sub
@@ -155,8 +160,7 @@ Partial Public Class ManagerTests
             Dim objLogger As FOXCore.CHistoryLogger = GetMember(frm, "mobjSessionStarter").HistoryLogger
             WithModalsClosed(frm, Sub() CallMember(frm, "tbrMain_MenuItemClicked", "mnuPopupSysTrayExit", "", False), Sub(frmSeen) Answer(frmSeen, DialogResult.Yes))
             Assert.True(frm.IsDisposed)
-            Dim objStored As New FOXCore.CUser With {.FTConfigFile_FullPath = objUser.FTConfigFile_FullPath, .ProfileID = objUser.ProfileID}
-            objStored.FTOPrefs.ReadAllPrefs()
+            Dim objStored As FOXCore.CUser = StoredPrefs(objUser)
             Assert.Equal("True", CStr(objStored.FTOPrefVal(genmFTO.QueueDetails)))
             Dim lstEvents As New List(Of Integer)
             Dim objDB As DAO.Database = New DAO.DBEngine().OpenDatabase(objLogger.HistoryLogPath)
@@ -228,8 +232,7 @@ Partial Public Class ManagerTests
         Using frm As frmManager = StartHubBehindLicence()
             Dim objUser As FOXCore.CUser = SignInNewUser(frm, "pw")
             ClickDiagMenu(frm, "mnuToolsClearExperienceLevel")
-            Dim objStored As New FOXCore.CUser With {.FTConfigFile_FullPath = objUser.FTConfigFile_FullPath, .ProfileID = objUser.ProfileID}
-            objStored.FTOPrefs.ReadAllPrefs()
+            Dim objStored As FOXCore.CUser = StoredPrefs(objUser)
             Assert.Equal(CInt(genmExperienceLevel.Inactive), CInt(objStored.FTOPrefVal(genmFTO.ExperienceLevel)))
         End Using
     End Sub

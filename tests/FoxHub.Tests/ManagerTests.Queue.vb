@@ -54,12 +54,15 @@ Partial Public Class ManagerTests
             Dim objRecords As New DraroRa.CAssignedRecords With {.ConfigPath = objQueue.AssignedRecordsDictionary.ConfigPath}
             objRecords.AssignRecordToBot(intQueueItemID, 7, 1)
             objRecords.AssignRecordToBot(intQueueItemID, 8, 2)
-            objRecords.RemoveAssignedRecord(intQueueItemID, 8)
-            QueueBehindLicence(frm)
-            Dim objRead As DraroRa.CAssignedRecords = objQueue.AssignedRecordsDictionary.AssignedRecords(intQueueItemID)
-            Assert.Equal({7}, objRead.GetAssignedRecordIndexesAsList())
-            Assert.Equal(7, objRead.AssignedRecordByBotID(1).AssignedRecordNumber)
-            objRecords.RemoveAssignedRecord(intQueueItemID, 7)
+            Try
+                objRecords.RemoveAssignedRecord(intQueueItemID, 8)
+                QueueBehindLicence(frm)
+                Dim objRead As DraroRa.CAssignedRecords = objQueue.AssignedRecordsDictionary.AssignedRecords(intQueueItemID)
+                Assert.Equal({7}, objRead.GetAssignedRecordIndexesAsList())
+                Assert.Equal(7, objRead.AssignedRecordByBotID(1).AssignedRecordNumber)
+            Finally
+                objRecords.RemoveAssignedRecord(intQueueItemID, 7)
+            End Try
         End Using
     End Sub
 
@@ -69,19 +72,11 @@ Partial Public Class ManagerTests
         Return CType(GetMember(frm, "mobjSession").Bots.Values, IEnumerable).Cast(Of Object).First(Function(b) CStr(b.BotComputerName) = "localhost").BotID
     End Function
 
-    ''' <summary>Adds a solo job on the bot "localhost" in the Jobs view, and runs the job from the Jobs view; returns its queue item.</summary>
-    Private Shared Function RunNewJobOnABot(ByVal frm As frmManager, ByVal strJob As String) As Object
-        Dim intBotID As Integer = LocalhostBotID(frm)
-        Dim objProject As FOXProject.CProject = NewProject(strJob)
-        Dim objJobView As Object = GetMember(frm, "ucJobView_FTMgr1")
-        objJobView.DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer) From {intBotID}, genmMgrJobType.Solo, CType(0, genmDataSourceType), "", 0)
-        CallMember(frm, "HandleMainNavBar_Click", genmMgrView.JobScreen)
-        Pump()
-        Dim objGrid As Object = objJobView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objJobView)
-        objGrid.SetSelectedRow(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CStr(objGrid.GetRowTag(i).JobName) = strJob), False, True)
-        objJobView.DoCmd_RunJob()
-        Pump()
-        Return CType(GetMember(frm, "mobjQueueItems"), DraroRa.CQueueItems).Values.Single(Function(q) q.Nickname = strJob)
+    ''' <summary>RunNewJob, its queue item given the bot "localhost"; returns the queue item.</summary>
+    Private Shared Function RunNewJobOnABot(ByVal frm As frmManager, ByVal strJob As String) As DraroRa.CQueueItem
+        Dim objItem As DraroRa.CQueueItem = RunNewJob(frm, strJob)
+        objItem.BotIDs.Add(LocalhostBotID(frm))
+        Return objItem
     End Function
 
     ''' <summary>Two jobs run from the Jobs view, listed in the Running view with its grid; returns the view.</summary>
@@ -205,8 +200,10 @@ Partial Public Class ManagerTests
                 Thread.Sleep(500)
                 Pump()
                 Assert.Equal(genmMgrQueueItemRunState.Paused, objItem.QueueItemRunState)
+                Dim lstStates As New List(Of genmMgrQueueItemRunState)
+                AddHandler objItem.QueueItemRunStateChanged, Sub() lstStates.Add(objItem.QueueItemRunState)
                 objView.GetType().GetMethod("ucGrid1_InfoButtonClicked", menmFLAGS).Invoke(objView, {Nothing, EventArgs.Empty, RowOf(objView, objItem), 1})
-                Assert.NotEqual(genmMgrQueueItemRunState.Paused, objItem.QueueItemRunState)
+                Assert.Contains(genmMgrQueueItemRunState.QueueItemRunState_Resume, lstStates.ToArray())
             Finally
                 objSession.QueueItemsThread.StopThread()
             End Try
@@ -231,7 +228,11 @@ Partial Public Class ManagerTests
                 Assert.True(CBool(SendAPIRequest(genmFoxHubAPITransactionEventType.RequeueQueueItem, New Object() {"1.0.0.0", intID})(1)))
                 ' Its thread takes it up again (here its bot, with no service, fails it), where a start
                 ' once left it Loaded.
-                Assert.DoesNotContain(objItem.QueueItemRunState, {genmMgrQueueItemRunState.Stopped, genmMgrQueueItemRunState.Loaded})
+                Dim dtmUntil As Date = Now.AddSeconds(10)
+                Do Until objItem.QueueItemRunState = genmMgrQueueItemRunState.Error OrElse Now > dtmUntil
+                    Application.DoEvents()
+                Loop
+                Assert.Equal(genmMgrQueueItemRunState.Error, objItem.QueueItemRunState)
             Finally
                 CType(GetMember(frm, "mobjAPIListener"), CHubAPIListener).Dispose()
                 objSession.QueueItemsThread.StopThread()

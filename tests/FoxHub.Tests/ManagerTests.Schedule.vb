@@ -82,6 +82,9 @@ Partial Public Class ManagerTests
     Public Sub SchedulePopupDetailsListTheJob()
         Using frm As frmManager = StartHubBehindLicence()
             Dim objItem As DraroRa.CScheduleItem = SelectNewSchedule(frm)
+            ' The schedule took its job's name; another name for the schedule tells the two apart.
+            Dim strJob As String = objItem.ScheduleItemName
+            objItem.ScheduleItemName = "Other " & strJob
             Dim lstTexts As New List(Of String)
             WithModalsClosed(frm, Sub() ClickSchedulePopup(frm, "mnuPopupScheduleItemsDetails"),
                              Sub(frmSeen)
@@ -89,7 +92,7 @@ Partial Public Class ManagerTests
                                  Dim objDetails As Object = GetType(frmDiag_Details_FTMgr).GetProperty("grdMain", menmFLAGS).GetValue(frmSeen)
                                  lstTexts.AddRange(Enumerable.Range(1, CInt(objDetails.RowCount)).Select(Function(i) CStr(objDetails.GetCellText(i, 2))))
                              End Sub)
-            Assert.Contains("Job ID [" & objItem.JobIDs(1) & "] Name '" & objItem.ScheduleItemName & "'", lstTexts)
+            Assert.Contains("Job ID [" & objItem.JobIDs(1) & "] Name '" & strJob & "'", lstTexts)
         End Using
     End Sub
 

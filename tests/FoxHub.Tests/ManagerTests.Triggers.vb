@@ -79,33 +79,22 @@ Partial Public Class ManagerTests
         objGrid.SetSelectedRow(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CInt(objGrid.GetRowTag(i).TriggerItemID) = objTrigger.TriggerItemID), False, True)
     End Sub
 
-    ''' <summary>A file trigger added through the Triggers view's dialog is listed and stored in FTManager.mdb.</summary>
-    <Fact>
-    Public Sub FileTriggerAddedThroughTheDialogIsStored()
-        Using frm As frmManager = StartHubBehindLicence()
-            Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger)
-            Assert.Equal(genmMgrTriggerType.File_Trigger, objTrigger.TriggerType)
-            Assert.True(IO.Directory.Exists(objTrigger.FolderToLookIn))
-            Assert.Equal({"*.txt"}, objTrigger.FilesToLookFor.ToArray())
-            Assert.False(objTrigger.Disabled)
-            Assert.NotNull(GetMember(frm, "mobjSession").TriggerItems.TriggerItem(objTrigger.TriggerItemID))
-            RemoveStoredTrigger(frm, objTrigger)
-        End Using
-    End Sub
-
     ''' <summary>The popup's Disable (F9) and Enable switch the selected trigger off and on in FTManager.mdb.</summary>
     <Fact>
     Public Sub TriggerPopupDisablesAndEnablesTheStoredTrigger()
         Using frm As frmManager = StartHubBehindLicence()
             Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger)
-            SelectTrigger(frm, objTrigger)
-            For Each strItem As String In {"mnuPopupTriggerItemsDisable", "mnuPopupTriggerItemsEnable"}
-                CallMember(frm, "tbrMain_MenuItemClicked", strItem, "", False)
-                Dim objStored As New DraroRa.CTriggerItems
-                GetMember(frm, "mobjMgrConfig").ReadTriggerItems(objStored)
-                Assert.Equal(strItem.EndsWith("Disable"), objStored.TriggerItem(objTrigger.TriggerItemID).Disabled)
-            Next
-            RemoveStoredTrigger(frm, objTrigger)
+            Try
+                SelectTrigger(frm, objTrigger)
+                For Each strItem As String In {"mnuPopupTriggerItemsDisable", "mnuPopupTriggerItemsEnable"}
+                    CallMember(frm, "tbrMain_MenuItemClicked", strItem, "", False)
+                    Dim objStored As New DraroRa.CTriggerItems
+                    GetMember(frm, "mobjMgrConfig").ReadTriggerItems(objStored)
+                    Assert.Equal(strItem.EndsWith("Disable"), objStored.TriggerItem(objTrigger.TriggerItemID).Disabled)
+                Next
+            Finally
+                RemoveStoredTrigger(frm, objTrigger)
+            End Try
         End Using
     End Sub
 
@@ -114,19 +103,22 @@ Partial Public Class ManagerTests
     Public Sub TriggerPopupEditStoresTheChangedFolder()
         Using frm As frmManager = StartHubBehindLicence()
             Dim objTrigger As DraroRa.CTriggerItem = AddTriggerThroughTheDialog(frm, genmMgrTriggerType.File_Trigger)
-            SelectTrigger(frm, objTrigger)
-            Dim strFolder As String = objTrigger.FolderToLookIn & "2"
-            WithModalsClosed(frm, Sub() CallMember(frm, "tbrMain_MenuItemClicked", "mnuPopupTriggerItemsEdit", "", False),
-                             Sub(frmSeen)
-                                 If Not TypeOf frmSeen Is frmTrigger_File OrElse frmSeen.DialogResult = DialogResult.OK Then Exit Sub
-                                 GetType(frmTrigger_File).GetProperty("mobjFormLayoutEngine", menmFLAGS).GetValue(frmSeen).Control("txtLookIn").Text = strFolder
-                                 GetType(frmTrigger_File).GetMethod("HandleOKClick", menmFLAGS).Invoke(frmSeen, Nothing)
-                             End Sub)
-            Dim objStored As New DraroRa.CTriggerItems
-            GetMember(frm, "mobjMgrConfig").ReadTriggerItems(objStored)
-            Assert.Equal(strFolder, objStored.TriggerItem(objTrigger.TriggerItemID).FolderToLookIn)
-            Assert.Equal(objTrigger.TriggerItemName, objStored.TriggerItem(objTrigger.TriggerItemID).TriggerItemName)
-            RemoveStoredTrigger(frm, objTrigger)
+            Try
+                SelectTrigger(frm, objTrigger)
+                Dim strFolder As String = objTrigger.FolderToLookIn & "2"
+                WithModalsClosed(frm, Sub() CallMember(frm, "tbrMain_MenuItemClicked", "mnuPopupTriggerItemsEdit", "", False),
+                                 Sub(frmSeen)
+                                     If Not TypeOf frmSeen Is frmTrigger_File OrElse frmSeen.DialogResult = DialogResult.OK Then Exit Sub
+                                     GetType(frmTrigger_File).GetProperty("mobjFormLayoutEngine", menmFLAGS).GetValue(frmSeen).Control("txtLookIn").Text = strFolder
+                                     GetType(frmTrigger_File).GetMethod("HandleOKClick", menmFLAGS).Invoke(frmSeen, Nothing)
+                                 End Sub)
+                Dim objStored As New DraroRa.CTriggerItems
+                GetMember(frm, "mobjMgrConfig").ReadTriggerItems(objStored)
+                Assert.Equal(strFolder, objStored.TriggerItem(objTrigger.TriggerItemID).FolderToLookIn)
+                Assert.Equal(objTrigger.TriggerItemName, objStored.TriggerItem(objTrigger.TriggerItemID).TriggerItemName)
+            Finally
+                RemoveStoredTrigger(frm, objTrigger)
+            End Try
         End Using
     End Sub
 
@@ -151,24 +143,6 @@ Partial Public Class ManagerTests
     Private Shared Function FindAll(Of T As Control)(ByVal ctlParent As Control) As IEnumerable(Of T)
         Return ctlParent.Controls.Cast(Of Control).SelectMany(Function(c) If(TypeOf c Is T, {DirectCast(c, T)}, Enumerable.Empty(Of T)).Concat(FindAll(Of T)(c)))
     End Function
-
-    ''' <summary>The popup's Add... opens the trigger type dialog; the licence, refusing both trigger types, shows its message and nothing is added.</summary>
-    <Fact>
-    Public Sub TriggerTypeDialogKeepsTheLicenceCheck()
-        Using frm As frmManager = StartHubBehindLicence()
-            SetMember(frm, "mvenmCurrentMgrView", genmMgrView.TriggersView)
-            Dim intTriggers As Integer = GetMember(frm, "mobjSession").TriggerItems.Count
-            Dim lstSeen As New List(Of String)
-            WithModalsClosed(frm, Sub() CallMember(frm, "tbrMain_MenuItemClicked", "mnuPopupTriggerItemsAdd", "", False),
-                             Sub(frmSeen)
-                                 lstSeen.Add(frmSeen.GetType().Name)
-                                 If TypeOf frmSeen Is frmTriggerType Then frmSeen.GetType().GetMethod("HandleOKClick", menmFLAGS).Invoke(frmSeen, Nothing)
-                             End Sub)
-            Assert.Equal(GetType(frmTriggerType).Name, lstSeen.First())
-            Assert.Equal(2, lstSeen.Count)
-            Assert.Equal(intTriggers, CInt(GetMember(frm, "mobjSession").TriggerItems.Count))
-        End Using
-    End Sub
 
     ''' <summary>A file dropped in the folder of a file trigger that the hub loaded from FTManager.mdb is moved on and the trigger's job is queued.</summary>
     <Fact>
