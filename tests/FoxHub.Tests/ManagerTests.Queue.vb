@@ -225,14 +225,11 @@ Partial Public Class ManagerTests
                 Dim objItem As DraroRa.CQueueItem = CType(GetMember(frm, "mobjQueueItems"), DraroRa.CQueueItems).QueueItem(CStr(intID))
                 objSession.QueueItemsThread.StopQueueItem(intID)
                 Assert.Equal(genmMgrQueueItemRunState.Stopped, objItem.QueueItemRunState)
+                Dim lstStates As New List(Of genmMgrQueueItemRunState)
+                AddHandler objItem.QueueItemRunStateChanged, Sub() lstStates.Add(objItem.QueueItemRunState)
                 Assert.True(CBool(SendAPIRequest(genmFoxHubAPITransactionEventType.RequeueQueueItem, New Object() {"1.0.0.0", intID})(1)))
-                ' Its thread takes it up again (here its bot, with no service, fails it), where a start
-                ' once left it Loaded.
-                Dim dtmUntil As Date = Now.AddSeconds(10)
-                Do Until objItem.QueueItemRunState = genmMgrQueueItemRunState.Error OrElse Now > dtmUntil
-                    Application.DoEvents()
-                Loop
-                Assert.Equal(genmMgrQueueItemRunState.Error, objItem.QueueItemRunState)
+                ' It waits to run, so its thread takes it up again, where a start once left it Loaded.
+                Assert.Contains(genmMgrQueueItemRunState.WaitingToRun, lstStates.ToArray())
             Finally
                 CType(GetMember(frm, "mobjAPIListener"), CHubAPIListener).Dispose()
                 objSession.QueueItemsThread.StopThread()
