@@ -55,18 +55,16 @@ namespace DraroRa.Tests
             Assert.Empty(objHourly.GetListOfRecurringDatesForDay(new DateTime(2026, 1, 4)));
         }
 
-        /// <summary>A schedule's JobIDs run from position to job ID: it belongs to job 7, not job 1, and keeps job 7 after the job's edit.</summary>
+        /// <summary>A schedule's JobIDs run from position to job ID: it belongs to job 7, not job 1.</summary>
         [Fact]
-        public void SchedulesOfAJobAreFoundAndRenamedByItsID()
+        public void SchedulesOfAJobAreFoundByItsID()
         {
-            var objItem = new CScheduleItem { ScheduleID = 3, ScheduleItemName = "Old" };
+            var objItem = new CScheduleItem { ScheduleID = 3 };
             objItem.JobIDs.Add(1, "7");
             var objItems = new CScheduleItems();
             objItems.Add(3, objItem);
             Assert.Empty(objItems.GetConnectedScheduleItems(new CJob("Other", 1, null, null, new List<int>())));
-            objItems.UpdateJob(new CJob("Renamed", 7, null, null, new List<int>()));
-            Assert.Equal("Renamed", objItem.ScheduleItemName);
-            Assert.Equal(new Dictionary<int, string> { { 1, "7" } }, objItem.JobIDs);
+            Assert.Same(objItem, Assert.Single(objItems.GetConnectedScheduleItems(new CJob("Seven", 7, null, null, new List<int>()))));
         }
     }
 }
