@@ -118,26 +118,33 @@ namespace DraroRa.Tests
                 Assert.Contains("done Bob,,1,A,2", strCsv);
             }
         }
-            [Fact]
+        /// <summary>The rig's bot takes the project and succeeds each record after intDelay ms; returns the customers it saw.</summary>
+        private static List<string> AnswerRecordsSlowly(CHubRig objRig, int intDelay)
+        {
+            var lstSeen = new List<string>();
+            objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
+            {
+                if (e.Type == genmBotTransactionEventType.ReceiveProject)
+                    e.Response = new object[] { mstrVER, true, 0, "", "", "" };
+                else if (e.Type == genmBotTransactionEventType.ProcessRecord)
+                {
+                    var objRecord = (CRecord)((object[])e.Parameters)[1];
+                    lock (lstSeen) lstSeen.Add((string)objRecord.FieldValueDictionary["Customer"]);
+                    Thread.Sleep(intDelay);
+                    e.Response = new object[] { mstrVER, objRecord, genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
+                }
+                else
+                    e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
+            };
+            return lstSeen;
+        }
+
+        [Fact]
         public void TheHigherPriorityItemGetsTheBotBeforeTheLowerOneEnds()
         {
             using (var objRig = new CHubRig())
             {
-                var lstSeen = new List<string>();
-                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
-                {
-                    if (e.Type == genmBotTransactionEventType.ReceiveProject)
-                        e.Response = new object[] { mstrVER, true, 0, "", "", "" };
-                    else if (e.Type == genmBotTransactionEventType.ProcessRecord)
-                    {
-                        var objRecord = (CRecord)((object[])e.Parameters)[1];
-                        lock (lstSeen) lstSeen.Add((string)objRecord.FieldValueDictionary["Customer"]);
-                        Thread.Sleep(200);
-                        e.Response = new object[] { mstrVER, objRecord, genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
-                    }
-                    else
-                        e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
-                };
+                List<string> lstSeen = AnswerRecordsSlowly(objRig, 200);
                 CQueueItem objLow = objRig.Queue(2, 2, "Z1", "Z2", "Z3", "Z4", "Z5", "Z6");
                 CQueueItem objHigh = objRig.Queue(1, 1, "Ann", "Bob");
                 objRig.QueueItems.RaiseEvent_AddedQueueItem();
@@ -152,21 +159,7 @@ namespace DraroRa.Tests
         {
             using (var objRig = new CHubRig())
             {
-                var lstSeen = new List<string>();
-                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
-                {
-                    if (e.Type == genmBotTransactionEventType.ReceiveProject)
-                        e.Response = new object[] { mstrVER, true, 0, "", "", "" };
-                    else if (e.Type == genmBotTransactionEventType.ProcessRecord)
-                    {
-                        var objRecord = (CRecord)((object[])e.Parameters)[1];
-                        lock (lstSeen) lstSeen.Add((string)objRecord.FieldValueDictionary["Customer"]);
-                        Thread.Sleep(300);
-                        e.Response = new object[] { mstrVER, objRecord, genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
-                    }
-                    else
-                        e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
-                };
+                List<string> lstSeen = AnswerRecordsSlowly(objRig, 300);
                 objRig.Queue(1, 1, "Ann", "Bob");
                 objRig.QueueItems.RaiseEvent_AddedQueueItem();
                 Assert.True(CHubRig.WaitFor(() => { lock (lstSeen) return lstSeen.Count > 0; }));

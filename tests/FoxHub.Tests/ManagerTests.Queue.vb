@@ -83,6 +83,11 @@ Partial Public Class ManagerTests
     Private Shared Function RunningViewWith(ByVal frm As frmManager, ByRef objFirst As Object, ByRef objSecond As Object) As Object
         objFirst = RunNewJob(frm, "First " & Guid.NewGuid().ToString("N").Substring(0, 6))
         objSecond = RunNewJob(frm, "Second " & Guid.NewGuid().ToString("N").Substring(0, 6))
+        Return ShowRunningView(frm)
+    End Function
+
+    ''' <summary>The Running view as the nav bar shows it, refreshed.</summary>
+    Private Shared Function ShowRunningView(ByVal frm As frmManager) As Object
         CallMember(frm, "HandleMainNavBar_Click", genmMgrView.RunningScreen)
         Pump()
         Dim objView As Object = GetMember(frm, "ucRunningView_FTMgr1")
@@ -124,10 +129,7 @@ Partial Public Class ManagerTests
     Public Sub RunningViewStopsAndDeletesAQueueItem()
         Using frm As frmManager = StartHubBehindLicence()
             Dim objSecond As Object = RunNewJobOnABot(frm, "Stop " & Guid.NewGuid().ToString("N").Substring(0, 6))
-            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.RunningScreen)
-            Pump()
-            Dim objView As Object = GetMember(frm, "ucRunningView_FTMgr1")
-            objView.RefreshView(False)
+            Dim objView As Object = ShowRunningView(frm)
             Dim intID As Integer = CInt(objSecond.QueueItemID)
             ' The queue thread the session starts behind the licence check.
             Dim objSession As Object = GetMember(frm, "mobjSession")
@@ -184,10 +186,7 @@ Partial Public Class ManagerTests
     Public Sub RunningViewPausesAndResumesAQueueItem()
         Using frm As frmManager = StartHubBehindLicence()
             Dim objItem As DraroRa.CQueueItem = RunNewJobOnABot(frm, "Pause " & Guid.NewGuid().ToString("N").Substring(0, 6))
-            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.RunningScreen)
-            Pump()
-            Dim objView As Object = GetMember(frm, "ucRunningView_FTMgr1")
-            objView.RefreshView(False)
+            Dim objView As Object = ShowRunningView(frm)
             Dim objSession As Object = GetMember(frm, "mobjSession")
             objSession.QueueItemsThread.StartThread(objSession.Diag, objSession.QueueItems, objSession.Bots, objSession.ServiceClient)
             Try
@@ -242,10 +241,7 @@ Partial Public Class ManagerTests
     Public Sub RunningViewPopupDetailsOpensTheItemsWorkspace()
         Using frm As frmManager = StartHubBehindLicence()
             Dim objItem As DraroRa.CQueueItem = RunNewJobOnABot(frm, "Details " & Guid.NewGuid().ToString("N").Substring(0, 6))
-            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.RunningScreen)
-            Pump()
-            Dim objView As Object = GetMember(frm, "ucRunningView_FTMgr1")
-            objView.RefreshView(False)
+            Dim objView As Object = ShowRunningView(frm)
             SelectRow(objView, objItem)
             CallMember(frm, "tbrMain_MenuItemClicked", GetType(frmManager).GetField("mstrPOPUPMENU_QUEUE_DETAILS", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), "", False)
             Pump()
