@@ -1897,6 +1897,9 @@ namespace DraroRa
                                                       0, 0, false, genmTraceLineColor.TraceLine_NA, true, false, intThreadID);
                             }
                         }
+                        else if (mobjQueueItem.JobType == genmMgrJobType.Data && mobjQueueItem.QueueItemRunState != genmMgrQueueItemRunState.Completed && mobjQueueItem.GetUnmarkedRecords() == 0 && !mobjQueueItem.HasRunningBots())
+                            // No record is left to run (those run before were kept marked): the item is done.
+                            mobjQueueItems.RaiseEvent_QueueItemCompletedRecord(mobjQueueItem);
                         else if (mobjQueueItem.QueueItemRunState == genmMgrQueueItemRunState.Running && !mobjQueueItem.HasRunningBots())
                             mobjQueueItem.QueueItemRunState = genmMgrQueueItemRunState.WaitingToRun;
 

@@ -24,7 +24,8 @@ namespace DraroRa
 
     /// <summary>
     /// The wire between hub, service and bots: .NET Remoting over TCP on 127.0.0.1. The hub listens
-    /// on 12650, the service on 12651, a bot on 12655 or the port of its own the hub gives it.
+    /// on 12650, the service on 12651, a bot on 12655 or the port of its own the hub gives it; each
+    /// listener's object is named by its port too, so bots of one process keep apart.
     /// </summary>
     internal static class CRemoting
     {
@@ -48,7 +49,7 @@ namespace DraroRa
             IDictionary dicProps = new Hashtable { ["name"] = strUri + "_" + intPort, ["port"] = intPort, ["bindTo"] = "127.0.0.1" };
             var objChannel = new TcpChannel(dicProps, new BinaryClientFormatterSinkProvider(), objServer);
             ChannelServices.RegisterChannel(objChannel, false);
-            RemotingServices.Marshal(objEndpoint, strUri);
+            RemotingServices.Marshal(objEndpoint, strUri + intPort);
             return new CListening(objChannel, objEndpoint);
         }
 
@@ -93,7 +94,7 @@ namespace DraroRa
                     mblnClientChannel = true;
                 }
             }
-            var objEndpoint = (CRemoteEndpoint)Activator.GetObject(typeof(CRemoteEndpoint), "tcp://" + Address(strHost) + ":" + intPort + "/" + strUri);
+            var objEndpoint = (CRemoteEndpoint)Activator.GetObject(typeof(CRemoteEndpoint), "tcp://" + Address(strHost) + ":" + intPort + "/" + strUri + intPort);
             return objEndpoint.Send(intType, objParams);
         }
 

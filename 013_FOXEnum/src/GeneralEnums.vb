@@ -299,7 +299,6 @@ Public Enum genmBotRunState
     MonitorEmail = 43
     MonitorProcess = 44
     Processing = 45
-    PullQueueSuccess = 46
     STILL_ALIVE_BOT_RUNNING_JOB = 47
     STILL_ALIVE_BOT_RUNNING_JOB_QUEUE_ITEM = 48
     STILL_ALIVE_BOT_SHUTDOWN_DO_NOT_RESET_AFTER_SHUTDOWN = 49
@@ -334,8 +333,9 @@ Public Enum genmBotRunState
     Start = Starting
     Started = Starting
     BotRunState_Idle = Ready
-    Idle_RunTab = Ready
     STILL_ALIVE_BOT_READY = Ready
+    ' The bot recovered from an error pulls the hub's next record: it is ready.
+    PullQueueSuccess = Ready
     ReceivingJobFromServer = ReceivingProject
     Sending_Project = ReceivingProject
     BotRunState_Fetch = ReceivingRecord
@@ -358,12 +358,16 @@ Public Enum genmBotRunState
     Completed = Complete
     genmBotRunState_Done = Complete
     MM_BRS_COMPLETED = Complete
+    ' The bot's run tab is idle after a solo job it finished: the hub's Success.
+    Idle_RunTab = Complete
     SoloJobFinished = Complete
     SoloJobFinished_Successfully = Complete
     Success = Complete
     genmBotRunState_Cancelled = Stopped
     MM_BRS_ABORTED = Stopped
     MM_BRS_STOPPED = Stopped
+    ' The bot's record run that an action error stopped: the hub counts the bot as errored for the item.
+    CloseByMgrError = Stopped
     SoloJobFinished_ManuallyAborted = Stopped
     MM_BRS_RETRY_REQUESTED = Resetting
     Running__Restarting = Resetting
@@ -371,11 +375,11 @@ Public Enum genmBotRunState
     genmBotRunState_Holding = Paused
     MM_BRS_PAUSED = Paused
     Paused_RunTab = Paused
+    ' The bot's record run that a pause stopped: the hub waits for its resume.
+    CloseToMgrErrorActive = Paused
     STILL_ALIVE_BOT_PAUSED_JOB = Paused
     STILL_ALIVE_BOT_PAUSED_QUEUE_ITEM = Paused
     BotRunState_Error = [Error]
-    CloseByMgrError = [Error]
-    CloseToMgrErrorActive = [Error]
     Error_RunTab = [Error]
     Errored = [Error]
     Exception = [Error]
@@ -425,7 +429,6 @@ Public Enum genmBotRunState_Detail
     BotRunState_Detail_Recovery = 32
     BotRunState_Detail_ShutDown = 33
     BotView = 34
-    BotViewOffload = 35
     botWarningOccurred = 36
     botWindowNotFoundError = 37
     ExecuteAPIScript = 38
@@ -462,6 +465,8 @@ Public Enum genmBotRunState_Detail
     Connected_Idle = None
     IdleNormal_RunTab = None
     Status_Ready = None
+    ' The bot's record run that ended normally: it is ready for the hub's next record.
+    BotViewOffload = None
     CloseProject_No_Error = Success
     genmBotRunState_Detail_Done = Success
     SoloJobFinished_Successfully = Success
@@ -2640,7 +2645,8 @@ Public Enum genmManagerStartupStep
     Startup_Step_Logon = GetLoginInfo
     Step2_LoginPage = GetLoginInfo
     Startup_Step_Users = CurrentUserCheck
-    UserAccessCheck = CurrentUserCheck
+    ' A failed sign-in goes back to the user access check: the login page.
+    UserAccessCheck = GetLoginInfo
     SelectExperienceLevel = ExperienceLevel
     DisplayBotGrid = Step5_StartApp
     AppStartup_Ended = FinalStep
@@ -2672,7 +2678,8 @@ Public Enum genmMgrJobType
     Data = 1
     Solo = 2
     Trigger_Project = Data
-    AssignedRecords = 4
+    ' A data job's records are assigned to its bots, each bot taking the next unmarked one.
+    AssignedRecords = Data
     BOT = Data
     BotRunner = 6
     ConvertFile = Solo

@@ -288,7 +288,7 @@ Public Class CRun
 
         If mblnScriptIsRunning Then Exit Sub
         objProject = mobjProject
-        If objProject Is Nothing OrElse objProject.StartupTask Is Nothing Then Exit Sub
+        If objProject Is Nothing OrElse objProject.StartupTask Is Nothing Then RunState = genmRunState.Stopped : Exit Sub
         Try
             mblnScriptIsRunning = True
             mobjAbort.ResetAbort(True, False)

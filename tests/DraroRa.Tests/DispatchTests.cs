@@ -2,17 +2,24 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Threading;
+using System.Windows.Forms;
 using DraroRa;
 using FOXCore;
 using FOXDiag;
 using FOXEnum;
 using FOXProject;
+using Foxtrot;
 using Xunit;
 
 namespace DraroRa.Tests
 {
-    /// <summary>A hub with its queue and a bot machine (service and bot listener) in this process.</summary>
+    /// <summary>
+    /// A hub with its queue and a bot machine in this process: the service, and as the bot Foxtrot's
+    /// main window behind its licence check, as its start leaves it for a hub (/HUB, /PORT), its
+    /// session answering the hub through its bot listener.
+    /// </summary>
     public sealed class CHubRig : IDisposable
     {
         public readonly CBots Bots = new CBots();
@@ -21,18 +28,64 @@ namespace DraroRa.Tests
         // Each rig's bot gets a port of its own, so threads left by an earlier rig find no bot.
         private static int mintNextPort = 12701;
         public readonly int Port = mintNextPort++;
-        public readonly CBotListener BotListener;
+        public readonly frmMain Bot;
         private readonly CServiceListener mobjService = new CServiceListener();
         public readonly string Folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "draro" + Guid.NewGuid().ToString("N"))).FullName;
+        /// <summary>The actions each queued job's botflow runs for a record (or once, for a solo job).</summary>
+        public readonly List<CAction> Actions = new List<CAction>();
 
         public CHubRig()
         {
-            BotListener = new CBotListener { Port = Port };
             Bots.AddBot(new CBot(Environment.MachineName, 1) { PortNumber = Port });
             mobjService.Initialize();
-            BotListener.Initialize();
+            Bot = StartBot(Port);
             Dispatcher.StartThread(new CDiag(), QueueItems, Bots, new CServiceClient());
         }
+
+        public static object Member(object objOwner, string strName, object objValue = null, params object[] aryArgs)
+        {
+            const BindingFlags venmFlags = BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance;
+            Type objType = objOwner.GetType();
+            MethodInfo objMethod = objType.GetMethods(venmFlags).FirstOrDefault(o => o.Name == strName && o.GetParameters().Length == aryArgs.Length);
+            if (objMethod != null) return objMethod.Invoke(objOwner, aryArgs);
+            PropertyInfo objProperty = objType.GetProperty(strName, venmFlags);
+            FieldInfo objField = objType.GetField(strName, venmFlags);
+            if (objValue == null) return objProperty != null ? objProperty.GetValue(objOwner) : objField.GetValue(objOwner);
+            if (objProperty != null) objProperty.SetValue(objOwner, objValue); else objField.SetValue(objOwner, objValue);
+            return null;
+        }
+
+        /// <summary>The start's steps after its licence check, for a bot of this machine's hub on intPort: its session, then the main window, which starts the bot listener.</summary>
+        private static frmMain StartBot(int intPort)
+        {
+            var frm = new frmMain();
+            Member(frm, "mobjDiag", new CDiag(false));
+            Member(frm, "mobjTheme", new FOXThemes.CTheme());
+            Member(frm, "mobjBuildDef", new CBuildDef());
+            Member(frm, "mobjBotRunState", new CBotRunState { BotRunState = genmBotRunState.Starting, BotRunState_Detail = genmBotRunState_Detail.None });
+            Member(frm, "mblnBotMode", true);
+            Member(frm, "mintBotPort", intPort);
+            Member(frm, "mstrHubMachineName", Environment.MachineName);
+            IntPtr hwnd = frm.Handle;
+            Member(frm, "CreateSession");
+            Member(frm, "mobjSessionStarter_SessionInit");
+            ((FOXSession.CSession)Member(frm, "mobjSession")).CurrentUser = new CUser { UserName = "bot" };
+            Member(frm, "AfterLogin");
+            return frm;
+        }
+
+        /// <summary>The bot's listener, for a test to watch what the hub asks and the bot answers.</summary>
+        public CBotListener BotListener => (CBotListener)Member(Bot, "mobjBotListener");
+
+        public static CAction Action(genmAction venmType, params string[] aryNameValues)
+        {
+            var objAction = new CAction { ActionType = venmType };
+            for (int i = 0; i < aryNameValues.Length; i += 2) objAction.ExtProp.SetValue(aryNameValues[i], aryNameValues[i + 1]);
+            return objAction;
+        }
+
+        /// <summary>A Delay action of intMilliseconds.</summary>
+        public static CAction Delay(int intMilliseconds) => Action(genmAction.Delay, "WAITUNIT", "1", "WAITMILLISECONDS", intMilliseconds.ToString());
 
         /// <summary>A Data job over a CSV of the given customers (or a Solo job when none).</summary>
         public CQueueItem Queue(int intID, int intPriority, params string[] aryCustomers)
@@ -47,6 +100,8 @@ namespace DraroRa.Tests
             }
             var objProject = new CProject();
             objProject.AddTask("Main", genmTaskType.taskNormal, "", "", "", false, false, false, false, false);
+            CTaskGroup objGroup = null;
+            for (int i = 0; i < Actions.Count; i++) objProject.Task("Main", ref objGroup).AddAction(Actions[i], i + 1, false);
             var objItem = new CQueueItem("Job" + intID, ref objProject, ref objDataEng, new List<int> { 1 }, Bots)
             {
                 QueueItemID = intID,
@@ -60,81 +115,63 @@ namespace DraroRa.Tests
             return objItem;
         }
 
+        /// <summary>Waits for fnDone, running this thread's messages meanwhile (the bot answers on it).</summary>
         public static bool WaitFor(Func<bool> fnDone, int intSeconds = 20)
         {
             DateTime dtGiveUp = DateTime.Now.AddSeconds(intSeconds);
             while (!fnDone())
             {
                 if (DateTime.Now > dtGiveUp) return false;
-                Thread.Sleep(100);
+                Application.DoEvents();
+                Thread.Sleep(10);
             }
+            return true;
+        }
+
+        /// <summary>Runs a hub call that waits for the bot's answer on a worker, running this thread's messages meanwhile; false when it has not returned in time.</summary>
+        public static bool Pumping(Action actCall, int intSeconds = 20)
+        {
+            var objCall = System.Threading.Tasks.Task.Run(actCall);
+            if (!WaitFor(() => objCall.IsCompleted, intSeconds)) return false;
+            objCall.Wait();
             return true;
         }
 
         public void Dispose()
         {
             Dispatcher.StopThread();
-            BotListener.Dispose();
+            BotListener?.Dispose();
+            Bot.Dispose();
             mobjService.Dispose();
         }
     }
 
     public class DispatchTests
     {
-        private static readonly string mstrVER = "15.0.0.0";
-
         [Fact]
         public void DataJobSendsEachRecordToTheBotAndMarksTheResults()
         {
             using (var objRig = new CHubRig())
             {
-                var lstSeen = new List<string>();
-                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
-                {
-                    switch (e.Type)
-                    {
-                        case genmBotTransactionEventType.ReceiveProject:
-                            Assert.IsType<CRemotableProjectCore>(((object[])e.Parameters)[1]);
-                            e.Response = new object[] { mstrVER, true, 0, "", "", "" };
-                            break;
-                        case genmBotTransactionEventType.ProcessRecord:
-                            var objRecord = (CRecord)((object[])e.Parameters)[1];
-                            string strCustomer = (string)objRecord.FieldValueDictionary["Customer"];
-                            lstSeen.Add(strCustomer);
-                            objRecord.FieldValueDictionary["Customer"] = "done " + objRecord.FieldValueDictionary["Customer"];
-                            e.Response = new object[] { mstrVER, objRecord, genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
-                            break;
-                        default:
-                            e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
-                            break;
-                    }
-                };
+                objRig.Actions.Add(CHubRig.Action(genmAction.SetField, "emPROP_Field_Field", "[!Customer]", "emPROP_Field_Value", "done [!Customer]"));
                 CQueueItem objItem = objRig.Queue(1, 1, "Ann", "Bob");
                 objRig.QueueItems.RaiseEvent_AddedQueueItem();
 
                 Assert.True(CHubRig.WaitFor(() => objItem.CompletedRecords == 2));
-                Assert.Equal(new[] { "Ann", "Bob" }, lstSeen);
                 string strCsv = File.ReadAllText(Path.Combine(objRig.Folder, "orders1.csv"));
+                Assert.Contains("done Ann,,1,A,", strCsv);
                 Assert.Contains("done Bob,,1,A,2", strCsv);
             }
         }
-        /// <summary>The rig's bot takes the project and succeeds each record after intDelay ms; returns the customers it saw.</summary>
+        /// <summary>The bot's botflow takes intDelay ms a record; returns the customers of the records it answered, in order.</summary>
         private static List<string> AnswerRecordsSlowly(CHubRig objRig, int intDelay)
         {
+            objRig.Actions.Add(CHubRig.Delay(intDelay));
             var lstSeen = new List<string>();
             objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
             {
-                if (e.Type == genmBotTransactionEventType.ReceiveProject)
-                    e.Response = new object[] { mstrVER, true, 0, "", "", "" };
-                else if (e.Type == genmBotTransactionEventType.ProcessRecord)
-                {
-                    var objRecord = (CRecord)((object[])e.Parameters)[1];
-                    lock (lstSeen) lstSeen.Add((string)objRecord.FieldValueDictionary["Customer"]);
-                    Thread.Sleep(intDelay);
-                    e.Response = new object[] { mstrVER, objRecord, genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
-                }
-                else
-                    e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
+                if (e.Type == genmBotTransactionEventType.ProcessRecord)
+                    lock (lstSeen) lstSeen.Add((string)((CRecord)((object[])e.Response)[1]).FieldValueDictionary["Customer"]);
             };
             return lstSeen;
         }
@@ -177,20 +214,12 @@ namespace DraroRa.Tests
         {
             using (var objRig = new CHubRig())
             {
+                objRig.Actions.Add(CHubRig.Delay(100));
                 var lstItemIDs = new List<int>();
                 objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
                 {
-                    if (e.Type == genmBotTransactionEventType.ReceiveProject)
-                        e.Response = new object[] { mstrVER, true, 0, "", "", "" };
-                    else if (e.Type == genmBotTransactionEventType.ProcessRecord)
-                    {
-                        var objRecord = (CRecord)((object[])e.Parameters)[1];
-                        lock (lstItemIDs) lstItemIDs.Add(objRecord.QueueItemID);
-                        Thread.Sleep(100);
-                        e.Response = new object[] { mstrVER, objRecord, genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
-                    }
-                    else
-                        e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
+                    if (e.Type == genmBotTransactionEventType.ProcessRecord)
+                        lock (lstItemIDs) lstItemIDs.Add(((CRecord)((object[])e.Parameters)[1]).QueueItemID);
                 };
                 CQueueItem objFirst = objRig.Queue(1, 1, "A1", "A2", "A3");
                 CQueueItem objSecond = objRig.Queue(2, 1, "B1", "B2", "B3");
@@ -207,15 +236,6 @@ namespace DraroRa.Tests
         {
             using (var objRig = new CHubRig())
             {
-                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
-                {
-                    if (e.Type == genmBotTransactionEventType.ReceiveProject)
-                        e.Response = new object[] { mstrVER, true, 0, "", "", "" };
-                    else if (e.Type == genmBotTransactionEventType.RunSoloJob)
-                        e.Response = new object[] { mstrVER, genmBotRunState.Success, genmBotRunState_Detail.SoloJobFinished_Successfully };
-                    else
-                        e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
-                };
                 var objProject = new CProject();
                 objProject.AddTask("Main", genmTaskType.taskNormal, "", "", "", false, false, false, false, false);
                 Assert.True(objRig.QueueItems.AddItemToQueueFromAPI(new CJob("ApiJob", 9, objProject, null, new List<int> { 1 }) { JobType = genmMgrJobType.Solo }));
@@ -244,15 +264,7 @@ namespace DraroRa.Tests
                 int intRuns = 0;
                 objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
                 {
-                    if (e.Type == genmBotTransactionEventType.ReceiveProject)
-                        e.Response = new object[] { mstrVER, true, 0, "", "", "" };
-                    else if (e.Type == genmBotTransactionEventType.RunSoloJob)
-                    {
-                        intRuns++;
-                        e.Response = new object[] { mstrVER, genmBotRunState.Success, genmBotRunState_Detail.SoloJobFinished_Successfully };
-                    }
-                    else
-                        e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
+                    if (e.Type == genmBotTransactionEventType.RunSoloJob) intRuns++;
                 };
                 CQueueItem objItem = objRig.Queue(3, 1);
                 objRig.QueueItems.RaiseEvent_AddedQueueItem();
@@ -268,36 +280,20 @@ namespace DraroRa.Tests
         {
             using (var objRig = new CHubRig())
             {
-                bool blnFail = true;
-                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
-                {
-                    object[] aryParams = (object[])e.Parameters;
-                    switch (e.Type)
-                    {
-                        case genmBotTransactionEventType.ReceiveProject:
-                            e.Response = new object[] { mstrVER, true, 0, "", "", "" };
-                            break;
-                        case genmBotTransactionEventType.ProcessRecord:
-                            e.Response = blnFail
-                                ? new object[] { mstrVER, aryParams[1], genmBotRunState.Stopped, genmBotRunState_Detail.ErrorWhileRunning }
-                                : new object[] { mstrVER, aryParams[1], genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
-                            break;
-                        case genmBotTransactionEventType.RecoverErroredBot:
-                            blnFail = false;
-                            e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
-                            break;
-                        default:
-                            e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
-                            break;
-                    }
-                };
+                // The botflow sets a field the records lack, so each record fails on the bot.
+                CAction objFailing = CHubRig.Action(genmAction.SetField, "emPROP_Field_Field", "[!Missing]", "emPROP_Field_Value", "x");
+                objRig.Actions.Add(objFailing);
                 CQueueItem objItem = objRig.Queue(1, 1, "A", "B", "C");
                 objRig.QueueItems.RaiseEvent_AddedQueueItem();
                 Assert.True(CHubRig.WaitFor(() => objItem.QueueItemRunState == genmMgrQueueItemRunState.Error));
                 Assert.Equal(1, objItem.ErroredBots);
 
+                // The botflow mended, the bot is reset.
+                objFailing.Disabled = true;
                 CBot objBot = objRig.Bots[1];
-                Assert.True(new CBotClient { UseCustomPort = true, CustomPort = objRig.Port.ToString() }.ResetErroredBot(ref objBot));
+                bool blnReset = false;
+                Assert.True(CHubRig.Pumping(() => blnReset = new CBotClient { UseCustomPort = true, CustomPort = objRig.Port.ToString() }.ResetErroredBot(ref objBot)));
+                Assert.True(blnReset);
                 objRig.Dispatcher.ResetBotAvailable();
                 Assert.Equal(genmBotRunState.Ready, objBot.BotRunState);
                 Assert.Equal(0, objItem.ErroredBots);
@@ -313,27 +309,19 @@ namespace DraroRa.Tests
         {
             using (var objRig = new CHubRig())
             {
-                bool blnFail = true;
-                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
-                {
-                    if (e.Type == genmBotTransactionEventType.ReceiveProject)
-                        e.Response = new object[] { mstrVER, !blnFail, 0, "", "", "" };
-                    else if (e.Type == genmBotTransactionEventType.ProcessRecord)
-                        e.Response = new object[] { mstrVER, ((object[])e.Parameters)[1], genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
-                    else if (e.Type == genmBotTransactionEventType.RecoverErroredBot)
-                    {
-                        blnFail = false;
-                        e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
-                    }
-                    else
-                        e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
-                };
                 CQueueItem objItem = objRig.Queue(1, 1, "A", "B");
+                // A folder where the bot saves the project it is sent: the bot cannot take it.
+                objItem.ProjectFileName = "Job" + Guid.NewGuid().ToString("N");
+                string strBlocked = Path.Combine(((FOXSession.CSessionStarter)CHubRig.Member(objRig.Bot, "mobjSessionStarter")).Workstation.UserCfgPath, "BotProjects", objItem.ProjectFileName + ".fsp");
+                Directory.CreateDirectory(strBlocked);
                 objRig.QueueItems.RaiseEvent_AddedQueueItem();
                 Assert.True(CHubRig.WaitFor(() => objItem.FailedBotIDs.Contains(1)));
 
+                Directory.Delete(strBlocked);
                 CBot objBot = objRig.Bots[1];
-                Assert.True(new CBotClient { UseCustomPort = true, CustomPort = objRig.Port.ToString() }.ResetErroredBot(ref objBot));
+                bool blnReset = false;
+                Assert.True(CHubRig.Pumping(() => blnReset = new CBotClient { UseCustomPort = true, CustomPort = objRig.Port.ToString() }.ResetErroredBot(ref objBot)));
+                Assert.True(blnReset);
                 objRig.Dispatcher.ResetBotAvailable();
                 Assert.True(CHubRig.WaitFor(() => objItem.CompletedRecords == 2));
             }
@@ -344,63 +332,45 @@ namespace DraroRa.Tests
         {
             using (var objRig = new CHubRig())
             {
-                bool blnPaused = false;
-                CRecord objHeld = null;
-                int intProcessed = 0;
-                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
-                {
-                    object[] aryParams = (object[])e.Parameters;
-                    switch (e.Type)
-                    {
-                        case genmBotTransactionEventType.ReceiveProject:
-                            e.Response = new object[] { mstrVER, true, 0, "", "", "" };
-                            break;
-                        case genmBotTransactionEventType.ProcessRecord:
-                            Thread.Sleep(300);
-                            objHeld = (CRecord)aryParams[1];
-                            e.Response = blnPaused
-                                ? new object[] { mstrVER, objHeld, genmBotRunState.Paused, genmBotRunState_Detail.PausedByMgr }
-                                : new object[] { mstrVER, objHeld, genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
-                            if (!blnPaused) intProcessed++;
-                            break;
-                        case genmBotTransactionEventType.PauseRunningBot:
-                            blnPaused = true;
-                            e.Response = new object[] { mstrVER, genmBotRunState.Paused, genmBotRunState_Detail.PausedByMgr };
-                            break;
-                        case genmBotTransactionEventType.ResumeRunningBot:
-                            blnPaused = false;
-                            intProcessed++;
-                            e.Response = new object[] { mstrVER, objHeld, genmBotRunState.Success, genmBotRunState_Detail.Status_Ready };
-                            break;
-                        default:
-                            e.Response = new object[] { mstrVER, genmBotRunState.Ready, genmBotRunState_Detail.None };
-                            break;
-                    }
-                };
+                AnswerRecordsSlowly(objRig, 300);
                 CQueueItem objItem = objRig.Queue(1, 1, "A", "B", "C", "D", "E", "F");
                 objRig.QueueItems.RaiseEvent_AddedQueueItem();
-                Assert.True(CHubRig.WaitFor(() => intProcessed >= 1));
+                Assert.True(CHubRig.WaitFor(() => objItem.CompletedRecords >= 1));
 
-                objRig.Dispatcher.PauseQueueItem(1);
+                Assert.True(CHubRig.Pumping(() => objRig.Dispatcher.PauseQueueItem(1)));
                 Assert.Equal(genmMgrQueueItemRunState.Paused, objItem.QueueItemRunState);
-                Thread.Sleep(1000);
-                int intAtPause = intProcessed;
-                Thread.Sleep(1000);
-                Assert.Equal(intAtPause, intProcessed);
+                CHubRig.WaitFor(() => false, 1);
+                int intAtPause = objItem.CompletedRecords;
+                CHubRig.WaitFor(() => false, 1);
+                Assert.Equal(intAtPause, objItem.CompletedRecords);
                 Assert.Equal(genmBotRunState.Paused, objRig.Bots[1].BotRunState);
 
-                objRig.Dispatcher.ResumeQueueItemThread(1);
+                Assert.True(CHubRig.Pumping(() => objRig.Dispatcher.ResumeQueueItemThread(1)));
                 Assert.True(CHubRig.WaitFor(() => objItem.CompletedRecords >= intAtPause + 1));
                 Assert.NotEqual(genmMgrQueueItemRunState.Paused, objItem.QueueItemRunState);
 
                 // Stopped while paused again, the item ends at once and leaves its last records.
-                objRig.Dispatcher.PauseQueueItem(1);
-                Thread.Sleep(1000);
+                Assert.True(CHubRig.Pumping(() => objRig.Dispatcher.PauseQueueItem(1)));
+                CHubRig.WaitFor(() => false, 1);
                 DateTime dtStop = DateTime.Now;
-                objRig.Dispatcher.StopQueueItem(1);
+                Assert.True(CHubRig.Pumping(() => objRig.Dispatcher.StopQueueItem(1)));
                 Assert.True(DateTime.Now - dtStop < TimeSpan.FromSeconds(10));
                 Assert.Equal(genmMgrQueueItemRunState.Stopped, objItem.QueueItemRunState);
                 Assert.True(objItem.CompletedRecords < 6);
+            }
+        }
+
+        /// <summary>An idle bot that the hub pauses and resumes (no botflow runs) still closes when its hub asks.</summary>
+        [Fact]
+        public void AnIdleBotPausedAndResumedStillClosesForItsHub()
+        {
+            using (var objRig = new CHubRig())
+            {
+                var objClient = new CBotClient { UseCustomPort = true, CustomPort = objRig.Port.ToString() };
+                object objReply = null;
+                foreach (var venmType in new[] { genmBotTransactionEventType.PauseBot, genmBotTransactionEventType.ResumeBot, genmBotTransactionEventType.CloseBot })
+                    Assert.True(CHubRig.Pumping(() => objClient.SendMsgToBot(Environment.MachineName, venmType, ref objReply, new object[] { venmType == genmBotTransactionEventType.CloseBot ? Environment.MachineName : "1.0.0.0" }), 10), venmType.ToString());
+                Assert.True(objRig.Bot.IsDisposed);
             }
         }
     }
