@@ -180,7 +180,7 @@ Public Class frmDataJob
 			' read from it.
 			With mobjSession
 				mobjCurrentUser = .CurrentUser
-				mobjDataEng = .DataEng
+				mobjDataEng = New CEngine_Database With {.Diag = mobjSession.Diag, .SessionSettings = mobjSession.SessionSettings, .RunSettings = mobjSession.RunSettings, .MgrDatabase = True}
 				mobjDataImport = .DataImport
 				mobjDiag = .Diag
 				mobjEngineTokens = .EngineTokens

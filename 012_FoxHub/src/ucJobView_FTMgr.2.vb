@@ -20,12 +20,13 @@ Partial Public Class ucJobView_FTMgr
                 Dim objQueuedJob As CJob = objJob
                 Me.Invoke(Sub()
                               ' Each run gets its own botflow, opened from the job's file as the scheduler and
-                              ' the triggers do (a job read from FTManager.mdb has none, a dialog's is closed).
+                              ' the triggers do (a job read from FTManager.mdb has none, a dialog's is closed);
+                              ' a data job's database is opened the same way when its engine is not open.
                               Dim objProject As New FOXProject.CProject With {.SessionSettings = mobjSession.SessionSettings}
                               If Not IO.File.Exists(objQueuedJob.FullProjectPath) OrElse Not objProject.OpenProject(objQueuedJob.FullProjectPath, False) Then
                                   RaiseEvent InvalidJobProject(objQueuedJob)
                               Else
-                                  If objQueuedJob.JobType = FOXEnum.genmMgrJobType.Data AndAlso objQueuedJob.DataEng Is Nothing Then objQueuedJob.DataEng = GetDatabase(objQueuedJob.FullDatabasePath, objQueuedJob.SourceDatabaseType)
+                                  If objQueuedJob.JobType = FOXEnum.genmMgrJobType.Data AndAlso (objQueuedJob.DataEng Is Nothing OrElse Not objQueuedJob.DataEng.IsOpen) Then objQueuedJob.DataEng = GetDatabase(objQueuedJob.FullDatabasePath, objQueuedJob.SourceDatabaseType)
                                   AddQueueItem(objQueuedJob, objQueuedJob.DataEng, objProject)
                               End If
                               If mlstQueueItemsLoading IsNot Nothing Then mlstQueueItemsLoading.Remove(objQueuedJob.JobName)
