@@ -72,7 +72,8 @@ procError:
 
         On Error GoTo procError
 
-        If mobjSessionStarter.RequireLogin = False OrElse (mobjBuildDef.IgnoreLogins = True) Then 'IT1052mod
+        ' A locked hub always asks for its user's password.
+        If (mobjSessionStarter.RequireLogin = False OrElse (mobjBuildDef.IgnoreLogins = True)) AndAlso Not mblnHubLocked Then 'IT1052mod
             mvenmStartupStep = genmManagerStartupStep.Startup_Step_Users
             mobjSession.CurrentUser = mobjUsers.CurrentUser
         Else

@@ -93,9 +93,9 @@ ErrorHandler:
         mvenmStartupStep = venmStepToShow
 
         Select Case venmStepToShow
-            ' These steps hide the master panel and show the activation area. Of them, only
-            ' InitializeSplash explicitly shows the logo and status label.
-            Case FOXEnum.genmManagerStartupStep.InitializeSplash, FOXEnum.genmManagerStartupStep.ActivatingLicense, FOXEnum.genmManagerStartupStep.UpgradeEnvironment, FOXEnum.genmManagerStartupStep.ApplyingCountriesPreferences
+            ' These steps hide the master panel and show the activation area (the login's, for
+            ' GetLoginInfo). Of them, only InitializeSplash explicitly shows the logo and status label.
+            Case FOXEnum.genmManagerStartupStep.InitializeSplash, FOXEnum.genmManagerStartupStep.ActivatingLicense, FOXEnum.genmManagerStartupStep.UpgradeEnvironment, FOXEnum.genmManagerStartupStep.ApplyingCountriesPreferences, FOXEnum.genmManagerStartupStep.GetLoginInfo
                 With pnlMaster
                     .Enabled = False
                     .Visible = False
