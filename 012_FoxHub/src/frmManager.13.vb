@@ -71,6 +71,9 @@ Partial Public Class frmManager
             'Popup menu - queue
             .AddItem(mstrPOPUPMENU_QUEUE, ccToolbar.genmToolbarItemType.cctlToolbarItemMenu, , , , False, , False)
             With .Item(mstrPOPUPMENU_QUEUE).Menu
+                .AddMenuItem(mstrPOPUPMENU_QUEUE_RUN, ccToolbar.genmMenuItemType.cctlMenuItemButton, "Run")
+                .AddMenuItem(mstrPOPUPMENU_QUEUE_STOP, ccToolbar.genmMenuItemType.cctlMenuItemButton, "Stop")
+                .AddMenuItem(mstrPOPUPMENU_QUEUE_PAUSE, ccToolbar.genmMenuItemType.cctlMenuItemButton, "Pause")
                 .AddMenuItem(mstrPOPUPMENU_QUEUE_TRIGGER, ccToolbar.genmMenuItemType.cctlMenuItemButton, "Go to Trigger")
                 .AddMenuItem(mstrPOPUPMENU_QUEUE_TRIGGERDIV, ccToolbar.genmMenuItemType.cctlMenuItemDivider)
                 .AddMenuItem(mstrPOPUPMENU_QUEUE_SCHEDULE, ccToolbar.genmMenuItemType.cctlMenuItemButton, "Go to Schedule")

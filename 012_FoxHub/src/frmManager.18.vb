@@ -55,6 +55,15 @@ Partial Public Class frmManager
                     Case genmMgrView.RunningView
 
                         Select Case strKey
+                            Case mstrPOPUPMENU_QUEUE_RUN
+                                ucRunningView_FTMgr1.DoCmd_StartSelectedProject(ucRunningView_FTMgr1.GetSelectedQueueItem(), False)
+
+                            Case mstrPOPUPMENU_QUEUE_STOP
+                                ucRunningView_FTMgr1.DoCmd_StopSelectedQueueItem(ucRunningView_FTMgr1.GetSelectedQueueItem(), False)
+
+                            Case mstrPOPUPMENU_QUEUE_PAUSE
+                                ucRunningView_FTMgr1.DoCmd_PauseSelectedQueueItem(ucRunningView_FTMgr1.GetSelectedQueueItem(), False)
+
                             Case mstrPOPUPMENU_QUEUE_DELETE
                                 ucRunningView_FTMgr1.DoCmd_DeleteSelectedQueueItem()
 
