@@ -388,21 +388,26 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>A user of the hub's users database (FTConfiguration.mdb, where the session's security looks) with that password; returns the name.</summary>
+    Private Shared Function AddHubUser(ByVal frm As frmManager, ByVal strPassword As String) As String
+        Dim strConfig As String = IO.Path.Combine(CStr(GetMember(frm, "mobjSessionStarter").Workstation.UserCfgPath).Replace("\"c, "/"c), "FTConfiguration.mdb")
+        GetMember(frm, "mobjSession").Core.AppSecurity.DatabasePath = strConfig
+        Dim strUser As String = "hubuser" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim objDB As DAO.Database = New DAO.DBEngine().OpenDatabase(strConfig)
+        Dim rst As DAO.Recordset = objDB.OpenRecordset("Users", DAO.RecordsetTypeEnum.dbOpenTable)
+        Using objEncryption As New FOXEncryption.CAESEncryption
+            rst.AddNew() : rst.Fields("Username").Value = strUser : rst.Fields("ProfileType").Value = 1
+            rst.Fields("AccessCode").Value = objEncryption.Encrypt(strPassword) & "|2|{U}|{D}|0|0|0|0|0" : rst.Update()
+        End Using
+        rst.Close() : objDB.Close()
+        Return strUser
+    End Function
+
     ''' <summary>An application logs in to a locked hub through the API: a wrong password is refused, the user's own unlocks it.</summary>
     <Fact>
     Public Sub APILoginUnlocksTheLockedHub()
         Using frm As frmManager = StartHubBehindLicence()
-            Dim objSession As Object = GetMember(frm, "mobjSession")
-            Dim strConfig As String = IO.Path.Combine(CStr(GetMember(frm, "mobjSessionStarter").Workstation.UserCfgPath).Replace("\"c, "/"c), "FTConfiguration.mdb")
-            objSession.Core.AppSecurity.DatabasePath = strConfig
-            Dim strUser As String = "hubuser" & Guid.NewGuid().ToString("N").Substring(0, 6)
-            Dim objDB As DAO.Database = New DAO.DBEngine().OpenDatabase(strConfig)
-            Dim rst As DAO.Recordset = objDB.OpenRecordset("Users", DAO.RecordsetTypeEnum.dbOpenTable)
-            Using objEncryption As New FOXEncryption.CAESEncryption
-                rst.AddNew() : rst.Fields("Username").Value = strUser : rst.Fields("ProfileType").Value = 1
-                rst.Fields("AccessCode").Value = objEncryption.Encrypt("s3cret") & "|2|{U}|{D}|0|0|0|0|0" : rst.Update()
-            End Using
-            rst.Close() : objDB.Close()
+            Dim strUser As String = AddHubUser(frm, "s3cret")
             CallMember(frm, "DoCmd_LockHub")
             Pump()
             SetMember(frm, "mobjAPIListener", New CHubAPIListener)
