@@ -45,6 +45,7 @@ Public Class CRun
     Private mobjLookupLists As CLookupLists
     Private mobjDataEng As CEngine_Database
     Private mintRepeatEndingDbaseRec As Integer
+    Private mintRecordsCompleted As Integer
     Private ReadOnly mobjRunSettings As New CRunSettings
     Private ReadOnly mobjStack As New CStack
     Private ReadOnly mobjLiveStack As New CStack
@@ -303,7 +304,7 @@ Public Class CRun
                 mobjStack.AddTopStackItem(objProject.BeforeTask.TaskName, 1)
                 blnFinished = RunLevels(objProject, 1)
             End If
-            If blnFinished Then blnFinished = RunLevels(objProject, 0)
+            If blnFinished Then blnFinished = RunRecords(objProject)
             If blnFinished AndAlso objProject.AfterTaskTurnedOn AndAlso objProject.AfterTask IsNot Nothing Then
                 mobjStack.AddTopStackItem(objProject.AfterTask.TaskName, 1)
                 blnFinished = RunLevels(objProject, 0)
@@ -322,6 +323,7 @@ Public Class CRun
             End If
             If blnFinished OrElse Not mobjAbort.AbortCondition = genmAbortCondition.AbortFromPauseButton Then
                 mobjStack.ClearStack()
+                mintRecordsCompleted = 0
                 For Each objTracker As CLoopTracker In mobjLoopTrackers.Cast(Of CLoopTracker).ToList
                     mobjLoopTrackers.DeleteAllLoopTrackersForLoopGUID(objTracker.GUID)
                 Next
@@ -343,6 +345,29 @@ Public Class CRun
             RunState = If(mobjAbort.AbortCondition = genmAbortCondition.AbortFromPauseButton, genmRunState.Paused, genmRunState.Stopped)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Runs the task list once, or, with a data file open (not a bot's record), once for each
+    ''' turned-on record (ADDED not "A") up to RepeatEndingDbaseRec: the data engine moves to the
+    ''' record, the run turns it off when its task list ends, then raises the records completed and
+    ''' remaining. A paused run goes on with the turned-on record it stopped in.
+    ''' </summary>
+    Private Function RunRecords(ByVal objProject As CProject) As Boolean
+        Dim objData As CEngine_Database = mobjDataEng
+        If objData Is Nothing OrElse Not objData.IsOpen OrElse objData.RPABotMode OrElse objData.UnmarkedRecords() = 0 Then Return RunLevels(objProject, 0)
+        mintRepeatEndingDbaseRec = objData.RecordCount
+        objData.MoveTo(1, True)
+        objData.FindNextUnmarkedRecord(mintRepeatEndingDbaseRec, True)
+        Do
+            If Not RunLevels(objProject, 0) Then Return False
+            objData.MarkRecords(objData.CurRecPtr, 0, True)
+            mintRecordsCompleted += 1
+            RaiseEvent UpdateStatRecordsCompleted(mintRecordsCompleted.ToString)
+            RaiseEvent UpdateStatRecordsRemaining(objData.UnmarkedRecords().ToString)
+            If Not objData.FindNextUnmarkedRecord(mintRepeatEndingDbaseRec, True) Then Return True
+            mobjStack.ResetToTopOfStartupTask()
+        Loop
+    End Function
 
     ''' <summary>
     ''' Runs the top level's task from its line on; when a task ends its level is taken off and the

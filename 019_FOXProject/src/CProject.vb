@@ -705,6 +705,7 @@ Public Class CProject
         mobjCommand.ClearStacks()
         mstrFullPath = ""
         mstrProjectName = ""
+        mobjDirty.Dirty = False
         RaiseEvent AfterCloseProject(blnShowHomeScreen)
         Return True
     End Function

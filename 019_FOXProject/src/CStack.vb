@@ -41,6 +41,15 @@ Public Class CStack
         End Get
     End Property
 
+    ''' <summary>
+    ''' The levels from the bottom one (where the run started) up to the running one.
+    ''' </summary>
+    Public ReadOnly Property Items As IReadOnlyList(Of CStackItem)
+        Get
+            Return mlstItems.AsReadOnly
+        End Get
+    End Property
+
     Public Sub RemoveTopStackItem()
         If mlstItems.Count > 0 Then mlstItems.RemoveAt(mlstItems.Count - 1)
     End Sub

@@ -259,9 +259,9 @@ namespace Foxtrot.Tests
                 Assert.True(objSession.DataEng.IsOpen);
                 var objToolTip = (ToolTip)typeof(frmMain).GetProperty("ToolTip1", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(frm);
                 Assert.EndsWith("(2 records)", objToolTip.GetToolTip(Find<ucRunBar>(frm)));
-                Call(frm, "tbrMain_MenuItemClicked", "mnuDataTurnOnAllRecords", "", false);
-                Assert.Equal(2, objSession.DataEng.MarkedRecords());
                 Call(frm, "tbrMain_MenuItemClicked", "mnuDataTurnOffAllRecords", "", false);
+                Assert.Equal(2, objSession.DataEng.MarkedRecords());
+                Call(frm, "tbrMain_MenuItemClicked", "mnuDataTurnOnAllRecords", "", false);
                 Assert.Equal(0, objSession.DataEng.MarkedRecords());
                 Call(frm, "tbrMain_MenuItemClicked", "mnuDataCloseData", "", false);
                 Assert.False(objSession.DataEng.IsOpen);
