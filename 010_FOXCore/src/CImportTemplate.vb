@@ -2983,6 +2983,8 @@ Err_:
             End If
         End If
 
+        ' The output as stored is the user's text: the template saved again keeps it.
+        mstrDatabaseOutputToken = strDBOutput
         ReadTemplate = True
 
 

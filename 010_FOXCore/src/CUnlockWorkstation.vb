@@ -1,13 +1,14 @@
 Imports FOXEnum
 
 ''' <summary>
-''' Hands an unlock request to the suite's credential provider and reads its answer. This system
-''' has no such provider, so the request is only recorded on FOXWin32API's workstation stand-in and
-''' the answer stays "waiting" until the caller's timeout.
+''' Hands an unlock request to the suite's credential provider, here the workstation stand-in
+''' (FOXWin32API.CWorkstationStandIn), and reads its answer: success once it has unlocked the
+''' workstation, else "waiting" until the caller's timeout.
 ''' </summary>
 Public Class CUnlockWorkstation
     Private mobjDiag As FOXDiag.CDiag
     Private mstrUser As String = ""
+    Private mvenmResponse As genmResponseCodes = genmResponseCodes.genmCSPWaiting
 
     Public Property Diag As FOXDiag.CDiag
         Get
@@ -21,14 +22,15 @@ Public Class CUnlockWorkstation
     Public Sub UnlockWorkstation(ByVal strDomain As String, ByVal strUsername As String, ByVal strPassword As String,
                                  ByVal intSession As Integer, ByVal intTimeoutMilliseconds As Integer)
         mstrUser = strDomain & "\" & strUsername
-        FOXWin32API.CWorkstationStandIn.RecordAction("UnlockRequest " & mstrUser)
+        If FOXWin32API.CWorkstationStandIn.Unlock(strDomain, strUsername, strPassword) Then mvenmResponse = genmResponseCodes.genmCSPSuccess
     End Sub
 
     Public Function ReadResponseString() As genmResponseCodes
-        Return genmResponseCodes.genmCSPWaiting
+        Return mvenmResponse
     End Function
 
     Public Sub ClearUnlockValues()
         mstrUser = ""
+        mvenmResponse = genmResponseCodes.genmCSPWaiting
     End Sub
 End Class

@@ -3156,6 +3156,7 @@ End Enum
 
 Public Enum genmResponseCodes
     genmCSPWaiting = 0
+    genmCSPSuccess = -1
 End Enum
 
 Public Enum genmRESTAccept

@@ -347,7 +347,8 @@ Public Class CRun
     ''' <summary>
     ''' Runs the top level's task from its line on; when a task ends its level is taken off and the
     ''' level below goes on. True once only intFloor levels are left; False when an abort, a pause,
-    ''' a breakpoint or an action error stopped it (each level then names its next line).
+    ''' a breakpoint or an action error stopped it (each level then names its next line). The line
+    ''' reached is its task's CurrentAction.
     ''' </summary>
     Private Function RunLevels(ByVal objProject As CProject, ByVal intFloor As Integer) As Boolean
         Do While mobjStack.Count > intFloor
@@ -359,6 +360,7 @@ Public Class CRun
                 Continue Do
             End If
             Dim objAction As CAction = objTask.Action(objItem.ActionPointer)
+            objTask.CurrentAction = objAction
             RaiseEvent UpdateExecutionPointer()
             If objAction.Breakpoint AndAlso mintActionsRun > 0 AndAlso Not mobjRunSettings.IgnoreBreakpoints Then
                 mobjAbort.AbortScript(genmAbortCondition.AbortFromPauseButton, False)

@@ -597,21 +597,22 @@ Partial Public Class CWin32Helper
         Return Not FOXWin32API.CWorkstationStandIn.IsLocked
     End Function
 
-    ''' <summary>Unlocking needs the suite's credential provider, which this system does not have.</summary>
+    ''' <summary>Unlocking needs the suite's credential provider: here the workstation stand-in, while it is on.</summary>
     Public Function IsUnlockWorkstationRunnable() As Boolean
         Return IsFoxtrotCredentialProviderInstalled() AndAlso IsFoxtrotCredentialProviderRegistered()
     End Function
 
     Public Function IsFoxtrotCredentialProviderInstalled() As Boolean
-        Return False
+        Return True
     End Function
 
     Public Function IsFoxtrotCredentialProviderRegistered() As Boolean
-        Return False
+        Return FOXWin32API.CWorkstationStandIn.CredentialProviderOn
     End Function
 
-    ''' <summary>Records on the workstation stand-in whether the unlock feature is blocked.</summary>
+    ''' <summary>Turns the workstation stand-in's credential provider off while the unlock feature is blocked.</summary>
     Public Sub ToggleCredentialProvider(ByVal blnBlocked As Boolean)
+        FOXWin32API.CWorkstationStandIn.CredentialProviderOn = Not blnBlocked
         FOXWin32API.CWorkstationStandIn.RecordAction("CredentialProvider " & If(blnBlocked, "Off", "On"))
     End Sub
 

@@ -117,4 +117,18 @@ Public Class ImportTests
             End Using
         End Try
     End Sub
+    <Fact>
+    Public Sub ATemplateReadAndSavedAgainKeepsItsOutput()
+        Dim strFile As String = Path.Combine(Path.GetTempPath(), "foxcore-" & Guid.NewGuid.ToString("N") & ".foxdata")
+        Dim strOutput As String = Path.Combine(Path.GetTempPath(), "orders.accdb")
+        Dim objSaved As New CImportTemplate With {.InputDatabaseType = genmDataSourceType.dstCSV, .OutputDatabaseType = genmOutputDatabaseType.odtAccess,
+            .DatabaseOutfile = strOutput, .DatabaseOutfileToken = strOutput}
+        objSaved.WriteTemplate(strFile)
+        Dim objRead As New CImportTemplate With {.InputDatabaseType = genmDataSourceType.dstCSV}
+        Assert.True(objRead.ReadTemplate(strFile))
+        objRead.WriteTemplate(strFile)
+        Dim objReadAgain As New CImportTemplate With {.InputDatabaseType = genmDataSourceType.dstCSV}
+        Assert.True(objReadAgain.ReadTemplate(strFile))
+        Assert.Equal(strOutput, objReadAgain.DatabaseOutfile)
+    End Sub
 End Class

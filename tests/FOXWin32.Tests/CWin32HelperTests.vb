@@ -62,4 +62,16 @@ Public Class CWin32HelperTests
         Assert.False(mobjHelper.CompareVersion(2, 0, 1, FOXEnum.genmVersionComparison.enmVersionNewer_EqualTo, 2, 1, 0))
     End Sub
 
+    <Fact>
+    Public Sub UnlockIsRunnableOnlyWhileTheUnlockFeatureIsNotBlocked()
+        Try
+            mobjHelper.ToggleCredentialProvider(True)
+            Assert.False(mobjHelper.IsUnlockWorkstationRunnable())
+            mobjHelper.ToggleCredentialProvider(False)
+            Assert.True(mobjHelper.IsUnlockWorkstationRunnable())
+        Finally
+            mobjHelper.ToggleCredentialProvider(False)
+        End Try
+    End Sub
+
 End Class
