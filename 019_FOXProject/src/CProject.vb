@@ -552,8 +552,8 @@ Public Class CProject
     ''' An import template for an Open Data or Open List action: source type and file (DIModeProp
     ''' and SOURCEFILEPROP, or DATABASETYPE and SOURCEPATH), the Excel sheet or XML table
     ''' (TABLENAME), the output file (DESTFILE, also its token), with the action's version, its data
-    ''' read by GetData(blnCreateDefns, blnRaiseEvents, blnCreateRecordSet); a sheet whose first row
-    ''' holds names is read again with them as its field names.
+    ''' read by GetData(blnCreateDefns, blnRaiseEvents, blnCreateRecordSet); a sheet's first row holds
+    ''' its field names.
     ''' </summary>
     Public Function CreateImportTemplateFromAction(ByVal objAction As CAction, ByVal blnCreateDefns As Boolean, ByVal blnRaiseEvents As Boolean,
                                                    Optional ByVal blnCreateRecordSet As Boolean = True, Optional ByVal strActionVersion As String = "") As CImportTemplate
@@ -580,21 +580,9 @@ Public Class CProject
                 objTemplate.OutputDatabaseType = genmOutputDatabaseType.odtAccess
             End If
         End With
+        objTemplate.FieldNamesProvided = (objTemplate.InputDatabaseType = genmDataSourceType.dstEXL)
         objTemplate.GetData(blnCreateDefns, blnRaiseEvents, blnCreateRecordSet)
-        If objTemplate.InputDatabaseType = genmDataSourceType.dstEXL AndAlso FirstRowHoldsNames(objTemplate.RecordSet) Then
-            objTemplate.FieldNamesProvided = True
-            objTemplate.GetData(blnCreateDefns, blnRaiseEvents, blnCreateRecordSet)
-        End If
         Return objTemplate
-    End Function
-
-    ''' <summary>
-    ''' A sheet's first row holds its field names when it has some text and no number or date.
-    ''' </summary>
-    Private Shared Function FirstRowHoldsNames(ByVal objTable As DataTable) As Boolean
-        If objTable Is Nothing OrElse objTable.Rows.Count = 0 Then Return False
-        Dim lstCells As List(Of String) = objTable.Rows(0).ItemArray.Select(Function(objCell) If(IsDBNull(objCell), "", CStr(objCell)).Trim).Where(Function(strCell) strCell <> "").ToList
-        Return lstCells.Count > 0 AndAlso Not lstCells.Any(Function(strCell) IsNumeric(strCell) OrElse IsDate(strCell))
     End Function
 #End Region
 

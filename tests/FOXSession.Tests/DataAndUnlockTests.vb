@@ -98,15 +98,6 @@ Public Class DataAndUnlockTests
     End Sub
 
     <Fact>
-    Public Sub OpenDataKeepsAFirstRowHoldingANumberAsARecord()
-        Using objSession As CSession = NewSession()
-            AddOpenData(objSession, WriteWorkbook({"Ann", 10}, {"Bobby", 200}))
-            AssertRunWithoutError(objSession)
-            Assert.Equal(2, objSession.DataEng.RecordCount)
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub ASavedAndReReadTemplateKeepsItsOutput()
         Using objSession As CSession = NewSession()
             Dim objAction As CAction = AddOpenData(objSession, WriteWorkbook({"Customer"}, {"Ann"}))
