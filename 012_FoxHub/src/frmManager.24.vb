@@ -85,9 +85,12 @@ Partial Public Class frmManager
     End Function
 
     ''' <summary>
-    ''' The home screen's constants; the first commit gives it none to set.
+    ''' The home screen's fixed look: its panel (news and notifications) takes the theme's colour in
+    ''' place of its placeholder and fills the master panel below the main toolbar.
     ''' </summary>
     Private Sub TMIS_Main_Constants()
+        If mobjTheme IsNot Nothing Then pnlDashboard.BackColor = mobjTheme.SecondaryHeaderBackcolor
+        DoResize_Dashboard()
     End Sub
 
     ''' <summary>

@@ -3446,6 +3446,7 @@ Public Enum genmTaskType
 End Enum
 
 Public Enum genmTechnology
+    genm_None = -1
     actExcel = 0
     actAS400 = 1
     actPDF = 2

@@ -709,6 +709,7 @@ L2:
         ' Each refresh is independent. An error in one is logged, and the handler resumes at the
         ' next refresh, so the remaining collections are still updated.
         Call Target.Target_Excel.ExcelApps.RefreshExcelAppsAndWorkbooks()
+        Call Target.Target_Excel.ExcelConnections.SynchExcelReferences()
         Call Target.Target_HLLAPI.RefreshEmulatorCollection()
         Call Target.Target_PDF.RefreshPdfDocs()
         On Error Resume Next

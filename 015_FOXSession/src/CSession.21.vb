@@ -442,6 +442,15 @@ ErrorHandler:
 
 
     End Sub
+    ''' <summary>
+    ''' The Save Report and Print Report actions' report, made as Foxtrot's Reports menu makes it:
+    ''' printed, saved at strSavePath, or else opened.
+    ''' </summary>
+    Private Sub mobjTarget_DisplayReport(venmReportType As FOXEnum.genmReportType, blnPrintThenClose As Boolean, strSavePath As String) Handles mobjTarget.DisplayReport
+        Using objReport As New CReport With {.Project = mobjProject, .Theme = Theme, .ImageList = MainImageList, .LanguageEngine = LanguageEngine, .Diag = mobjDiag}
+            objReport.CreateReport(venmReportType, blnPrintThenClose, strSavePath)
+        End Using
+    End Sub
     Private Sub mobjVariables_HighlightVariableEvent(strVariableName As String) Handles mobjVariables.HighlightVariableEvent
         On Error GoTo ErrorHandler
         RaiseEvent HighlightVariable(strVariableName)

@@ -44,6 +44,7 @@ Public Class CTarget : Implements IDisposable
     Public Event TerminateSession(ByVal blnPromptForDirtySave As Boolean, ByVal blnAutoSave As Boolean)
     Public Event RequestDisplayMsgBox(ByVal strMessage As String, ByVal venmMessageStyle As MsgBoxStyle, ByVal strTitle As String)
     Public Event BringTinyFormToFront()
+    Public Event DisplayReport(ByVal venmReportType As genmReportType, ByVal blnPrintThenClose As Boolean, ByVal strSavePath As String)
     Public Event RequestViewChangeEvent(ByVal venmNewView As genmViewCenterView)
     Public Event RequestResetFoxtrot()
     Public Event HTMLDocLog(ByVal strMsg As String, ByVal strCallerName As String, ByRef objHTMLDoc As mshtml.HTMLDocument)
@@ -350,6 +351,10 @@ Public Class CTarget : Implements IDisposable
 
     Private Sub mobjTarget_None_BringTinyFormToFront() Handles mobjTarget_None.BringTinyFormToFront
         RaiseEvent BringTinyFormToFront()
+    End Sub
+
+    Private Sub mobjTarget_None_DisplayReport(ByVal venmReportType As genmReportType, ByVal blnPrintThenClose As Boolean, ByVal strSavePath As String) Handles mobjTarget_None.DisplayReport
+        RaiseEvent DisplayReport(venmReportType, blnPrintThenClose, strSavePath)
     End Sub
 
     Private Sub mobjExcelConnections_ExcelConnectionAdded(ByVal objExcelConnection As MibeVik.CExcelConnection) Handles mobjExcelConnections.ExcelConnectionAdded

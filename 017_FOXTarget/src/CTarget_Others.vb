@@ -2,7 +2,9 @@ Imports FOXProject
 
 ''' <summary>
 ''' The targets whose actions are not in this part: each holds what the session hands it and
-''' answers what the session asks of it.
+''' answers what the session asks of it. This machine runs no terminal emulator and no PDF viewer:
+''' emulator connections are linked to definitions only, and a PDF connection's document counts as
+''' open while its file exists.
 ''' </summary>
 Public Class CTarget_Excel
     Public Property ExcelConnections As New MibeVik.CExcelConnections
@@ -13,6 +15,11 @@ Public Class CTarget_Excel
     Public Property Abort As FOXCore.CAbort
     Public Property Project As CProject
     Public Property Engine_Tokens As FOXTokens.CEngine_Tokens
+
+    ''' <summary>The connections look for their workbooks among the running Excel instances this target lists.</summary>
+    Public Sub New()
+        ExcelConnections.ExcelApps = ExcelApps
+    End Sub
 
     ''' <summary>A column number as its letters ("1" is "A", "28" is "AB"); anything else as it is.</summary>
     Public Function ConvertColumnNumberToLetter(ByVal strColumn As String) As String
@@ -40,10 +47,19 @@ Public Class CTarget_HLLAPI
     End Sub
 
     ''' <summary>
-    ''' Links each connection to a running emulator session; no terminal emulator runs here, so the
-    ''' connections keep their settings and stay unlinked.
+    ''' Links the connections to the emulator definitions read last, and names each connection
+    ''' whose emulator has no definition (in a message too with blnShowErrors). No terminal
+    ''' emulator runs here, so no connection is linked to a running emulator session.
     ''' </summary>
     Public Sub RefreshEmulatorConnectionLinksToEmulators(ByVal blnShowErrors As Boolean)
+        EmulatorConnections.EmulatorDefs = EmulatorDefs
+        For Each objConnection As FOXTechHllapi.CEmulatorConnection In EmulatorConnections
+            If EmulatorDefs.GetEmulatorDefFromEmulatorType(objConnection.EmulatorType) Is Nothing Then
+                Dim strMsg As String = "Emulator connection " & objConnection.Letter & ": no emulator definition for " & objConnection.EmulatorType.ToString
+                FOXDiag.MyPrintMsg(System.Reflection.MethodBase.GetCurrentMethod, strMsg)
+                If blnShowErrors Then MsgBox(strMsg, MsgBoxStyle.Exclamation)
+            End If
+        Next
     End Sub
 End Class
 
@@ -57,8 +73,18 @@ Public Class CTarget_PDF
     Public Property Project As CProject
     Public Property RunStack As CStack
 
-    ''' <summary>The open PDF documents are the connections' files, read when an action opens them.</summary>
+    ''' <summary>
+    ''' Lists the connections' documents that are open now, each under its connection's letter,
+    ''' and hands the list to the connections. No PDF viewer runs here whose windows could be read,
+    ''' so a connection's document counts as open while its file (tokens translated) exists.
+    ''' </summary>
     Public Sub RefreshPdfDocs()
+        PdfDocs.Clear()
+        PdfConnections.PdfDocs = PdfDocs
+        For Each objConnection As FOXTechPDF.CPdfConnection In PdfConnections
+            Dim strFile As String = If(Engine_Tokens Is Nothing, objConnection.PdfName, Engine_Tokens.TranslateEntireString(objConnection.PdfName, False, False))
+            If IO.File.Exists(strFile) Then PdfDocs.Add(strFile, objConnection.Letter)
+        Next
     End Sub
 End Class
 

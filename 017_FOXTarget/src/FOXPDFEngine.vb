@@ -260,8 +260,12 @@ Namespace Global.FOXPDFEngine.Drawing
             mobjGraphics.Dispose()
         End Sub
 
+        ''' <summary>
+        ''' A System.Drawing rectangle may have a negative width or height (the report gives its target
+        ''' line one); PDFsharp's may not, so such a side counts as 0 and text starts at the left edge.
+        ''' </summary>
         Private Shared Function ToXRect(ByVal objRect As RectangleF) As PdfSharp.Drawing.XRect
-            Return New PdfSharp.Drawing.XRect(objRect.X, objRect.Y, objRect.Width, objRect.Height)
+            Return New PdfSharp.Drawing.XRect(objRect.X, objRect.Y, Math.Max(0, objRect.Width), Math.Max(0, objRect.Height))
         End Function
     End Class
 

@@ -14,7 +14,7 @@ Public Class CAction
 
     Private menmActionType As genmAction
     Private mstrGUID As String
-    Private menmTargetTechnology As genmTechnology
+    Private menmTargetTechnology As genmTechnology = genmTechnology.genm_None
     Private mblnBreakpoint As Boolean
     Private mblnBookmarked As Boolean
     Private mblnDisabled As Boolean

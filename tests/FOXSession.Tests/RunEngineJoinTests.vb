@@ -1,0 +1,172 @@
+Imports System.IO
+Imports System.IO.Compression
+Imports Excel = Microsoft.Office.Interop.Excel
+Imports FOXEnum
+Imports FOXProject
+Imports FOXSession
+
+''' <summary>
+''' The run engine joined to its targets, through a session made as Foxtrot's frmMain.CreateSession
+''' makes it, with actions run through CSession.Run.
+''' </summary>
+Public Class RunEngineJoinTests
+    Implements IDisposable
+
+    Private ReadOnly mstrDir As String = Path.Combine(Path.GetTempPath(), "foxjoin-" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly mobjSession As New CSession
+    Private ReadOnly mobjStarter As CSessionStarter
+    Private ReadOnly mlstTrace As New List(Of String)
+    Private ReadOnly mobjListener As New TraceLines(mlstTrace)
+
+    Public Sub New()
+        Directory.CreateDirectory(mstrDir)
+        Dim objImages As New ImageList
+        For Each strKey As String In {"REPORTICON_DATE", "REPORTICON_FILE", "START_DARK", "ERRORTASK_DARK", "LOCK", "BOOKMARK", "BREAKPOINT"}
+            objImages.Images.Add(strKey, New Bitmap(16, 16))
+        Next
+        mobjSession.BotRunState = New DraroRa.CBotRunState With {.BotRunState = genmBotRunState.Starting}
+        mobjSession.LanguageEngine = New FOXLanguage.CLanguage
+        mobjStarter = New CSessionStarter(mobjSession, New FOXDiag.CDiag(False), New FOXThemes.CTheme, objImages)
+        mobjStarter.BuildDef = New FOXCore.CBuildDef
+        mobjStarter.AppExeName = "Foxtrot.exe"
+        mobjStarter.InitializePaths()
+        mobjStarter.StartSessionHistoryRecord()
+        mobjStarter.SetUsers()
+        mobjSession.Project.AddTask("Main", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
+        Trace.Listeners.Add(mobjListener)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Trace.Listeners.Remove(mobjListener)
+        mobjStarter.Dispose()
+        Directory.Delete(mstrDir, True)
+    End Sub
+
+    Private Class TraceLines
+        Inherits TraceListener
+        Private ReadOnly mlstLines As List(Of String)
+        Public Sub New(ByVal lstLines As List(Of String))
+            mlstLines = lstLines
+        End Sub
+        Public Overrides Sub Write(ByVal strMessage As String)
+            SyncLock mlstLines
+                mlstLines.Add(strMessage)
+            End SyncLock
+        End Sub
+        Public Overrides Sub WriteLine(ByVal strMessage As String)
+            Write(strMessage)
+        End Sub
+    End Class
+
+    Private Function AddAction(ByVal strTask As String, ByVal venmType As genmAction, ParamArray aryNameValues() As Object) As CAction
+        Dim objAction As New CAction With {.ActionType = venmType}
+        For intCnt As Integer = 0 To aryNameValues.Length - 2 Step 2
+            objAction.ExtProp.SetValue(CStr(aryNameValues(intCnt)), aryNameValues(intCnt + 1))
+        Next
+        Dim objTask As CTask = mobjSession.Project.Task(strTask, Nothing)
+        objTask.AddAction(objAction, objTask.ActionCount + 1, False)
+        Return objAction
+    End Function
+
+    ''' <summary>The text a PDF's pages draw, string by string.</summary>
+    Private Shared Function PdfText(ByVal strFile As String) As String
+        Dim lstText As New List(Of String)
+        Dim objDocument = PdfSharp.Pdf.IO.PdfReader.Open(strFile, PdfSharp.Pdf.IO.PdfDocumentOpenMode.ReadOnly)
+        For Each objPage As PdfSharp.Pdf.PdfPage In objDocument.Pages
+            CollectStrings(PdfSharp.Pdf.Content.ContentReader.ReadContent(objPage), lstText)
+        Next
+        Return String.Join("|", lstText)
+    End Function
+
+    Private Shared Sub CollectStrings(ByVal objItem As PdfSharp.Pdf.Content.Objects.CObject, ByVal lstText As List(Of String))
+        If TypeOf objItem Is PdfSharp.Pdf.Content.Objects.CString Then
+            lstText.Add(CType(objItem, PdfSharp.Pdf.Content.Objects.CString).Value)
+        ElseIf TypeOf objItem Is PdfSharp.Pdf.Content.Objects.COperator Then
+            For Each objOperand In CType(objItem, PdfSharp.Pdf.Content.Objects.COperator).Operands
+                CollectStrings(objOperand, lstText)
+            Next
+        ElseIf TypeOf objItem Is PdfSharp.Pdf.Content.Objects.CSequence Then
+            For Each objChild In CType(objItem, PdfSharp.Pdf.Content.Objects.CSequence)
+                CollectStrings(objChild, lstText)
+            Next
+        End If
+    End Sub
+
+    ''' <summary>An .xlsx whose sheet Orders holds a header and one order.</summary>
+    Private Function WriteOrders() As String
+        Const strNS As String = "xmlns=""http://schemas.openxmlformats.org/spreadsheetml/2006/main"""
+        Dim strFile As String = Path.Combine(mstrDir, "Orders.xlsx")
+        Using objZip As New ZipArchive(File.Create(strFile), ZipArchiveMode.Create)
+            For Each aryEntry As String() In {
+                    New String() {"xl/workbook.xml", "<workbook " & strNS & " xmlns:r=""http://schemas.openxmlformats.org/officeDocument/2006/relationships""><sheets><sheet name=""Orders"" sheetId=""1"" r:id=""rId1""/></sheets></workbook>"},
+                    New String() {"xl/_rels/workbook.xml.rels", "<Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Target=""worksheets/sheet1.xml""/></Relationships>"},
+                    New String() {"xl/worksheets/sheet1.xml", "<worksheet " & strNS & "><sheetData><row r=""1""><c r=""A1"" t=""inlineStr""><is><t>Order</t></is></c></row>" &
+                        "<row r=""2""><c r=""A2"" t=""inlineStr""><is><t>SO-1001</t></is></c></row></sheetData></worksheet>"}}
+                Using objWriter As New StreamWriter(objZip.CreateEntry(aryEntry(0)).Open())
+                    objWriter.Write(aryEntry(1))
+                End Using
+            Next
+        End Using
+        Return strFile
+    End Function
+
+    <Fact>
+    Public Sub DetectingRunningAppsBindsExcelConnectionsAndListsOpenPdfDocuments()
+        Dim strBook As String = WriteOrders()
+        Dim strPdf As String = Path.Combine(mstrDir, "invoice.pdf")
+        File.WriteAllText(strPdf, "%PDF-1.4")
+        With mobjSession.Project
+            .Variables.AddVariableByName("Book", genmVariableDataType.gintVTypeText, genmLanguage.English, strBook, "", False)
+            Assert.True(.ExcelConnections.AddExcelConnection("A", "[%Book]", ""))
+            .PdfConnections.AddPdfConnectionByObject(New FOXTechPDF.CPdfConnection With {.Letter = "P", .PdfName = strPdf})
+            .PdfConnections.AddPdfConnectionByObject(New FOXTechPDF.CPdfConnection With {.Letter = "Q", .PdfName = Path.Combine(mstrDir, "none.pdf")})
+        End With
+        Dim objExcel As Excel.Application = CType(CreateObject("Excel.Application"), Excel.Application)
+        Try
+            objExcel.Workbooks.Open(strBook)
+            mobjSession.DetectRunningAppsForSupportedTechnologies()
+            Dim objOrders As Excel.Worksheet = CType(mobjSession.Project.ExcelConnections("A").LiveExcelWorkbook.Worksheets("Orders"), Excel.Worksheet)
+            Assert.Equal("SO-1001", objOrders.Cells(2, 1).Value)
+            Dim objDocs As FOXTechPDF.CPdfDocs = mobjSession.Target.Target_PDF.PdfDocs
+            Assert.Equal(1, objDocs.Count)
+            Assert.Equal(strPdf, objDocs.ItemByKey("P"))
+        Finally
+            objExcel.Quit()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SaveReportActionWritesTheTaskReport()
+        mobjSession.Project.AddTask("Billing", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
+        mobjSession.Project.Variables.AddVariableByName("Out", genmVariableDataType.gintVTypeText, genmLanguage.English, mstrDir, "", False)
+        AddAction("Main", genmAction.SaveReport, "REPORTTOSAVE", genmReportType.gintREPORTTYPE_TASK, "SAVEREPORTSAVETO", "[%Out]/tasks.pdf")
+        AddAction("Billing", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "Paid")
+
+        mobjSession.Run.RunScriptProject()
+
+        Assert.False(mobjSession.Run.RunSettings.Error_Action.ErrorOccurred, mobjSession.Run.RunSettings.Error_Action.ErrorDesc)
+        Dim strText As String = PdfText(Path.Combine(mstrDir, "tasks.pdf"))
+        Assert.Contains("|Main|", strText)
+        Assert.Contains("|Billing|", strText)
+        Assert.Contains("|Paid|", strText)
+    End Sub
+
+    <Fact>
+    Public Sub TaskReportShowsEachActionsTargetText()
+        Dim strFile As String = Path.Combine(mstrDir, "targets.pdf")
+        mobjSession.Project.AddTask("Targets", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
+        AddAction("Main", genmAction.SaveReport, "REPORTTOSAVE", genmReportType.gintREPORTTYPE_TASK, "SAVEREPORTSAVETO", strFile)
+        AddAction("Targets", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "Paid")
+        AddAction("Targets", genmAction.TOGGLEVARIABLE, "EXCELTARGETTYPE", genmControlType.ExcelCell, "EXCELADDRESS_TYPE", genmExcelAddressType.ceExcelAddressCell,
+                  "EXCELADDRESS_ADDRESS_WHOLEADDRESS", "b2").TargetTechnology = genmTechnology.genm_Excel
+        AddAction("Targets", genmAction.TOGGLEVARIABLE, "HLLAPI_ADDRESS_TYPE", genmEmulatorAddressType.ceEmulatorAddressRowCol,
+                  "HLLAPI_ROW", "5", "HLLAPI_COL", "10").TargetTechnology = genmTechnology.genm_Emulator
+
+        mobjSession.Run.RunScriptProject()
+
+        Dim strText As String = PdfText(strFile)
+        Assert.Contains("|b2|Cell B2|", strText)
+        Assert.Contains("|Row 5, Column 10|", strText)
+        Assert.DoesNotContain(mlstTrace, Function(s) s.Contains("GetTargetInfoText") OrElse s.Contains("DrawTasksReportGridRow"))
+    End Sub
+End Class
