@@ -85,9 +85,10 @@ Partial Public Class frmManager
     End Function
 
     ''' <summary>
-    ''' The home screen's constants; the first commit gives it none to set.
+    ''' The home screen's fixed layout: its panel fills the master panel below the main toolbar.
     ''' </summary>
     Private Sub TMIS_Main_Constants()
+        DoResize_Dashboard()
     End Sub
 
     ''' <summary>
