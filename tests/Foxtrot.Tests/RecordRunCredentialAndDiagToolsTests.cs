@@ -12,17 +12,30 @@ namespace Foxtrot.Tests
 {
     public partial class MainFormTests
     {
-        /// <summary>Answers the next modal file dialog as a user does: types strPath and clicks its Open button.</summary>
+        /// <summary>
+        /// Answers the next modal file dialog as a user does: types the folder of strPath and clicks
+        /// Open, then its full path and Open (the folder first, as the dialog may start in one that
+        /// is gone). A message box the dialog shows is closed, so the test fails instead of waiting.
+        /// </summary>
         private static void AnswerFileDialog(string strPath)
         {
+            int intStep = 0;
+            bool blnRefused = false;
             EventHandler hdlIdle = null;
             hdlIdle = (sender, e) =>
             {
-                Form frmModal = Application.OpenForms.Cast<Form>().FirstOrDefault(o => o.Modal);
-                if (frmModal == null) return;
-                Application.Idle -= hdlIdle;
-                Find<ComboBox>(frmModal, o => o.DropDownStyle == ComboBoxStyle.DropDown).Text = strPath;
+                Form frmModal = Application.OpenForms.Cast<Form>().LastOrDefault(o => o.Modal);
+                if (frmModal == null || blnRefused) return;
+                if (frmModal.GetType().Name.Contains("MessageBox"))
+                {
+                    blnRefused = true;
+                    frmModal.Close();
+                    return;
+                }
+                Find<ComboBox>(frmModal, o => o.DropDownStyle == ComboBoxStyle.DropDown).Text = intStep++ == 0 ? Path.GetDirectoryName(strPath) : strPath;
                 Find<Button>(frmModal, o => o.Text.Replace("&", "") == "Open").PerformClick();
+                if (blnRefused) frmModal.Close();
+                if (blnRefused || intStep == 2) Application.Idle -= hdlIdle;
             };
             Application.Idle += hdlIdle;
         }
@@ -131,7 +144,8 @@ namespace Foxtrot.Tests
                 Assert.Equal(new[] { "1: " + objTask.TaskName + ", line 2" }, ListedItems<FOXDiag.frmDiag_Stack>());
                 Assert.Matches(": iteration 0 of 3, level 1$", ListedItems<FOXDiag.frmDiag_LoopTrackers>().Single());
                 Assert.Contains("orders.mdb", ListedItems<FOXDiag.frmDiag_History>().Single());
-                Assert.Equal(new[] { "Installed: False", "Registered: False" }, ListedItems<FOXDiag.frmDiag_UnlockerStatus>());
+                FOXWin32.CWin32Helper objWin32 = Session(frm).FTWin32Helper;
+                Assert.Equal(new[] { "Installed: " + objWin32.IsFoxtrotCredentialProviderInstalled(), "Registered: " + objWin32.IsFoxtrotCredentialProviderRegistered() }, ListedItems<FOXDiag.frmDiag_UnlockerStatus>());
                 Assert.Contains(ListedItems<FOXDiag.frmDiag_EmulatorDictionary>(), o => o.StartsWith("BlueZone Mainframe ("));
             }, 2);
             File.Delete(strLog);
@@ -141,7 +155,9 @@ namespace Foxtrot.Tests
         [Fact]
         public void DecryptFileDecryptsATraceFileLineByLine()
         {
-            string strTrace = Path.Combine(Path.GetTempPath(), "FoxtrotTrace_" + Guid.NewGuid().ToString("N") + ".txt");
+            string strFolder = Path.Combine(Path.GetTempPath(), "FoxtrotTrace_" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(strFolder);
+            string strTrace = Path.Combine(strFolder, "Trace.txt");
             var objAES = new FOXEncryption.CAESEncryption();
             File.WriteAllText(strTrace, "\r\n" + objAES.Encrypt("[LineNumber],[Time]") + "\r\n" + objAES.Encrypt("1,10:00,frmMain,Load,started") + "\r\n");
             using (var frm = NewFormWithSession())
@@ -154,8 +170,7 @@ namespace Foxtrot.Tests
                 Find<ccButton>(ctlPassword).PerformClick();
             }
             Assert.Equal(new[] { "", "[LineNumber],[Time]", "1,10:00,frmMain,Load,started" }, File.ReadAllLines(strTrace + ".decrypted.txt"));
-            File.Delete(strTrace);
-            File.Delete(strTrace + ".decrypted.txt");
+            Directory.Delete(strFolder, true);
         }
     }
 }
