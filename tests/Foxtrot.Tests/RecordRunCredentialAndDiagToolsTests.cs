@@ -155,9 +155,10 @@ namespace Foxtrot.Tests
         [Fact]
         public void DecryptFileDecryptsATraceFileLineByLine()
         {
-            string strFolder = Path.Combine(Path.GetTempPath(), "FoxtrotTrace_" + Guid.NewGuid().ToString("N"));
+            // The folder stays: Mono's file dialogs start in the last one used, and one that is gone stops them.
+            string strFolder = Path.Combine(Path.GetTempPath(), "FoxtrotDecryptTest");
             Directory.CreateDirectory(strFolder);
-            string strTrace = Path.Combine(strFolder, "Trace.txt");
+            string strTrace = Path.Combine(strFolder, "Trace" + Guid.NewGuid().ToString("N") + ".txt");
             var objAES = new FOXEncryption.CAESEncryption();
             File.WriteAllText(strTrace, "\r\n" + objAES.Encrypt("[LineNumber],[Time]") + "\r\n" + objAES.Encrypt("1,10:00,frmMain,Load,started") + "\r\n");
             using (var frm = NewFormWithSession())
@@ -170,7 +171,8 @@ namespace Foxtrot.Tests
                 Find<ccButton>(ctlPassword).PerformClick();
             }
             Assert.Equal(new[] { "", "[LineNumber],[Time]", "1,10:00,frmMain,Load,started" }, File.ReadAllLines(strTrace + ".decrypted.txt"));
-            Directory.Delete(strFolder, true);
+            File.Delete(strTrace);
+            File.Delete(strTrace + ".decrypted.txt");
         }
     }
 }
