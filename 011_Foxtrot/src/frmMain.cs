@@ -656,6 +656,11 @@ namespace Foxtrot
 				CSession.StopRecordingEventEventHandler local48 = mobjSession_StopRecordingEvent;
 				CSession.UpdatePublisheBotflowEventHandler local49 = mobjSession_UpdatePublisheBotflow;
 				CSession.BringTinyFormToFrontEventHandler local50 = mobjSession_BringTinyFormToFront;
+				CSession.RequestEditActionEventEventHandler local51 = mobjSession_RequestEditActionEvent;
+				CSession.SetActiveActionEventEventHandler local52 = mobjSession_SetActiveActionEvent;
+				CSession.ActionsInTaskModifiedEventHandler local53 = mobjSession_ActionsInTaskModified;
+				CSession.ItemsViewModifiedEventHandler local54 = mobjSession_ItemsViewModified;
+				CSession.UpdateViewEventEventHandler local55 = mobjSession_UpdateViewEvent;
 				var obj = _mobjSession;
 				if (obj != null)
 				{
@@ -709,6 +714,11 @@ namespace Foxtrot
 					obj.StopRecordingEvent -= local48;
 					obj.UpdatePublisheBotflow -= local49;
 					obj.BringTinyFormToFront -= local50;
+					obj.RequestEditActionEvent -= local51;
+					obj.SetActiveActionEvent -= local52;
+					obj.ActionsInTaskModified -= local53;
+					obj.ItemsViewModified -= local54;
+					obj.UpdateViewEvent -= local55;
 				}
 				_mobjSession = value;
 				obj = _mobjSession;
@@ -764,6 +774,11 @@ namespace Foxtrot
 					obj.StopRecordingEvent += local48;
 					obj.UpdatePublisheBotflow += local49;
 					obj.BringTinyFormToFront += local50;
+					obj.RequestEditActionEvent += local51;
+					obj.SetActiveActionEvent += local52;
+					obj.ActionsInTaskModified += local53;
+					obj.ItemsViewModified += local54;
+					obj.UpdateViewEvent += local55;
 				}
 			}
 		}

@@ -32,6 +32,7 @@ Public Class ucThemed
         End Get
         Set(value As Object)
             mobjControlCore = value
+            Call OnControlCoreChanged()
             If value IsNot Nothing Then
                 Try
                     Me.Theme = TryCast(value.Theme, CTheme)
@@ -41,6 +42,10 @@ Public Class ucThemed
         End Set
     End Property
     Private mobjControlCore As Object
+
+    ''' <summary>A control that reads the session (its actions, its project) takes the new one here.</summary>
+    Protected Overridable Sub OnControlCoreChanged()
+    End Sub
 
     Private Sub mobjTheme_ThemeChanged() Handles mobjTheme.ThemeChanged
         Call ApplyTheme()
