@@ -10,13 +10,17 @@ namespace Foxtrot
 	/// <summary>
 	/// What an action holds, as the rows of the plain settings dialog (a property grid): one for each
 	/// of its named values (a yes/no value stays one), an Add Setting row whose text names a new
-	/// value to give it, its notes and its colour. Each change goes to the action given.
+	/// value to give it (it then shows that name, so the grid sees a change), its notes and its
+	/// colour. Each change goes to the action given.
 	/// </summary>
 	internal class CActionSettings : CustomTypeDescriptor
 	{
+		/// <summary>The row whose text names a new setting.</summary>
+		internal const string gstrADD_SETTING = "Add Setting";
 		private const string mstrCATEGORY_SETTINGS = "Settings";
 		private const string mstrCATEGORY_ACTION = "Action";
 		private readonly CAction mobjAction;
+		private string mstrAdded = "";
 
 		internal CActionSettings(CAction objAction)
 		{
@@ -37,12 +41,13 @@ namespace Foxtrot
 				bool blnYesNo = objProperty.Value is bool;
 				lstRows.Add(new CRow(strName, mstrCATEGORY_SETTINGS, blnYesNo ? typeof(bool) : typeof(string), () => blnYesNo ? mobjAction.ExtProp.Value(strName) : Convert.ToString(mobjAction.ExtProp.Value(strName)), objValue => mobjAction.ExtProp.SetValue(strName, objValue, true)));
 			}
-			lstRows.Add(new CRow("Add Setting", mstrCATEGORY_SETTINGS, typeof(string), () => "", objValue =>
+			lstRows.Add(new CRow(gstrADD_SETTING, mstrCATEGORY_SETTINGS, typeof(string), () => mstrAdded, objValue =>
 			{
 				string strName = Convert.ToString(objValue).Trim();
 				if (strName != "" && !mobjAction.ExtProp.PropertyExists(strName))
 				{
 					mobjAction.ExtProp.SetValue(strName, "", true);
+					mstrAdded = strName;
 				}
 			}));
 			lstRows.Add(new CRow("Notes", mstrCATEGORY_ACTION, typeof(string), () => mobjAction.Notes, objValue => mobjAction.Notes = Convert.ToString(objValue)));
