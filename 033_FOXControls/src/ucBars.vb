@@ -260,6 +260,7 @@ Public Class ucTaskEditor
             If value IsNot mobjTask Then mlstSelected.Clear()
             mobjTask = value
             Call ShowActions()
+            Call TakeSelection()
         End Set
     End Property
 
