@@ -3156,6 +3156,7 @@ End Enum
 
 Public Enum genmResponseCodes
     genmCSPWaiting = 0
+    genmCSPSuccess = -1
 End Enum
 
 Public Enum genmRESTAccept
@@ -3446,6 +3447,7 @@ Public Enum genmTaskType
 End Enum
 
 Public Enum genmTechnology
+    genm_None = -1
     actExcel = 0
     actAS400 = 1
     actPDF = 2
