@@ -51,10 +51,9 @@ End Class
 
 ''' <summary>
 ''' The builder's bar: the action types of the session's ActionDefs (ControlCore), by name, under a
-''' filter box. A double click or Enter on one adds a new action of that type after the selected line
-''' of the current task (its CurrentAction, which the task editor sets; at the end when none is
-''' selected) through FOXProject's CAddActionsCommand, so Undo takes it back, and asks the session to
-''' edit its settings. An If comes with its End If and a Loop with its End Loop, paired by one IFGUID
+''' filter box. A double click or Enter on one adds a new action of that type to the current task,
+''' after the last line selected in TaskEditor (at the end when none is), through FOXProject's
+''' CAddActionsCommand, so Undo takes it back, and asks the session to edit its settings. An If comes with its End If and a Loop with its End Loop, paired by one IFGUID
 ''' or LOOPGUID. No action type names a group, so the list is by name.
 ''' </summary>
 Public Class ucBuilderBar
@@ -71,6 +70,8 @@ Public Class ucBuilderBar
     Public Event StopBlackOut()
 
     Public Property Style As menmBuilderBarStyle
+    ''' <summary>The task editor whose selected line new actions follow.</summary>
+    Public Property TaskEditor As ucTaskEditor
 
     Private WithEvents mtxtFilter As TextBox
     Private WithEvents mlstActions As ListBox
@@ -156,8 +157,8 @@ Public Class ucBuilderBar
         End Try
         If objProject Is Nothing OrElse objProject.CurrentTask Is Nothing Then Exit Sub
         Dim objTask As CTask = objProject.CurrentTask
-        Dim intLine As Integer = If(objTask.CurrentAction Is Nothing, 0, objTask.GetLineNoFromActionGUID(objTask.CurrentAction.GUID))
-        If intLine = 0 Then intLine = objTask.ActionCount
+        Dim intLine As Integer = objTask.ActionCount
+        If TaskEditor IsNot Nothing AndAlso TaskEditor.SelectedActionsIndexes.Count > 0 Then intLine = Math.Min(intLine, TaskEditor.SelectedActionsIndexes.Max)
         Dim lstActions As New List(Of CAction) From {New CAction With {.ActionType = objItem.ActionType}}
         Dim strPairKey As String = If(objItem.ActionType = genmAction.actIf, "IFGUID", If(objItem.ActionType = genmAction.actLoop, "LOOPGUID", ""))
         If strPairKey <> "" Then
@@ -216,9 +217,9 @@ End Class
 ''' ActionDefs indented inside its If, Else or loop block, and its detail caption. A disabled action
 ''' is grey, a coloured one takes its theme colour, and while DrawHighlight is on the running line
 ''' (ActiveAction holds its number; None when nothing runs) is shaded. Click, Ctrl-click and
-''' Shift-click select; the last selected line becomes the task's CurrentAction, where the builder
-''' bar adds. A right click raises ShowContextMenu, typing StartActionSearch, a double click asks the
-''' session (ControlCore) to edit the action. Refresh reads the task again.
+''' Shift-click select (the builder bar adds after the last line selected). A right click raises
+''' ShowContextMenu, typing StartActionSearch, a double click asks the session (ControlCore) to edit
+''' the action. Refresh reads the task again.
 ''' </summary>
 Public Class ucTaskEditor
     Inherits ucThemed
@@ -260,7 +261,6 @@ Public Class ucTaskEditor
             If value IsNot mobjTask Then mlstSelected.Clear()
             mobjTask = value
             Call ShowActions()
-            Call TakeSelection()
         End Set
     End Property
 
@@ -272,7 +272,6 @@ Public Class ucTaskEditor
         Set(value As List(Of Integer))
             mlstSelected = New List(Of Integer)(value)
             Call ShowActions()
-            Call TakeSelection()
         End Set
     End Property
 
@@ -351,15 +350,8 @@ Public Class ucTaskEditor
             mintAnchor = intRow
         End If
         mlstSelected = mgrdActions.SelectedRows.OrderBy(Function(i) i).ToList
-        Call TakeSelection()
         RaiseEvent SelectionChanged()
         If e.Button = MouseButtons.Right Then RaiseEvent ShowContextMenu(mgrdActions.PointToScreen(e.Location))
-    End Sub
-
-    ''' <summary>The last selected line becomes the task's current action.</summary>
-    Private Sub TakeSelection()
-        Dim objTask As CTask = TryCast(mobjTask, CTask)
-        If objTask IsNot Nothing Then objTask.CurrentAction = If(mlstSelected.Count = 0, Nothing, objTask.Action(mlstSelected.Max))
     End Sub
 
     Private Sub mgrdActions_SelectionChangedByDoubleClick(intRowNumber As Integer) Handles mgrdActions.SelectionChangedByDoubleClick
