@@ -1,5 +1,4 @@
 Option Explicit On
-Option Strict On
 
 ''' <summary>
 ''' Answers the action-property names, token prefixes and separators that the engine asks for

@@ -327,7 +327,7 @@ End Sub
     ''' <summary>
     ''' Sets mstrMachineName and mstrDomainName from the licence path. A local path gives this
     ''' computer and its domain. A mapped drive or UNC path gives the server named by the path. Any
-    ''' other path leaves both empty.
+    ''' other path, or one that names no machine, gives this computer with an empty domain.
     ''' </summary>
     Private Sub AcquireDomainAndMachineName(ByVal strLicensePath As String)
 

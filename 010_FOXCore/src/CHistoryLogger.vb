@@ -1,4 +1,4 @@
-Imports Microsoft.Office.Interop.Access.Dao
+Imports DAO
 Imports System.Runtime.InteropServices
 Imports System.Reflection
 Imports FOXEnum

@@ -2,11 +2,11 @@ Option Strict On
 Option Explicit On
 
 Imports FOXCollection
-Imports FOXEnum.genmVariableDataType
-Imports FOXEnum.genmTraceLineColor
-Imports FOXEnum.genmCollectionKeyType
-Imports FOXEnum.genmLanguage
-Imports FOXDiag.modDiag
+Imports FOXCore.FOXEnum.genmVariableDataType
+Imports FOXCore.FOXEnum.genmTraceLineColor
+Imports FOXCore.FOXEnum.genmCollectionKeyType
+Imports FOXCore.FOXEnum.genmLanguage
+Imports FOXCore.FOXDiag.modDiag
 Public Class CVariables
     Inherits CGeneric_Collection
 
@@ -368,7 +368,7 @@ ErrorTrap:
         ' Positions run from 1 to Count, so the collection is indexed from 1.
         For intPositionIndex = 1 To Me.Count
             objVariable = CType(MyBase.ItemByIndex(intPositionIndex), CVariable)
-            If objVariable.DataType = enmText Then
+            If objVariable.DataType = genmVariableDataType.enmText Then
                 ' Passing True sets the dirty flag on each rebuilt text variable.
                 objVariable.SetValue(RebuildVariableValue(objVariable.Name, colVariablesToRemove), True)
                 If mobjDiag IsNot Nothing Then

@@ -1,17 +1,17 @@
 Option Explicit On
-Imports FOXEnum
-Imports FOXHubAlerts
-Imports FOXSession
-Imports DraroRa
-Imports FOXWin32
-Imports FOXControls
-Imports FOXThemes
+Imports FoxHub.FOXEnum
+Imports FoxHub.FOXHubAlerts
+Imports FoxHub.FOXSession
+Imports FoxHub.DraroRa
+Imports FoxHub.FOXWin32
+Imports FoxHub.FOXControls
+Imports FoxHub.FOXThemes
 Imports System.ComponentModel
-Imports FOXProject
-Imports FOXCore
-Imports FOXCollection
-Imports ValleMex
-Imports FOXDiag
+Imports FoxHub.FOXProject
+Imports FoxHub.FOXCore
+Imports FoxHub.FOXCollection
+Imports FoxHub.ValleMex
+Imports FoxHub.FOXDiag
 
 Partial Public Class frmManager
     Inherits System.Windows.Forms.Form

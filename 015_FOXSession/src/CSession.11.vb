@@ -29,7 +29,7 @@ Partial Public Class CSession
     ' Constructor:
     ' 
     '""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""
-    Public Sub New(Optional ByVal objLicActivationHelper As CLicenseActivationHelper = Nothing)
+    Public Sub New(Optional ByRef objLicActivationHelper As CLicenseActivationHelper = Nothing)
         ' Create new Engine object and set it up:
         On Error GoTo Error_Handler
         ' The trace object may not exist yet at construction. Every trace call in this class

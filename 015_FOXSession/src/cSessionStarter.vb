@@ -587,7 +587,7 @@ Err_:
     ''' Nothing. Any exception is swallowed, so a partly built starter can be returned; errors
     ''' inside SetUpSessionStarter are reported by its own handler.
     ''' </summary>
-    Public Sub New(ByVal objSession As ISession, ByVal objDiag As CDiag, ByVal objTheme As CTheme, ByVal objImageList As ImageList)
+    Public Sub New(ByRef objSession As ISession, ByRef objDiag As CDiag, ByRef objTheme As CTheme, ByRef objImageList As ImageList)
         Try
             Me.mobjSession = objSession
             Me.Diag = objDiag
