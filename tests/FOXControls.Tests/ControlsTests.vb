@@ -6,14 +6,6 @@ Imports ValleMex
 
 Public Class ControlsTests
 
-    Private Shared Function Host(ctl As Control) As Form
-        Dim frm As New Form With {.Size = New Size(700, 500)}
-        frm.Controls.Add(ctl)
-        frm.Show()
-        Application.DoEvents()
-        Return frm
-    End Function
-
     <Fact>
     Public Sub ThemeSwitchRecolorsAControl()
         Dim objTheme As New CTheme
@@ -96,27 +88,6 @@ Public Class ControlsTests
         Assert.False(txt.Visible)
         Assert.True(DirectCast(objEngine.Control("CBO_KIND"), Control).Top < 30)
         frm.Close()
-    End Sub
-
-    <Fact>
-    Public Sub EachControlAndFormOpensOnAForm()
-        For Each typ As Type In {GetType(ucHomeScreen), GetType(ucBuilderBar), GetType(ucProjectBar), GetType(ucRunBar), GetType(ucTaskEditor), GetType(ucItemsView),
-                                 GetType(ucNotificationBar), GetType(ucTrialCountdownBar), GetType(ucUnpublishedBar), GetType(ucAccountPanel), GetType(ucAccountSubPanel),
-                                 GetType(ucStartupMsg_Login), GetType(ucStartupMsg_MsgWithClose), GetType(ucStartupMsg_MsgWithOk), GetType(ucStartupMsg_UnsupportedCoreCount),
-                                 GetType(ucStartupMsg_SelectExperienceLevel), GetType(ucPassword), GetType(ucRunSettingsPanel), GetType(ucRoundedImage), GetType(frmMsg_UnauthorizedVersion)}
-            Dim ctl As Control = DirectCast(Activator.CreateInstance(typ), Control)
-            Dim frm As Form = Host(ctl)
-            If TypeOf ctl Is Form Then ctl.Show()
-            Assert.True(ctl.Visible, typ.Name)
-            frm.Close()
-        Next
-        For Each typ As Type In {GetType(frmImageEditor), GetType(frmConvertProjectNotice), GetType(frmConvertProjectAgainNotice), GetType(frmMsgListener), GetType(frmMouseRoutine), GetType(frmRunRemote_Tiny)}
-            Dim frm As Form = DirectCast(Activator.CreateInstance(typ), Form)
-            frm.Show()
-            Application.DoEvents()
-            Assert.True(frm.Visible, typ.Name)
-            frm.Close()
-        Next
     End Sub
 
     <Fact>

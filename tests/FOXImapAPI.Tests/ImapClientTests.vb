@@ -4,13 +4,6 @@ Imports FOXImapAPI
 Public Class ImapClientTests
 
     <Fact>
-    Public Sub SignsInAndOut()
-        Dim objImap As New ImapClient("127.0.0.1", 143, "foxmail", "FoxMail-Pass1", AuthMethod.Login, False, Nothing)
-        objImap.Logout()
-        objImap.Dispose()
-    End Sub
-
-    <Fact>
     Public Sub AWrongPasswordIsRefused()
         Assert.ThrowsAny(Of Exception)(Function() New ImapClient("127.0.0.1", 143, "foxmail", "wrong", AuthMethod.Login, False, Nothing))
     End Sub

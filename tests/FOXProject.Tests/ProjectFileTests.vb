@@ -67,6 +67,7 @@ Public Class ProjectFileTests
             Assert.Equal({1, 1, 1, 1, 1, 1, 1, 1}, {.ExcelConnections.Count, .EmulatorConnections.Count, .FTPConnections.Count, .PdfConnections.Count,
                                                     .SlackConnections.Count, .NWCConnections.Count, .EmailAccounts.Count, .SQLConnections.Count})
             Assert.Equal("book.xlsx", .ExcelConnections.ExcelConnection("A").WorkbookName)
+            Assert.Equal({"ftp.local", "one.pdf", "http://127.0.0.1/hook"}, {.FTPConnections.FtpConnection("A").Host, .PdfConnections.PdfConnection("A").PdfName, .SlackConnections.SlackConnection("A").WebhookURL})
             Assert.Equal("127.0.0.1", .EmailAccounts.EmailAccount("A").SMTPServer)
             Assert.Equal("db", .SQLConnections.SQLConnection("A").Database)
             Assert.Equal(1, .LookupLists.LookupList("Codes").RowCount)

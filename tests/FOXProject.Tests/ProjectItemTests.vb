@@ -10,8 +10,8 @@ Public Class ProjectItemTests
         Return New List(Of CCommand.ICommand) From {
             New CCommand.CExcel_AddConnection(objProject, "A", "book.xlsx", ""),
             New CCommand.CEmulator_AddConnection(objProject, "A", genmEmulatorType.EMUL_AVIVA, genmHostType.Unknown, "S", ""),
-            New CCommand.CFtpConnection_Add(objProject, New List(Of FOXTechFTP.CFtpConnection) From {New FOXTechFTP.CFtpConnection With {.Letter = "A"}}),
-            New CCommand.CPdfConnection_Add(objProject, New List(Of FOXTechPDF.CPdfConnection) From {New FOXTechPDF.CPdfConnection With {.Letter = "A"}}),
+            New CCommand.CFtpConnection_Add(objProject, New List(Of FOXTechFTP.CFtpConnection) From {New FOXTechFTP.CFtpConnection With {.Letter = "A", .Host = "ftp.local"}}),
+            New CCommand.CPdfConnection_Add(objProject, New List(Of FOXTechPDF.CPdfConnection) From {New FOXTechPDF.CPdfConnection With {.Letter = "A", .PdfName = "one.pdf"}}),
             New CCommand.CSlackConnection_Add(objProject, "A", "team", "http://127.0.0.1/hook", ""),
             New CCommand.CNWCConnection_Add(objProject, "A", "flows", "token", ""),
             New CCommand.CEmailAccount_Add(objProject, "A", "", False, genmEmailAccountPurpose.SendOnly, "me", "127.0.0.1", "25", False, "", "", False, ""),
@@ -144,6 +144,30 @@ Public Class ProjectItemTests
             objProject.Command.Undo()
         Next
         Assert.Equal(Enumerable.Repeat(1, 8), lstCount.Select(Function(fnCount) fnCount()))
+    End Sub
+
+    ''' <summary>The connection popup's Edit of an FTP, PDF and Slack connection: its settings under the new letter, and undo puts the old back.</summary>
+    <Fact>
+    Public Sub ConnectionEditsMoveToTheNewLetterAndUndo()
+        Dim objProject As CProject = ActionCommandTests.NewProject()
+        For Each objCommand As CCommand.ICommand In AddConnectionCommands(objProject)
+            objProject.Command.RunNewCommand(objCommand)
+        Next
+        With objProject.Command
+            .RunNewCommand(New CCommand.CFtpConnection_Edit(objProject, "A", New FOXTechFTP.CFtpConnection With {.Letter = "C", .Host = "files.local", .Port = "2121"}))
+            .RunNewCommand(New CCommand.CPdfConnection_Edit(objProject, "A", New FOXTechPDF.CPdfConnection With {.Letter = "C", .PdfName = "invoice.pdf"}))
+            .RunNewCommand(New CCommand.CSlackConnection_Edit(objProject, "A", "B", "ops", "http://127.0.0.1/ops", "note"))
+            Assert.Equal({"files.local", "2121"}, {objProject.FTPConnections.FtpConnection("C").Host, objProject.FTPConnections.FtpConnection("C").Port})
+            Assert.Equal("invoice.pdf", objProject.PdfConnections.PdfConnection("C").PdfName)
+            Assert.Equal("http://127.0.0.1/ops", objProject.SlackConnections.SlackConnection("B").WebhookURL)
+            Assert.False(objProject.FTPConnections.ItemExists("A") OrElse objProject.PdfConnections.ItemExists("A") OrElse objProject.SlackConnections.ItemExists("A"))
+            .Undo()
+            .Undo()
+            .Undo()
+        End With
+        Assert.Equal("ftp.local", objProject.FTPConnections.FtpConnection("A").Host)
+        Assert.Equal("one.pdf", objProject.PdfConnections.PdfConnection("A").PdfName)
+        Assert.Equal("http://127.0.0.1/hook", objProject.SlackConnections.SlackConnection("A").WebhookURL)
     End Sub
 
     <Fact>

@@ -10,23 +10,19 @@ Imports MailKit.Search
 Public Class EmailTests
     <Fact>
     Public Sub TextMessage_GoesThroughTheProjectsEmailAccountToTheCarriersGateway()
-        Dim objSession As New CSessionLike
+        Dim objSession = NewSession()
         IO.File.WriteAllText(New FOXWin32.CWin32Helper().GetFoxtrotProgramDataFolder() & "PhoneCarriers.txt", "local|~PHONENUMBER~@localhost" & vbLf)
         Dim objCredential As CCredential = objSession.Project.Credentials.CreateNewCredentialObject("Mail")
         objCredential.Username = "foxmail@localhost"
         objCredential.SetPassword("FoxMail-Pass1")
         objSession.Project.Credentials.AddCredentialByObject(objCredential)
-        With objSession.Project.EmailAccounts
-            .Credentials = objSession.Project.Credentials
-            .RunSettings = objSession.RunSettings
-            Assert.True(.AddEmailAccount("M", objCredential.GUID, True, genmEmailAccountPurpose.SendAndReceive, "Fox Bot", "127.0.0.1", "25", False, "127.0.0.1", "143", False, ""))
-        End With
+        Assert.True(objSession.Project.EmailAccounts.AddEmailAccount("M", objCredential.GUID, True, genmEmailAccountPurpose.SendAndReceive, "Fox Bot", "127.0.0.1", "25", False, "127.0.0.1", "143", False, ""))
         Dim strMark As String = Guid.NewGuid.ToString("N")
-        objSession.AddVariable("Mark", strMark)
+        AddVariable(objSession, "Mark", strMark)
 
-        Assert.True(objSession.Target.Target_None.Execute_TextMessage(objSession.NewAction("EMAIL_LETTER", "M",
+        Assert.True(objSession.Target.Target_None.Execute_TextMessage(NewAction("EMAIL_LETTER", "M",
             "ACTION_TEXT_PHONEDEFINDEXES", "0", "ACTION_TEXT_PHONENUMBERS", "local", "ACTION_TEXT_PHONEEXTENSIONS", "foxmail",
-            "ACTION_TEXT_ENTIREPHONEFORMATS", "", "ACTION_TEXT_TEXTMESSAGE_GENERALESSAGE", "Run [%Mark] done")), objSession.RunSettings.Error_Action.ErrorDesc)
+            "ACTION_TEXT_ENTIREPHONEFORMATS", "", "ACTION_TEXT_TEXTMESSAGE_GENERALESSAGE", "Run [%Mark] done")), objSession.Run.RunSettings.Error_Action.ErrorDesc)
 
         Using objClient As New ImapClient
             objClient.Connect("127.0.0.1", 143, MailKit.Security.SecureSocketOptions.None)

@@ -3,37 +3,38 @@ Imports System.IO
 Public Class FileTests
     <Fact>
     Public Sub ZipThenUnzip_GivesBackTheFolder()
-        Dim objSession As New CSessionLike
-        Dim strSource As String = Path.Combine(objSession.Folder, "in")
+        Dim objSession = NewSession()
+        Dim strFolder As String = NewFolder()
+        Dim strSource As String = Path.Combine(strFolder, "in")
         Directory.CreateDirectory(Path.Combine(strSource, "sub"))
         File.WriteAllText(Path.Combine(strSource, "a.txt"), "alpha")
         File.WriteAllText(Path.Combine(strSource, "sub", "b.txt"), "beta")
-        objSession.AddVariable("Dir", objSession.Folder)
-        Dim strZip As String = Path.Combine(objSession.Folder, "out.zip")
+        AddVariable(objSession, "Dir", strFolder)
+        Dim strZip As String = Path.Combine(strFolder, "out.zip")
 
-        Assert.True(objSession.Target.Target_None.Execute_Zip(objSession.NewAction("modConst_ActionPropNames_ZIP", "[%Dir]/in",
+        Assert.True(objSession.Target.Target_None.Execute_Zip(NewAction("modConst_ActionPropNames_ZIP", "[%Dir]/in",
             "modConst_ActionPropNames_ZIPFILE", "[%Dir]/out.zip", "modConst_ActionPropNames_BACKUPSPECIFIEDFILES", 2,
             "modConst_ActionPropNames_ZIPDUPLICATESMODE", 0)))
         Assert.True(File.Exists(strZip))
 
-        Dim strTarget As String = Path.Combine(objSession.Folder, "back")
-        Assert.True(objSession.Target.Target_None.Execute_Unzip(objSession.NewAction("const_ActionProperty_FileName", strZip,
+        Dim strTarget As String = Path.Combine(strFolder, "back")
+        Assert.True(objSession.Target.Target_None.Execute_Unzip(NewAction("const_ActionProperty_FileName", strZip,
             "const_ActionProperty_ExportPath", strTarget, "const_ActionProperty_DuplicateModeEx_NoIntDelay", 0)))
-        Assert.False(objSession.RunSettings.Error_Action.ErrorOccurred, objSession.RunSettings.Error_Action.ErrorDesc)
+        Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
         Dim lstFiles = Directory.GetFiles(strTarget, "*.txt", SearchOption.AllDirectories).Select(Function(f) File.ReadAllText(f)).OrderBy(Function(s) s)
         Assert.Equal({"alpha", "beta"}, lstFiles)
     End Sub
 
     <Fact>
     Public Sub DriveExists_WritesTheAnswerToTheVariable()
-        Dim objSession As New CSessionLike
-        objSession.AddVariable("Root")
-        objSession.AddVariable("Nowhere")
+        Dim objSession = NewSession()
+        AddVariable(objSession, "Root")
+        AddVariable(objSession, "Nowhere")
 
-        objSession.Target.Target_None.Execute_DriveExists(objSession.NewAction("DRIVEEXISTS_LETTER", "/", "DRIVEEXISTS_SENDRESULTO", "[%Root]"))
-        objSession.Target.Target_None.Execute_DriveExists(objSession.NewAction("DRIVEEXISTS_LETTER", "/no-such-drive", "DRIVEEXISTS_SENDRESULTO", "[%Nowhere]"))
+        objSession.Target.Target_None.Execute_DriveExists(NewAction("DRIVEEXISTS_LETTER", "/", "DRIVEEXISTS_SENDRESULTO", "[%Root]"))
+        objSession.Target.Target_None.Execute_DriveExists(NewAction("DRIVEEXISTS_LETTER", "/no-such-drive", "DRIVEEXISTS_SENDRESULTO", "[%Nowhere]"))
 
-        Assert.Equal("True", objSession.Value("Root"))
-        Assert.Equal("False", objSession.Value("Nowhere"))
+        Assert.Equal("True", Value(objSession, "Root"))
+        Assert.Equal("False", Value(objSession, "Nowhere"))
     End Sub
 End Class

@@ -1,18 +1,18 @@
 Public Class ListTests
     <Fact>
     Public Sub Calculate_EvaluatesTheTranslatedEquationIntoTheVariable()
-        Dim objSession As New CSessionLike
-        objSession.AddVariable("A", "20")
-        objSession.AddVariable("Result")
-        Dim objAction = objSession.NewAction("CALCULATEDESTINATION", "[%Result]", "CALCULATEEQUATION", "[%A] * 2 + 1.5")
+        Dim objSession = NewSession()
+        AddVariable(objSession, "A", "20")
+        AddVariable(objSession, "Result")
+        Dim objAction = NewAction("CALCULATEDESTINATION", "[%Result]", "CALCULATEEQUATION", "[%A] * 2 + 1.5")
 
         Assert.True(objSession.Target.Target_None.Execute_Calculate(objAction))
-        Assert.Equal("41.5", objSession.Value("Result"))
+        Assert.Equal("41.5", Value(objSession, "Result"))
     End Sub
 
     <Fact>
     Public Sub ShuffleList_KeepsEachRowsCellsTogether()
-        Dim objSession As New CSessionLike
+        Dim objSession = NewSession()
         Dim objTable As New DataTable
         For Each strColumn As String In {"A", "B", "C"}
             objTable.Columns.Add(strColumn)
@@ -22,7 +22,12 @@ Public Class ListTests
         Next
         objSession.Project.LookupLists.CreateAndAddLookupList(objTable, "Numbers", True)
 
-        objSession.Target.Target_None.Execute_ShuffleList(objSession.NewAction("SHUFFLELIST", "Numbers"))
+        ' A shuffle stops unless a run is going, so it runs as a project's action.
+        Dim objAction = NewAction("SHUFFLELIST", "Numbers")
+        objAction.ActionType = FOXEnum.genmAction.ShuffleList
+        objSession.Project.AddTask("Main", FOXEnum.genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
+        objSession.Project.CurrentTask.AddAction(objAction, 1, False)
+        objSession.Run.RunScriptProject()
 
         Dim objList = objSession.Project.LookupLists.LookupList("Numbers")
         Dim lstFirstColumn As New List(Of String)
@@ -41,28 +46,28 @@ Public Class ListTests
 
     <Fact>
     Public Sub SetListValue_WritesTheTranslatedValueIntoTheNamedColumnsRow()
-        Dim objSession As New CSessionLike
+        Dim objSession = NewSession()
         Dim objTable As New DataTable
         objTable.Columns.Add("Name")
         objTable.Columns.Add("City")
         objTable.Rows.Add("Ann", "Oslo")
         objTable.Rows.Add("Bob", "Rome")
         objSession.Project.LookupLists.CreateAndAddLookupList(objTable, "People", True)
-        objSession.AddVariable("Row", "2")
-        objSession.AddVariable("Town", "Lima")
+        AddVariable(objSession, "Row", "2")
+        AddVariable(objSession, "Town", "Lima")
 
-        objSession.Target.Target_None.Execute_SetListValue(objSession.NewAction("SETLISTVALUELIST", "People", "SETLISTVALUECOLUMN", "City",
+        objSession.Target.Target_None.Execute_SetListValue(NewAction("SETLISTVALUELIST", "People", "SETLISTVALUECOLUMN", "City",
             "SETLISTVALUEROW", "[%Row]", "SETLISTVALUEVALUE", "[%Town]"))
 
         Dim objList = objSession.Project.LookupLists.LookupList("People")
         Dim strValue As String = ""
         objList.GetLookupValueRowColumn(2, objList.Columns.GetColumnByName("City").ColumnOrder, strValue)
-        Assert.False(objSession.RunSettings.Error_Action.ErrorOccurred, objSession.RunSettings.Error_Action.ErrorDesc)
+        Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
         Assert.Equal("Lima", strValue)
     End Sub
     <Fact>
     Public Sub SortList_SortsTheRowsBelowTheHeaderOnTheColumnByValue()
-        Dim objSession As New CSessionLike
+        Dim objSession = NewSession()
         Dim objTable As New DataTable
         objTable.Columns.Add("Name")
         objTable.Columns.Add("Amount")
@@ -71,7 +76,7 @@ Public Class ListTests
         Next
         objSession.Project.LookupLists.CreateAndAddLookupList(objTable, "Sales", True)
 
-        objSession.Target.Target_None.Execute_SortList(objSession.NewAction("genmSortListListName", "Sales", "genmSortListColumn", "Amount",
+        objSession.Target.Target_None.Execute_SortList(NewAction("genmSortListListName", "Sales", "genmSortListColumn", "Amount",
             "genmSortListOrder", FOXEnum.genmSortListSortMode.Descending, "genmSortListDataType", FOXEnum.genmSortListComparisonType.NumericDate,
             "genmSortListHasHeaderRow", True))
 
@@ -82,32 +87,32 @@ Public Class ListTests
             objList.GetLookupValueRowColumn(intRow, objList.Columns.GetColumnByName("Name").ColumnOrder, strName)
             lstNames.Add(strName)
         Next
-        Assert.False(objSession.RunSettings.Error_Action.ErrorOccurred, objSession.RunSettings.Error_Action.ErrorDesc)
+        Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
         Assert.Equal({"Name", "Cid", "Ann", "Bob"}, lstNames)
     End Sub
 
     <Fact>
     Public Sub SortList_AColumnTheListLacksFailsTheAction()
-        Dim objSession As New CSessionLike
+        Dim objSession = NewSession()
         Dim objTable As New DataTable
         objTable.Columns.Add("Name")
         objTable.Rows.Add("Ann")
         objSession.Project.LookupLists.CreateAndAddLookupList(objTable, "People", True)
 
-        objSession.Target.Target_None.Execute_SortList(objSession.NewAction("genmSortListListName", "People", "genmSortListColumn", "City",
+        objSession.Target.Target_None.Execute_SortList(NewAction("genmSortListListName", "People", "genmSortListColumn", "City",
             "genmSortListOrder", FOXEnum.genmSortListSortMode.Ascending, "genmSortListDataType", FOXEnum.genmSortListComparisonType.Text,
             "genmSortListHasHeaderRow", False))
 
-        Assert.True(objSession.RunSettings.Error_Action.ErrorOccurred)
+        Assert.True(objSession.Run.RunSettings.Error_Action.ErrorOccurred)
     End Sub
 
     <Fact>
     Public Sub Calculate_WithAPowerEvaluatesThroughTheScriptEngine()
-        Dim objSession As New CSessionLike
-        objSession.AddVariable("N", "3")
-        objSession.AddVariable("Result")
+        Dim objSession = NewSession()
+        AddVariable(objSession, "N", "3")
+        AddVariable(objSession, "Result")
 
-        Assert.True(objSession.Target.Target_None.Execute_Calculate(objSession.NewAction("CALCULATEDESTINATION", "[%Result]", "CALCULATEEQUATION", "2 ^ [%N] * 5 - 1")))
-        Assert.Equal("39", objSession.Value("Result"))
+        Assert.True(objSession.Target.Target_None.Execute_Calculate(NewAction("CALCULATEDESTINATION", "[%Result]", "CALCULATEEQUATION", "2 ^ [%N] * 5 - 1")))
+        Assert.Equal("39", Value(objSession, "Result"))
     End Sub
 End Class

@@ -2,7 +2,8 @@ Imports FOXEnum
 Imports FOXTarget
 
 Public Class ReportTests
-    Private ReadOnly mobjSession As New CSessionLike
+    Private ReadOnly mobjSession As FOXSession.CSession = NewSession()
+    Private ReadOnly mstrFolder As String = NewFolder()
 
     Friend Function NewReport(Optional objProject As FOXProject.CProject = Nothing) As CReport
         Dim objImages As New ImageList
@@ -19,9 +20,9 @@ Public Class ReportTests
     <Fact>
     Public Sub VariableReport_IsWrittenAsAPdfFile()
         For intCnt As Integer = 1 To 60
-            mobjSession.AddVariable("Var" & intCnt, "value " & intCnt)
+            AddVariable(mobjSession, "Var" & intCnt, "value " & intCnt)
         Next
-        Dim strFile As String = IO.Path.Combine(mobjSession.Folder, "variables.pdf")
+        Dim strFile As String = IO.Path.Combine(mstrFolder, "variables.pdf")
 
         NewReport().CreateReport(genmReportType.gintREPORTTYPE_VARIABLE, False, strFile)
 
@@ -30,10 +31,10 @@ Public Class ReportTests
 
     <Fact>
     Public Sub ASecondReportOfTheSameInstanceStartsItsOwnPages()
-        mobjSession.AddVariable("Only", "1")
+        AddVariable(mobjSession, "Only", "1")
         Dim objReport As CReport = NewReport()
-        Dim strFirst As String = IO.Path.Combine(mobjSession.Folder, "first.pdf")
-        Dim strSecond As String = IO.Path.Combine(mobjSession.Folder, "second.pdf")
+        Dim strFirst As String = IO.Path.Combine(mstrFolder, "first.pdf")
+        Dim strSecond As String = IO.Path.Combine(mstrFolder, "second.pdf")
 
         objReport.CreateReport(genmReportType.gintREPORTTYPE_VARIABLE, False, strFirst)
         objReport.CreateReport(genmReportType.gintREPORTTYPE_VARIABLE, False, strSecond)
@@ -45,7 +46,8 @@ End Class
 Public Class OtherReportTests
     <Fact>
     Public Sub TaskListAndCredentialReports_AreWrittenAsPdfFiles()
-        Dim objSession As New CSessionLike
+        Dim objSession = NewSession()
+        Dim strFolder As String = NewFolder()
         Dim objTable As New DataTable
         objTable.Columns.Add("City")
         objTable.Rows.Add("Oslo")
@@ -56,7 +58,7 @@ Public Class OtherReportTests
         Dim objTest As New ReportTests
 
         For Each venmType As genmReportType In {genmReportType.gintREPORTTYPE_TASK, genmReportType.gintREPORTTYPE_LIST, genmReportType.gintREPORTTYPE_CREDENTIAL}
-            Dim strFile As String = IO.Path.Combine(objSession.Folder, venmType.ToString & ".pdf")
+            Dim strFile As String = IO.Path.Combine(strFolder, venmType.ToString & ".pdf")
             objTest.NewReport(objSession.Project).CreateReport(venmType, False, strFile)
             Assert.Equal(1, ReportTests.PageCount(strFile))
         Next

@@ -4,7 +4,8 @@ Imports MySql.Data.MySqlClient
 ''' <summary>Local MariaDB (127.0.0.1:3306, user fox/fox), as .ci/run starts it.</summary>
 Public Class SQLTests
     Private Const mstrDB As String = "foxtarget_test"
-    Private ReadOnly mobjSession As New CSessionLike
+    Private ReadOnly mobjSession As FOXSession.CSession = NewSession()
+    Private ReadOnly mstrFolder As String = NewFolder()
 
     Public Sub New()
         Using objSetup As New MySqlConnection("server=127.0.0.1;port=3306;User Id=fox;Password=fox;")
@@ -20,22 +21,18 @@ Public Class SQLTests
         objCredential.Username = "fox"
         objCredential.SetPassword("fox")
         mobjSession.Project.Credentials.AddCredentialByObject(objCredential)
-        With mobjSession.Project.SQLConnections
-            .Credentials = mobjSession.Project.Credentials
-            .DLLChecker = New FOXCore.CDLLChecker
-            .AddSQLConnection("M", "127.0.0.1", genmSQLServerType.MySQL, "3306", 0, objCredential.GUID, mstrDB, "", "30")
-        End With
-        mobjSession.AddVariable("City", "Oslo")
+        mobjSession.Project.SQLConnections.AddSQLConnection("M", "127.0.0.1", genmSQLServerType.MySQL, "3306", 0, objCredential.GUID, mstrDB, "", "30")
+        AddVariable(mobjSession, "City", "Oslo")
     End Sub
 
     Private Function SQLAction(strSave As String, Optional strFile As String = "") As FOXProject.CAction
-        Return mobjSession.NewAction("SQL_LETTER", "m", "SQLEXECUTEQUERY", "SELECT name FROM customers WHERE city = '[%City]' ORDER BY id",
+        Return NewAction("SQL_LETTER", "m", "SQLEXECUTEQUERY", "SELECT name FROM customers WHERE city = '[%City]' ORDER BY id",
             "SQLEXECUTENAME", "OsloCustomers", "SQLEXECUTESAVE", strSave, "SQLEXECUTEFILE", strFile, "SQLEXECUTEOVERWRITE", True, "SQLEXECUTETIMEOUT", "30")
     End Function
 
     <Fact>
     Public Sub ExecuteSQL_ResultsGoToAProjectList()
-        Assert.True(mobjSession.Target.Target_SQL.Execute_ExecuteSQL(SQLAction("List")), mobjSession.RunSettings.Error_Action.ErrorDesc)
+        Assert.True(mobjSession.Target.Target_SQL.Execute_ExecuteSQL(SQLAction("List")), mobjSession.Run.RunSettings.Error_Action.ErrorDesc)
 
         Dim objList = mobjSession.Project.LookupLists.LookupList("OsloCustomers")
         Dim strCy As String = ""
@@ -46,8 +43,8 @@ Public Class SQLTests
 
     <Fact>
     Public Sub ExecuteSQL_ResultsGoToADataFileThatBecomesTheOpenData()
-        Dim strFile As String = IO.Path.Combine(mobjSession.Folder, "result.accdb")
-        Assert.True(mobjSession.Target.Target_SQL.Execute_ExecuteSQL(SQLAction("Data", strFile)), mobjSession.RunSettings.Error_Action.ErrorDesc)
+        Dim strFile As String = IO.Path.Combine(mstrFolder, "result.accdb")
+        Assert.True(mobjSession.Target.Target_SQL.Execute_ExecuteSQL(SQLAction("Data", strFile)), mobjSession.Run.RunSettings.Error_Action.ErrorDesc)
 
         Assert.True(IO.File.Exists(strFile))
         Assert.Equal(2, mobjSession.DataEng.RecordCount)
@@ -57,10 +54,10 @@ Public Class SQLTests
 
     <Fact>
     Public Sub StoredProcedure_ResultsGoToADataFileThatBecomesTheOpenData()
-        Dim strFile As String = IO.Path.Combine(mobjSession.Folder, "proc.accdb")
-        Assert.True(mobjSession.Target.Target_SQL.Execute_StoredProcedure(mobjSession.NewAction("SQL_LETTER", "M", "STOREDPROCEDUREPROC", "customers_in",
+        Dim strFile As String = IO.Path.Combine(mstrFolder, "proc.accdb")
+        Assert.True(mobjSession.Target.Target_SQL.Execute_StoredProcedure(NewAction("SQL_LETTER", "M", "STOREDPROCEDUREPROC", "customers_in",
             "STOREDPROCEDURENUMPARAM", 1, "STOREDPROCEDUREPARAM1", "[%City]", "STOREDPROCEDURESAVE", "Data", "STOREDPROCEDUREFILE", strFile,
-            "STOREDPROCEDURENAME", "InCity", "STOREDPROCEDUREOVERWRITE", True, "STOREDPROCEDURETIMEOUT", "30")), mobjSession.RunSettings.Error_Action.ErrorDesc)
+            "STOREDPROCEDURENAME", "InCity", "STOREDPROCEDUREOVERWRITE", True, "STOREDPROCEDURETIMEOUT", "30")), mobjSession.Run.RunSettings.Error_Action.ErrorDesc)
 
         Assert.Equal(2, mobjSession.DataEng.RecordCount)
         mobjSession.DataEng.MoveTo(1)

@@ -3,43 +3,43 @@ Imports FOXEnum
 Public Class ScriptTests
     <Fact>
     Public Sub CSharp_CompilesAndRunsTheCode_SetVarLinesSetVariables()
-        Dim objSession As New CSessionLike
-        objSession.AddVariable("Answer")
-        objSession.AddVariable("Output")
+        Dim objSession = NewSession()
+        AddVariable(objSession, "Answer")
+        AddVariable(objSession, "Output")
         Dim strCode As String = "using System;" & vbLf &
             "class Script { static void Main() { int x = 6 * 7;" & vbLf &
             "RPAENGINE.SETVAR(""Answer"", x);" & vbLf &
             "Console.WriteLine(""hello [%Answer]""); } }"
 
-        objSession.Target.Target_None.Execute_CSharp(objSession.NewAction("CSHARPMETHOD", genmCSharpMethod.Code, "CSHARPTIMEOUT", "60",
+        objSession.Target.Target_None.Execute_CSharp(NewAction("CSHARPMETHOD", genmCSharpMethod.Code, "CSHARPTIMEOUT", "60",
             "CSHARPCODE", strCode, "CSHARPSAVERESULT", True, "CSHARPSAVERESULTTO", "Output"))
 
-        Assert.False(objSession.RunSettings.Error_Action.ErrorOccurred, objSession.RunSettings.Error_Action.ErrorDesc)
-        Assert.Equal("42", objSession.Value("Answer"))
-        Assert.Equal("hello", objSession.Value("Output"))
+        Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
+        Assert.Equal("42", Value(objSession, "Answer"))
+        Assert.Equal("hello", Value(objSession, "Output"))
     End Sub
 
     <Fact>
     Public Sub VBNET_CompilesAndRunsTheCode()
-        Dim objSession As New CSessionLike
-        objSession.AddVariable("Output")
+        Dim objSession = NewSession()
+        AddVariable(objSession, "Output")
         Dim strCode As String = "Module Script" & vbLf & "Sub Main()" & vbLf & "System.Console.WriteLine(""sum "" & (20 + 22))" & vbLf & "End Sub" & vbLf & "End Module"
 
-        objSession.Target.Target_None.Execute_VBNET(objSession.NewAction("VBNETMETHOD", 0, "VBNETTIMEOUT", "60",
+        objSession.Target.Target_None.Execute_VBNET(NewAction("VBNETMETHOD", 0, "VBNETTIMEOUT", "60",
             "VBNETCODE", strCode, "VBNETSAVERESULT", True, "VBNETSAVERESULTTO", "Output"))
 
-        Assert.False(objSession.RunSettings.Error_Action.ErrorOccurred, objSession.RunSettings.Error_Action.ErrorDesc)
-        Assert.Equal("sum 42", objSession.Value("Output"))
+        Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
+        Assert.Equal("sum 42", Value(objSession, "Output"))
     End Sub
     <Fact>
     Public Sub VBScript_RunsTheCodeAndReportsItsRuntimeError()
-        Dim objSession As New CSessionLike
-        objSession.AddVariable("Divisor", "0")
+        Dim objSession = NewSession()
+        AddVariable(objSession, "Divisor", "0")
         Dim strCode As String = "Dim total" & vbLf & "For i = 1 To 4" & vbLf & "If i Mod 2 = 0 Then total = total + i" & vbLf & "Next" & vbLf &
             "If total <> 6 Then Err.Raise 5, ""test"", ""loop total "" & total" & vbLf & "x = total / [%Divisor]"
 
-        Assert.False(objSession.Target.Target_None.Execute_VBScript(objSession.NewAction("VBSCRIPTSEEXTERNALFILE", False, "VBSCRIPTCODE", strCode)))
-        Assert.Contains("Division by zero", objSession.RunSettings.Error_Action.ErrorDesc)
+        Assert.False(objSession.Target.Target_None.Execute_VBScript(NewAction("VBSCRIPTSEEXTERNALFILE", False, "VBSCRIPTCODE", strCode)))
+        Assert.Contains("Division by zero", objSession.Run.RunSettings.Error_Action.ErrorDesc)
     End Sub
 End Class
 
@@ -47,16 +47,16 @@ End Class
 Public Class DOSCommandTests
     <Fact>
     Public Sub DOSCommand_SavesTheCommandsOutputToTheVariable()
-        Dim objSession As New CSessionLike
-        objSession.AddVariable("Word", "fox")
-        objSession.AddVariable("Output")
-        Dim objAction = objSession.NewAction("DOSCOMMANDCOMMAND", "echo quick [%Word]", "DOSCOMMANDTIMEOUT", "30",
+        Dim objSession = NewSession()
+        AddVariable(objSession, "Word", "fox")
+        AddVariable(objSession, "Output")
+        Dim objAction = NewAction("DOSCOMMANDCOMMAND", "echo quick [%Word]", "DOSCOMMANDTIMEOUT", "30",
             "DOSCOMMANDSAVERESULT", True, "DOSCOMMANDSAVERESULTTO", "Output")
         objAction.ActionType = CType(GenmActionType.mintActionType_DOSCommand, genmAction)
 
         objSession.Target.Target_None.Execute_DOSCommand(objAction)
 
-        Assert.False(objSession.RunSettings.Error_Action.ErrorOccurred, objSession.RunSettings.Error_Action.ErrorDesc)
-        Assert.Equal("quick fox", objSession.Value("Output"))
+        Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
+        Assert.Equal("quick fox", Value(objSession, "Output"))
     End Sub
 End Class

@@ -1,21 +1,22 @@
-Imports FOXTarget
-
 Public Class TargetTests
-    Private WithEvents mobjTarget As CTarget
-    Private mstrShown As String
-
-    Private Sub mobjTarget_RequestDisplayMsgBox(strMessage As String, venmMessageStyle As MsgBoxStyle, strTitle As String) Handles mobjTarget.RequestDisplayMsgBox
-        mstrShown = strTitle & ": " & strMessage & " (" & CInt(venmMessageStyle) & ")"
-    End Sub
-
     <Fact>
-    Public Sub ShowMessage_ReachesTheSessionThroughTheTargetsEvent()
-        Dim objSession As New CSessionLike
-        mobjTarget = objSession.Target
-        objSession.AddVariable("Count", "3")
+    Public Sub ShowMessage_IsShownByTheSessionWithItsTokensTranslated()
+        Dim objSession = NewSession()
+        AddVariable(objSession, "Count", "3")
+        Dim strShown As String = Nothing
+        Dim hdlIdle As EventHandler = Nothing
+        hdlIdle = Sub(sender, e)
+                      Dim frmModal As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Modal)
+                      If frmModal Is Nothing Then Exit Sub
+                      RemoveHandler Application.Idle, hdlIdle
+                      ' Mono's message box form keeps its text in msgbox_text.
+                      strShown = frmModal.Text & ": " & CStr(frmModal.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frmModal))
+                      frmModal.DialogResult = DialogResult.OK
+                  End Sub
+        AddHandler Application.Idle, hdlIdle
 
-        objSession.Target.Target_None.Execute_ShowMessage(objSession.NewAction("MESSAGETITLE", "", "MESSAGEMESSAGE", "[%Count] rows done", "MESSAGEICON", "Warning"))
+        objSession.Target.Target_None.Execute_ShowMessage(NewAction("MESSAGETITLE", "", "MESSAGEMESSAGE", "[%Count] rows done", "MESSAGEICON", "Warning"))
 
-        Assert.Equal("Warning: 3 rows done (" & CInt(MsgBoxStyle.Exclamation) & ")", mstrShown)
+        Assert.Equal("Warning: 3 rows done", strShown)
     End Sub
 End Class

@@ -3,10 +3,10 @@ Imports FOXEnum
 Public Class TextTests
     <Fact>
     Public Sub RegularExpression_ReplaceSavesTheResultToTheVariable()
-        Dim objSession As New CSessionLike
-        objSession.AddVariable("Input", "a1b22c333")
-        objSession.AddVariable("Out")
-        Dim objAction = objSession.NewAction("REGULAREXPRESSIONVALUE", "[%Input]",
+        Dim objSession = NewSession()
+        AddVariable(objSession, "Input", "a1b22c333")
+        AddVariable(objSession, "Out")
+        Dim objAction = NewAction("REGULAREXPRESSIONVALUE", "[%Input]",
             "REGULAREXPRESSIONMETHOD", genmRegularExpressionMethod.genmRegularExpressionMethodReplace,
             "REGULAREXPRESSIONEXPRESSION", "\d+", "REGULAREXPRESSIONREPLACEWITH", "#",
             "REGULAREXPRESSIONSAVETO", genmRegularExpressionSaveTo.genmRegularExpressionSaveToVariable,
@@ -14,22 +14,22 @@ Public Class TextTests
 
         objSession.Target.Target_None.Execute_RegularExpression(objAction)
 
-        Assert.False(objSession.RunSettings.Error_Action.ErrorOccurred, objSession.RunSettings.Error_Action.ErrorDesc)
-        Assert.Equal("a#b#c#", objSession.Value("Out"))
+        Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
+        Assert.Equal("a#b#c#", Value(objSession, "Out"))
     End Sub
 
     <Fact>
     Public Sub ConvertVariable_RewritesADateInTheDestinationsCulture()
-        Dim objSession As New CSessionLike
-        objSession.AddVariable("UsDate", "12/31/2024", genmVariableDataType.genmVariableDataTypeDate, genmLanguage.EnglishUSA)
-        objSession.AddVariable("CaDate", "", genmVariableDataType.enmText, genmLanguage.English_Canada)
-        Dim objAction = objSession.NewAction("CONVERTVARIABLE_SOURCE", "[%UsDate]", "CONVERTVARIABLE_DESTINATION", "[%CaDate]")
+        Dim objSession = NewSession()
+        AddVariable(objSession, "UsDate", "12/31/2024", genmVariableDataType.genmVariableDataTypeDate, genmLanguage.EnglishUSA)
+        AddVariable(objSession, "CaDate", "", genmVariableDataType.enmText, genmLanguage.English_Canada)
+        Dim objAction = NewAction("CONVERTVARIABLE_SOURCE", "[%UsDate]", "CONVERTVARIABLE_DESTINATION", "[%CaDate]")
         objAction.ActionType = CType(genmActionDataType.genmActionConvertVariable, genmAction)
 
         objSession.Target.Target_None.Execute_ConvertVariable(objAction)
 
-        Assert.False(objSession.RunSettings.Error_Action.ErrorOccurred, objSession.RunSettings.Error_Action.ErrorDesc)
-        Assert.Equal(#12/31/2024#, Date.Parse(objSession.Value("CaDate"), Globalization.CultureInfo.GetCultureInfo("en-CA")))
-        Assert.NotEqual("12/31/2024", objSession.Value("CaDate"))
+        Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
+        Assert.Equal(#12/31/2024#, Date.Parse(Value(objSession, "CaDate"), Globalization.CultureInfo.GetCultureInfo("en-CA")))
+        Assert.NotEqual("12/31/2024", Value(objSession, "CaDate"))
     End Sub
 End Class

@@ -4,7 +4,7 @@ Imports FOXEnum
 Public Class WebTests
     <Fact>
     Public Sub REST_GetSavesTheResponseAndStatusToVariables()
-        Dim objSession As New CSessionLike
+        Dim objSession = NewSession()
         Dim intPort As Integer = New Random().Next(20000, 40000)
         Dim strRequest As String = ""
         Using objListener As New HttpListener
@@ -18,18 +18,18 @@ Public Class WebTests
                                                         objContext.Response.OutputStream.Write(abytBody, 0, abytBody.Length)
                                                         objContext.Response.Close()
                                                     End Sub)
-            objSession.AddVariable("Id", "7")
-            objSession.AddVariable("Body")
-            objSession.AddVariable("Status")
+            AddVariable(objSession, "Id", "7")
+            AddVariable(objSession, "Body")
+            AddVariable(objSession, "Status")
 
-            objSession.Target.Target_None.Execute_REST(objSession.NewAction("RESTURL", "http://127.0.0.1:" & intPort & "/items/[%Id]",
+            objSession.Target.Target_None.Execute_REST(NewAction("RESTURL", "http://127.0.0.1:" & intPort & "/items/[%Id]",
                 "RESTMETHOD", genmRESTMethod.genmRESTMethod_GET, "RESTSAVETO", genmRESTSaveTo.genmRESTSaveTo_Variable, "RESTSAVETOSTRING", "Body",
                 "RESTSTATUSCODE", True, "RESTSTATUSCODESTRING", "Status"))
             objServe.Wait(5000)
         End Using
 
         Assert.Equal("GET /items/7", strRequest)
-        Assert.Equal("{""id"":7}", objSession.Value("Body"))
-        Assert.Equal("200: OK", objSession.Value("Status"))
+        Assert.Equal("{""id"":7}", Value(objSession, "Body"))
+        Assert.Equal("200: OK", Value(objSession, "Status"))
     End Sub
 End Class

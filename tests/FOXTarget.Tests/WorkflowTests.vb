@@ -12,20 +12,20 @@ Public Class WorkflowTests
         Using objServer As New CWorkflowCloudServer(intPort, "tok-9")
             objServer.Start()
             Environment.SetEnvironmentVariable("IXSAZO_API_URL", objServer.BaseUrl)
-            Dim objSession As New CSessionLike
+            Dim objSession = NewSession()
             objSession.Project.NWCConnections.AddNWCConnection("N", "Cloud", "tok-9", "")
-            objSession.AddVariable("Amount", "12.5")
-            objSession.AddVariable("Instance")
+            AddVariable(objSession, "Amount", "12.5")
+            AddVariable(objSession, "Instance")
 
-            Assert.True(objSession.Target.Target_None.Execute_RunWorkflow(objSession.NewAction("NWC_LETTER", "N", "RUNWORKFLOWWORKFLOWID", "wf-invoice",
+            Assert.True(objSession.Target.Target_None.Execute_RunWorkflow(NewAction("NWC_LETTER", "N", "RUNWORKFLOWWORKFLOWID", "wf-invoice",
                 "RUNWORKFLOWSAVETO", True, "RUNWORKFLOWSAVETOLOC", "Instance",
                 "RUNWORKFLOWSTARTDATAFIELDLABEL0", "Urgent", "RUNWORKFLOWSTARTDATAFIELDVALUE0", "true",
-                "RUNWORKFLOWSTARTDATAFIELDLABEL1", "Amount", "RUNWORKFLOWSTARTDATAFIELDVALUE1", "[%Amount]")), objSession.RunSettings.Error_Action.ErrorDesc)
+                "RUNWORKFLOWSTARTDATAFIELDLABEL1", "Amount", "RUNWORKFLOWSTARTDATAFIELDVALUE1", "[%Amount]")), objSession.Run.RunSettings.Error_Action.ErrorDesc)
 
             Dim objInstance As CWorkflowInstance = objServer.Instances.Single
             Assert.Equal(12.5, CDbl(objInstance.StartData("se_amount")))
             Assert.True(CBool(objInstance.StartData("se_urgent")))
-            Assert.Contains(objInstance.ID, objSession.Value("Instance"))
+            Assert.Contains(objInstance.ID, Value(objSession, "Instance"))
         End Using
     End Sub
 End Class

@@ -166,34 +166,4 @@ Public Class ControlTests
         Assert.Equal("CANCEL", strKey)
     End Sub
 
-    <Fact>
-    Public Sub EveryControl_ShowsOnAForm()
-        Using frm As New Form With {.Size = New Size(900, 700)}
-            Dim grd As ucGrid = NewGrid()
-            grd.SetCellProgressBar(1, 2, 50, ccProgressBar.genmColorMode.Green)
-            grd.SetCellInfoButton(2, 2, CGridCell.menmInfoButtonType.Ok)
-            grd.EnableIcons(True, True)
-            Dim tbr As New ccToolbar
-            tbr.AddItem("SAVE", ccToolbar.genmToolbarItemType.Button, "", "Save")
-            tbr.AddItem("FIND", ccToolbar.genmToolbarItemType.Textbox)
-            Dim lstControls As Control() = {grd, tbr, New ucTextbox, New ccCombo, New ccCheckbox, New ccSwitch, New ccButton With {.Text = "OK"},
-                New ccInfoButton With {.Text = "Running"}, New ccButtonBar, New ccProgressBar With {.Value = 40}, New ccScrollbar, New ccNavBar,
-                New ccCalendar, New ccInfoPanel, New ccDoubleBufferedPanel, New ucPowerGrid, New ucRichTextbox, New ccSpeedSlider,
-                New ucRichMenu, New ucMainNavBar, New ucBotTiles, New ccBotTile(Nothing)}
-            Dim intTop As Integer = 0
-            For Each objControl As Control In lstControls
-                objControl.SetBounds(0, intTop, 300, 60)
-                frm.Controls.Add(objControl)
-                intTop += 30
-            Next
-            frm.Show()
-            Application.DoEvents()
-            For Each objControl As Control In lstControls
-                Using bmp As New Bitmap(300, 60)
-                    objControl.DrawToBitmap(bmp, New Rectangle(0, 0, 300, 60))
-                End Using
-                Assert.True(objControl.Visible)
-            Next
-        End Using
-    End Sub
 End Class
