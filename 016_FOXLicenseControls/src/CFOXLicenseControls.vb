@@ -251,8 +251,8 @@ errHandler:
                 .LanguagEngine = objLanguageEngine
             End If 'Not mobjLanguage Is Nothing
 
-            .Theme = mobjTheme
             .ProductKeyinfo = objProductKeyInfo
+            .Theme = mobjTheme
             ' Core is passed only in Activation mode. Other modes never receive it.
             If venmFormMode = FOXEnum.genmFormMode.genmFormMode_Activation Then .Core = mobjCore
 

@@ -63,9 +63,13 @@ Public Class frmEdition
         mtxtName.Text = mobjEdition.PublicName
         If ProductKeyView Then Me.Text = "Edition of " & ProductKey
         objFeatures = If(ProductKeyView AndAlso OverriddenFeatures IsNot Nothing, OverriddenFeatures, mobjEdition.Features)
-        For Each enmFeature As genmFeatureID In [Enum].GetValues(GetType(genmFeatureID))
+        ' Each feature once, by its declared name: a later name for the same number (an alias) is skipped.
+        Dim lstListed As New HashSet(Of genmFeatureID)
+        For Each objField As Reflection.FieldInfo In GetType(genmFeatureID).GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static)
+            Dim enmFeature As genmFeatureID = CType(objField.GetValue(Nothing), genmFeatureID)
+            If Not lstListed.Add(enmFeature) Then Continue For
             Dim objFeature As FOXClientLicense.CFeature = objFeatures.ItemByFeatureID(enmFeature)
-            If objFeature IsNot Nothing Then mlstFeatures.Items.Add(enmFeature.ToString() & ": " & objFeature.Value.ToString())
+            If objFeature IsNot Nothing Then mlstFeatures.Items.Add(objField.Name & ": " & objFeature.Value.ToString())
         Next
     End Sub
 
