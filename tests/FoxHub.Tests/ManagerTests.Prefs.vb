@@ -197,6 +197,32 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Email settings (the nav bar's email item): the alert settings given in the dialog become the hub's alert account, stored in FTManager.mdb.</summary>
+    <Fact>
+    Public Sub EmailSettingsStoreTheAlertAccount()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strTo As String = "ops" & Guid.NewGuid().ToString("N").Substring(0, 6) & "@localhost"
+            WithModalsClosed(frm, Sub() CallMember(frm, "HandleMainNavBar_Click", genmMgrView.Email_Settings),
+                             Sub(frmSeen)
+                                 If Not TypeOf frmSeen Is frmHubEmailAccount OrElse frmSeen.DialogResult = DialogResult.OK Then Exit Sub
+                                 Dim objLayout As Object = GetType(frmHubEmailAccount).GetProperty("mobjFormLayoutEngine", menmFLAGS).GetValue(frmSeen)
+                                 objLayout.Control("txtEmail").Text = "hub@localhost"
+                                 objLayout.Control("cboPurpose").SelectItemByTag(genmEmailAccountPurpose.ENUM_EMAILACCOUNT_PURPOSE_SEND, True)
+                                 objLayout.Control("txtSMTPServer").Text = "127.0.0.1"
+                                 objLayout.Control("txtSMTPPort").Text = "25"
+                                 objLayout.Control("cboSMTPSSL").SelectItemByTag("No", True)
+                                 objLayout.Control("chkAlerts").Checked = True
+                                 objLayout.Control("txtAlerts_To").Text = strTo
+                                 GetType(frmHubEmailAccount).GetMethod("HandleOKClick", menmFLAGS).Invoke(frmSeen, Nothing)
+                             End Sub)
+            Assert.Equal(strTo, CStr(GetMember(frm, "mobjEmailAccount").AlertsTo))
+            Dim objStored As New FOXSession.CMgrConfig With {.EmailAccount = New FOXHubAlerts.CEmailAlert, .ConfigPath = GetMember(frm, "mobjMgrConfig").ConfigPath}
+            Assert.True(objStored.ReadEmailAccount())
+            Assert.True(objStored.EmailAccount.SendAlerts)
+            Assert.Equal(strTo, objStored.EmailAccount.AlertsTo)
+        End Using
+    End Sub
+
     ''' <summary>Diag View 1: its log shows the hub's trace lines live.</summary>
     <Fact>
     Public Sub DiagView1ShowsTheLiveTrace()

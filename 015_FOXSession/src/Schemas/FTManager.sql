@@ -38,7 +38,7 @@ CREATE TABLE tblTriggerJobs (
   TriggerJobID INTEGER PRIMARY KEY AUTOINCREMENT, TriggerItemID LONG, JobID LONG, JobName TEXT(255));
 CREATE TABLE tblEmailAccount (
   EmailAccountID INTEGER PRIMARY KEY AUTOINCREMENT,
-  Letter TEXT(10), Email TEXT(255), Password MEMO, Purpose LONG, DisplayName TEXT(255),
+  Letter TEXT(50), Email TEXT(255), Password MEMO, Purpose LONG, DisplayName TEXT(255),
   SMTPServer TEXT(255), SMTPPort TEXT(10), SMTPSSL BIT, IMAPServer TEXT(255), IMAPPort TEXT(10), IMAPSSL BIT,
   Note MEMO, RequireAuth BIT, SendAlerts BIT, AlertsCC MEMO, AlertsTo MEMO);
 CREATE TABLE tblMgrHistoryItems (
