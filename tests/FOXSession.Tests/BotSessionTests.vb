@@ -7,30 +7,20 @@ Imports FOXSession
 Public Class BotSessionTests
 
     ''' <summary>
-    ''' A bot session whose project toggles Flag in Main and sets Done in its after task.
+    ''' A bot session (as Foxtrot started by the hub makes it) whose project toggles Flag in Main and sets Done in its after task.
     ''' </summary>
     Private Shared Function BotSession() As CSession
-        Dim objSession As New CSession With {.BotRunState = New CBotRunState, .SessionSettings = New FOXCore.CSessionSettings}
+        Dim objSession As CSession = NewSession(blnBotMode:=True)
         With objSession.Project
             .AddTask("Main", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
             .AddTask("Wrap", genmTaskType.taskNormal, "", "", "", False, False, False, True, False)
             .Variables.AddVariableByName("Flag", genmVariableDataType.BOOLEAN, genmLanguage.English, "False", "", False)
             .Variables.AddVariableByName("Done", genmVariableDataType.BOOLEAN, genmLanguage.English, "False", "", False)
-            .Task("Main", Nothing).AddAction(Toggle("Flag"), 1, False)
-            .Task("Main", Nothing).AddAction(Toggle("Flag"), 2, False)
-            .Task("Wrap", Nothing).AddAction(Toggle("Done"), 1, False)
         End With
+        AddAction(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "Flag")
+        AddAction(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "Flag")
+        AddAction(objSession, "Wrap", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "Done")
         Return objSession
-    End Function
-
-    Private Shared Function Toggle(ByVal strVariable As String) As CAction
-        Dim objAction As New CAction With {.ActionType = genmAction.TOGGLEVARIABLE}
-        objAction.ExtProp.SetValue("TOGGLEVARIABLE_VARIABLE", strVariable)
-        Return objAction
-    End Function
-
-    Private Shared Function Value(ByVal objSession As CSession, ByVal strVariable As String) As String
-        Return objSession.Project.Variables.VariableByName(strVariable).Value(False).ToString
     End Function
 
     <Fact>

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.IO.Compression
 Imports Excel = Microsoft.Office.Interop.Excel
 Imports FOXEnum
 Imports FOXProject
@@ -13,25 +12,16 @@ Public Class RunEngineJoinTests
     Implements IDisposable
 
     Private ReadOnly mstrDir As String = Path.Combine(Path.GetTempPath(), "foxjoin-" & Guid.NewGuid.ToString("N"))
-    Private ReadOnly mobjSession As New CSession
+    Private ReadOnly mobjSession As CSession
     Private ReadOnly mobjStarter As CSessionStarter
     Private ReadOnly mlstTrace As New List(Of String)
     Private ReadOnly mobjListener As New TraceLines(mlstTrace)
 
     Public Sub New()
         Directory.CreateDirectory(mstrDir)
-        Dim objImages As New ImageList
-        For Each strKey As String In {"REPORTICON_DATE", "REPORTICON_FILE", "START_DARK", "ERRORTASK_DARK", "LOCK", "BOOKMARK", "BREAKPOINT"}
-            objImages.Images.Add(strKey, New Bitmap(16, 16))
-        Next
-        mobjSession.BotRunState = New DraroRa.CBotRunState With {.BotRunState = genmBotRunState.Starting}
-        mobjSession.LanguageEngine = New FOXLanguage.CLanguage
-        mobjStarter = New CSessionStarter(mobjSession, New FOXDiag.CDiag(False), New FOXThemes.CTheme, objImages)
-        mobjStarter.BuildDef = New FOXCore.CBuildDef
-        mobjStarter.AppExeName = "Foxtrot.exe"
-        mobjStarter.InitializePaths()
-        mobjStarter.StartSessionHistoryRecord()
-        mobjStarter.SetUsers()
+        Dim objStarter As CSessionStarter = Nothing
+        mobjSession = NewSession(objStarter:=objStarter)
+        mobjStarter = objStarter
         mobjSession.Project.AddTask("Main", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
         Trace.Listeners.Add(mobjListener)
     End Sub
@@ -58,16 +48,6 @@ Public Class RunEngineJoinTests
         End Sub
     End Class
 
-    Private Function AddAction(ByVal strTask As String, ByVal venmType As genmAction, ParamArray aryNameValues() As Object) As CAction
-        Dim objAction As New CAction With {.ActionType = venmType}
-        For intCnt As Integer = 0 To aryNameValues.Length - 2 Step 2
-            objAction.ExtProp.SetValue(CStr(aryNameValues(intCnt)), aryNameValues(intCnt + 1))
-        Next
-        Dim objTask As CTask = mobjSession.Project.Task(strTask, Nothing)
-        objTask.AddAction(objAction, objTask.ActionCount + 1, False)
-        Return objAction
-    End Function
-
     ''' <summary>The text a PDF's pages draw, string by string.</summary>
     Private Shared Function PdfText(ByVal strFile As String) As String
         Dim lstText As New List(Of String)
@@ -92,27 +72,9 @@ Public Class RunEngineJoinTests
         End If
     End Sub
 
-    ''' <summary>An .xlsx whose sheet Orders holds a header and one order.</summary>
-    Private Function WriteOrders() As String
-        Const strNS As String = "xmlns=""http://schemas.openxmlformats.org/spreadsheetml/2006/main"""
-        Dim strFile As String = Path.Combine(mstrDir, "Orders.xlsx")
-        Using objZip As New ZipArchive(File.Create(strFile), ZipArchiveMode.Create)
-            For Each aryEntry As String() In {
-                    New String() {"xl/workbook.xml", "<workbook " & strNS & " xmlns:r=""http://schemas.openxmlformats.org/officeDocument/2006/relationships""><sheets><sheet name=""Orders"" sheetId=""1"" r:id=""rId1""/></sheets></workbook>"},
-                    New String() {"xl/_rels/workbook.xml.rels", "<Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Target=""worksheets/sheet1.xml""/></Relationships>"},
-                    New String() {"xl/worksheets/sheet1.xml", "<worksheet " & strNS & "><sheetData><row r=""1""><c r=""A1"" t=""inlineStr""><is><t>Order</t></is></c></row>" &
-                        "<row r=""2""><c r=""A2"" t=""inlineStr""><is><t>SO-1001</t></is></c></row></sheetData></worksheet>"}}
-                Using objWriter As New StreamWriter(objZip.CreateEntry(aryEntry(0)).Open())
-                    objWriter.Write(aryEntry(1))
-                End Using
-            Next
-        End Using
-        Return strFile
-    End Function
-
     <Fact>
     Public Sub DetectingRunningAppsBindsExcelConnectionsAndListsOpenPdfDocuments()
-        Dim strBook As String = WriteOrders()
+        Dim strBook As String = WriteWorkbook(Path.Combine(mstrDir, "Orders.xlsx"), {"Order"}, {"SO-1001"})
         Dim strPdf As String = Path.Combine(mstrDir, "invoice.pdf")
         File.WriteAllText(strPdf, "%PDF-1.4")
         With mobjSession.Project
@@ -139,8 +101,8 @@ Public Class RunEngineJoinTests
     Public Sub SaveReportActionWritesTheTaskReport()
         mobjSession.Project.AddTask("Billing", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
         mobjSession.Project.Variables.AddVariableByName("Out", genmVariableDataType.gintVTypeText, genmLanguage.English, mstrDir, "", False)
-        AddAction("Main", genmAction.SaveReport, "REPORTTOSAVE", genmReportType.gintREPORTTYPE_TASK, "SAVEREPORTSAVETO", "[%Out]/tasks.pdf")
-        AddAction("Billing", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "Paid")
+        AddAction(mobjSession, "Main", genmAction.SaveReport, "REPORTTOSAVE", genmReportType.gintREPORTTYPE_TASK, "SAVEREPORTSAVETO", "[%Out]/tasks.pdf")
+        AddAction(mobjSession, "Billing", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "Paid")
 
         mobjSession.Run.RunScriptProject()
 
@@ -155,11 +117,11 @@ Public Class RunEngineJoinTests
     Public Sub TaskReportShowsEachActionsTargetText()
         Dim strFile As String = Path.Combine(mstrDir, "targets.pdf")
         mobjSession.Project.AddTask("Targets", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
-        AddAction("Main", genmAction.SaveReport, "REPORTTOSAVE", genmReportType.gintREPORTTYPE_TASK, "SAVEREPORTSAVETO", strFile)
-        AddAction("Targets", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "Paid")
-        AddAction("Targets", genmAction.TOGGLEVARIABLE, "EXCELTARGETTYPE", genmControlType.ExcelCell, "EXCELADDRESS_TYPE", genmExcelAddressType.ceExcelAddressCell,
+        AddAction(mobjSession, "Main", genmAction.SaveReport, "REPORTTOSAVE", genmReportType.gintREPORTTYPE_TASK, "SAVEREPORTSAVETO", strFile)
+        AddAction(mobjSession, "Targets", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "Paid")
+        AddAction(mobjSession, "Targets", genmAction.TOGGLEVARIABLE, "EXCELTARGETTYPE", genmControlType.ExcelCell, "EXCELADDRESS_TYPE", genmExcelAddressType.ceExcelAddressCell,
                   "EXCELADDRESS_ADDRESS_WHOLEADDRESS", "b2").TargetTechnology = genmTechnology.genm_Excel
-        AddAction("Targets", genmAction.TOGGLEVARIABLE, "HLLAPI_ADDRESS_TYPE", genmEmulatorAddressType.ceEmulatorAddressRowCol,
+        AddAction(mobjSession, "Targets", genmAction.TOGGLEVARIABLE, "HLLAPI_ADDRESS_TYPE", genmEmulatorAddressType.ceEmulatorAddressRowCol,
                   "HLLAPI_ROW", "5", "HLLAPI_COL", "10").TargetTechnology = genmTechnology.genm_Emulator
 
         mobjSession.Run.RunScriptProject()

@@ -4,8 +4,8 @@ Imports FOXProject
 Imports FOXSession
 
 Public Class RunTests
-    Private Shared Function NewSession() As CSession
-        Dim objSession As New CSession With {.SessionSettings = New FOXCore.CSessionSettings}
+    Private Shared Function NewSession(Optional blnBare As Boolean = False) As CSession
+        Dim objSession As CSession = If(blnBare, New CSession With {.SessionSettings = New FOXCore.CSessionSettings}, modFoxtrotSession.NewSession())
         With objSession.Project
             .AddTask("Main", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
             .AddTask("Sub", genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
@@ -17,30 +17,17 @@ Public Class RunTests
         Return objSession
     End Function
 
-    Private Shared Sub Add(ByVal objSession As CSession, ByVal strTask As String, ByVal venmType As genmAction, ParamArray arrNameValues() As String)
-        Dim objAction As New CAction With {.ActionType = venmType}
-        For intCnt As Integer = 0 To arrNameValues.Length - 2 Step 2
-            objAction.ExtProp.SetValue(arrNameValues(intCnt), arrNameValues(intCnt + 1))
-        Next
-        Dim objTask As CTask = objSession.Project.Task(strTask, Nothing)
-        objTask.AddAction(objAction, objTask.ActionCount + 1, False)
-    End Sub
-
-    Private Shared Function Value(ByVal objSession As CSession, ByVal strName As String) As String
-        Return objSession.Project.Variables.VariableByName(strName).Value(False).ToString
-    End Function
-
     <Fact>
     Public Sub IfRunsItsLinesSkipsItsElseAndLoopMakesOnePass()
         Using objSession As CSession = NewSession()
-            Add(objSession, "Main", genmAction.actIf, "IFGUID", "I1", "COMPLEX", "True")
-            Add(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "A")
-            Add(objSession, "Main", genmAction.actElse, "IFGUID", "I1")
-            Add(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "B")
-            Add(objSession, "Main", genmAction.actEnd_Of_If, "IFGUID", "I1")
-            Add(objSession, "Main", genmAction.actLoop, "LOOPGUID", "L1")
-            Add(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "C")
-            Add(objSession, "Main", genmAction.actEnd_Loop, "LOOPGUID", "L1")
+            AddAction(objSession, "Main", genmAction.actIf, "IFGUID", "I1", "COMPLEX", "True")
+            AddAction(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "A")
+            AddAction(objSession, "Main", genmAction.actElse, "IFGUID", "I1")
+            AddAction(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "B")
+            AddAction(objSession, "Main", genmAction.actEnd_Of_If, "IFGUID", "I1")
+            AddAction(objSession, "Main", genmAction.actLoop, "LOOPGUID", "L1")
+            AddAction(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "C")
+            AddAction(objSession, "Main", genmAction.actEnd_Loop, "LOOPGUID", "L1")
             objSession.Run.RunScriptProject()
             Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
             Assert.Equal({"True", "False", "True"}, {Value(objSession, "A"), Value(objSession, "B"), Value(objSession, "C")})
@@ -49,9 +36,10 @@ Public Class RunTests
 
     <Fact>
     Public Sub AMembersErrorTextStopsTheRunAsTheActionError()
-        Using objSession As CSession = NewSession()
-            Add(objSession, "Main", genmAction.DiagnosticLine)
-            Add(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "A")
+        ' Bare: the text asserted is the one a session without a Diag object gives; frmMain's session always holds one.
+        Using objSession As CSession = NewSession(blnBare:=True)
+            AddAction(objSession, "Main", genmAction.DiagnosticLine)
+            AddAction(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "A")
             objSession.Run.RunScriptProject()
             Assert.True(objSession.Run.RunSettings.Error_Action.ErrorOccurred)
             Assert.Equal("The Diagnostic object is not available.", objSession.Run.RunSettings.Error_Action.ErrorDesc)
@@ -62,10 +50,10 @@ Public Class RunTests
     <Fact>
     Public Sub PauseInACalledTaskResumesThere()
         Using objSession As CSession = NewSession()
-            Add(objSession, "Main", genmAction.actCallTask, "SEQGUID", objSession.Project.Task("Sub", Nothing).TaskGUID)
-            Add(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "C")
-            Add(objSession, "Sub", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "A")
-            Add(objSession, "Sub", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "B")
+            AddAction(objSession, "Main", genmAction.actCallTask, "SEQGUID", objSession.Project.Task("Sub", Nothing).TaskGUID)
+            AddAction(objSession, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "C")
+            AddAction(objSession, "Sub", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "A")
+            AddAction(objSession, "Sub", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "B")
             objSession.Project.Task("Sub", Nothing).Action(2).Breakpoint = True
             objSession.Run.RunScriptProject()
             Assert.Equal(genmRunState.Paused, objSession.Run.RunState)
@@ -81,11 +69,11 @@ Public Class RunTests
     Public Sub CommandLineOpensRunsAndEndsTheSession()
         Dim strPath As String = Path.Combine(Path.GetTempPath(), "foxrun-" & Guid.NewGuid.ToString("N") & FOXConstants.modConstants_ProductInfo.gstrPROJECT_FILE_EXT_NEW)
         Using objSource As CSession = NewSession()
-            Add(objSource, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "A")
+            AddAction(objSource, "Main", genmAction.TOGGLEVARIABLE, "TOGGLEVARIABLE_VARIABLE", "A")
             objSource.Project.FullPath = strPath
             Assert.True(objSource.Project.SaveProject())
         End Using
-        Using objSession As New CSession With {.SessionSettings = New FOXCore.CSessionSettings}
+        Using objSession As CSession = modFoxtrotSession.NewSession()
             Dim lstCommands As New List(Of String)
             Dim blnTerminated As Boolean
             AddHandler objSession.CommandEvent, Sub(strCommand) lstCommands.Add(strCommand)
