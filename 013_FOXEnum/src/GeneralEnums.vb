@@ -3163,6 +3163,7 @@ End Enum
 
 Public Enum genmResponseCodes
     genmCSPWaiting = 0
+    genmCSPSuccess = -1
 End Enum
 
 Public Enum genmRESTAccept
@@ -3453,6 +3454,7 @@ Public Enum genmTaskType
 End Enum
 
 Public Enum genmTechnology
+    genm_None = -1
     actExcel = 0
     actAS400 = 1
     actPDF = 2

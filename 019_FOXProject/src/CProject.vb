@@ -551,8 +551,9 @@ Public Class CProject
     ''' <summary>
     ''' An import template for an Open Data or Open List action: source type and file (DIModeProp
     ''' and SOURCEFILEPROP, or DATABASETYPE and SOURCEPATH), the Excel sheet or XML table
-    ''' (TABLENAME), the output file (DESTFILE), with the action's version, its data read by
-    ''' GetData(blnCreateDefns, blnRaiseEvents, blnCreateRecordSet).
+    ''' (TABLENAME), the output file (DESTFILE, also its token), with the action's version, its data
+    ''' read by GetData(blnCreateDefns, blnRaiseEvents, blnCreateRecordSet); a sheet's first row holds
+    ''' its field names.
     ''' </summary>
     Public Function CreateImportTemplateFromAction(ByVal objAction As CAction, ByVal blnCreateDefns As Boolean, ByVal blnRaiseEvents As Boolean,
                                                    Optional ByVal blnCreateRecordSet As Boolean = True, Optional ByVal strActionVersion As String = "") As CImportTemplate
@@ -575,9 +576,11 @@ Public Class CProject
             End If
             If .PropertyExists("DESTFILE") Then
                 objTemplate.DatabaseOutfile = CStr(.Value("DESTFILE"))
+                objTemplate.DatabaseOutfileToken = objTemplate.DatabaseOutfile
                 objTemplate.OutputDatabaseType = genmOutputDatabaseType.odtAccess
             End If
         End With
+        objTemplate.FieldNamesProvided = (objTemplate.InputDatabaseType = genmDataSourceType.dstEXL)
         objTemplate.GetData(blnCreateDefns, blnRaiseEvents, blnCreateRecordSet)
         Return objTemplate
     End Function
@@ -705,6 +708,7 @@ Public Class CProject
         mobjCommand.ClearStacks()
         mstrFullPath = ""
         mstrProjectName = ""
+        mobjDirty.Dirty = False
         RaiseEvent AfterCloseProject(blnShowHomeScreen)
         Return True
     End Function
