@@ -514,7 +514,7 @@ Partial Public Class frmManager
 
                                         ' Try to Build Counter Table and the Key Constraints
                                         Try
-                                            Me.Invoke(New BuildCounterTableAndKeyConstraintsHandler(Sub() If objImportTemplate.CreationDefinitions Is Nothing OrElse objImportTemplate.CreationDefinitions.Count = 0 Then objImportTemplate.GenerateCreationDefinitions()))
+                                            Me.Invoke(New BuildCounterTableAndKeyConstraintsHandler(Sub() If objImportTemplate.CreationDefinitions Is Nothing OrElse objImportTemplate.CreationDefinitions.Count = 0 Then objImportTemplate.GenerateCreationDefinitions(If(objImportTemplate.FieldNamesProvided, objImportTemplate.RawData(0), ""))))
                                         Catch ex As Exception
                                             intSubError = ex.HResult
                                             strSubError = ex.Message

@@ -430,7 +430,8 @@ Public Class ManagerTests
 
     ''' <summary>
     ''' An application queues a data job through the API: the hub converts its CSV file by the
-    ''' template into an engine database and queues the job on it.
+    ''' template, whose fields it takes from the file's header row, into an engine database and
+    ''' queues the job on it.
     ''' </summary>
     <Fact>
     Public Sub APIQueuesADataJobOnItsConvertedFile()
@@ -443,8 +444,6 @@ Public Class ManagerTests
             Dim objTemplate As New FOXCore.CImportTemplate With {.InputDatabaseType = genmDataSourceType.dstCSV, .Delimiter = ",", .FieldNamesProvided = True,
                 .InputFile = IO.Path.ChangeExtension(objProject.FullPath, ".csv"), .LanguageEngine = New FOXLanguage.CLanguage, .SessionSettings = New FOXCore.CSessionSettings}
             IO.File.WriteAllText(objTemplate.InputFile, "Customer,Amount" & vbCrLf & "Ann,10" & vbCrLf & "Bobby,200" & vbCrLf)
-            objTemplate.GetData()
-            objTemplate.GenerateCreationDefinitions(objTemplate.RawData(0))
             objTemplate.WriteTemplate(strTemplate)
             SetMember(frm, "mobjAPIListener", New CHubAPIListener)
             Try
@@ -460,6 +459,7 @@ Public Class ManagerTests
             End Try
             Dim objItem As Object = CType(GetMember(frm, "mobjQueueItems").Values, IEnumerable).Cast(Of Object).Single(Function(q) CStr(q.Nickname) = strJob)
             Assert.Equal(2, CInt(objItem.DataEng.RecordCount))
+            Assert.True(CBool(objItem.DataEng.FieldExists("Customer")))
         End Using
     End Sub
 
