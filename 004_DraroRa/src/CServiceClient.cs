@@ -59,11 +59,15 @@ namespace DraroRa
         public void StopScan() => StopTryingConnections = true;
 
         /// <summary>
-        /// Whether the hub's user may see and use the bot. No bot has a users group here, so every
-        /// bot is Valid; Unknown without a bot.
+        /// Asks the service on the bot's computer whether the bot's Windows user is one of that
+        /// machine's users (Valid or Invalid); Unknown without a bot or an answer.
         /// </summary>
-        public genmBotStatusForSpecificUser TestBotUserIsValid(CBot objBot) =>
-            objBot == null ? genmBotStatusForSpecificUser.Unknown : genmBotStatusForSpecificUser.Valid;
+        public genmBotStatusForSpecificUser TestBotUserIsValid(CBot objBot)
+        {
+            object objValid = null;
+            return objBot != null && SendMsgToSvc(objBot.BotComputerName, genmServiceTransactionEventType.TestBotUserIsValid, ref objValid, objBot.WindowsUsername)
+                && objValid is genmBotStatusForSpecificUser venmValid ? venmValid : genmBotStatusForSpecificUser.Unknown;
+        }
 
         /// <summary>Sends a request to the service on strComputerName; False when it cannot be reached.</summary>
         public bool SendMsgToSvc(string strComputerName, genmServiceTransactionEventType venmType, ref object objReturn, object objParams)

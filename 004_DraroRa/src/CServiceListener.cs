@@ -1,6 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using System.Threading;
 using FOXDiag;
@@ -11,7 +12,8 @@ namespace DraroRa
     /// <summary>
     /// The service end on a bot machine (in FoxService): answers the hub's alive check and, for
     /// StartBot, starts FoxBot.exe from the service's own folder for the hub, unless a bot
-    /// already listens on the port asked for.
+    /// already listens on the port asked for; for TestBotUserIsValid, whether a user is one of
+    /// this machine's users.
     /// </summary>
     public class CServiceListener : IDisposable
     {
@@ -52,10 +54,16 @@ namespace DraroRa
                     return true;
                 case genmServiceTransactionEventType.StartBot:
                     return StartBot((string[])objParams);
+                case genmServiceTransactionEventType.TestBotUserIsValid:
+                    return TestBotUserIsValid((string)objParams);
                 default:
                     return null;
             }
         }
+
+        /// <summary>Valid when strUser names one of this machine's users (/etc/passwd), else Invalid.</summary>
+        private static genmBotStatusForSpecificUser TestBotUserIsValid(string strUser) =>
+            File.ReadLines("/etc/passwd").Any(strLine => strLine.Split(':')[0] == strUser) ? genmBotStatusForSpecificUser.Valid : genmBotStatusForSpecificUser.Invalid;
 
         /// <summary>
         /// aryParams: hub machine name, hub domain, Windows user, password, user kind, port ("0" =

@@ -3296,6 +3296,7 @@ End Enum
 Public Enum genmServiceTransactionEventType
     ClientRequest_CheckServiceAlive = 0
     StartBot = 1
+    TestBotUserIsValid = 2
 End Enum
 
 Public Enum genmSessionStatus

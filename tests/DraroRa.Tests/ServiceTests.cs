@@ -90,5 +90,20 @@ namespace DraroRa.Tests
                 Assert.False(objClient.ScanDomain(objScan, ref strDomain, ref intError, null, true));
             }
         }
+
+        [Fact]
+        public void TheServiceAnswersWhetherTheBotsUserIsOneOfItsMachinesUsers()
+        {
+            var objClient = new CServiceClient();
+            var objBot = new CBot(Environment.MachineName, 1) { WindowsUsername = "root" };
+            Assert.Equal(genmBotStatusForSpecificUser.Unknown, objClient.TestBotUserIsValid(objBot));
+            using (var objService = new CServiceListener())
+            {
+                objService.Initialize();
+                Assert.Equal(genmBotStatusForSpecificUser.Valid, objClient.TestBotUserIsValid(objBot));
+                objBot.WindowsUsername = "nosuchfoxbotuser";
+                Assert.Equal(genmBotStatusForSpecificUser.Invalid, objClient.TestBotUserIsValid(objBot));
+            }
+        }
     }
 }
