@@ -69,9 +69,10 @@ Partial Public Class frmManager
                 If mstrCommandLine.Trim <> "" Then
                 End If
 
-                ' mvenmStartupStep is checked again after the objects are instantiated. Step3 or
-                ' Step4 is shown directly and login is skipped; any other value goes on to login.
-                If mvenmStartupStep = genmManagerStartupStep.Step3_CreateRPB OrElse mvenmStartupStep = genmManagerStartupStep.Step4_CreateTrigger Then
+                ' mvenmStartupStep is checked again after the objects are instantiated. Step3,
+                ' Step4 or a refused licence's message is shown directly and login is skipped (the
+                ' users are read only behind the licence); any other value goes on to login.
+                If mvenmStartupStep = genmManagerStartupStep.Step3_CreateRPB OrElse mvenmStartupStep = genmManagerStartupStep.Step4_CreateTrigger OrElse mvenmStartupStep = genmManagerStartupStep.Startup_Step_ShowMsgBoxBlkFeat Then
                     '   If the Create Project has a command line overriding the state to "Add" then the power to change the startup step is given to the command line.
                     '   Otherwise, proceed to perform the normal tasks
                     ShowStep(mvenmStartupStep)

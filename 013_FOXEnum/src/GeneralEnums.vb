@@ -2614,7 +2614,8 @@ Public Enum genmManagerStartupStep
     STEP0_UNINITIALIZED = 0
     Starting = 1
     SetCurrentDirectory = 2
-    InitializingDiagProcess = 3
+    ' The hub builds its window and its diag before the splash, at step 0.
+    InitializingDiagProcess = STEP0_UNINITIALIZED
     UpgradeEnvironment = 4
     ActivatingLicense = 5
     Startup_Step_ShowMsgBoxBlkFeat = 6
@@ -3401,7 +3402,8 @@ Public Enum genmStackType
 End Enum
 
 Public Enum genmStartupStep
-    genmStartBeginLoadFinish = 0
+    ' No hub step is of this type (ApplyTheme compares it with genmManagerStartupStep): it shares none of their numbers.
+    genmStartBeginLoadFinish = -1
 End Enum
 
 Public Enum genmStayOnTopPreference

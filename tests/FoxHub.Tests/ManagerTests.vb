@@ -94,13 +94,19 @@ Public Class ManagerTests
         Return frm
     End Function
 
+    ''' <summary>The start stops at the licence's message, and its window logs nothing on the way (no unset object, no unknown view).</summary>
     <Fact>
     Public Sub StartStopsAtTheLicenceRefusal()
+        Dim swLog As New IO.StringWriter
+        Dim objListener As New TextWriterTraceListener(swLog)
+        Trace.Listeners.Add(objListener)
         Using frm As frmManager = StartHub()
+            Trace.Listeners.Remove(objListener)
             Dim objMsg As ucStartupMsg_MsgWithClose = Find(Of ucStartupMsg_MsgWithClose)(frm)
             Assert.NotNull(objMsg)
             Assert.Contains("Invalid Licensing Library", objMsg.Message)
             Assert.True(objMsg.Visible)
+            Assert.DoesNotContain("{frmManager}", swLog.ToString())
         End Using
     End Sub
 
