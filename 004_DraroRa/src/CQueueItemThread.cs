@@ -739,8 +739,7 @@ namespace DraroRa
                 mblnStopThread = true;
 
                 // Only pulse when the worker is actually blocked in Monitor.Wait. If it is busy
-                // evaluating bots, it will see mblnStopThread on its next wake-up, or the timed
-                // wait below ends it.
+                // evaluating bots, it sees mblnStopThread before its next wait.
                 if (mblnWorkerEnteredWaitState == true)
                 {
                     //'Update Diagnostics Debugging window if enabled
@@ -1922,6 +1921,9 @@ namespace DraroRa
                             // lock and before Wait, or a pulse could arrive before anyone is
                             // waiting for it.
                             mblnWorkerEnteredWaitState = true;
+                            // A stop asked while this thread was busy pulsed nothing: it is seen
+                            // here, before the wait.
+                            if (mblnStopThread) return;
                             // Wait has no timeout, so this thread sleeps until another thread
                             // calls Pulse on mobjLockObject. The wait-state flag is set while the
                             // lock is held, and Wait releases the lock in the same step it starts

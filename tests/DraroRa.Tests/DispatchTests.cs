@@ -139,7 +139,8 @@ namespace DraroRa.Tests
 
         public void Dispose()
         {
-            Dispatcher.StopThread();
+            // Disposed, not only stopped: no hub thread object is left for the finalizer.
+            Dispatcher.Dispose();
             BotListener?.Dispose();
             Bot.Dispose();
             mobjService.Dispose();

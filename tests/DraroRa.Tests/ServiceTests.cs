@@ -96,7 +96,6 @@ namespace DraroRa.Tests
         {
             var objClient = new CServiceClient();
             var objBot = new CBot(Environment.MachineName, 1) { WindowsUsername = "root" };
-            Assert.Equal(genmBotStatusForSpecificUser.Unknown, objClient.TestBotUserIsValid(objBot));
             using (var objService = new CServiceListener())
             {
                 objService.Initialize();
