@@ -32,10 +32,10 @@ namespace DraroRa.Tests
             Assert.False(new CSharpCodeProvider().CompileAssemblyFromSource(objOptions, mstrFAKE_BOT).Errors.HasErrors);
 
             Process.Start("mono-service", "-l:" + strLock + " -d:" + strDir + " FoxService.exe").WaitForExit();
+            var objClient = new CServiceClient();
+            object objReply = null;
             try
             {
-                var objClient = new CServiceClient();
-                object objReply = null;
                 for (int i = 0; i < 50 && !objClient.SendMsgToSvc(Environment.MachineName, genmServiceTransactionEventType.ClientRequest_CheckServiceAlive, ref objReply, null); i++)
                     Thread.Sleep(200);
                 Assert.Equal(true, objReply);
@@ -55,6 +55,9 @@ namespace DraroRa.Tests
                     Process.Start("kill", objService.Id.ToString()).WaitForExit();
                     objService.WaitForExit(10000);
                     File.Delete(strLock);
+                    // Not a child of this process: it is gone when its port no longer answers.
+                    for (int i = 0; i < 50 && objClient.SendMsgToSvc(Environment.MachineName, genmServiceTransactionEventType.ClientRequest_CheckServiceAlive, ref objReply, null); i++)
+                        Thread.Sleep(200);
                 }
                 File.Delete(Path.Combine(strDir, "FoxBot.exe"));
             }
