@@ -29,4 +29,6 @@ End Class
 ''' The options of one expression builder request, handed from the session to its window.
 ''' </summary>
 Public Class CExpBldrArgs
+    ''' <summary>The expression's text, handed back edited.</summary>
+    Public Property Expression As String = String.Empty
 End Class

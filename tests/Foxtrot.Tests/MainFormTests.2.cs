@@ -354,5 +354,20 @@ namespace Foxtrot.Tests
                 Assert.True(objProject.LookupLists.ItemExists("Codes Copy"));
             });
         }
+
+        /// <summary>The session's expression builder request prompts for the expression's text and hands it back edited.</summary>
+        [Fact]
+        public void ExpressionBuilderHandsBackTheEditedText()
+        {
+            using (var frm = NewFormWithSession())
+            {
+                var objArgs = new FOXCore.CExpBldrArgs { Expression = "[%Total]" };
+                string strShown = null;
+                AnswerDialog(frmPrompt => { Control txtValue = frmPrompt.Controls.Find("txtValue", true)[0]; strShown = txtValue.Text; txtValue.Text = "[%Total] + 1"; });
+                Assert.True(Session(frm).ShowExpressionBuilder(ref objArgs));
+                Assert.Equal("[%Total]", strShown);
+                Assert.Equal("[%Total] + 1", objArgs.Expression);
+            }
+        }
     }
 }
