@@ -74,9 +74,67 @@ Public Class frmMsgListener
     Inherits Form
 End Class
 
-''' <summary>The mouse recorder's window.</summary>
+''' <summary>
+''' The mouse recorder's window: between Start and Stop it samples the pointer as Mono reads it
+''' from the display (off this window) and records its moves and button presses and releases as
+''' mouse events; Stop hands them on through Recorded.
+''' </summary>
 Public Class frmMouseRoutine
     Inherits Form
+
+    Public Event Recorded(colMouseEvents As ValraRa.CMouseEvents)
+
+    Private Shared ReadOnly maryButtons As (Button As MouseButtons, Down As genmMouseButtonEvent, Up As genmMouseButtonEvent)() = {
+        (MouseButtons.Left, genmMouseButtonEvent.LeftButtonDown, genmMouseButtonEvent.LeftButtonUp),
+        (MouseButtons.Right, genmMouseButtonEvent.RightButtonDown, genmMouseButtonEvent.RightButtonUp),
+        (MouseButtons.Middle, genmMouseButtonEvent.MiddleButtonDown, genmMouseButtonEvent.MiddleButtonUp)}
+    Private WithEvents btnStart As New Button With {.Name = "btnStart", .Text = "Start", .Location = New Point(8, 8)}
+    Private WithEvents btnStop As New Button With {.Name = "btnStop", .Text = "Stop", .Location = New Point(90, 8), .Enabled = False}
+    Private lblCount As New Label With {.Name = "lblCount", .Location = New Point(8, 40), .AutoSize = True, .Text = "0 mouse events"}
+    Private WithEvents tmrSample As New Timer With {.Interval = 20}
+    Private mcolMouseEvents As ValraRa.CMouseEvents
+    Private mptLast As Point
+    Private menmLastButtons As MouseButtons
+
+    Public Sub New()
+        Me.ClientSize = New Size(180, 64)
+        Me.Controls.AddRange({btnStart, btnStop, lblCount})
+    End Sub
+
+    Private Sub btnStart_Click(sender As Object, e As EventArgs) Handles btnStart.Click
+        mcolMouseEvents = New ValraRa.CMouseEvents
+        mptLast = New Point(Integer.MinValue, Integer.MinValue)
+        menmLastButtons = MouseButtons.None
+        btnStart.Enabled = False
+        btnStop.Enabled = True
+        tmrSample.Start()
+    End Sub
+
+    Private Sub tmrSample_Tick(sender As Object, e As EventArgs) Handles tmrSample.Tick
+        Dim ptNow As Point = Control.MousePosition
+        Dim enmButtons As MouseButtons = Control.MouseButtons
+        If Bounds.Contains(ptNow) Then Return
+        If ptNow <> mptLast Then AddMouseEvent(genmMouseButtonEvent.MouseMove, ptNow)
+        For Each objButton In maryButtons
+            If (enmButtons And objButton.Button) <> (menmLastButtons And objButton.Button) Then
+                AddMouseEvent(If((enmButtons And objButton.Button) <> 0, objButton.Down, objButton.Up), ptNow)
+            End If
+        Next
+        mptLast = ptNow
+        menmLastButtons = enmButtons
+    End Sub
+
+    Private Sub AddMouseEvent(enmEvent As genmMouseButtonEvent, ptAt As Point)
+        mcolMouseEvents.Add(New ValraRa.CMouseEvent(Nothing, enmEvent, ptAt.X, ptAt.Y))
+        lblCount.Text = mcolMouseEvents.Count & " mouse events"
+    End Sub
+
+    Private Sub btnStop_Click(sender As Object, e As EventArgs) Handles btnStop.Click
+        tmrSample.Stop()
+        btnStart.Enabled = True
+        btnStop.Enabled = False
+        RaiseEvent Recorded(mcolMouseEvents)
+    End Sub
 End Class
 
 ''' <summary>The small window of a bot run from the hub.</summary>
