@@ -198,14 +198,21 @@ namespace DraroRa.Tests
             using (var objRig = new CHubRig())
             {
                 List<string> lstSeen = AnswerRecordsSlowly(objRig, 300);
+                CQueueItem objLow = null;
+                bool blnWaited = false;
+                // The lower item is queued while the bot answers the higher one's first record.
+                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
+                {
+                    if (e.Type != genmBotTransactionEventType.ProcessRecord || objLow != null) return;
+                    objLow = objRig.Queue(2, 2, "Zed");
+                    objLow.QueueItemRunStateChanged += (o, a) => blnWaited |= objLow.QueueItemRunState == genmMgrQueueItemRunState.WaitingToRun;
+                    objRig.QueueItems.RaiseEvent_AddedQueueItem();
+                };
                 objRig.Queue(1, 1, "Ann", "Bob");
                 objRig.QueueItems.RaiseEvent_AddedQueueItem();
-                Assert.True(CHubRig.WaitFor(() => { lock (lstSeen) return lstSeen.Count > 0; }));
-                CQueueItem objLow = objRig.Queue(2, 2, "Zed");
-                objRig.QueueItems.RaiseEvent_AddedQueueItem();
-                Assert.True(CHubRig.WaitFor(() => objLow.QueueItemRunState == genmMgrQueueItemRunState.WaitingToRun, 5));
 
-                Assert.True(CHubRig.WaitFor(() => objLow.CompletedRecords == 1));
+                Assert.True(CHubRig.WaitFor(() => objLow != null && objLow.CompletedRecords == 1));
+                Assert.True(blnWaited);
                 lock (lstSeen) Assert.Equal(new[] { "Ann", "Bob", "Zed" }, lstSeen);
             }
         }
