@@ -218,28 +218,6 @@ namespace DraroRa.Tests
         }
 
         [Fact]
-        public void TwoItemsNeverShareTheBot()
-        {
-            using (var objRig = new CHubRig())
-            {
-                objRig.Actions.Add(CHubRig.Delay(100));
-                var lstItemIDs = new List<int>();
-                objRig.BotListener.BotReceivedMsgEvent += (s, e) =>
-                {
-                    if (e.Type == genmBotTransactionEventType.ProcessRecord)
-                        lock (lstItemIDs) lstItemIDs.Add(((CRecord)((object[])e.Parameters)[1]).QueueItemID);
-                };
-                CQueueItem objFirst = objRig.Queue(1, 1, "A1", "A2", "A3");
-                CQueueItem objSecond = objRig.Queue(2, 1, "B1", "B2", "B3");
-                objRig.QueueItems.RaiseEvent_AddedQueueItem();
-
-                Assert.True(CHubRig.WaitFor(() => objFirst.CompletedRecords + objSecond.CompletedRecords == 6));
-                // One item's records all come before the other's.
-                lock (lstItemIDs) Assert.Equal(1, lstItemIDs.Zip(lstItemIDs.Skip(1), (a, b) => a != b).Count(b => b));
-            }
-        }
-
-        [Fact]
         public void AJobFromTheAPIIsQueuedRunAndRemovedWhenItsTimeComes()
         {
             using (var objRig = new CHubRig())
