@@ -19,6 +19,8 @@ namespace Foxtrot.Tests
         [Fact]
         public void RecordedMouseSequencePastesAsAMouseMove()
         {
+            // The recorder samples the pointer on its timer: the form's messages run for 300 ms.
+            void Pump() { for (var objWatch = Stopwatch.StartNew(); objWatch.ElapsedMilliseconds < 300; Thread.Sleep(10)) Application.DoEvents(); }
             WithTask((frm, objTask) =>
             {
                 Menu(frm, "mnuToolsRecordMouse");
@@ -31,10 +33,10 @@ namespace Foxtrot.Tests
                     Find<Button>(frmRecorder, o => o.Name == "btnStart").PerformClick();
                     foreach (string strStep in new[] { "mousedown 1", "mouseup 1", "mousemove_relative 30 20" })
                     {
-                        for (var objWatch = Stopwatch.StartNew(); objWatch.ElapsedMilliseconds < 300; Thread.Sleep(10)) Application.DoEvents();
+                        Pump();
                         Process.Start("xdotool", strStep).WaitForExit();
                     }
-                    for (var objWatch = Stopwatch.StartNew(); objWatch.ElapsedMilliseconds < 300; Thread.Sleep(10)) Application.DoEvents();
+                    Pump();
                     Find<Button>(frmRecorder, o => o.Name == "btnStop").PerformClick();
                     Menu(frm, "mnuEditPaste");
                     CAction objPasted = objTask.get_Action(1);
