@@ -41,7 +41,10 @@ namespace DraroRa
                 objBot.BotRunState != genmBotRunState.Error && objBot.BotRunState != genmBotRunState.Bot_Error;
         }
 
-        /// <summary>Sends a request the bot answers with [version, state, detail], and sets that state on objBot.</summary>
+        /// <summary>
+        /// Sends a request the bot answers with [version, state, detail], or for a data job [version, current
+        /// record, state, detail], and sets that state on objBot.
+        /// </summary>
         internal bool AskState(CBot objBot, genmBotTransactionEventType venmType, object[] aryParams)
         {
             object objReturn = null;
@@ -49,7 +52,8 @@ namespace DraroRa
                 return false;
             object[] aryReturn = objReturn as object[];
             if (aryReturn == null || aryReturn.Length < 3) return false;
-            objBot.SetBotRunState((genmBotRunState)aryReturn[1], (genmBotRunState_Detail)aryReturn[2], true);
+            int intState = aryReturn.Length - 2;
+            objBot.SetBotRunState((genmBotRunState)aryReturn[intState], (genmBotRunState_Detail)aryReturn[intState + 1], true);
             return true;
         }
 

@@ -85,7 +85,7 @@ namespace DraroRa
             }
         }
 
-        /// <summary>Asks the bot to pause; the bot's answer [version, state, detail] is set on objBot.</summary>
+        /// <summary>Asks the bot to pause; the state and detail of its answer are set on objBot.</summary>
         public bool PauseRunningBot(ref CBot objBot) => AskBot(objBot, genmBotTransactionEventType.PauseRunningBot);
 
         /// <summary>Reads the bot's run state [version, state, detail] into objBot.</summary>

@@ -56,7 +56,13 @@ Partial Public Class frmManager
 
                         Select Case strKey
                             Case mstrPOPUPMENU_QUEUE_RUN
-                                ucRunningView_FTMgr1.DoCmd_StartSelectedProject(ucRunningView_FTMgr1.GetSelectedQueueItem(), False)
+                                ' As the row's status button: a paused item resumes, any other starts.
+                                Dim objQueueItem As CQueueItem = ucRunningView_FTMgr1.GetSelectedQueueItem()
+                                If objQueueItem IsNot Nothing AndAlso objQueueItem.QueueItemRunState = genmMgrQueueItemRunState.Paused Then
+                                    ucRunningView_FTMgr1.DoCmd_ResumeSelectedQueueItem(objQueueItem, False)
+                                Else
+                                    ucRunningView_FTMgr1.DoCmd_StartSelectedProject(objQueueItem, False)
+                                End If
 
                             Case mstrPOPUPMENU_QUEUE_STOP
                                 ucRunningView_FTMgr1.DoCmd_StopSelectedQueueItem(ucRunningView_FTMgr1.GetSelectedQueueItem(), False)

@@ -151,7 +151,7 @@ Partial Public Class ucBotView_FTMgr
     Private mlstBotsToReset As List(Of DraroRa.CBot)
 
     'General Drawing Variables
-    Private mlstbuttonHotSpots As List(Of Rectangle)
+    Private mlstbuttonHotSpots As List(Of Rectangle) = New List(Of Rectangle)
     Private mstrActiveButton_Name As String
     ''' <summary>
     ''' Rectangle is a structure compared by value, so two buttons with identical bounds share one

@@ -3889,9 +3889,9 @@ Public Enum genmWindowsUser
     menmWindowsUser_Active = 1
     menmWindowsUser_Exact = 2
     CORP_Service = 3
-    BotUser_Owner = menmWindowsUser_Active
-    CORP_User = menmWindowsUser_Active
-    BotUser_Action = menmWindowsUser_Exact
+    BotUser_Owner = menmWindowsUser_Exact
+    CORP_User = menmWindowsUser_Exact
+    BotUser_Action = menmWindowsUser_Active
     SPECIFY_USER = menmWindowsUser_Exact
     Robot = CORP_Service
 End Enum

@@ -137,8 +137,9 @@ Partial Public Class CSession
                 If mobjDiag.IsTraceOn() Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "Exitinng -> call to ResumeRunningBot for a 'DATA JOB'.")
             End If
 
-            ' Set the session RPABotRecord, to be passed back to the Botmanager...
-            mobjCurrentRecord.FieldValueDictionary = mobjEngine_Database.RPABotRecord
+            ' Set the session RPABotRecord, to be passed back to the Botmanager... An idle bot that has had
+            ' no record yet passes back Nothing as its record, and still its state.
+            If mobjCurrentRecord IsNot Nothing Then mobjCurrentRecord.FieldValueDictionary = mobjEngine_Database.RPABotRecord
 
             'Send back to the Robot... (NOTE: State and StateDetail are not changed by the ResumeBot function ... just passed back to the Bot EXE...
             objErrArray(1) = mobjCurrentRecord

@@ -346,15 +346,23 @@ namespace DraroRa.Tests
             }
         }
 
-        /// <summary>An idle bot that the hub pauses and resumes (no botflow runs) still closes when its hub asks.</summary>
+        /// <summary>
+        /// An idle bot that the hub pauses (as its Bots view does) and resumes (no botflow runs) still closes
+        /// when its hub asks; the state it answers the pause with is set on the hub's bot.
+        /// </summary>
         [Fact]
         public void AnIdleBotPausedAndResumedStillClosesForItsHub()
         {
             using (var objRig = new CHubRig())
             {
+                CBot objBot = objRig.Bots[1];
+                bool blnPaused = false;
+                Assert.True(CHubRig.Pumping(() => blnPaused = new CServiceClient().PauseRunningBot(ref objBot), 10));
+                Assert.True(blnPaused);
+                Assert.Equal(((CBotRunState)CHubRig.Member(objRig.Bot, "mobjBotRunState")).BotRunState, objBot.BotRunState);
                 var objClient = new CBotClient { UseCustomPort = true, CustomPort = objRig.Port.ToString() };
                 object objReply = null;
-                foreach (var venmType in new[] { genmBotTransactionEventType.PauseBot, genmBotTransactionEventType.ResumeBot, genmBotTransactionEventType.CloseBot })
+                foreach (var venmType in new[] { genmBotTransactionEventType.ResumeBot, genmBotTransactionEventType.CloseBot })
                     Assert.True(CHubRig.Pumping(() => objClient.SendMsgToBot(Environment.MachineName, venmType, ref objReply, new object[] { venmType == genmBotTransactionEventType.CloseBot ? Environment.MachineName : "1.0.0.0" }), 10), venmType.ToString());
                 Assert.True(objRig.Bot.IsDisposed);
             }

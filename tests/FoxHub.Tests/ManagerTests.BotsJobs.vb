@@ -66,6 +66,36 @@ Partial Public Class ManagerTests
     End Sub
 
     ''' <summary>
+    ''' The Bots view's user check asks this machine's service about the user of each Exact bot: one whose
+    ''' user the machine lacks shows Offline; one with root, and an Active bot (no user, as its dialog adds
+    ''' it), show the state the service gives them.
+    ''' </summary>
+    <Fact>
+    Public Sub BotsViewShowsOfflineTheExactBotWhoseUserTheMachineLacks()
+        Using frm As frmManager = StartHubBehindLicence(), objService As New DraroRa.CServiceListener
+            objService.Initialize()
+            Dim strMadeUp As String = "nosuch" & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim objBots As Object = GetMember(frm, "mobjSession").Bots
+            For Each objOld As Object In CType(objBots.Values, IEnumerable).Cast(Of Object).Where(Function(b) CStr(b.BotComputerName) = "127.0.0.1").ToList()
+                GetMember(frm, "mobjMgrConfig").RemoveBot(objOld)
+                objBots.RemoveByKey(CInt(objOld.BotID))
+            Next
+            Dim objBotView As Object = GetMember(frm, "ucBotView_FTMgr1")
+            objBotView.DoCmd_AddBot("127.0.0.1", "", "", genmWindowsUser.menmWindowsUser_Active, 0)
+            For Each strUser As String In {"root", strMadeUp}
+                objBotView.DoCmd_AddBot("127.0.0.1", "", strUser, genmWindowsUser.menmWindowsUser_Exact, 0)
+            Next
+            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.BotScreen)
+            Dim objGrid As Object = objBotView.GetType().GetProperty("UcGrid1", menmFLAGS).GetValue(objBotView)
+            Dim fnStatus As Func(Of String, genmWindowsUser, String) =
+                Function(strUser, venmUser) Enumerable.Range(1, CInt(objGrid.RowCount)).Where(Function(i) objGrid.GetRowTag(i).BotComputerName = "127.0.0.1" AndAlso objGrid.GetRowTag(i).WindowsUsername = strUser AndAlso objGrid.GetRowTag(i).WindowsUser = venmUser).Select(Function(i) CStr(objGrid.Cell(i, objGrid.ColumnNoByColumnKey("COLUMN_STATUS")).Text)).Single()
+            Assert.True(WaitUntil(Function() fnStatus(strMadeUp, genmWindowsUser.menmWindowsUser_Exact) = "Offline", 10))
+            Assert.Equal("Online", fnStatus("root", genmWindowsUser.menmWindowsUser_Exact))
+            Assert.Equal("Online", fnStatus("", genmWindowsUser.menmWindowsUser_Active))
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Find in the Bots view's popup: frmScan's scan finds this machine's service (started here as the
     ''' service does), its completion fills the list, and the found bot checked and taken with OK is stored.
     ''' </summary>

@@ -262,21 +262,48 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
-    ''' <summary>A stopped queue item runs again from the Running view's menu: Stop, then Run, which completes it on the real bot.</summary>
+    ''' <summary>
+    ''' The Running view's menu on the real bot: Pause, then Run, on a running item resumes it, and it
+    ''' completes and reaches the history; Stop, then Run, on the completed item completes it again.
+    ''' </summary>
     <Fact>
-    Public Sub RunningViewMenuRunsAStoppedItemAgain()
+    Public Sub RunningViewMenuResumesAPausedItemAndRunsAStoppedOneAgain()
         WithRealBots(Sub(frm, aryBots, lstBotIDs)
                          Dim strJob As String = "Rerun " & Guid.NewGuid().ToString("N").Substring(0, 6)
                          Dim objProject As FOXProject.CProject = NewProject(strJob)
+                         Dim objDelay As New FOXProject.CAction With {.ActionType = genmAction.Delay}
+                         objDelay.ExtProp.SetValue("WAITUNIT", "0")
+                         objDelay.ExtProp.SetValue("WAITSECONDS", "3")
+                         objProject.Task("Main", Nothing).AddAction(objDelay, 1, False)
+                         Assert.True(objProject.SaveProject())
                          GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer)(lstBotIDs), genmMgrJobType.Solo, CType(0, genmDataSourceType), "", 0)
-                         Dim objItem As DraroRa.CQueueItem = RunUntilCompleted(frm, strJob)
-                         Dim objView As Object = ShowRunningView(frm)
-                         For Each strKey As String In {"mnuPopupQueueStop", "mnuPopupQueueRun"}
+                         Dim objQueue As DraroRa.CQueueItems = GetMember(frm, "mobjQueueItems")
+                         Dim objItem As DraroRa.CQueueItem = Nothing
+                         SelectJob(frm, strJob)
+                         Dim objView As Object = Nothing
+                         ' Pause is clicked while the bot runs the botflow (the bot answers on this thread, within its run).
+                         Using tmrPause As New Timer With {.Interval = 20}
+                             AddHandler tmrPause.Tick, Sub()
+                                                           objItem = objQueue.Values.FirstOrDefault(Function(q) q.Nickname = strJob)
+                                                           If objItem Is Nothing OrElse BotMember(aryBots(0), "mobjSession").Run.RunState <> genmRunState.Running Then Exit Sub
+                                                           tmrPause.Stop()
+                                                           objView = ShowRunningView(frm)
+                                                           SelectRow(objView, objItem)
+                                                           ClickPopup(frm, "mnuPopupQueuePause")
+                                                       End Sub
+                             tmrPause.Start()
+                             WithModalsClosed(frm, Sub()
+                                                       GetMember(frm, "ucJobView_FTMgr1").DoCmd_RunJob()
+                                                       Assert.True(WaitUntil(Function() objItem IsNot Nothing AndAlso objItem.QueueItemRunState = genmMgrQueueItemRunState.Paused))
+                                                   End Sub, AddressOf AnswerYes)
+                         End Using
+                         For Each strKey As String In {"mnuPopupQueueRun", "mnuPopupQueueStop", "mnuPopupQueueRun"}
                              SelectRow(objView, objItem)
                              WithModalsClosed(frm, Sub() ClickPopup(frm, strKey), AddressOf AnswerYes)
-                             If strKey.EndsWith("Stop") Then Assert.True(WaitUntil(Function() objItem.QueueItemRunState = genmMgrQueueItemRunState.Stopped, 10))
+                             Dim venmState As genmMgrQueueItemRunState = If(strKey.EndsWith("Stop"), genmMgrQueueItemRunState.Stopped, genmMgrQueueItemRunState.Completed)
+                             Assert.True(WaitUntil(Function() objItem.QueueItemRunState = venmState), strKey)
+                             If venmState = genmMgrQueueItemRunState.Completed Then Assert.True(WaitUntil(Function() StoredHistory(frm, strJob) IsNot Nothing, 5))
                          Next
-                         Assert.True(WaitUntil(Function() objItem.QueueItemRunState = genmMgrQueueItemRunState.Completed))
                      End Sub, 12655)
     End Sub
 End Class
