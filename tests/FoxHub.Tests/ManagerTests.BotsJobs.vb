@@ -16,6 +16,15 @@ Partial Public Class ManagerTests
         Return CType(GetMember(frm, "mobjSession").Bots.Values, IEnumerable).Cast(Of Object).Single(Function(b) CStr(b.BotComputerName) = strBot)
     End Function
 
+    ''' <summary>Removes the hub's bots that fnOld picks from its session and from FTManager.mdb.</summary>
+    Private Shared Sub RemoveBots(ByVal frm As frmManager, ByVal fnOld As Func(Of Object, Boolean))
+        Dim objBots As Object = GetMember(frm, "mobjSession").Bots
+        For Each objOld As Object In CType(objBots.Values, IEnumerable).Cast(Of Object).Where(fnOld).ToList()
+            GetMember(frm, "mobjMgrConfig").RemoveBot(objOld)
+            objBots.RemoveByKey(CInt(objOld.BotID))
+        Next
+    End Sub
+
     ''' <summary>A popup menu item of the hub's current view, as the toolbar raises it.</summary>
     Private Shared Sub ClickPopup(ByVal frm As frmManager, ByVal strKey As String)
         CallMember(frm, "tbrMain_MenuItemClicked", strKey, "", False)
@@ -75,11 +84,7 @@ Partial Public Class ManagerTests
         Using frm As frmManager = StartHubBehindLicence(), objService As New DraroRa.CServiceListener
             objService.Initialize()
             Dim strMadeUp As String = "nosuch" & Guid.NewGuid().ToString("N").Substring(0, 6)
-            Dim objBots As Object = GetMember(frm, "mobjSession").Bots
-            For Each objOld As Object In CType(objBots.Values, IEnumerable).Cast(Of Object).Where(Function(b) CStr(b.BotComputerName) = "127.0.0.1").ToList()
-                GetMember(frm, "mobjMgrConfig").RemoveBot(objOld)
-                objBots.RemoveByKey(CInt(objOld.BotID))
-            Next
+            RemoveBots(frm, Function(b) CStr(b.BotComputerName) = "127.0.0.1")
             Dim objBotView As Object = GetMember(frm, "ucBotView_FTMgr1")
             objBotView.DoCmd_AddBot("127.0.0.1", "", "", genmWindowsUser.menmWindowsUser_Active, 0)
             For Each strUser As String In {"root", strMadeUp}
@@ -103,12 +108,8 @@ Partial Public Class ManagerTests
     Public Sub BotsViewScanFindsAndAddsThisMachine()
         Using frm As frmManager = StartHubBehindLicence(), objService As New DraroRa.CServiceListener
             objService.Initialize()
-            Dim objBots As Object = GetMember(frm, "mobjSession").Bots
             ' Only a stored bot of this machine added as the scan adds it would make the add a duplicate.
-            For Each objOld As Object In CType(objBots.Values, IEnumerable).Cast(Of Object).Where(Function(b) String.Equals(CStr(b.BotComputerName), Environment.MachineName, StringComparison.OrdinalIgnoreCase) AndAlso b.WindowsUser = genmWindowsUser.CORP_Service).ToList()
-                GetMember(frm, "mobjMgrConfig").RemoveBot(objOld)
-                objBots.RemoveByKey(CInt(objOld.BotID))
-            Next
+            RemoveBots(frm, Function(b) String.Equals(CStr(b.BotComputerName), Environment.MachineName, StringComparison.OrdinalIgnoreCase) AndAlso b.WindowsUser = genmWindowsUser.CORP_Service)
             CallMember(frm, "HandleMainNavBar_Click", genmMgrView.BotScreen)
             Pump()
             Dim strCompleted As String = Nothing

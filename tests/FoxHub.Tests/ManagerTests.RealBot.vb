@@ -63,10 +63,7 @@ Partial Public Class ManagerTests
                 objSession.QueueItemsThread.StartThread(objSession.Diag, objSession.QueueItems, objSession.Bots, objSession.ServiceClient)
                 ' This machine answers to its name and to localhost: one bot under each, on its own port.
                 Dim aryNames As String() = {Environment.MachineName, "localhost"}
-                For Each objOld As Object In CType(objSession.Bots.Values, IEnumerable).Cast(Of Object).Where(Function(b) aryNames.Contains(CStr(b.BotComputerName), StringComparer.OrdinalIgnoreCase)).ToList()
-                    GetMember(frm, "mobjMgrConfig").RemoveBot(objOld)
-                    objSession.Bots.RemoveByKey(CInt(objOld.BotID))
-                Next
+                RemoveBots(frm, Function(b) aryNames.Contains(CStr(b.BotComputerName), StringComparer.OrdinalIgnoreCase))
                 Dim lstBotIDs As New List(Of Integer)
                 For i As Integer = 0 To aryPorts.Length - 1
                     GetMember(frm, "ucBotView_FTMgr1").DoCmd_AddBot(aryNames(i), "", "", genmWindowsUser.NONE, aryPorts(i))
