@@ -261,10 +261,9 @@ namespace IxsaZo
 			bool blnFound = false;
 			try
 			{
-				// The loop starts at 1 and stops before base.Count, so with one-based positions
-				// the last entry is never checked, and with zero-based ones the first is skipped;
-				// an empty or single-entry collection always returns false.
-				for (intIndex = 1; intIndex < base.Count; intIndex++)
+				// The loop runs from 1 through base.Count, so with one-based positions every
+				// entry is checked; an empty collection always returns false.
+				for (intIndex = 1; intIndex <= base.Count; intIndex++)
 				{
 					objNWCConnection = NWCConnection(intIndex);
 					if (mobjDiag != null && mobjDiag.IsTraceOn) mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Checking Connection " + objNWCConnection.Letter + " -> (objNWCConnection.NWCName=//" + objNWCConnection.NWCName + "//)", 0, 0, false, genmTraceLineColor.Black, true, false);
@@ -536,6 +535,7 @@ namespace IxsaZo
 				if (objNewNWCConnection == null) return;
 
 				strNewLetter = strNewLetter.Trim().ToUpper();
+				if (strOrigLetter != strNewLetter && ItemExists(strNewLetter) && NWCConnection(strNewLetter) != objNewNWCConnection) return;
 
 				// Nothing changed, so return early without raising NWCConnectionChanged or marking
 				// the set dirty.
@@ -558,9 +558,9 @@ namespace IxsaZo
 
 
 				// strOrigLetter is not trimmed or upper-cased, so " a" against "A" counts as a
-				// letter change and re-keys the entry even though the letter is the same. No check
-				// is made that strNewLetter is free; if it is taken, base.Add throws after the
-				// Remove, the catch swallows it, and the entry is left out of the collection.
+				// letter change and re-keys the entry even though the letter is the same. A
+				// strNewLetter already held by another connection is rejected earlier, before
+				// anything is changed.
 				if (strOrigLetter != strNewLetter)
 				{
 					//Remove the item from the collection under this strOrigLetter
