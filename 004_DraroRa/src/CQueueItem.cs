@@ -2625,11 +2625,12 @@ namespace DraroRa
             {
                 if (!String.IsNullOrEmpty(strStartdateToCopy))
                 {
-                    this.mblnProjectStarted = true;
-
-                    // A string that fails to parse still marks the project as started, with
-                    // mdatStart at DateTime.MinValue.
+                    // A string that fails to parse, or the minimum date of an item that never
+                    // started, leaves mdatStart at DateTime.MinValue and marks the project as not
+                    // started.
                     DateTime.TryParse(strStartdateToCopy, out mdatStart);
+
+                    this.mblnProjectStarted = mdatStart != DateTime.MinValue;
 
                 }
                 else
