@@ -194,9 +194,13 @@ namespace DraroRa
                     while (this.Count > 0)
                     {
                         // Each pass removes the position equal to Count, so earlier positions
-                        // never shift while the loop empties the collection, and each thread is
-                        // disposed before it leaves.
-                        RemoveByIndex(this.Count);
+                        // never shift while the loop empties the collection, and each thread it
+                        // removes is disposed before it leaves; a pass that cannot remove its
+                        // entry ends the loop and leaves the rest to Clear below.
+                        if (!RemoveByIndex(this.Count))
+                        {
+                            break;
+                        }
                     }
                 }
 
