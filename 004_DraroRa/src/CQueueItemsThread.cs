@@ -978,7 +978,7 @@ namespace DraroRa
 
                 // A background worker can also be in WaitSleepJoin or AbortRequested states, and
                 // these are waited on the same as running.
-                while (mobjThread.ThreadState != ThreadState.Stopped && mobjThread.ThreadState != ThreadState.Aborted)
+                while (mobjThread.IsAlive)
                 {
                     if (objTimer.GetElapsedMillisecs(false, ref strTimerStatus) > dblTimeoutMS)
                     {
@@ -989,7 +989,7 @@ namespace DraroRa
                     Application.DoEvents();
                 }
 
-                if (mobjThread.ThreadState != ThreadState.Stopped && mobjThread.ThreadState != ThreadState.Aborted)
+                if (mobjThread.IsAlive)
                 {
                    
                     if (mobjDiag != null && mobjDiag.IsTraceOn)
@@ -1011,7 +1011,7 @@ namespace DraroRa
 
                     objTimer.StartTimer();
 
-                    while (mobjThread.ThreadState != ThreadState.Stopped && mobjThread.ThreadState != ThreadState.Aborted)
+                    while (mobjThread.IsAlive)
                     {
                         if (objTimer.GetElapsedMillisecs(false, ref strTimerStatus) > dblTimeoutMS)
                         {
@@ -1022,7 +1022,7 @@ namespace DraroRa
                         Application.DoEvents();
                     }
 
-                    if (mobjThread.ThreadState == ThreadState.Stopped || mobjThread.ThreadState == ThreadState.Aborted)
+                    if (!mobjThread.IsAlive)
                     {
                         if (mobjDiag != null && mobjDiag.IsTraceOn)
                         {
@@ -1679,6 +1679,12 @@ namespace DraroRa
                             // lost.
                             mblnWorkerEnteredWaitState = true; // will be switched Back to False if Monitor.Wait() -> returns True
                                                              // -->>
+
+                            // Check again under the lock for an item added before the flag was set
+                            if (mobjQueueItems.Count != 0 && !AllQueueItemsHaveRunningThreads())
+                            {
+                                continue;
+                            }
 
                             // signal that we're 'free' and prepared waiting for some additional work (and Thread.Abort() almost never works .. Abort() won't kill the topmost instance)
                             if (Monitor.Wait(mobjLockObject))
