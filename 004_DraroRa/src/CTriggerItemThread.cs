@@ -87,6 +87,8 @@ namespace DraroRa
                     {
                         // The unhook is skipped when tmrMain is null.
                         tmrMain.Elapsed -= new ElapsedEventHandler(ThreadWorker_RunTriggerItem_Inner);
+                        tmrMain.Stop();
+                        tmrMain.Dispose();
                     }
 
                     if (mobjDiag != null)
@@ -356,10 +358,11 @@ namespace DraroRa
         }
 
         /// <summary>
-        /// Stops the worker. It sets the stop flag, pulses the lock if the worker is parked, and
+        /// Stops the worker. It stops the timer, sets the stop flag, pulses the lock if the worker is parked, and
         /// then polls for up to 60 s while pumping Windows messages. If the thread is still alive
-        /// after that, it is aborted and given 50 ms more. It returns at once when there is no
-        /// thread, or the thread is unstarted, stopped or aborted.
+        /// after that, it is aborted and given 50 ms more. When there is no thread, or the thread
+        /// is unstarted, stopped or aborted, it only stops the timer, sets the flag and pulses a
+        /// parked tick before returning.
         /// </summary>
         public void StopThread()
         {
@@ -372,6 +375,14 @@ namespace DraroRa
 
             try
             {
+                // The timer keeps ticking after the thread entry returns, so it is stopped here in
+                // every case.
+                mblnStopThread = true;
+                if (tmrMain != null)
+                {
+                    tmrMain.Stop();
+                }
+
                 // Only these three exact states count as not running. Any other value, including
                 // combined flag values, goes on to the stop sequence.
                 if (mobjThread == null || (mobjThread != null && (mobjThread.ThreadState == ThreadState.Unstarted || mobjThread.ThreadState == ThreadState.Aborted || mobjThread.ThreadState == ThreadState.Stopped)))
@@ -389,6 +400,13 @@ namespace DraroRa
                             {
                                 mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + mobjTriggerItem.TriggerItemName + ") -> NO Thread to STOP! -> mobjThread Is NOTHING -> Exit Function");
                             }
+                        }
+                    }
+                    if (mblnWorkerEnteredWaitState == true)
+                    {
+                        lock (mobjLockObject)
+                        {
+                            Monitor.Pulse(mobjLockObject);
                         }
                     }
                     return;
@@ -1460,11 +1478,11 @@ namespace DraroRa
 
                 // Setup the timer event
                 tmrMain = new System.Timers.Timer();
-                // 500 ms between ticks. With AutoReset true, a tick can start while an earlier one
-                // is still running, for example when RunJobs or a parked wait takes longer.
+                // 500 ms between ticks. AutoReset is false and each tick re-arms the timer when it
+                // ends, so a tick never starts while an earlier one is still running.
                 tmrMain.Interval = 500;
                 tmrMain.Elapsed += new System.Timers.ElapsedEventHandler(ThreadWorker_RunTriggerItem_Inner);
-                tmrMain.AutoReset = true;
+                tmrMain.AutoReset = false;
                 tmrMain.Enabled = true;
 
                 return;
@@ -1479,14 +1497,13 @@ namespace DraroRa
                             + mstrTriggerItemName + ")", 0, 0, true, genmTraceLineColor.Red, true, false, -1);
                     }
                 }
+                // A timer that failed to start is dropped.
+                tmrMain = null;
             }
 
             finally
             {
-                // This clears only the field. The timer was enabled above and keeps raising
-                // Elapsed through its event subscription. Dispose skips the unhook while this
-                // field is null.
-                tmrMain = null;
+                // The field keeps the running timer so StopThread and Dispose can stop it.
 
                 if (mobjDiag != null)
                 {
@@ -1706,6 +1723,11 @@ namespace DraroRa
 
             finally
             {
+                // AutoReset is off, so the next tick is armed only after this one ends.
+                if (mblnStopThread == false && mblnDisposedValue == false)
+                {
+                    ((System.Timers.Timer)source).Start();
+                }
 
                 if (mobjDiag != null)
                 {
