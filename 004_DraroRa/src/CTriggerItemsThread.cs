@@ -1279,8 +1279,7 @@ namespace DraroRa
 
 				// Application.DoEvents keeps the calling UI thread pumping messages while it
 				// polls. This also means other UI handlers can run in the middle of StopThread.
-				while (mobjThread.ThreadState != System.Threading.ThreadState.Stopped &&
-					mobjThread.ThreadState != System.Threading.ThreadState.Aborted)
+				while (mobjThread.IsAlive)
 				{
 					if (objHighPerformanceTimer.GetElapsedMillisecs(false, ref strTimeUnits) > sngTimeOut)
 					{
@@ -1290,8 +1289,7 @@ namespace DraroRa
 					System.Windows.Forms.Application.DoEvents();
 				}
 
-				if (mobjThread.ThreadState != System.Threading.ThreadState.Stopped &&
-					mobjThread.ThreadState != System.Threading.ThreadState.Aborted)
+				if (mobjThread.IsAlive)
 				{
 					if (mobjDiag != null)
 					{
