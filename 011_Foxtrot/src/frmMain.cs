@@ -1373,11 +1373,10 @@ namespace Foxtrot
 			void TraceRecord(string strPrefix, CRecord objRecord)
 			{
 				TraceItem(strPrefix + "RecordNumber(" + Conversions.ToString(objRecord.RecordNumber) + "), QueueItemID(" + Conversions.ToString(objRecord.QueueItemID) + "), ProjectID(" + objRecord.ProjectID + ")");
-				// Field values are printed with ToString, so a null field value throws here and
-				// stops the trace of the record.
+				// Field values are printed with ToString; a null field value prints as empty.
 				foreach (KeyValuePair<string, object> objField in (IDictionary<string, object>)objRecord.FieldValueDictionary)
 				{
-					TraceItem("[" + objField.Key + "] = [" + objField.Value.ToString() + "]", 2);
+					TraceItem("[" + objField.Key + "] = [" + objField.Value?.ToString() + "]", 2);
 				}
 			}
 
