@@ -1660,7 +1660,7 @@ namespace DraroRa
                 objBotStopTimer = new CHighPerformanceTimer();
                 objBotStopTimer.StartTimer();
 
-                while (mobjThread.ThreadState != ThreadState.Stopped & mobjThread.ThreadState != ThreadState.Aborted)
+                while (mobjThread.IsAlive)
                 {
                     if (objBotStopTimer.GetElapsedMillisecs(false, ref strError) > dblTimeout)
                     {
@@ -1674,7 +1674,7 @@ namespace DraroRa
                 }
 
                 // third force the issue with a thread abort call...
-                if (mobjThread.ThreadState != ThreadState.Stopped && mobjThread.ThreadState != ThreadState.Aborted)
+                if (mobjThread.IsAlive)
                 {
                     if (mobjDiag != null)
                     {
@@ -1691,7 +1691,7 @@ namespace DraroRa
                     // re-wait here again - this is not as long since we (hopefully) fall into the event handler aboundant exception AS it is dead at this point
                     dblTimeout = 50;
                     objBotStopTimer.StartTimer();
-                    while (mobjThread.ThreadState != ThreadState.Stopped & mobjThread.ThreadState != ThreadState.Aborted)
+                    while (mobjThread.IsAlive)
                     {
                         if (objBotStopTimer.GetElapsedMillisecs(false, ref strError) > dblTimeout)
                         {
@@ -1701,7 +1701,7 @@ namespace DraroRa
                         Application.DoEvents();
                     }
 
-                    if (mobjThread.ThreadState == ThreadState.Stopped || mobjThread.ThreadState == ThreadState.Aborted)
+                    if (!mobjThread.IsAlive)
                     {
                         if (mobjDiag != null)
                         {

@@ -813,9 +813,9 @@ namespace DraroRa
                 DebugTimer = new CHighPerformanceTimer();
                 Timer.StartTimer();
 
-                // The loop polls ThreadState with no sleep, so it keeps a core busy for as long as
+                // The loop polls IsAlive with no sleep, so it keeps a core busy for as long as
                 // the worker takes to stop, up to the cutoff.
-                while ((mobjThread.ThreadState != ThreadState.Stopped) && (mobjThread.ThreadState != ThreadState.Aborted))
+                while (mobjThread.IsAlive)
                 {
                     //'Protected loop from hanging
                     if (Timer.GetElapsedMillisecs(false, ref strReturn) > dbCutoff)
@@ -826,7 +826,7 @@ namespace DraroRa
                     Application.DoEvents();
                 }
 
-                if (mobjThread.ThreadState != ThreadState.Stopped && mobjThread.ThreadState != ThreadState.Aborted)
+                if (mobjThread.IsAlive)
                 {
                     //'Update Diagnostics Debugging window if enabled
                     if (mobjDiag is object && mobjDiag.IsTraceOn == true)
@@ -847,7 +847,7 @@ namespace DraroRa
                     dbCutoff = 50;   //'msec
                     Timer.StartTimer();
 
-                    while ((mobjThread.ThreadState != ThreadState.Stopped) && (mobjThread.ThreadState != ThreadState.Aborted))
+                    while (mobjThread.IsAlive)
                     {
                         //'Protected loop from hanging
                         if (Timer.GetElapsedMillisecs(false, ref strReturn) > dbCutoff)
@@ -858,7 +858,7 @@ namespace DraroRa
                         Application.DoEvents();
                     }
 
-                    if (mobjThread.ThreadState == ThreadState.Stopped || mobjThread.ThreadState == ThreadState.Aborted)
+                    if (!mobjThread.IsAlive)
                     {
                         //'Update Diagnostics Debugging window if enabled
                         if (mobjDiag is object && mobjDiag.IsTraceOn == true)

@@ -485,7 +485,7 @@ namespace DraroRa
                 CHighPerformanceTimer objHiPerfTimer2 = new CHighPerformanceTimer();
 
                 objHiPerfTimer.StartTimer();
-                while (!(mobjThread.ThreadState == ThreadState.Stopped || mobjThread.ThreadState == ThreadState.Aborted))
+                while (mobjThread.IsAlive)
                 {
                     // If Timer has expired -> Break LOOP
                     if (objHiPerfTimer.GetElapsedMillisecs(false, ref strErrmsg) > sngTimeoutMillisecs)
@@ -498,7 +498,7 @@ namespace DraroRa
                 }
 
                 // test if thread has stopped
-                if (!(mobjThread.ThreadState == ThreadState.Stopped || mobjThread.ThreadState == ThreadState.Aborted))
+                if (mobjThread.IsAlive)
                 {
 
                     if (mobjDiag != null)
@@ -519,7 +519,7 @@ namespace DraroRa
                     // alive after that, this is traced and the method returns anyway.
                     sngTimeoutMillisecs = 50;
                     objHiPerfTimer.StartTimer();
-                    while (!(mobjThread.ThreadState == ThreadState.Stopped || mobjThread.ThreadState == ThreadState.Aborted))
+                    while (mobjThread.IsAlive)
                     {
                         // If Timer has expired -> Break LOOP
                         if (objHiPerfTimer.GetElapsedMillisecs(false, ref strErrmsg) > sngTimeoutMillisecs)
@@ -529,7 +529,7 @@ namespace DraroRa
                         Application.DoEvents();
                     }
 
-                    if (mobjThread.ThreadState == System.Threading.ThreadState.Stopped || mobjThread.ThreadState == System.Threading.ThreadState.Aborted)
+                    if (!mobjThread.IsAlive)
                     {
                         if (mobjDiag != null)
                         {

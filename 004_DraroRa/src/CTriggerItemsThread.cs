@@ -1311,8 +1311,7 @@ namespace DraroRa
 
 					objHighPerformanceTimer.StartTimer();
 
-					while (mobjThread.ThreadState != System.Threading.ThreadState.Stopped &&
-						mobjThread.ThreadState != System.Threading.ThreadState.Aborted)
+					while (mobjThread.IsAlive)
 					{
 						if (objHighPerformanceTimer.GetElapsedMillisecs(false, ref strTimeUnits) > sngTimeOut)
 						{
@@ -1322,8 +1321,7 @@ namespace DraroRa
 						System.Windows.Forms.Application.DoEvents();
 					}
 
-					if (mobjThread.ThreadState == System.Threading.ThreadState.Stopped ||
-						mobjThread.ThreadState == System.Threading.ThreadState.Aborted)
+					if (!mobjThread.IsAlive)
 					{
 						if (mobjDiag != null)
 						{
