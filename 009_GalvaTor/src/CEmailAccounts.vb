@@ -494,6 +494,9 @@ Err_Handler:
         ' An unknown old letter ends the edit here: nothing is replaced, no event is raised and
         ' the dirty flag is untouched.
         If objOldEmailAccount Is Nothing Then GoTo Exit_Function
+        ' So does a new letter that another account holds: removing this account and adding it
+        ' under a taken letter would lose it.
+        If EmailAccount(strNewLetter) IsNot Nothing AndAlso EmailAccount(strNewLetter) IsNot objOldEmailAccount Then GoTo Exit_Function
 
         '   Create a copy of the existing CEmailAccount object for editing purposes
         '   and to be used as a reference for determining what, if anything, has changed in
