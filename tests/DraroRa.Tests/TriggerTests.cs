@@ -23,7 +23,7 @@ namespace DraroRa.Tests
         }
 
         [Fact]
-        public void FileTriggerFiresOnAMatchingFileAndMovesIt()
+        public void FileTriggerFiresOnAMatchingFileAndMovesItUntilStopped()
         {
             string strRoot = Path.Combine(Path.GetTempPath(), "ftrig" + Guid.NewGuid().ToString("N"));
             string strIn = Directory.CreateDirectory(Path.Combine(strRoot, "in")).FullName;
@@ -31,7 +31,7 @@ namespace DraroRa.Tests
             var objTrigger = new CTriggerItem { TriggerItemID = 1, TriggerType = genmMgrTriggerType.File_Trigger, FolderToLookIn = strIn, FolderToMoveTo = strDone };
             objTrigger.FilesToLookFor.Add("*.TXT");
             var objFired = new ManualResetEvent(false);
-            Start(objTrigger, objFired);
+            CTriggerItemsThread objThread = Start(objTrigger, objFired);
 
             File.WriteAllText(Path.Combine(strIn, "other.csv"), "x");
             Thread.Sleep(1500);
@@ -42,6 +42,13 @@ namespace DraroRa.Tests
             Assert.False(File.Exists(Path.Combine(strIn, "orders.txt")));
             Assert.True(File.Exists(Path.Combine(strDone, "orders.txt")));
             Assert.True(File.Exists(Path.Combine(strIn, "other.csv")));
+
+            // A stopped trigger's timer no longer looks in the folder.
+            objThread.StopThread();
+            Thread.Sleep(1000);
+            File.WriteAllText(Path.Combine(strIn, "late.txt"), "x");
+            Thread.Sleep(1500);
+            Assert.True(File.Exists(Path.Combine(strIn, "late.txt")));
         }
 
         [Fact]

@@ -170,6 +170,23 @@ Public Class ProjectItemTests
         Assert.Equal("http://127.0.0.1/hook", objProject.SlackConnections.SlackConnection("A").WebhookURL)
     End Sub
 
+    ''' <summary>The connection popup's Edit of an NWC connection or email account to a letter that another one holds leaves both as they were.</summary>
+    <Fact>
+    Public Sub ConnectionEditToATakenLetterLosesNoConnection()
+        Dim objProject As CProject = ActionCommandTests.NewProject()
+        For Each objCommand As CCommand.ICommand In AddConnectionCommands(objProject)
+            objProject.Command.RunNewCommand(objCommand)
+        Next
+        With objProject.Command
+            .RunNewCommand(New CCommand.CNWCConnection_Add(objProject, "B", "other", "token2", ""))
+            .RunNewCommand(New CCommand.CEmailAccount_Add(objProject, "B", "", False, genmEmailAccountPurpose.SendOnly, "you", "127.0.0.1", "25", False, "", "", False, ""))
+            .RunNewCommand(New CCommand.CNWCConnection_Edit(objProject, "A", "B", "renamed", "token", ""))
+            .RunNewCommand(New CCommand.CEmailAccount_Edit(objProject, "A", "B", "", False, genmEmailAccountPurpose.SendOnly, "renamed", "127.0.0.1", "25", False, "", "", False, ""))
+        End With
+        Assert.Equal({"flows", "other"}, {objProject.NWCConnections.NWCConnection("A").NWCName, objProject.NWCConnections.NWCConnection("B").NWCName})
+        Assert.Equal({"me", "you"}, {objProject.EmailAccounts.EmailAccount("A").DisplayName, objProject.EmailAccounts.EmailAccount("B").DisplayName})
+    End Sub
+
     <Fact>
     Public Sub CredentialEditAndDeleteWithUndo()
         Dim objProject As CProject = ActionCommandTests.NewProject()
