@@ -3,7 +3,7 @@ Imports FOXEnum
 
 ''' <summary>
 ''' The Windows helper the parts call for paths, files, folders, INI files, names, GUIDs and
-''' versions. Written with managed calls that work under Mono; see CWin32Helper.2.vb for
+''' versions. Written with managed calls that work under Mono; see CWin32Helper.System.vb for
 ''' processes, services, network and screen.
 ''' </summary>
 Partial Public Class CWin32Helper
