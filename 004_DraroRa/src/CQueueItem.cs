@@ -839,7 +839,7 @@ namespace DraroRa
                 this.QueueItemRunState = objSource.QueueItemRunState;
                 // An empty source start date turns the project-started flag copied above back to
                 // false.
-                this.CopyStarteDate(objSource.StartDate);
+                this.CopyStartDate(objSource.StartDate);
                 this.CopyTotalRecordsToProcess(objSource.TotalRecordsToProcess);
                 this.UpdateCurrentRunState = objSource.UpdateCurrentRunState;
                 // A null source bot set leaves this item's own bots in place.
@@ -996,7 +996,7 @@ namespace DraroRa
         public string GetEstimate(bool blnFromQueueItemView = false)
         {
 
-            double dbltimeElapsed = 0;
+            double dblTimeElapsed = 0;
             double dblRemainingTime = 0;
             string strResult = "";
             string strEstimate = "";
@@ -1029,7 +1029,7 @@ namespace DraroRa
 
                 // The timer is read without being stopped, so the estimate can be recomputed while
                 // the job runs.
-                dbltimeElapsed = this.mobjHighPerformanceTimer.GetElapsedMillisecs(false, ref strResult);
+                dblTimeElapsed = this.mobjHighPerformanceTimer.GetElapsedMillisecs(false, ref strResult);
 
 
                 if (this.mintCompletedRecords > 0)
@@ -1041,14 +1041,14 @@ namespace DraroRa
                     // run's work. Example: total 100, initial 20, completed 20 gives a fraction of
                     // 20 / 80 = 0.25. With 10 minutes elapsed, the run is projected at 40 minutes
                     // from mdatStart.
-                    dblRemainingTime = dbltimeElapsed / (this.mintCompletedRecords / ((double)this.mintTotalRecords - (double)this.mintInitialCompletedRecords));
+                    dblRemainingTime = dblTimeElapsed / (this.mintCompletedRecords / ((double)this.mintTotalRecords - (double)this.mintInitialCompletedRecords));
                 }
                 else
                 {
                     // Before any record completes, the estimate treats the run as if one record
                     // were done, so a time can still be shown. Example: total 100, initial 20, 30
                     // seconds elapsed gives 30 s / (1 / 80) = 40 minutes from mdatStart.
-                    dblRemainingTime = dbltimeElapsed / (1.0 / ((double)this.mintTotalRecords - (double)this.mintInitialCompletedRecords));
+                    dblRemainingTime = dblTimeElapsed / (1.0 / ((double)this.mintTotalRecords - (double)this.mintInitialCompletedRecords));
                 }
 
 
@@ -2619,16 +2619,16 @@ namespace DraroRa
             }
 
         }
-        private void CopyStarteDate(string strStartdateToCopy)
+        private void CopyStartDate(string strStartDateToCopy)
         {
             try
             {
-                if (!String.IsNullOrEmpty(strStartdateToCopy))
+                if (!String.IsNullOrEmpty(strStartDateToCopy))
                 {
                     // A string that fails to parse, or the minimum date of an item that never
                     // started, leaves mdatStart at DateTime.MinValue and marks the project as not
                     // started.
-                    DateTime.TryParse(strStartdateToCopy, out mdatStart);
+                    DateTime.TryParse(strStartDateToCopy, out mdatStart);
 
                     this.mblnProjectStarted = mdatStart != DateTime.MinValue;
 
@@ -2650,11 +2650,11 @@ namespace DraroRa
             }
 
         }
-        private void CopyTotalRecordsToProcess(int intTotalRecsToProcesToCopy)
+        private void CopyTotalRecordsToProcess(int intTotalRecsToProcessToCopy)
         {
             try
             {
-                this.mintTotalRecords = intTotalRecsToProcesToCopy;
+                this.mintTotalRecords = intTotalRecsToProcessToCopy;
             }
             catch (Exception ex)
             {
