@@ -1048,7 +1048,7 @@ namespace DraroRa
         /// A null or empty FailedBotIDs list means no bot has failed before. Any exception also
         /// returns false, so the bot is treated as not failed.
         /// </summary>
-        private bool BotFailedOnPreviouseAttempt(int intBotID)
+        private bool BotFailedOnPreviousAttempt(int intBotID)
         {
             genmTraceLineColor intTraceLineColor = genmTraceLineColor.TraceLine_NA;
             int intThreadID = Thread.CurrentThread.ManagedThreadId;
@@ -1291,7 +1291,7 @@ namespace DraroRa
                                                               0, 0, false, intTraceLineColor, true);
                                     }
                                 }
-                                else if (BotFailedOnPreviouseAttempt(intBotID) == false)
+                                else if (BotFailedOnPreviousAttempt(intBotID) == false)
                                 {
                                     // The owner is read once per bot. The queue-item loop below
                                     // compares this value rather than re-reading it.
@@ -2051,7 +2051,7 @@ namespace DraroRa
                                                                   0, 0, false, genmTraceLineColor.TraceLine_NA, true);
                                         }
                                     }
-                                    else if (BotFailedOnPreviouseAttempt(intBotID) == false)
+                                    else if (BotFailedOnPreviousAttempt(intBotID) == false)
                                     {
                                         //'Check to see if there is a higher priority Queue Item that is using this Bot already
                                         objOwnerQueueItem = mobjBots.Bot(intBotID).OwnerQueueItem;
