@@ -286,7 +286,7 @@ namespace DraroRa
         //********************************************************************************************* 
         public void WakeBotThread()
         {
-            genmTraceLineColor inttColor = genmTraceLineColor.None;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.None;
             int intThreadMgdID = Thread.CurrentThread.ManagedThreadId;
 
             try
@@ -298,7 +298,7 @@ namespace DraroRa
                         if (mobjDiag.IsTraceOn)
                         {
                             mobjDiag.AddTraceDivider(">-", 0, 50, genmTraceLineColor.None);
-                            mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mblnBotEnteredWaitState = True -> mobjQueueItem(" + mobjQueueItem.QueueItemID + ", " + mobjQueueItem.Nickname + ") QueueItemBotThread ( " + Bot.BotComputerName + ")-> PULSE the Lock Object to UNPause it!", 0, 0, false, inttColor, true, false, intThreadMgdID);
+                            mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mblnBotEnteredWaitState = True -> mobjQueueItem(" + mobjQueueItem.QueueItemID + ", " + mobjQueueItem.Nickname + ") QueueItemBotThread ( " + Bot.BotComputerName + ")-> PULSE the Lock Object to UNPause it!", 0, 0, false, enmTraceLineColor, true, false, intThreadMgdID);
                             mobjDiag.AddTraceDivider(">-", 0, 50, genmTraceLineColor.None);
                         }
                     }
@@ -1816,7 +1816,7 @@ namespace DraroRa
         /// </summary>
         private void CloseBot(string strComputerName)
         {
-            genmTraceLineColor inttColor = genmTraceLineColor.None;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.None;
             int intThreadMgdID = Thread.CurrentThread.ManagedThreadId;
             object objReturn = new object();
             object[] aryParams = new object[2];
@@ -1827,7 +1827,7 @@ namespace DraroRa
                 {
                     if (mobjDiag.IsTraceOn)
                     {
-                        mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), "Closing Bot(" + strComputerName + ")", 0, inttColor, intThreadMgdID);
+                        mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), "Closing Bot(" + strComputerName + ")", 0, enmTraceLineColor, intThreadMgdID);
                     }
                 }
 
@@ -1854,7 +1854,7 @@ namespace DraroRa
                 {
                     if (mobjDiag.IsTraceOn)
                     {
-                        mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, inttColor, intThreadMgdID);
+                        mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, enmTraceLineColor, intThreadMgdID);
                     }
                 }
             }
@@ -2328,7 +2328,7 @@ namespace DraroRa
         /// </summary>
         private int? FindNextUnmarkedRecordIndex()
         {
-            genmTraceLineColor inttColor = genmTraceLineColor.None;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.None;
             int intThreadMgdID = Thread.CurrentThread.ManagedThreadId;
             int? lngRetVal = default;
             List<int> objList = new List<int>();
@@ -2345,7 +2345,7 @@ namespace DraroRa
                 {
                     if (mobjDiag.IsTraceOn)
                     {
-                        mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "CQueueItem(" + mobjQueueItem.QueueItemID + "), Bot(" + mobjBot.BotID + ", " + mobjBot.BotComputerName + "), Dbase(" + mobjDataEng.DatabaseName + ") -> Return -> intRecordNumber(" + (!lngRetVal.HasValue ? "null" : lngRetVal.ToString()) + ")", 0, 0, false, inttColor, true, false, intThreadMgdID);
+                        mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "CQueueItem(" + mobjQueueItem.QueueItemID + "), Bot(" + mobjBot.BotID + ", " + mobjBot.BotComputerName + "), Dbase(" + mobjDataEng.DatabaseName + ") -> Return -> intRecordNumber(" + (!lngRetVal.HasValue ? "null" : lngRetVal.ToString()) + ")", 0, 0, false, enmTraceLineColor, true, false, intThreadMgdID);
                     }
                 }
 
@@ -2611,7 +2611,7 @@ namespace DraroRa
 
         private bool IPAddressExistsInErrorDescription(string strErrorDesc, ref string strIPAddress, ref string strPortNumber)
         {
-            genmTraceLineColor inttColor = genmTraceLineColor.None;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.None;
             int intThreadMgdID = Thread.CurrentThread.ManagedThreadId;
             bool blnRetVal = false;
 
@@ -2621,7 +2621,7 @@ namespace DraroRa
                 {
                     if (mobjDiag.IsTraceOn)
                     {
-                        mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, inttColor, intThreadMgdID);
+                        mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, enmTraceLineColor, intThreadMgdID);
                     }
                 }
 
@@ -2639,7 +2639,7 @@ namespace DraroRa
                     {
                         if (mobjDiag.IsTraceOn)
                         {
-                            mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Extracted Port Number from strErrorDesc -> PortNumber(" + strPortNumber + ")", 0, 0, false, inttColor, true, false, intThreadMgdID);
+                            mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Extracted Port Number from strErrorDesc -> PortNumber(" + strPortNumber + ")", 0, 0, false, enmTraceLineColor, true, false, intThreadMgdID);
                         }
                     }
 
@@ -2654,7 +2654,7 @@ namespace DraroRa
                             {
                                 if (mobjDiag.IsTraceOn)
                                 {
-                                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Extracted IP Address from strErrorDesc -> RETURN -> IP Address(" + strIPAddress + ")", 0, 0, false, inttColor, true, false, intThreadMgdID);
+                                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Extracted IP Address from strErrorDesc -> RETURN -> IP Address(" + strIPAddress + ")", 0, 0, false, enmTraceLineColor, true, false, intThreadMgdID);
                                 }
                             }
                             if (strIPAddress != "")
@@ -2685,7 +2685,7 @@ namespace DraroRa
                 {
                     if (mobjDiag.IsTraceOn)
                     {
-                        mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, inttColor, intThreadMgdID);
+                        mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, enmTraceLineColor, intThreadMgdID);
                     }
                 }
             }
@@ -2694,7 +2694,7 @@ namespace DraroRa
         // Check that the incoming IPAddress matches the Local Manager IP Address ...
         private bool IPAddressMatchesLocalIPAddress(string strIPAddress)
         {
-            genmTraceLineColor inttColor = genmTraceLineColor.None;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.None;
             int intThreadMgdID = Thread.CurrentThread.ManagedThreadId;
             List<string> strIPAddressList = null;
             bool blnRetval = false;
@@ -2705,7 +2705,7 @@ namespace DraroRa
                 {
                     if (mobjDiag.IsTraceOn)
                     {
-                        mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, inttColor, intThreadMgdID);
+                        mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, enmTraceLineColor, intThreadMgdID);
                     }
                 }
 
@@ -2721,7 +2721,7 @@ namespace DraroRa
                         {
                             if (mobjDiag.IsTraceOn)
                             {
-                                mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "IP Address(" + strIPAddress + ") MATCHES Mgr Computer's Local IP Address(" + strLoacalIPAddress + ")", 0, 0, false, inttColor, true, false, intThreadMgdID);
+                                mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "IP Address(" + strIPAddress + ") MATCHES Mgr Computer's Local IP Address(" + strLoacalIPAddress + ")", 0, 0, false, enmTraceLineColor, true, false, intThreadMgdID);
                             }
                         }
                         blnRetval = true;
@@ -2733,7 +2733,7 @@ namespace DraroRa
                         {
                             if (mobjDiag.IsTraceOn)
                             {
-                                mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "IP Address(" + strIPAddress + ") does NOT match Mgr Computer's Local IP Address(" + strLoacalIPAddress + ")", 0, 0, false, inttColor, true, false, intThreadMgdID);
+                                mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "IP Address(" + strIPAddress + ") does NOT match Mgr Computer's Local IP Address(" + strLoacalIPAddress + ")", 0, 0, false, enmTraceLineColor, true, false, intThreadMgdID);
                             }
                         }
                     }
@@ -2761,7 +2761,7 @@ namespace DraroRa
                 {
                     if (mobjDiag.IsTraceOn)
                     {
-                        mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, inttColor, intThreadMgdID);
+                        mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, enmTraceLineColor, intThreadMgdID);
                     }
                 }
             }
@@ -3104,7 +3104,7 @@ namespace DraroRa
         /// </summary>
         public void WaitToFinishWork()
         {
-            genmTraceLineColor inttColor = genmTraceLineColor.None;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.None;
             CHighPerformanceTimer objTimerMsgForTimeout = null;
             CHighPerformanceTimer objTimerMsgForSilence = null;
             double dblTimeout = 0.0D;
@@ -3121,7 +3121,7 @@ namespace DraroRa
                         {
                             strDatabase = mobjDataEng.DatabasePath + @"\" + mobjDataEng.DatabaseName;
                         }
-                        mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), "CBot(" + mobjBot.BotID + "," + mobjBot.BotComputerName + "), mobjDataEng(" + strDatabase + ") -> WAIT for Thread to Complete processing currently assigned Record", 1, inttColor);
+                        mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), "CBot(" + mobjBot.BotID + "," + mobjBot.BotComputerName + "), mobjDataEng(" + strDatabase + ") -> WAIT for Thread to Complete processing currently assigned Record", 1, enmTraceLineColor);
                     }
                 }
 
@@ -3163,7 +3163,7 @@ namespace DraroRa
                     {
                         if (mobjDiag.IsTraceOn)
                         {
-                            mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), "CBot(" + mobjBot.BotID + "," + mobjBot.BotComputerName + "), mobjDataEng(" + strDatabase + ") -> Timeout for ThreadWorker to finish EXPIRED -> Reset -> mblnProcessing = false", 1, inttColor);
+                            mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), "CBot(" + mobjBot.BotID + "," + mobjBot.BotComputerName + "), mobjDataEng(" + strDatabase + ") -> Timeout for ThreadWorker to finish EXPIRED -> Reset -> mblnProcessing = false", 1, enmTraceLineColor);
                         }
                     }
                 }
@@ -3172,7 +3172,7 @@ namespace DraroRa
                 {
                     if (mobjDiag.IsTraceOn)
                     {
-                        mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), "CBot(" + mobjBot.BotID + "," + mobjBot.BotComputerName + "), mobjDataEng(" + strDatabase + ")", 1, inttColor);
+                        mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), "CBot(" + mobjBot.BotID + "," + mobjBot.BotComputerName + "), mobjDataEng(" + strDatabase + ")", 1, enmTraceLineColor);
                     }
                 }
 

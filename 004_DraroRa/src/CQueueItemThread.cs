@@ -568,7 +568,7 @@ namespace DraroRa
         public void StartThread(CDiag objDiag, CQueueItem objQueueItem, CQueueItems objQueueItems,
                                 CBots objBots, CServiceClient objServiceClient, String strMgrExeVersion)
         {
-            genmTraceLineColor intTraceLineColor = genmTraceLineColor.TraceLine_NA;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.TraceLine_NA;
 
             try
             {
@@ -589,7 +589,7 @@ namespace DraroRa
                     if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                     {
                         mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error -> Invalid incoming Param -> Abort!",
-                                              0, 0, false, intTraceLineColor, true);
+                                              0, 0, false, enmTraceLineColor, true);
                     }
 
                     return;
@@ -602,7 +602,7 @@ namespace DraroRa
                 if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                 {
                     mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), "Processing CQueueItem(" + mobjQueueItem.QueueItemID + ", " + mobjQueueItem.Nickname + ") -> Start NEW Thread",
-                                          0, intTraceLineColor, -1);
+                                          0, enmTraceLineColor, -1);
 
                 }
 
@@ -644,7 +644,7 @@ namespace DraroRa
                 if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                 {
                     mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), "Processing CQueueItem(" + mobjQueueItem.QueueItemID + ", " + mobjQueueItem.Nickname + ")",
-                                          0, intTraceLineColor, -1);
+                                          0, enmTraceLineColor, -1);
                 }
             }
         }
@@ -912,7 +912,7 @@ namespace DraroRa
         /// </summary>
         public void WakeThreadWorker()
         {
-            genmTraceLineColor intTraceLineColor = genmTraceLineColor.TraceLine_NA;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.TraceLine_NA;
             int intThreadID = Thread.CurrentThread.ManagedThreadId;
 
             try
@@ -926,7 +926,7 @@ namespace DraroRa
                     {
                         mobjDiag.AddTraceDivider(">-", 0, 50, genmTraceLineColor.TraceLine_NA);
                         mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mblnWorkerEnteredWaitState = True -> mobjQueueItem(" + mobjQueueItem.QueueItemID + ", " + mobjQueueItem.Nickname + ") -> PULSE the Lock Object to UNPause it!",
-                                              0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                              0, 0, false, enmTraceLineColor, true, false, intThreadID);
                         mobjDiag.AddTraceDivider(">-", 0, 50, genmTraceLineColor.TraceLine_NA);
                     }
 
@@ -1050,7 +1050,7 @@ namespace DraroRa
         /// </summary>
         private bool BotFailedOnPreviousAttempt(int intBotID)
         {
-            genmTraceLineColor intTraceLineColor = genmTraceLineColor.TraceLine_NA;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.TraceLine_NA;
             int intThreadID = Thread.CurrentThread.ManagedThreadId;
 
             try
@@ -1065,7 +1065,7 @@ namespace DraroRa
                             if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                             {
                                 mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mobjQueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ") -> Bot(" + mobjBots.Bot(intBotID).BotComputerName + ") is NOT AVAILABLE it has FAILED in a PREVIOUS attempt, the Bot Runstate is -> " + mobjBots.Bot(intBotID).BotRunState.ToString() + " The Bot Detail is -> " + mobjBots.Bot(intBotID).BotRunState_Detail.ToString() + ".",
-                                                      0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                                      0, 0, false, enmTraceLineColor, true, false, intThreadID);
                             }
 
                             return true;
@@ -1076,7 +1076,7 @@ namespace DraroRa
                 if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                 {
                     mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mobjQueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ") -> Bot(" + mobjBots.Bot(intBotID).BotComputerName + ") is AVAILABLE it has NOT FAILED in a PREVIOUS attempt, the Bot Runstate is -> " + mobjBots.Bot(intBotID).BotRunState.ToString() + " The Bot Detail is -> " + mobjBots.Bot(intBotID).BotRunState_Detail.ToString() + ".",
-                                          0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                          0, 0, false, enmTraceLineColor, true, false, intThreadID);
 
                 }
 
@@ -1100,7 +1100,7 @@ namespace DraroRa
         /// </summary>
         private bool CheckAllBotsAreErrored()
         {
-            genmTraceLineColor intTraceLineColor = genmTraceLineColor.TraceLine_NA;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.TraceLine_NA;
             int intThreadID = Thread.CurrentThread.ManagedThreadId;
             CBot objBot = null;
             bool blnReturn = false;
@@ -1115,7 +1115,7 @@ namespace DraroRa
                     if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                     {
                         mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Return = " + blnReturn.ToString() + " -> mobjQueueItem == null",
-                                              0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                              0, 0, false, enmTraceLineColor, true, false, intThreadID);
                     }
 
                     return blnReturn;
@@ -1185,7 +1185,7 @@ namespace DraroRa
                             if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                             {
                                 mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mobjQueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ") -> Detected Special Error when using MoveNext while looping through mobjQueueItems -> Set blnDetectedCollectionMoveNextError = True",
-                                                      0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                                      0, 0, false, enmTraceLineColor, true, false, intThreadID);
                             }
                         }
                     }
@@ -1203,7 +1203,7 @@ namespace DraroRa
                             if (mobjDiag.IsTraceOn == true)
                             {
                                 mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mobjQueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ") -> blnDetectedCollectionMoveNextError = True -> RETRY Bot Check -> ReTry #" + intAttempt,
-                                                      0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                                      0, 0, false, enmTraceLineColor, true, false, intThreadID);
                             }
                         }
                     }
@@ -1213,7 +1213,7 @@ namespace DraroRa
                 if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                 {
                     mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Return = " + blnReturn.ToString() + " -> QueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ")",
-                                          0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                          0, 0, false, enmTraceLineColor, true, false, intThreadID);
                 }
 
                 return blnReturn;
@@ -1237,7 +1237,7 @@ namespace DraroRa
         /// </summary>
         private bool CheckForAvailableBots()
         {
-            genmTraceLineColor intTraceLineColor = genmTraceLineColor.TraceLine_NA;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.TraceLine_NA;
             int intThreadID = Thread.CurrentThread.ManagedThreadId;
             CQueueItem objCurrQueueItem = null;
             CQueueItem objOwnerQueueItem = null;
@@ -1253,7 +1253,7 @@ namespace DraroRa
                     if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                     {
                         mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Return = " + blnReturn.ToString() + " -> mobjQueueItem == null",
-                                              0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                              0, 0, false, enmTraceLineColor, true, false, intThreadID);
                     }
 
                     return blnReturn;
@@ -1265,7 +1265,7 @@ namespace DraroRa
                     if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                     {
                         mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "UsingMaxNumberOfBotsNeeded = True -> Return False -> QueueItem(" + mobjQueueItem.QueueItemID + ", " + mstrQueueItemName + ")",
-                                              0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                              0, 0, false, enmTraceLineColor, true, false, intThreadID);
                     }
 
                     return blnReturn;
@@ -1288,7 +1288,7 @@ namespace DraroRa
                                     if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                                     {
                                         mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mobjQueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ") -> Bot(" + mobjBots.Bot(intBotID).BotComputerName + ") is NOT AVAILABLE, the Bot Runstate is -> " + mobjBots.Bot(intBotID).BotRunState.ToString() + " The Bot Detail is -> " + mobjBots.Bot(intBotID).BotRunState_Detail.ToString() + ".",
-                                                              0, 0, false, intTraceLineColor, true);
+                                                              0, 0, false, enmTraceLineColor, true);
                                     }
                                 }
                                 else if (BotFailedOnPreviousAttempt(intBotID) == false)
@@ -1300,10 +1300,10 @@ namespace DraroRa
                                     {
                                         if (!(objOwnerQueueItem is null))
                                             mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mobjQueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ") -> Bot(" + intBotID + ", " + mobjBots.Bot(intBotID).BotComputerName + ") -> OwnerQueueItem is SOMETHING -> OwnerQueueItem(" + objOwnerQueueItem.QueueItemID + "," + objOwnerQueueItem.Nickname + ")",
-                                                                  0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                                                  0, 0, false, enmTraceLineColor, true, false, intThreadID);
                                         else
                                             mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mobjQueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ") -> Bot(" + intBotID + ", " + mobjBots.Bot(intBotID).BotComputerName + ") -> OwnerQueueItem is NULL",
-                                                                  0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                                                  0, 0, false, enmTraceLineColor, true, false, intThreadID);
                                     }
 
                                     // mobjQueueItems is walked in its own order. Entries reached
@@ -1321,7 +1321,7 @@ namespace DraroRa
                                                 if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                                                 {
                                                     mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mobjQueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ") -> Bot(" + mobjBots.Bot(intBotID).BotComputerName + ") is ALREADY in use by THIS Queue Item",
-                                                                          0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                                                          0, 0, false, enmTraceLineColor, true, false, intThreadID);
                                                 }
 
                                                 // This break leaves only the loop over queue items.
@@ -1337,7 +1337,7 @@ namespace DraroRa
                                                 if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                                                 {
                                                     mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Found Bot(" + mobjBots.Bot(intBotID).BotComputerName + ") being used by LOWER Priority QueueItem(" + mobjBots.Bot(intBotID).OwnerQueueItem.QueueItemID + ", " + mobjBots.Bot(intBotID).OwnerQueueItem.Nickname + ") -> QueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ")",
-                                                                          0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                                                          0, 0, false, enmTraceLineColor, true, false, intThreadID);
                                                 }
 
                                                 // The bot has an owner that was not found among the
@@ -1351,7 +1351,7 @@ namespace DraroRa
                                             if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                                             {
                                                 mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mobjQueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ") -> Bot(" + mobjBots.Bot(intBotID).BotComputerName + ") is AVAILABLE -> Return True",
-                                                                      0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                                                      0, 0, false, enmTraceLineColor, true, false, intThreadID);
                                             }
 
                                             // One usable bot is enough for this method to return
@@ -1371,7 +1371,7 @@ namespace DraroRa
                                                 if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                                                 {
                                                     mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mobjQueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ") -> Bot(" + intBotID + ", " + mobjBots.Bot(intBotID).BotComputerName + ").OwnerQueueItem == objQueueItem (" + objCurrQueueItem.QueueItemID + "," + objCurrQueueItem.Nickname + ") with Higher Priority -> Skip this Bot -> Examine Next Bot",
-                                                                          0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                                                          0, 0, false, enmTraceLineColor, true, false, intThreadID);
                                                 }
 
                                                 // The bot is held by a higher-priority item, so it
@@ -1382,7 +1382,7 @@ namespace DraroRa
                                             if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                                             {
                                                 mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mobjQueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ") -> Bot(" + intBotID + ", " + mobjBots.Bot(intBotID).BotComputerName + ").OwnerQueueItem (" + objOwnerQueueItem.QueueItemID + "," + objOwnerQueueItem.Nickname + ") != objQueueItem (" + objCurrQueueItem.QueueItemID + "," + objCurrQueueItem.Nickname + ") with Higher Priority -> Keep examining Queue Items for this Bot",
-                                                                      0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                                                      0, 0, false, enmTraceLineColor, true, false, intThreadID);
                                             }
                                         }
                                         else
@@ -1394,7 +1394,7 @@ namespace DraroRa
                                                 if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                                                 {
                                                     mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mobjQueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ") -> Bot(" + mobjBots.Bot(intBotID).BotComputerName + ") is RESERVED for Higher Priority QueueItem(" + objCurrQueueItem.QueueItemID + ", " + objCurrQueueItem.Nickname + ")",
-                                                                          0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                                                          0, 0, false, enmTraceLineColor, true, false, intThreadID);
                                                 }
 
                                                 break;
@@ -1403,7 +1403,7 @@ namespace DraroRa
                                             if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                                             {
                                                 mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mobjQueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ") -> Bot(" + intBotID + ", " + mobjBots.Bot(intBotID).BotComputerName + ") -> Skip Current objQueueItem(" + objCurrQueueItem.QueueItemID + "," + objCurrQueueItem.Nickname + ") -> objQueueItem.QueueItemRunState(" + objCurrQueueItem.QueueItemRunState.ToString() + ") -> objQueueItem.UsingMaxNumberOfBotsNeeded(" + objCurrQueueItem.UsingMaxNumberOfBotsNeeded().ToString() + ") -> Keep examining Queue Items for this Bot",
-                                                                      0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                                                      0, 0, false, enmTraceLineColor, true, false, intThreadID);
                                             }
                                         }
 
@@ -1435,7 +1435,7 @@ namespace DraroRa
                             if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                             {
                                 mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mobjQueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ") -> Detected Special Error when using MoveNext while looping through mobjQueueItems -> Set blnDetectedCollectionMoveNextError = True",
-                                                      0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                                      0, 0, false, enmTraceLineColor, true, false, intThreadID);
                             }
                         }
                     }
@@ -1453,7 +1453,7 @@ namespace DraroRa
                             if (mobjDiag.IsTraceOn == true)
                             {
                                 mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mobjQueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ") -> blnDetectedCollectionMoveNextError = True -> RETRY Bot Check -> ReTry #" + intAttempt,
-                                                      0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                                      0, 0, false, enmTraceLineColor, true, false, intThreadID);
                             }
                         }
                     }
@@ -1464,7 +1464,7 @@ namespace DraroRa
                 if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                 {
                     mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Return = " + blnReturn.ToString() + " -> QueueItem(" + mintQueueItemID + ", " + mstrQueueItemName + ")",
-                                          0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                          0, 0, false, enmTraceLineColor, true, false, intThreadID);
                 }
 
                 return blnReturn;
@@ -1488,7 +1488,7 @@ namespace DraroRa
         /// </summary>
         private void HandleBotIsReady(object sender, EventArgs e)
         {
-            genmTraceLineColor intTraceLineColor = genmTraceLineColor.TraceLine_NA;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.TraceLine_NA;
             int intThreadID = Thread.CurrentThread.ManagedThreadId;
 
             try
@@ -1502,7 +1502,7 @@ namespace DraroRa
                     {
                         mobjDiag.AddTraceDivider(">-", 0, 50, genmTraceLineColor.TraceLine_NA);
                         mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mblnWorkerEnteredWaitState = True -> PULSE the Lock Object to UNPause it!",
-                                              0, 0, false, intTraceLineColor, true, false, intThreadID);
+                                              0, 0, false, enmTraceLineColor, true, false, intThreadID);
                         mobjDiag.AddTraceDivider(">-", 0, 50, genmTraceLineColor.TraceLine_NA);
                     }
 
@@ -1771,7 +1771,7 @@ namespace DraroRa
         /// </summary>
         private void RaiseBotFinishedEvent(object sender, EventArgs e)
         {
-            genmTraceLineColor intTraceLineColor = genmTraceLineColor.TraceLine_NA;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.TraceLine_NA;
             int intThreadID = Thread.CurrentThread.ManagedThreadId;
 
 
@@ -1779,7 +1779,7 @@ namespace DraroRa
             {
                 if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                 {
-                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, intTraceLineColor, intThreadID);
+                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, enmTraceLineColor, intThreadID);
                 }
 
                 BotFinishedEvent?.Invoke(this, EventArgs.Empty);   //'V15.0.3 use Singleton EventArgs instead
@@ -1799,7 +1799,7 @@ namespace DraroRa
             {
                 if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                 {
-                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, intTraceLineColor, intThreadID);
+                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, enmTraceLineColor, intThreadID);
                 }
             }
         }
@@ -1809,7 +1809,7 @@ namespace DraroRa
         /// </summary>
         private void RaiseBotMissingLicenseEvent(object sender, string strBotName)
         {
-            genmTraceLineColor intTraceLineColor = genmTraceLineColor.TraceLine_NA;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.TraceLine_NA;
             int intThreadID = Thread.CurrentThread.ManagedThreadId;
 
 
@@ -1817,7 +1817,7 @@ namespace DraroRa
             {
                 if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                 {
-                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, intTraceLineColor, intThreadID);
+                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, enmTraceLineColor, intThreadID);
                 }
 
                 BotMissingLicense?.Invoke(this, strBotName);
@@ -1837,7 +1837,7 @@ namespace DraroRa
             {
                 if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                 {
-                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, intTraceLineColor, intThreadID);
+                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, enmTraceLineColor, intThreadID);
                 }
             }
         }

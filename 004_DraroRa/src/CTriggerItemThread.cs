@@ -232,7 +232,7 @@ namespace DraroRa
         /// </summary>
         public void StartThread(CDiag objDiag, CTriggerItem objTriggerItem, CTriggerItems objTriggerItems, CWin32Helper objFTWin32Helper, string strMgrExeVersion)
         {
-            genmTraceLineColor intTraceLineColor = genmTraceLineColor.Blue;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.Blue;
 
 
             try
@@ -252,7 +252,7 @@ namespace DraroRa
                     {
                         if (mobjDiag.IsTraceOn)
                         {
-                            mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "Error -> Invalid incoming Param -> Abort!", 0, 0, false, intTraceLineColor);
+                            mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "Error -> Invalid incoming Param -> Abort!", 0, 0, false, enmTraceLineColor);
                         }
                     }
                     return;
@@ -305,7 +305,7 @@ namespace DraroRa
                 {
                     if (mobjDiag.IsTraceOn)
                     {
-                        mobjDiag.AddTraceExit(System.Reflection.MethodBase.GetCurrentMethod(), "Processing CTriggerItem(" + Convert.ToString(mobjTriggerItem.TriggerItemID) + ", " + mobjTriggerItem.TriggerItemName + ")", 0, intTraceLineColor, -1);
+                        mobjDiag.AddTraceExit(System.Reflection.MethodBase.GetCurrentMethod(), "Processing CTriggerItem(" + Convert.ToString(mobjTriggerItem.TriggerItemID) + ", " + mobjTriggerItem.TriggerItemName + ")", 0, enmTraceLineColor, -1);
                     }
                 }
             }
@@ -367,7 +367,7 @@ namespace DraroRa
         public void StopThread()
         {
 
-            genmTraceLineColor intTraceLineColor = genmTraceLineColor.Blue;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.Blue;
 
             CHighPerformanceTimer objHiPerfTimer = null;
             double sngTimeoutMillisecs = 0;
@@ -427,7 +427,7 @@ namespace DraroRa
                         {
                             mobjDiag.AddTraceDivider(">-", 0, 50, genmTraceLineColor.Blue);
                             mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + mobjTriggerItem.TriggerItemID + ") -> mblnWorkerEnteredWaitState = True -> "
-                                + "PULSE the Lock Object to RELEASE the Lock and TERMINATE the STA ThreadWorker funct!", 0, 0, false, intTraceLineColor);
+                                + "PULSE the Lock Object to RELEASE the Lock and TERMINATE the STA ThreadWorker funct!", 0, 0, false, enmTraceLineColor);
                             mobjDiag.AddTraceDivider(">-", 0, 50, genmTraceLineColor.Blue);
                         }
                     }
@@ -463,7 +463,7 @@ namespace DraroRa
                         if (mobjDiag.IsTraceOn)
                         {
                             mobjDiag.AddTraceDivider(">-", 0, 50, genmTraceLineColor.Blue);
-                            mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + mobjTriggerItem.TriggerItemID + ") -> mblnWorkerEnteredWaitState = False -> Thread is NOT Locked", 0, 0, false, intTraceLineColor);
+                            mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + mobjTriggerItem.TriggerItemID + ") -> mblnWorkerEnteredWaitState = False -> Thread is NOT Locked", 0, 0, false, enmTraceLineColor);
                             mobjDiag.AddTraceDivider(">-", 0, 50, genmTraceLineColor.Blue);
                         }
                     }
@@ -507,7 +507,7 @@ namespace DraroRa
                         {
                             mobjDiag.AddTraceDivider("*", 0, 100, genmTraceLineColor.Blue);
                             mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + Convert.ToString(mobjTriggerItem.TriggerItemID) + ") -> Timer EXPIRED (after Waiting for " + sngTimeoutMillisecs.ToString()
-                                + " ms) -> Thread is STILL RUNNING -> FORCE the Thread to STOP -> Call mobjThread.Abort()", 0, 0, false, intTraceLineColor);
+                                + " ms) -> Thread is STILL RUNNING -> FORCE the Thread to STOP -> Call mobjThread.Abort()", 0, 0, false, enmTraceLineColor);
                             mobjDiag.AddTraceDivider("*", 0, 100, genmTraceLineColor.Blue);
                         }
                     }
@@ -536,7 +536,7 @@ namespace DraroRa
                             if (mobjDiag.IsTraceOn)
                             {
                                 mobjDiag.AddTraceDivider("*", 0, 100, genmTraceLineColor.Blue);
-                                mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + Convert.ToString(mobjTriggerItem.TriggerItemID) + ") -> THREAD STOPPED", 0, 0, false, intTraceLineColor);
+                                mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + Convert.ToString(mobjTriggerItem.TriggerItemID) + ") -> THREAD STOPPED", 0, 0, false, enmTraceLineColor);
                             }
                         }
                     }
@@ -548,7 +548,7 @@ namespace DraroRa
                             {
                                 mobjDiag.AddTraceDivider("*", 0, 100, genmTraceLineColor.Blue);
                                 mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + Convert.ToString(mobjTriggerItem.TriggerItemID)
-                                    + ") -> TIMEOUT has been reached (" + Convert.ToString(sngTimeoutMillisecs) + "ms) but it is EXPECTED to be ABORTED", 0, 0, false, intTraceLineColor);
+                                    + ") -> TIMEOUT has been reached (" + Convert.ToString(sngTimeoutMillisecs) + "ms) but it is EXPECTED to be ABORTED", 0, 0, false, enmTraceLineColor);
                             }
                         }
                     }
@@ -560,7 +560,7 @@ namespace DraroRa
                         if (mobjDiag.IsTraceOn)
                         {
                             mobjDiag.AddTraceDivider("<>", 0, 100, genmTraceLineColor.Blue);
-                            mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + mobjTriggerItem.TriggerItemID + ") -> Thread has been SUCCESSFULLY STOPPED!", 0, 0, false, intTraceLineColor);
+                            mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + mobjTriggerItem.TriggerItemID + ") -> Thread has been SUCCESSFULLY STOPPED!", 0, 0, false, enmTraceLineColor);
                             mobjDiag.AddTraceDivider("<>", 0, 100, genmTraceLineColor.Blue);
                         }
                     }
@@ -593,7 +593,7 @@ namespace DraroRa
         /// </summary>
         public void WakeThreadWorker()
         {
-            genmTraceLineColor intTraceLineColor = genmTraceLineColor.Blue;
+            genmTraceLineColor enmTraceLineColor = genmTraceLineColor.Blue;
 
             int intManagedThreadId = Thread.CurrentThread.ManagedThreadId;
 
@@ -607,7 +607,7 @@ namespace DraroRa
                         {
                             mobjDiag.AddTraceDivider(">-", 0, 50, genmTraceLineColor.Blue);
                             mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "mblnWorkerEnteredWaitState = True -> mobjTriggerItem(" + mobjTriggerItem.TriggerItemID + ", "
-                                + mobjTriggerItem.TriggerItemName + ") -> PULSE the Lock Object to UNPause it!", 0, 0, false, intTraceLineColor, true, false, intManagedThreadId);
+                                + mobjTriggerItem.TriggerItemName + ") -> PULSE the Lock Object to UNPause it!", 0, 0, false, enmTraceLineColor, true, false, intManagedThreadId);
                             mobjDiag.AddTraceDivider(">-", 0, 50, genmTraceLineColor.Blue);
                         }
                     }

@@ -1390,7 +1390,7 @@ namespace DraroRa
 		private void WakeThreadWorker()
 		{
 			// declarations
-			genmTraceLineColor intTraceLineColor = genmTraceLineColor.Null;
+			genmTraceLineColor enmTraceLineColor = genmTraceLineColor.Null;
 			int intThreadID;
 
 			
@@ -1410,7 +1410,7 @@ namespace DraroRa
 							mobjDiag.AddTraceDivider(">-", 0, 50);
 							mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(),
 								"mblnWorkerEnteredWaitState = True -> PULSE the Lock Object to UNPause it!",
-								0, 0, false, intTraceLineColor, true, false, intThreadID);
+								0, 0, false, enmTraceLineColor, true, false, intThreadID);
 							mobjDiag.AddTraceDivider(">-", 0, 50);
 						}
 					}
