@@ -1272,7 +1272,7 @@ namespace DraroRa
 					}
 				}
 
-				sngTimeOut = Convert.ToDouble(3000);
+				sngTimeOut = 3000;
 
 				objHighPerformanceTimer = new CHighPerformanceTimer();
 				objHighPerformanceTimer.StartTimer();
@@ -1307,7 +1307,7 @@ namespace DraroRa
 
 					// The same timer is restarted, so the second wait is measured from the moment
 					// Abort is called, not from the start of StopThread.
-					sngTimeOut = Convert.ToDouble(50);
+					sngTimeOut = 50;
 
 					objHighPerformanceTimer.StartTimer();
 
