@@ -687,7 +687,7 @@ namespace DraroRa
                 // Check if 'strFolder' is a valid path.
                 if (strWorkFolder.Substring(strWorkFolder.Length - 2, 1).Contains("\\") == false)
                 {
-                    strWorkFolder = strWorkFolder + Convert.ToString('\\');
+                    strWorkFolder = strWorkFolder + "\\";
                 }
 
                 // An invalid path is only traced. Execution continues to the existence check and
@@ -708,7 +708,7 @@ namespace DraroRa
                 // so a further backslash is appended. For a UNC path it is '\'.
                 if (strWorkFolder.Substring(1,1).Contains("\\") == false)
                 {
-                    strWorkFolder = strWorkFolder + Convert.ToString('\\');
+                    strWorkFolder = strWorkFolder + "\\";
                 }
 
                 // Check if the folder already exists, if not create it.
@@ -816,7 +816,7 @@ namespace DraroRa
                     if (strFileMask.Contains("."))
                     {
                         // Proceed to compare the Filename and Extension separately
-                        string[] arrDelimiter = strFileMask.Split(Convert.ToChar("."));
+                        string[] arrDelimiter = strFileMask.Split('.');
                         if (arrDelimiter.Length == 2)
                         {
                             // The first element represents the FILE NAME
