@@ -1080,7 +1080,7 @@ namespace DraroRa
             // Returns true when every queue item in the WaitingToRun or Running state has a
             // matching CQueueItemThread. Items in any other state are ignored. An empty queue also
             // gives true.
-            bool blnFoundQueueItemThrad = false;
+            bool blnFoundQueueItemThread = false;
 
             try
             {
@@ -1089,7 +1089,7 @@ namespace DraroRa
                 //       so some of the "spare" Queue objects are not valid and need to be ignored
                 foreach (CQueueItem objQueueItem in mobjQueueItems.Values)
                 {
-                    blnFoundQueueItemThrad = false;
+                    blnFoundQueueItemThread = false;
                     if (objQueueItem.QueueItemRunState == genmMgrQueueItemRunState.MgrQueueItemRunStateWaitingToRun || objQueueItem.QueueItemRunState == genmMgrQueueItemRunState.MgrQueueItemRunStateRunning)
                     {
                         // objQueueItem is in the queue to be processed -> check if objQueueItem exists in mobjStructure
@@ -1098,12 +1098,12 @@ namespace DraroRa
                         {
                             if (objQueueItemThread.QueueItem.QueueItemID == objQueueItem.QueueItemID)
                             {
-                                blnFoundQueueItemThrad = true;
+                                blnFoundQueueItemThread = true;
                                 break;
                             }
                         }
 
-                        if (!blnFoundQueueItemThrad)
+                        if (!blnFoundQueueItemThread)
                         {
                             // found one
                             blnAllQueueItemsHaveThreads = false;
