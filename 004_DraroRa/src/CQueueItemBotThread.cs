@@ -810,13 +810,13 @@ namespace DraroRa
 
                         // CloseProject is sent whether or not the After Task ran or succeeded. Its
                         // result is only traced.
-                        object[] aryParamsClosProject = new object[1];
+                        object[] aryParamsCloseProject = new object[1];
 
-                        object objReturnClosProject = new object();
+                        object objReturnCloseProject = new object();
 
-                        aryParamsClosProject[0] = mstrMgrExeVersion;
+                        aryParamsCloseProject[0] = mstrMgrExeVersion;
 
-                        if (!mobjBotClient.SendMsgToBot(mobjBot.BotComputerName, genmBotTransactionEventType.CloseProject, ref objReturnClosProject, aryParamsClosProject))
+                        if (!mobjBotClient.SendMsgToBot(mobjBot.BotComputerName, genmBotTransactionEventType.CloseProject, ref objReturnCloseProject, aryParamsCloseProject))
                         {
                             if (mobjDiag != null)
                             {
@@ -2330,7 +2330,7 @@ namespace DraroRa
         {
             genmTraceLineColor enmTraceLineColor = genmTraceLineColor.None;
             int intThreadMgdID = Thread.CurrentThread.ManagedThreadId;
-            int? lngRetVal = default;
+            int? intRecordNumber = default;
             List<int> objList = new List<int>();
 
             try
@@ -2338,18 +2338,18 @@ namespace DraroRa
                 objList = mobjQueueItem.AssignedRecords.GetAssignedRecordIndexesAsList();
                 if (mobjDataEng.FindNextUnassignedRecord(objList, false, false))
                 {
-                    lngRetVal = mobjDataEng.CurRecPtr;
+                    intRecordNumber = mobjDataEng.CurRecPtr;
                 }
 
                 if (mobjDiag != null)
                 {
                     if (mobjDiag.IsTraceOn)
                     {
-                        mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "CQueueItem(" + mobjQueueItem.QueueItemID + "), Bot(" + mobjBot.BotID + ", " + mobjBot.BotComputerName + "), Dbase(" + mobjDataEng.DatabaseName + ") -> Return -> intRecordNumber(" + (!lngRetVal.HasValue ? "null" : lngRetVal.ToString()) + ")", 0, 0, false, enmTraceLineColor, true, false, intThreadMgdID);
+                        mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "CQueueItem(" + mobjQueueItem.QueueItemID + "), Bot(" + mobjBot.BotID + ", " + mobjBot.BotComputerName + "), Dbase(" + mobjDataEng.DatabaseName + ") -> Return -> intRecordNumber(" + (!intRecordNumber.HasValue ? "null" : intRecordNumber.ToString()) + ")", 0, 0, false, enmTraceLineColor, true, false, intThreadMgdID);
                     }
                 }
 
-                return lngRetVal;
+                return intRecordNumber;
             }
             catch (Exception ex)
             {
@@ -2360,7 +2360,7 @@ namespace DraroRa
                         mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, intThreadMgdID);
                     }
                 }
-                return lngRetVal;
+                return intRecordNumber;
             }
         }
 
@@ -2713,15 +2713,15 @@ namespace DraroRa
                 strIPAddressList = new List<string>();
                 mobjFTWin32API.GetLocalIPv4Address(NetworkInterfaceType.Ethernet, ref strIPAddressList);
 
-                foreach (var strLoacalIPAddress in strIPAddressList)
+                foreach (var strLocalIPAddress in strIPAddressList)
                 {
-                    if (strIPAddress == strLoacalIPAddress)
+                    if (strIPAddress == strLocalIPAddress)
                     {
                         if (mobjDiag != null)
                         {
                             if (mobjDiag.IsTraceOn)
                             {
-                                mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "IP Address(" + strIPAddress + ") MATCHES Mgr Computer's Local IP Address(" + strLoacalIPAddress + ")", 0, 0, false, enmTraceLineColor, true, false, intThreadMgdID);
+                                mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "IP Address(" + strIPAddress + ") MATCHES Mgr Computer's Local IP Address(" + strLocalIPAddress + ")", 0, 0, false, enmTraceLineColor, true, false, intThreadMgdID);
                             }
                         }
                         blnRetval = true;
@@ -2733,7 +2733,7 @@ namespace DraroRa
                         {
                             if (mobjDiag.IsTraceOn)
                             {
-                                mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "IP Address(" + strIPAddress + ") does NOT match Mgr Computer's Local IP Address(" + strLoacalIPAddress + ")", 0, 0, false, enmTraceLineColor, true, false, intThreadMgdID);
+                                mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "IP Address(" + strIPAddress + ") does NOT match Mgr Computer's Local IP Address(" + strLocalIPAddress + ")", 0, 0, false, enmTraceLineColor, true, false, intThreadMgdID);
                             }
                         }
                     }
