@@ -1230,7 +1230,7 @@ namespace DraroRa
             // Variable indicating whether a valid Idle Time value was abtained during the time consuming looping
             bool blnValidIdleTime = false;
 
-            genmTriggerJobRunState intJRS = genmTriggerJobRunState.JRS_Unknown;
+            genmTriggerJobRunState venmTriggerJobRunState = genmTriggerJobRunState.JRS_Unknown;
 
             try
             {
@@ -1251,13 +1251,13 @@ namespace DraroRa
 
                 // JRS_Unknown is normalized to JRS_NotStarted and written back, so a new item is
                 // armed on its first idle tick.
-                intJRS = mobjTriggerItem.TriggerJobRunState;
+                venmTriggerJobRunState = mobjTriggerItem.TriggerJobRunState;
 
                 // A trigger job that new has JRS_Unknown -> Set to JRS_NotStarted
-                if (intJRS == genmTriggerJobRunState.JRS_Unknown)
+                if (venmTriggerJobRunState == genmTriggerJobRunState.JRS_Unknown)
                 {
-                    intJRS = genmTriggerJobRunState.JRS_NotStarted;
-                    mobjTriggerItem.TriggerJobRunState = intJRS;
+                    venmTriggerJobRunState = genmTriggerJobRunState.JRS_NotStarted;
+                    mobjTriggerItem.TriggerJobRunState = venmTriggerJobRunState;
                 }
 
                 try
@@ -1341,7 +1341,7 @@ namespace DraroRa
                     {
                         mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "In ProcessIdleTriggerItem: blnValidIdleLimit = " + blnValidIdleLimit.ToString(), 0, 0, true, genmTraceLineColor.Red, true, false, intManagedThreadId);
                         mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "In ProcessIdleTriggerItem: blnValidIdleTime = " + blnValidIdleTime.ToString(), 0, 0, true, genmTraceLineColor.Red, true, false, intManagedThreadId);
-                        mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "In ProcessIdleTriggerItem: venmTriggerJobRunState = " + intJRS.ToString(), 0, 0, true, genmTraceLineColor.Red, true, false, intManagedThreadId);
+                        mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "In ProcessIdleTriggerItem: venmTriggerJobRunState = " + venmTriggerJobRunState.ToString(), 0, 0, true, genmTraceLineColor.Red, true, false, intManagedThreadId);
                         mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "In ProcessIdleTriggerItem: intIdleTime(milliSeconds) = " + intCurIdleTimeMilliseconds.ToString(), 0, 0, true, genmTraceLineColor.Red, true, false, intManagedThreadId);
                         mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "In ProcessIdleTriggerItem: intIdleLimitSeconds = " + intIdleLimitSeconds.ToString(), 0, 0, true, genmTraceLineColor.Red, true, false, intManagedThreadId);
                         mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "In ProcessIdleTriggerItem: blnValidIdleLimit = " + blnValidIdleLimit.ToString(), 0, 0, true, genmTraceLineColor.Red, true, false, intManagedThreadId);
@@ -1357,7 +1357,7 @@ namespace DraroRa
                     if (blnValidIdleTime == true)
                     {
 
-                        switch (intJRS)
+                        switch (venmTriggerJobRunState)
                         {
 
                             // Nothing here moves an item out of JRS_InProgress. Some other code
