@@ -621,10 +621,8 @@ namespace DraroRa
 		{
 			try
 			{
-				foreach (CTriggerItemThread tempLoopVar_TriggerItemThread in this)
+				foreach (CTriggerItemThread objTriggerItemThread in this)
 				{
-					CTriggerItemThread objTriggerItemThread = tempLoopVar_TriggerItemThread;
-
 					if (objTriggerItemThread.TriggerItem.TriggerItemID == intTriggerItemID)
 					{
 						return objTriggerItemThread;
@@ -853,9 +851,8 @@ namespace DraroRa
 
 			try
 			{
-				foreach (CTriggerItem tempLoopVar_TriggerItem in mobjTriggerItems.Values)
+				foreach (CTriggerItem objTriggerItem in mobjTriggerItems.Values)
 				{
-					CTriggerItem objTriggerItem = tempLoopVar_TriggerItem;
 					blnFound = false;
 
 					if (objTriggerItem.TriggerItemRunState 
@@ -868,9 +865,9 @@ namespace DraroRa
 						!= genmTriggerItemRunState.Disabled
 						&& objTriggerItem.Disabled == false)
 					{
-						foreach (CTriggerItemThread tempLoopVar_TriggerItemThread in this)
+						foreach (CTriggerItemThread objTriggerItemThread in this)
 						{
-							if (tempLoopVar_TriggerItemThread.TriggerItem.TriggerItemID == objTriggerItem.TriggerItemID)
+							if (objTriggerItemThread.TriggerItem.TriggerItemID == objTriggerItem.TriggerItemID)
 							{
 								blnFound = true;
 								break;
