@@ -266,7 +266,7 @@ namespace DraroRa
                 {
                     if (mobjDiag.IsTraceOn)
                     {
-                        mobjDiag.AddTraceEnter(System.Reflection.MethodBase.GetCurrentMethod(), "Processing CTriggerItem(" + Convert.ToString(mobjTriggerItem.TriggerItemID) + ", " + mobjTriggerItem.TriggerItemName + ") -> Start NEW Thread");
+                        mobjDiag.AddTraceEnter(System.Reflection.MethodBase.GetCurrentMethod(), "Processing CTriggerItem(" + mobjTriggerItem.TriggerItemID + ", " + mobjTriggerItem.TriggerItemName + ") -> Start NEW Thread");
                     }
                 }
 
@@ -305,7 +305,7 @@ namespace DraroRa
                 {
                     if (mobjDiag.IsTraceOn)
                     {
-                        mobjDiag.AddTraceExit(System.Reflection.MethodBase.GetCurrentMethod(), "Processing CTriggerItem(" + Convert.ToString(mobjTriggerItem.TriggerItemID) + ", " + mobjTriggerItem.TriggerItemName + ")", 0, enmTraceLineColor, -1);
+                        mobjDiag.AddTraceExit(System.Reflection.MethodBase.GetCurrentMethod(), "Processing CTriggerItem(" + mobjTriggerItem.TriggerItemID + ", " + mobjTriggerItem.TriggerItemName + ")", 0, enmTraceLineColor, -1);
                     }
                 }
             }
@@ -394,7 +394,7 @@ namespace DraroRa
                         {
                             if (mobjThread != null)
                             {
-                                mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + Convert.ToString(mobjTriggerItem.TriggerItemID) + ") -> mobjThread.ThreadState = " + mobjThread.ThreadState.ToString() + " -> Thread is ALREADY STOPPED! -> Exit Function");
+                                mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + mobjTriggerItem.TriggerItemID + ") -> mobjThread.ThreadState = " + mobjThread.ThreadState.ToString() + " -> Thread is ALREADY STOPPED! -> Exit Function");
                             }
                             else
                             {
@@ -506,7 +506,7 @@ namespace DraroRa
                         if (mobjDiag.IsTraceOn)
                         {
                             mobjDiag.AddTraceDivider("*", 0, 100, genmTraceLineColor.Blue);
-                            mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + Convert.ToString(mobjTriggerItem.TriggerItemID) + ") -> Timer EXPIRED (after Waiting for " + sngTimeoutMillisecs.ToString()
+                            mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + mobjTriggerItem.TriggerItemID + ") -> Timer EXPIRED (after Waiting for " + sngTimeoutMillisecs.ToString()
                                 + " ms) -> Thread is STILL RUNNING -> FORCE the Thread to STOP -> Call mobjThread.Abort()", 0, 0, false, enmTraceLineColor);
                             mobjDiag.AddTraceDivider("*", 0, 100, genmTraceLineColor.Blue);
                         }
@@ -536,7 +536,7 @@ namespace DraroRa
                             if (mobjDiag.IsTraceOn)
                             {
                                 mobjDiag.AddTraceDivider("*", 0, 100, genmTraceLineColor.Blue);
-                                mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + Convert.ToString(mobjTriggerItem.TriggerItemID) + ") -> THREAD STOPPED", 0, 0, false, enmTraceLineColor);
+                                mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + mobjTriggerItem.TriggerItemID + ") -> THREAD STOPPED", 0, 0, false, enmTraceLineColor);
                             }
                         }
                     }
@@ -547,8 +547,8 @@ namespace DraroRa
                             if (mobjDiag.IsTraceOn)
                             {
                                 mobjDiag.AddTraceDivider("*", 0, 100, genmTraceLineColor.Blue);
-                                mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + Convert.ToString(mobjTriggerItem.TriggerItemID)
-                                    + ") -> TIMEOUT has been reached (" + Convert.ToString(sngTimeoutMillisecs) + "ms) but it is EXPECTED to be ABORTED", 0, 0, false, enmTraceLineColor);
+                                mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + mobjTriggerItem.TriggerItemID
+                                    + ") -> TIMEOUT has been reached (" + sngTimeoutMillisecs + "ms) but it is EXPECTED to be ABORTED", 0, 0, false, enmTraceLineColor);
                             }
                         }
                     }
