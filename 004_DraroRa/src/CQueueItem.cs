@@ -1166,12 +1166,10 @@ namespace DraroRa
         public string GetNumIssues()
         {
             int intThreadID = Thread.CurrentThread.ManagedThreadId;
-            int intNumErroredBots = 0;
 
             try
             {
-                intNumErroredBots = this.mintErroredBots;
-                return intNumErroredBots.ToString();
+                return this.mintErroredBots.ToString();
             }
             catch (Exception ex)
             {
