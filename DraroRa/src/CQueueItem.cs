@@ -837,8 +837,8 @@ namespace DraroRa
                 // Going through the property raises QueueItemRunStateChanged only when the copied
                 // state differs. A copied Running state also clears this item's failed list.
                 this.QueueItemRunState = objSource.QueueItemRunState;
-                // An empty source start date turns the project-started flag copied above back to
-                // false.
+                // The start date's text is never empty, so the project-started flag copied above
+                // stands.
                 this.CopyStartDate(objSource.StartDate);
                 this.CopyTotalRecordsToProcess(objSource.TotalRecordsToProcess);
                 this.UpdateCurrentRunState = objSource.UpdateCurrentRunState;
@@ -2623,12 +2623,9 @@ namespace DraroRa
             {
                 if (!String.IsNullOrEmpty(strStartDateToCopy))
                 {
-                    // A string that fails to parse, or the minimum date of an item that never
-                    // started, leaves mdatStart at DateTime.MinValue and marks the project as not
-                    // started.
+                    // A string that fails to parse leaves mdatStart at DateTime.MinValue. The
+                    // project-started flag stays the one copied from the source.
                     DateTime.TryParse(strStartDateToCopy, out mdatStart);
-
-                    this.mblnProjectStarted = mdatStart != DateTime.MinValue;
 
                 }
                 else
