@@ -376,7 +376,8 @@ namespace DraroRa
             try
             {
                 // The timer keeps ticking after the thread entry returns, so it is stopped here in
-                // every case.
+                // every case. The flag is set before any pulse below, so a woken tick sees it at
+                // its stop check.
                 mblnStopThread = true;
                 if (tmrMain != null)
                 {
@@ -411,9 +412,6 @@ namespace DraroRa
                     }
                     return;
                 }
-
-                // Set before the pulse so the woken tick sees it at its stop check.
-                mblnStopThread = true;
 
                 // ***
 
