@@ -1300,7 +1300,7 @@ ErrHnd:
 
         ExecuteQuery = False
 
-        If mobjDBConnection Is Nothing Then
+        If mobjDBConnection Is Nothing OrElse mobjDBConnection.State = ADODB.ObjectStateEnum.adStateClosed Then
             If Not ConnectToServer() Then
                 strErrMsg = "Could not connect to the SQL Server"
                 If Not mobjDiag Is Nothing Then
