@@ -124,9 +124,9 @@ ErrorHandler:
             End If
         End If
         MyPrintErr(Reflection.MethodBase.GetCurrentMethod, lngErrNumber, strErrMessage)
-        ' Execution resumes after the failing statement instead of aborting. The caller gets
+        ' Execution continues at ExitProc instead of aborting. The caller gets
         ' whatever result was last assigned before the error.
-        Resume Next
+        Resume ExitProc
     End Function
 
 
@@ -196,6 +196,7 @@ ErrorHandler:
         ' The ReDim above discards whatever the caller passed in, leaving a single element before
         ' the share list is filled.
         mobjFTWin32APIHelper.GetComputersNetworkShares(aryNetworkShares)
+        GetLocalShares = True
 
         On Error Resume Next
         Exit Function
