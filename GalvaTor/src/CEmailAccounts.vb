@@ -513,7 +513,7 @@ Err_Handler:
                 AndAlso (.Purpose = venmPurpose) AndAlso (.DisplayName = strDisplayName) _
                 AndAlso (.SMTPServer = strSMTPServer) AndAlso (.SMTPPort = strSMTPPort) AndAlso (.SMTPSSL = blnSMTPSSL) _
                 AndAlso (.IMAPServer = strIMAPServer) AndAlso (.IMAPPort = strIMAPPort) AndAlso (.IMAPSSL = blnIMAPSSL) _
-                AndAlso (blnUpdateNote = True) AndAlso (.Note = strNote) Then
+                AndAlso ((blnUpdateNote = False) OrElse (.Note = strNote)) Then
 
                 ' All values equal: nothing is replaced, no event is raised and the dirty flag is
                 ' untouched.
