@@ -533,7 +533,7 @@ ErrorHandler:
         FOXDiag.modDiag.MyPrintErr(System.Reflection.MethodInfo.GetCurrentMethod(),
                                    lintErrNumber, strErrDescription)
 
-        Resume Next
+        Resume IgnoreError
     End Function
 
     ''' <summary>
@@ -569,7 +569,7 @@ ErrorHandler:
         FOXDiag.modDiag.MyPrintErr(System.Reflection.MethodInfo.GetCurrentMethod(),
                                    lintErrNumber, strErrDescription)
 
-        Resume Next
+        Resume IgnoreError
     End Function
 
     ''' <summary>
@@ -603,7 +603,7 @@ ErrorHandler:
         FOXDiag.modDiag.MyPrintErr(System.Reflection.MethodInfo.GetCurrentMethod(),
                                    lintErrNumber, strErrDescription)
 
-        Resume Next
+        Resume IgnoreError
     End Function
 
 #End Region
