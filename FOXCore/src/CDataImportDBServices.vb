@@ -626,6 +626,7 @@ Err_Handler:
         End With
 
 Exit_Handler:
+        On Error Resume Next
         strCustomerNames = vbNullString
         strSQL = vbNullString
         arrFoundNames = New String(0) {}
@@ -762,6 +763,7 @@ Err_Handler:
         If oRs.BOF Then
             ImportMsgLogs("There are no records to import.")
 
+            oRs.Close()
             oRs = Nothing
             RaiseEvent NoRecords()
             Exit Function
@@ -810,6 +812,7 @@ Err_Handler:
 Exit_Handler:
         On Error Resume Next
 
+        oRs.Close()
         oRs = Nothing
         Return blnStatus
 
@@ -856,11 +859,13 @@ Err_Handler:
 
 
         Dim DBE As DAO.DBEngine
+        Dim wsTemp As DAO.Workspace
         DBE = New DAO.DBEngine
         ' The folder is opened as a dBASE III database and the file name becomes the table name.
         ' For example, "C:\out\cust.dbf" gives folder "C:\out" and table "cust.dbf".
         strPath = Left$(strFileName, InStrRev(strFileName, "\", , CompareMethod.Text) - 1)
-        dbTemp = DBE.CreateWorkspace("Temp", "ADMIN", "").OpenDatabase(strPath, False, False, "dBASE III;")
+        wsTemp = DBE.CreateWorkspace("Temp", "ADMIN", "")
+        dbTemp = wsTemp.OpenDatabase(strPath, False, False, "dBASE III;")
         objTableDef = dbTemp.CreateTableDef(Mid(strFileName, InStrRev(strFileName, "\", , CompareMethod.Text) + 1))
         ' Rename numbering restarts at 1 for each export.
         m_intSeqNo = 1
@@ -994,13 +999,19 @@ Err_Handler:
         blnStatus = True
 
 Exit_Handler:
+        On Error Resume Next
         strFleldNames = vbNullString
         strPath = vbNullString
         strFields = vbNullString
         arrParts = New String(0) {}
         objAccessDAO = Nothing
         objTableDef = Nothing
+        If recTemp IsNot Nothing Then recTemp.Close()
+        recTemp = Nothing
+        If dbTemp IsNot Nothing Then dbTemp.Close()
         dbTemp = Nothing
+        If wsTemp IsNot Nothing Then wsTemp.Close()
+        wsTemp = Nothing
 
         '*** return to caller
         Return blnStatus
