@@ -318,6 +318,15 @@ Err_:
 ' The result is already False. The error goes to the FTError event when blnIgnoreErrorObj is set,
 ' otherwise to the run settings error object.
 Err_:
+        lngNumber = Err.Number
+        strDescription = Err.Description
+        On Error Resume Next
+        If Not rsLocal Is Nothing Then rsLocal.Close()
+        If Not dbLocal Is Nothing Then dbLocal.Close()
+        If Not wsLocal Is Nothing Then wsLocal.Close()
+        If Not rsTemp Is Nothing Then rsTemp.Close()
+        If Not dbTemp Is Nothing Then dbTemp.Close()
+        If Not wsTemp Is Nothing Then wsTemp.Close()
         NewTable = Nothing
         wsLocal = Nothing
         dbLocal = Nothing
@@ -327,8 +336,6 @@ Err_:
         rsTemp = Nothing
         ConvertODBC = False
 
-        lngNumber = Err.Number
-        strDescription = Err.Description
         MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod(), lngNumber, strDescription)
         If blnIgnoreErrorObj Then
             RaiseEvent FTError(strDescription, System.Reflection.MethodBase.GetCurrentMethod.ToString, 0, 0)
@@ -416,7 +423,7 @@ Err_:
                 ' DefaultButton2 makes No the default answer, so pressing Enter keeps the existing
                 ' file.
                 If MsgBox("'" & strOutputFileName & "' already exists. Do you want to replace it?",
-                        CType(MsgBoxStyle.YesNo + MsgBoxStyle.Critical +
+                        CType(MsgBoxStyle.YesNo +
                          MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2, MsgBoxStyle),
                         "Warning") = MsgBoxResult.Yes Then
                     ' Deleting the .DBF before the new table is appended keeps Append from meeting
@@ -426,6 +433,11 @@ Err_:
                 Else
                     ' Declining counts as success: True is returned and nothing is written.
                     ConvertSpreadsheet = True
+                    minRs.Close()
+                    DataB.Close()
+                    outDB.Close()
+                    OWorkspace.Close()
+                    outWSpace.Close()
                     Exit Function
                 End If
             End If
@@ -498,6 +510,9 @@ Err_:
                     DataB.Close()
                     DataB = Nothing
                 End If
+                outDB.Close()
+                OWorkspace.Close()
+                outWSpace.Close()
                 RaiseEvent WaitMsgClose()
                 Exit Function
             End If
@@ -598,6 +613,13 @@ Err_:
         ' The empty output table has already been appended by now, so it stays in the output
         ' folder when this exits with False.
         If RcdCnt = 0 Then
+            minRs.Close()
+            outrs.Close()
+            DataB.Close()
+            outDB.Close()
+            OWorkspace.Close()
+            outWSpace.Close()
+            RaiseEvent WaitMsgClose()
             If blnIgnoreErrorObj Then
                 RaiseEvent FTError("No records to import!", System.Reflection.MethodBase.GetCurrentMethod.ToString, 0, 0)
                 Exit Function
@@ -774,6 +796,12 @@ Err_:
         End Select
 
         On Error Resume Next
+        If Not minRs Is Nothing Then minRs.Close()
+        If Not outrs Is Nothing Then outrs.Close()
+        If Not DataB Is Nothing Then DataB.Close()
+        If Not outDB Is Nothing Then outDB.Close()
+        If Not OWorkspace Is Nothing Then OWorkspace.Close()
+        If Not outWSpace Is Nothing Then outWSpace.Close()
         minRs = Nothing
         DataB = Nothing
         OWorkspace = Nothing
