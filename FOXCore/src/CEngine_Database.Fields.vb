@@ -143,14 +143,14 @@ PROC_ERR:
 			FieldSize = 0
 		Else
 			With mobjRecordset.Fields(strFieldName)
-				' Only code 10 returns the field's defined Size; the other codes get fixed widths,
+				' Only codes 10 and 9 return the field's defined Size; the other codes get fixed widths,
 				' and every code not listed falls to 255.
 				Select Case .Type
-					Case 10     'text
+					Case 10, 9  'text, binary
 						FieldSize = .Size
 					Case 8, 23  'date/time
 						FieldSize = 10
-					Case 1, 9   'boolean
+					Case 1      'boolean
 						FieldSize = 1
 					Case Else   'numeric
 						FieldSize = 255
@@ -213,7 +213,7 @@ PROC_ERR:
 		ElseIf IsDBNull(mobjRecordset.Fields(strFieldName).Value) Then
 			'If the value of a numeric field is NULL, then return ZERO, otherwise an empty string
 			Select Case FieldType(strFieldName)
-				Case Microsoft.Office.Interop.Access.Dao.DataTypeEnum.dbBigInt, Microsoft.Office.Interop.Access.Dao.DataTypeEnum.dbLongBinary, Microsoft.Office.Interop.Access.Dao.DataTypeEnum.dbCurrency, Microsoft.Office.Interop.Access.Dao.DataTypeEnum.dbDecimal, Microsoft.Office.Interop.Access.Dao.DataTypeEnum.dbDouble, Microsoft.Office.Interop.Access.Dao.DataTypeEnum.dbFloat
+				Case Microsoft.Office.Interop.Access.Dao.DataTypeEnum.dbBigInt, Microsoft.Office.Interop.Access.Dao.DataTypeEnum.dbByte, Microsoft.Office.Interop.Access.Dao.DataTypeEnum.dbCurrency, Microsoft.Office.Interop.Access.Dao.DataTypeEnum.dbDecimal, Microsoft.Office.Interop.Access.Dao.DataTypeEnum.dbDouble, Microsoft.Office.Interop.Access.Dao.DataTypeEnum.dbFloat
 					Return 0
 				Case Microsoft.Office.Interop.Access.Dao.DataTypeEnum.dbInteger, Microsoft.Office.Interop.Access.Dao.DataTypeEnum.dbLong, Microsoft.Office.Interop.Access.Dao.DataTypeEnum.dbNumeric, Microsoft.Office.Interop.Access.Dao.DataTypeEnum.dbSingle
 					Return 0
