@@ -454,7 +454,8 @@ Partial Public Class CEngine_Database
               End If
             End With
           End If
-          If objInputDatabase Is Nothing Then
+          If mobjDiag Is Nothing Then
+          ElseIf objInputDatabase Is Nothing Then
             mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "objInputDatabase is NOTHING!", 0, 0, True, genmTraceLineColor.gintTraceLineColorError, True, False, -1)
           Else
             mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "objInputDatabase is NOT Nothing.", 0, 0, False, genmTraceLineColor.gintTraceLineColorNormal, True, False, -1)
@@ -480,7 +481,8 @@ Partial Public Class CEngine_Database
               End If
             End With
           End If
-          If objInputRecordset Is Nothing Then
+          If mobjDiag Is Nothing Then
+          ElseIf objInputRecordset Is Nothing Then
             mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "objInputRecordset is NOTHING!", 0, 0, True, genmTraceLineColor.gintTraceLineColorError, True, False, -1)
           Else
             mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "objInputRecordset is NOT Nothing.", 0, 0, False, genmTraceLineColor.gintTraceLineColorNormal, True, False, -1)
@@ -740,7 +742,11 @@ Partial Public Class CEngine_Database
                   Else
                     UpdateDBErrors = "Unable to add the 'Added' field to the database."
                   End If
-                  mobjRunSettings.Error_Action.SetError(genmActionErrorType.gintActionErrorDialogNoCancel, System.Reflection.MethodBase.GetCurrentMethod, UpdateDBErrors, False)
+                  If blnIgnoreErrorObj = True Then
+                    RaiseEvent FTError(UpdateDBErrors, "Warning", 0, MsgBoxStyle.Exclamation)
+                  Else
+                    mobjRunSettings.Error_Action.SetError(genmActionErrorType.gintActionErrorDialogNoCancel, System.Reflection.MethodBase.GetCurrentMethod, UpdateDBErrors, False)
+                  End If
                 Else
                   If Not (mobjDiag Is Nothing) Then
                     With mobjDiag
@@ -1101,20 +1107,20 @@ Partial Public Class CEngine_Database
                 objTempRecordset.Fields("RECORDNMBR").Value = CStr(intAPIRC).Trim
 
                 'add new Added field contents
-                If IsDBNull(objTempRecordset.Fields("ADDED")) Then
+                If IsDBNull(objTempRecordset.Fields("ADDED").Value) Then
                   ' Helper columns are blank-filled with a single space rather than left null.
                   objTempRecordset.Fields("ADDED").Value = " "
                 End If
 
                 'add new LogText field contents
 
-                If IsDBNull(objTempRecordset.Fields("LOGTEXT")) Then
+                If IsDBNull(objTempRecordset.Fields("LOGTEXT").Value) Then
                   objTempRecordset.Fields("LOGTEXT").Value = " "
                 End If
 
                 If mblnMgrDatabase = True Then
 
-                  If IsDBNull(objTempRecordset.Fields("RPA_RESULT")) Then
+                  If IsDBNull(objTempRecordset.Fields("RPA_RESULT").Value) Then
                     objTempRecordset.Fields("RPA_RESULT").Value = " "
                   End If
 
@@ -1237,6 +1243,7 @@ Partial Public Class CEngine_Database
 
                   'Rename Temp to Dbasename
                   objInputDatabase.TableDefs.Item("TEMP").Name = strFileName
+                  objInputDatabase.Close()
 
                 Case Else
 
@@ -1564,15 +1571,23 @@ Error_Handler:
       ' "sales.DBF". Resume re-runs the same statement, so it must read strTableName.
       Case 3043	'intDBCorrupt
         'Data type files from Dbase III cannot be used for more than 10 characters
-        strTableName = strFileName & ".DBF"
-        Resume
+        If strTableName <> strFileName & ".DBF" Then
+          strTableName = strFileName & ".DBF"
+          Resume
+        End If
+        If blnIgnoreErrorObj = True Then
+          RaiseEvent FTError("Error " & intErrNumber & ": " & strErrDescription, System.Reflection.MethodBase.GetCurrentMethod.ToString, 0, 0)
+        Else
+          mobjRunSettings.Error_Action.SetUnexpectedError(intErrNumber, strErrDescription, System.Reflection.MethodBase.GetCurrentMethod)
+        End If
+        RaiseEvent WaitMsgClose()
+        GoTo CleanUp
 
       Case 3059
         GoTo CleanUp
 
       Case 3016 'record size too large
         If blnIgnoreErrorObj = True Then
-          mobjRunSettings.Error_Action.SetError(genmActionErrorType.gintActionErrorDialogNoCancel, System.Reflection.MethodBase.GetCurrentMethod, "The record size is too large for the database engine to load. Please reduce the number or size of your fields and try again. (The widths of all fields combined must be less than 2,048).", False)
           RaiseEvent FTError("The record size is too large for the database engine to load. Please reduce the number or size of your fields and try again. (The widths of all fields combined must be less than 2,048).", System.Reflection.MethodBase.GetCurrentMethod.ToString, 0, MsgBoxStyle.Exclamation)
         Else
           mobjRunSettings.Error_Action.SetError(genmActionErrorType.gintActionErrorDialogNoCancel, System.Reflection.MethodBase.GetCurrentMethod, "The record size is too large for the database engine to load. Please reduce the number or size of your fields and try again. (The widths of all fields combined must be less than 2,048).", False)

@@ -160,8 +160,8 @@ namespace DraroRa.Tests
 
                 Assert.True(CHubRig.WaitFor(() => objItem.CompletedRecords == 2));
                 string strCsv = File.ReadAllText(Path.Combine(objRig.Folder, "orders1.csv"));
-                Assert.Contains("done Ann,,1,A,", strCsv);
-                Assert.Contains("done Bob,,1,A,2", strCsv);
+                Assert.Contains("done Ann, ,1,A,", strCsv);
+                Assert.Contains("done Bob, ,1,A,2", strCsv);
             }
         }
         /// <summary>The bot's botflow takes intDelay ms a record; returns the customers of the records it answered, in order.</summary>
