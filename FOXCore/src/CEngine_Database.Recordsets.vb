@@ -1158,10 +1158,10 @@ Select_GetVarType:
 
                 Case DAO.DataTypeEnum.dbDate, DAO.DataTypeEnum.dbTime, DAO.DataTypeEnum.dbTimeStamp
                     If VarType(vntValue) = Microsoft.VisualBasic.VariantType.Date OrElse VarType(vntValue) = Microsoft.VisualBasic.VariantType.String Then
-                        ' DateValue keeps only the date, so any time of day is dropped. A value of
+                        ' CDate keeps both the date and any time of day. A value of
                         ' any other type leaves the field unchanged, yet Update below still runs
                         ' and the function returns True.
-                        objCachedRecordset.Fields(strFieldName).Value = DateValue(CStr(vntValue))
+                        objCachedRecordset.Fields(strFieldName).Value = CDate(vntValue)
                     End If
 
             End Select
