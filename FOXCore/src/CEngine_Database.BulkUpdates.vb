@@ -92,6 +92,7 @@ Partial Public Class CEngine_Database
         Dim blnRecFound As Boolean = False
         Dim intIndex As Integer
         Dim strErr As String
+        Dim blnWaitShown As Boolean = False
 
         ' --- move to beginning of file ---
         MoveFirst(False)
@@ -104,6 +105,7 @@ Partial Public Class CEngine_Database
         Else
             RaiseEvent WaitMsgLoad("Processing Records", 1, mintFilteredRecCount, True, False)
         End If
+        blnWaitShown = True
 
         ' Every pass, including records skipped by the tag test, has to reach MoveNext, or the
         ' loop never ends.
@@ -161,6 +163,14 @@ L1:
         intIndex = Err.Number
         strErr = Err.Description
         MyPrintErr(System.Reflection.MethodInfo.GetCurrentMethod, intIndex, strErr)
+
+        If blnWaitShown Then
+            blnWaitShown = False
+            On Error Resume Next
+            ' --- move back to original record and close wait box progress bar ---
+            MoveTo(intCurrentRecno, False, False)
+            RaiseEvent WaitMsgClose()
+        End If
 
         If blnIgnoreErrorObj = True Then
             RaiseEvent FTError(strErr, System.Reflection.MethodBase.GetCurrentMethod.ToString, 0, 0)
