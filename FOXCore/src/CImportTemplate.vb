@@ -478,9 +478,13 @@ Err_:
 
     ' IDisposable
     Protected Overridable Sub Dispose(ByVal blnDisposing As Boolean)
-        ' Only references are dropped here; nothing is closed or released.
+        ' The SQL connection is closed here; otherwise only references are dropped.
         On Error GoTo Err_
         If Not Me.mblnDisposedValue Then
+            If Not mobjDBConnection Is Nothing Then
+                If mobjDBConnection.State <> ADODB.ObjectStateEnum.adStateClosed Then mobjDBConnection.Close()
+                mobjDBConnection = Nothing
+            End If
             mobjRecordSet = Nothing
             mobjValidationThread = Nothing
             mobjDiag = Nothing
@@ -1820,6 +1824,9 @@ Err_:
     Public Sub InitializeSQLConnection()
         On Error GoTo Err_
         mobjDataImportFromDB = New CDataImportDBServices(mobjSessionSettings.DLLChecker)
+        If Not mobjDBConnection Is Nothing Then
+            If mobjDBConnection.State <> ADODB.ObjectStateEnum.adStateClosed Then mobjDBConnection.Close()
+        End If
         mobjDBConnection = New ADODB.Connection
         With mobjDataImportFromDB
             .ServerName = mstrSQLServerName
@@ -2170,7 +2177,7 @@ Err_:
 
 
             If venmQueryType = genmQueryType.qtSelectSpecificRecords OrElse venmQueryType = genmQueryType.qtUseQueryBuilder Then
-                strSQL = "SELECT * FROM " & strDatabasename & "." & strRecordSource
+                strSQL = "SELECT * FROM `" & strDatabasename.Replace("`", "``") & "`.`" & strRecordSource.Replace("`", "``") & "`"
             Else
                 strSQL = Trim(strRecordSource)
             End If
@@ -3609,7 +3616,7 @@ Err_:
             For lngCurrentRecordIndex = 0 To Me.mlstParsingDefinitions.Count - 1
                 If lngCurrentRecordIndex <> 0 Then
                     If objStringBuilder.Length < Me.mlstParsingDefinitions(lngCurrentRecordIndex).Start Then
-                        For intNewPosition = objStringBuilder.Length To Me.mlstParsingDefinitions(lngCurrentRecordIndex).Start
+                        For intNewPosition = objStringBuilder.Length To Me.mlstParsingDefinitions(lngCurrentRecordIndex).Start - 1
                             objStringBuilder.Append(" ")
                         Next
                     ElseIf objStringBuilder.Length >= Me.mlstParsingDefinitions(lngCurrentRecordIndex).Start Then
