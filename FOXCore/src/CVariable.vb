@@ -370,9 +370,8 @@ Err_:
 
         With objSourceVariable
             ' LanguageEngine, DataType and Culture are taken before SetValue. The source value is
-            ' first formatted as text in the source's culture, then parsed back in the same
-            ' culture as the same type. For example, 1.5 in a culture with a decimal comma goes
-            ' across as "1,5" and is read back as 1.5.
+            ' passed in its own runtime type and converted to the same data type, so nothing is
+            ' lost to formatting as text, such as the milliseconds of a date.
             Me.LanguageEngine = .LanguageEngine
 
             Me.Name = .Name
@@ -380,7 +379,7 @@ Err_:
             Me.Notes = .Notes
             Me.DataType = .DataType
             Me.Culture = .Culture
-            Me.SetValue(CStr(.Value(True)), True)
+            Me.SetValue(.Value(False), True)
             ' Dirty is assigned after SetValue. Any change mark from that call therefore goes to
             ' the CDirty this variable held before the copy, not to the source's.
             Me.Dirty = .Dirty
@@ -639,6 +638,9 @@ Err_:
                 If varValue Is Nothing OrElse varValue.GetType().FullName = "System.DBNull" Then
                     varValue = CByte(0)
                 End If
+                If Not IsNumeric(varValue) Then varValue = CByte(0)
+                ' A number that CByte would round outside 0 to 255 falls back to zero too.
+                If TypeOf varValue IsNot Boolean AndAlso (Math.Round(CDbl(varValue)) < 0 OrElse Math.Round(CDbl(varValue)) > 255) Then varValue = CByte(0)
 
                 mvenmVariableDataType = FOXEnum.genmVariableDataType.gintVTypeByte
                 mobjVariableValue = CByte(varValue)
