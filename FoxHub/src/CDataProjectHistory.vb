@@ -385,7 +385,7 @@ ErrorHandler:
       objDatabaseHelper = New CGeneric_AccessDatabase
 
       ' Open the database.
-      dbManager = objDatabaseHelper.OpenAccessDatabase(strDatabasePath, False, True, "FTManager.mdb", True)
+      dbManager = objDatabaseHelper.OpenAccessDatabase(strDatabasePath, False, True, FOXTOKENS.ftmanager_token, True)
 
       strSQL = "SELECT * FROM tblMgrHistoryItems"
 
@@ -679,10 +679,11 @@ ErrorHandler:
 
 #Region "ReadNewHistoryItemID"
   ''' <summary>
-  ''' Returns the HistoryItemID of the last row a dynaset over all of tblMgrHistoryItems reaches.
+  ''' Returns the highest HistoryItemID in tblMgrHistoryItems, read from the last row of a dynaset
+  ''' ordered by that column.
   ''' Returns -1 when the connection is Nothing, the table is missing, the table is empty or that ID
   ''' is Null. AddHistoryEntry calls it right after its INSERT on the same connection, so the result
-  ''' is the new ID only while the inserted row is the one returned last.
+  ''' is the new ID while the inserted row holds the highest ID.
   ''' </summary>
   Private Function ReadNewHistoryItemID(ByRef dbManager As DAO.Database) As Integer
     Dim rsHistoryItem As DAO.Recordset = Nothing
@@ -704,13 +705,13 @@ ErrorHandler:
       Else
         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(Reflection.MethodBase.GetCurrentMethod(), "Found table tblMgrHistoryItems.")
 
-        strSQL = "SELECT * FROM tblMgrHistoryItems"
+        strSQL = "SELECT * FROM tblMgrHistoryItems ORDER BY HistoryItemID"
         rsHistoryItem = dbManager.OpenRecordset(strSQL, DAO.RecordsetTypeEnum.dbOpenDynaset)
 
         If objDatabaseHelper.IsEmptyRecordset(rsHistoryItem) = False Then
           With rsHistoryItem
-            ' The ID read below comes from whatever row MoveLast lands on. The SQL has no ORDER
-            ' BY, so nothing else decides which row that is.
+            ' The ID read below comes from whatever row MoveLast lands on. The SQL orders by
+            ' HistoryItemID, so that is the row with the highest ID.
             .MoveFirst()
             .MoveLast()
           End With
