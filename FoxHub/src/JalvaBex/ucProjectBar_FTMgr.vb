@@ -133,6 +133,7 @@ Error_Handler:
 
             btnBot.MainImageList = mobjMainImageList
             btnJob.MainImageList = mobjMainImageList
+            btnSchedule.MainImageList = mobjMainImageList
         End Set
     End Property
 
@@ -711,7 +712,9 @@ Error_Handler:
 
             '---Draw the "Manage" header.
             mobjBrush.Color = Color.White
-            .DrawString("Manage", New Font("Segoe UI", 10), mobjBrush, intDisplayWidth + 7, 6)
+            Dim objManageFont As Font = New Font("Segoe UI", 10)
+            .DrawString("Manage", objManageFont, mobjBrush, intDisplayWidth + 7, 6)
+            objManageFont.Dispose()
 
             '---Draw the add items hotspot rectangle.
             mrectAddHotspot = New Rectangle(intDisplayWidth, mintHEADER_HEIGHT, intRequiredControlWidth, 52)
@@ -866,6 +869,7 @@ Error_Handler:
                 ' The text is centred vertically in the 30-pixel header. A string 18 pixels high
                 ' starts at (30 - 18) / 2 = 6.
                 .DrawString(strText, objFont, mobjBrush, 8, CInt((mintHEADER_HEIGHT - CInt(strSize.Height)) / 2))
+                objFont.Dispose()
 
                 .ResetClip()
             End If
