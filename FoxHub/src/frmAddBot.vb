@@ -185,7 +185,7 @@ CollectError:
             ' The button bar gets the first look at each key, so its hotkeys win over the form's
             ' default key handling.
             If (mobjFormLayoutEngine.BottomButtonBar.HandleHotkeys(keyData)) Then
-                Exit Function
+                Return True
             End If
         End If
 
