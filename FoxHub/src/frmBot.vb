@@ -173,7 +173,7 @@ Err_Renamed:
         ' Keys the button bar acts on are not passed on to the base key processing.
         If mobjFormLayoutEngine.BottomButtonBar Is Nothing = False Then
             If mobjFormLayoutEngine.BottomButtonBar.HandleHotkeys(keyData) Then
-                GoTo CleanReturn
+                Return True
             End If
         End If
 
@@ -683,6 +683,7 @@ Err_Renamed:
     Private Sub LoadFormValues()
         On Error GoTo Err_Renamed
         Dim objfind As CBot = Nothing
+        Dim intCallerPort As Integer = mintPort
         ' Runs before the edit values are loaded so that mintPort already holds a free port when
         ' the user switches to Exact in Add mode.
         FindAvailableBotPort()
@@ -703,6 +704,7 @@ Err_Renamed:
                 objfind.Notes = mstrNotes
                 objfind.FoxtrotUsername = mstrUserName
                 objfind.WindowsUser = mvenmWindowsUser
+                mintPort = intCallerPort
             End If
             ' Edit mode with no bot matching BotIDToEdit leaves the fields at their defaults.
             If objfind Is Nothing Then
@@ -733,7 +735,7 @@ Err_Renamed:
                 If (mvenmFormMode = menmFormMode_Text_Edit) Then
 
                     If (.Control(mstrKEY_TEXTBOX_PORT) Is Nothing = False) Then
-                        CType(.Control(mstrKEY_TEXTBOX_PORT), ValleMex.ucTextbox).Text = objfind.PortNumber.ToString
+                        CType(.Control(mstrKEY_TEXTBOX_PORT), ValleMex.ucTextbox).Text = If(mblnEditingFindForm, mintPort, objfind.PortNumber).ToString
                     End If
                 End If
 
@@ -742,7 +744,7 @@ Err_Renamed:
         End If
 CleanReturn:
         On Error Resume Next
-        If Not objfind Is Nothing Then
+        If mblnEditingFindForm AndAlso Not objfind Is Nothing Then
             objfind.Dispose()
             objfind = Nothing
         End If
@@ -842,9 +844,9 @@ Err_Renamed:
                     ' one computer.
                     strBotComputerName = mobjFTWin32.GetHostNameFromIPAddress(.Text.Trim.ToUpper)
                     For Each itemBot As CBot In mobjSession.Bots.Values
-                        ' The Exact user-name test here compares against the form's mstrUserName
-                        ' field, not the text in the username box.
-                        If (mobjFTWin32.GetHostNameFromIPAddress(itemBot.BotComputerName.Trim.ToUpper) = strBotComputerName AndAlso itemBot.WindowsUser = genmWindowsUser.menmWindowsUser_Active AndAlso enmBotUserType = genmWindowsUser.menmWindowsUser_Active) OrElse (mobjFTWin32.GetHostNameFromIPAddress(itemBot.BotComputerName.Trim.ToUpper) = strBotComputerName AndAlso itemBot.WindowsUser = genmWindowsUser.menmWindowsUser_Exact AndAlso enmBotUserType = genmWindowsUser.menmWindowsUser_Exact AndAlso [String].CompareOrdinal(itemBot.WindowsUsername.ToLower.Trim, mstrUserName.ToLower.Trim) = 0) Then
+                        ' The Exact user-name test here compares against the text in the
+                        ' username box.
+                        If (mobjFTWin32.GetHostNameFromIPAddress(itemBot.BotComputerName.Trim.ToUpper) = strBotComputerName AndAlso itemBot.WindowsUser = genmWindowsUser.menmWindowsUser_Active AndAlso enmBotUserType = genmWindowsUser.menmWindowsUser_Active) OrElse (mobjFTWin32.GetHostNameFromIPAddress(itemBot.BotComputerName.Trim.ToUpper) = strBotComputerName AndAlso itemBot.WindowsUser = genmWindowsUser.menmWindowsUser_Exact AndAlso enmBotUserType = genmWindowsUser.menmWindowsUser_Exact AndAlso [String].CompareOrdinal(itemBot.WindowsUsername.ToLower.Trim, strBotUsername.ToLower.Trim) = 0) Then
                             ' The typed text matched the stored name exactly, ignoring case, so
                             ' the message repeats the typed name. Otherwise the message also shows
                             ' the stored name it resolved to.
@@ -928,7 +930,7 @@ Err_Renamed:
         Dim strErrDesc As String = Err.Description
 
         MyPrintErr(MethodBase.GetCurrentMethod(), intErrNum, strErrDesc)
-        Resume Next
+        Resume Cleanreturn
     End Function
 
 #End Region
