@@ -683,6 +683,7 @@ Continue_Final_:
             venmEndType = .EndType
             venmRule = .RecurrenceRule
             venmScheduleType = .ScheduleType
+            venmScheduleItemType = .ScheduleItemType
             strScheduleName = .ScheduleItemName
             blnActive = .Active
             blnSunday = .Sunday
