@@ -502,7 +502,7 @@ eh:
                Dim d As New Action(Of String)(AddressOf UpdateTextbox)
                txtRunningBotDetails.BeginInvoke(d, mobjNotificationStringBuilder.ToString)
             End SyncLock
-         Else
+         ElseIf Me.IsHandleCreated Then
             SyncLock mobjNotificationStringBuilder
                txtRunningBotDetails.Text = mobjNotificationStringBuilder.ToString
             End SyncLock
@@ -562,14 +562,18 @@ eh:
          If mobjDiag.IsTraceOn Then
             mobjDiag.AddTraceEnter(System.Reflection.MethodInfo.GetCurrentMethod())
             mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod(), "Bef -> call to mobjServiceClient.AddTransaction(" & RunningFoxBotsSelectedRowCellValue(1).ToString & ", ServerRequest_StartFoxBot )")
-            UpdateTextbox("Bef -> call to mobjServiceClient.AddTransaction(" & RunningFoxBotsSelectedRowCellValue(1).ToString & ", ServerRequest_StartFoxBot )")
+            SyncLock mobjNotificationStringBuilder
+               mobjNotificationStringBuilder.Append(Environment.NewLine & "Bef -> call to mobjServiceClient.AddTransaction(" & RunningFoxBotsSelectedRowCellValue(1).ToString & ", ServerRequest_StartFoxBot )")
+            End SyncLock
          End If
       End If
 
       If mobjDiag IsNot Nothing Then
          If mobjDiag.IsTraceOn Then
             mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod(), "Aft -> call to mobjServiceClient.AddTransaction(" & RunningFoxBotsSelectedRowCellValue(1).ToString & ", ServerRequest_StartFoxBot )")
-            UpdateTextbox("Aft -> call to mobjServiceClient.AddTransaction(" & RunningFoxBotsSelectedRowCellValue(1).ToString & ", ServerRequest_StartFoxBot )")
+            SyncLock mobjNotificationStringBuilder
+               mobjNotificationStringBuilder.Append(Environment.NewLine & "Aft -> call to mobjServiceClient.AddTransaction(" & RunningFoxBotsSelectedRowCellValue(1).ToString & ", ServerRequest_StartFoxBot )")
+            End SyncLock
          End If
       End If
 
