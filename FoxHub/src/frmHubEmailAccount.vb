@@ -919,10 +919,10 @@ ErrorHandler:
             If blnSMTP Then
                 'validate SMTP server
                 Dim txtSMTPServer As ucTextbox = .Control(mstrKEY_TEXTBOX_SMTPSERVER)
-                ' Only an empty string fails here. Whitespace-only input passes, although
-                ' SaveValues trims it to an empty string. Any non-empty port text, for example
+                ' An empty or whitespace-only value fails here, because SaveValues trims it to an
+                ' empty string. Any non-blank port text, for example
                 ' "abc", is accepted.
-                If txtSMTPServer.Text = String.Empty Then
+                If txtSMTPServer.Text.Trim = String.Empty Then
                     txtSMTPServer.Focus()
                     MsgBox("Please enter the SMTP server.", MsgBoxStyle.Exclamation, "Warning")
                     Exit Function
@@ -931,7 +931,7 @@ ErrorHandler:
 
                 'validate SMTP port
                 Dim txtSMTPPort As ucTextbox = .Control(mstrKEY_TEXTBOX_SMTPPORT)
-                If txtSMTPPort.Text = String.Empty Then
+                If txtSMTPPort.Text.Trim = String.Empty Then
                     txtSMTPPort.Focus()
                     MsgBox("Please enter the SMTP port.", MsgBoxStyle.Exclamation, "Warning")
                     Exit Function
@@ -1202,7 +1202,7 @@ ErrorHandler:
         If Not mobjFormLayoutEngine.BottomButtonBar Is Nothing Then
             If mobjFormLayoutEngine.BottomButtonBar.HandleHotkeys(keyData) = True Then
                 On Error Resume Next
-                Exit Function
+                Return True
             End If
         End If
 
