@@ -255,11 +255,12 @@ ErrHandler:
         If mobjFormLayoutEngine.BottomButtonBar IsNot Nothing Then
             If mobjFormLayoutEngine.BottomButtonBar.HandleHotkeys(keyData) Then
                 ' handled
+                ProcessCmdKey = True
                 GoTo ExitHere
             End If
         End If
         ' When the button bar handles the key, this line is skipped and the function returns
-        ' False.
+        ' True.
         Return MyBase.ProcessCmdKey(msg, keyData)
 ExitHere:
         On Error Resume Next
