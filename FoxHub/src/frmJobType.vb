@@ -543,6 +543,8 @@ ErrorHandler:
             GetSoloDetailsRec = rectReturn
         End If
         On Error Resume Next ' #ErrorHandler#
+        gobjStringFormat.Dispose()
+        grafContext.Dispose()
         grafContext = Nothing
         Exit Function
 
@@ -657,6 +659,8 @@ ErrorHandler:
 
         End If
         On Error Resume Next ' #ErrorHandler#
+        gobjStringFormat.Dispose()
+        grafContext.Dispose()
         grafContext = Nothing
         Exit Function
 
