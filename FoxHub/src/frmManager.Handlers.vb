@@ -52,7 +52,7 @@ Partial Public Class frmManager
     Private Sub HandleMainNavBar_Click(ByVal venmKey As genmMgrView)
         ' A failing step is skipped and the next one still runs, so the theme is applied even if
         ' SwitchView fails.
-        On Error Resume Next
+        On Error GoTo PROC_ERR
         '' If User enters the same view, return
         If mvenmCurrentMgrView = venmKey AndAlso mvenmCurrentMgrView <> genmMgrView.All_Bots OrElse venmKey = genmMgrView.All_Bots AndAlso
                     mvenmCurrentMgrView = genmMgrView.All_Bots AndAlso ucBotView_FTMgr1.BotView_Mode = ucBotView_FTMgr.menmBotViewMode.All_Bots Then
