@@ -837,6 +837,9 @@ Err_Placeholder:
         pnlActivationMessages.Controls.Add(mobjStartupMsg_Login)
         mobjStartupMsg_Login.Focus()
 
+        '-- Set the function return value as successful
+        ShowLoginForm = True
+
         On Error Resume Next
         Exit Function 'success
 
