@@ -342,7 +342,7 @@ ErrorHandler:
         With Me.ucRunningView_FTMgr1
             ' The running view sits between the nav bar's right edge and the divider. It shares
             ' the divider's Top and Height.
-            .SetBounds(Me.ucMainNavBar1.Right, Me.pnlDivider_Tracking.Top, Me.pnlDivider_Tracking.Left, Me.pnlDivider_Tracking.Height)
+            .SetBounds(Me.ucMainNavBar1.Right, Me.pnlDivider_Tracking.Top, Me.pnlDivider_Tracking.Left - Me.ucMainNavBar1.Right, Me.pnlDivider_Tracking.Height)
             ' A repaint is forced only when the divider moved.
             If blnTriggerredByDividerMove Then .Refresh()
         End With
