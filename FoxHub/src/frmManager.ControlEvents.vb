@@ -98,7 +98,7 @@ Partial Public Class frmManager
         End With
         'HWL-7119
 
-        SwitchView_Toolbar(genmMgrView.genmMgrViewSchedulingPackages)
+        SwitchView_Toolbar(genmMgrView.genmMgrViewTracking)
 
         ' Both tracking views are refreshed on every switch, after their visibility has been set.
         Call ucRunningView_FTMgr1.UpdateRunningView()
@@ -341,9 +341,9 @@ PROC_ERR:
                     If objQueueItem.DataEng Is Nothing Then Continue For
                     If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(Reflection.MethodBase.GetCurrentMethod, "objQueueItem found:" & "ID -> " & objQueueItem.QueueItemID, 0, 0, False, genmTraceLineColor.genmTraceLineColorNormal, True, False, -1)
 
-                    ' Paths are compared ordinally, so two paths that differ only in letter case
-                    ' do not count as a clash and no rename happens.
-                    If String.CompareOrdinal(strTempFilePath, objQueueItem.DataEng.DatabasePath) = 0 Then
+                    ' Paths are compared ordinally ignoring case, so two paths that differ only in
+                    ' letter case count as a clash and a rename happens.
+                    If String.Compare(strTempFilePath, objQueueItem.DataEng.DatabasePath, StringComparison.OrdinalIgnoreCase) = 0 Then
                         blnRename = RenameOutPutFile(strTempFilePath)
                         Exit For
                     End If
