@@ -292,12 +292,15 @@ Partial Public Class frmManager
                             intSubError = ex.HResult
                             strSubError = ex.Message
                             If mobjDiag IsNot Nothing Then If mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Error HResult = " & intSubError & " Error = '" & strSubError & "'", Nothing, Nothing, False, Nothing, True, False, -1)
+                            lngQueueItemID = 0
+                            GoTo Exit_QueueAJob
                         End Try
 
                         Dim blnConvertDatabase As Boolean
 
                         Dim objOriginalDatabase As CEngine_Database = Nothing
                         Dim objImportTemplate As iImportTemplate
+                        Dim blnJobQueued As Boolean = False
 
                         Try
                             objImportTemplate = New CImportTemplate
@@ -633,6 +636,7 @@ Partial Public Class frmManager
                                         mobjSession.SuppressMessages = False
                                         GoTo Exit_QueueAJob
                                     End If
+                                    blnJobQueued = True
                                     lngQueueItemID = mobjQueueItems.Values.First(Function(q) q.Project Is objTempJob.Project).QueueItemID
                                 Catch ex As Exception
                                     intSubError = ex.HResult
@@ -656,6 +660,10 @@ Partial Public Class frmManager
                             intSubError = ex.HResult
                             strSubError = ex.Message
                             If mobjDiag IsNot Nothing Then If mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Error HResult = " & intSubError & " Error = '" & strSubError & "'", Nothing, Nothing, False, Nothing, True, False, -1)
+                        Finally
+                            If blnJobQueued = False AndAlso objTempProject IsNot Nothing Then
+                                objTempProject.CloseProject(False, True, False, True, True)
+                            End If
                         End Try
 
                     Catch ex As Exception
@@ -868,6 +876,8 @@ Exit_QueueAJob:
                             intSubError = ex.HResult
                             strSubError = ex.Message
                             If mobjDiag IsNot Nothing Then If mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Error HResult = " & intSubError & " Error = '" & strSubError & "'", Nothing, Nothing, False, Nothing, True, False, -1)
+                            lngQueueItemID = 0
+                            GoTo Exit_AddNewJob
                         End Try
 
                         ' Create Job to add to Queue
@@ -1130,22 +1140,6 @@ Exit_Login:
 
                     Try
                         If mobjQueueItems.Contains(CStr(intQueueItemID)) = True Then
-                            Try
-                                Me.Invoke(New RemoveQueueItemFromCompletedQueueWithIDHandler(AddressOf RemoveQueueItemFromCompletedQueueWithID), intQueueItemID.ToString)
-                            Catch ex As Exception
-                                intSubError = ex.HResult
-                                strSubError = ex.Message
-                                If mobjDiag IsNot Nothing Then If mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Error HResult = " & intSubError & " Error = '" & strSubError & "'", Nothing, Nothing, False, Nothing, True, False, -1)
-                            End Try
-                            Try
-                                Me.Invoke(New ResendQueueItem(AddressOf ReQueueJobWithID), intQueueItemID.ToString)
-                            Catch ex As Exception
-                                intSubError = ex.HResult
-                                strSubError = ex.Message
-                                If mobjDiag IsNot Nothing Then If mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Error HResult = " & intSubError & " Error = '" & strSubError & "'", Nothing, Nothing, False, Nothing, True, False, -1)
-                            End Try
-
-
                             blnQueueItemContains = True
                         Else
                             blnQueueItemContains = False
