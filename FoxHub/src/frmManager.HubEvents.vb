@@ -143,26 +143,29 @@ Partial Public Class frmManager
                     ' item views are refreshed below.
                     objBot = mobjBots.Bot(intBotId)
 
-                    objMsg = New Object
-                    If (mobjDiag IsNot Nothing) Then
-                        If (mobjDiag.IsTraceOn = True) Then
-                            mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Bef -> SendMsgToSvc(" & objBot.BotComputerName & ", ServerRequest_CheckServiceAlive)", 0, , False, , , , -1)
-                        End If
-                    End If
-                    ' CBool(objMsg) is evaluated only when SendMsgToSvc returns True. The bot is
-                    ' marked Connected_Idle only when the send succeeds and the service reports
-                    ' itself alive. Any other outcome marks it Disconnected_ServiceNotRunning.
-                    If (Me.mobjServiceClient.SendMsgToSvc(objBot.BotComputerName, genmServiceTransactionEventType.ClientRequest_CheckServiceAlive, objMsg, Nothing) AndAlso CBool(objMsg) = True) Then
-                        objBot.BotRunState = genmBotRunState.Connected
-                        objBot.BotRunState_Detail = genmBotRunState_Detail.Connected_Idle
-                    Else
-                        objBot.BotRunState = genmBotRunState.Disconnected
-                        objBot.BotRunState_Detail = genmBotRunState_Detail.Disconnected_ServiceNotRunning
+                    If (objBot IsNot Nothing) Then
+                        objMsg = New Object
                         If (mobjDiag IsNot Nothing) Then
                             If (mobjDiag.IsTraceOn = True) Then
-                                mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Aft -> SendMsgToSvc(" & objBot.BotComputerName & ", ServerRequest_CheckServiceAlive) -> Returned False -> Machine is OFFLINE", 0, , False, , , , -1)
+                                mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Bef -> SendMsgToSvc(" & objBot.BotComputerName & ", ServerRequest_CheckServiceAlive)", 0, , False, , , , -1)
                             End If
                         End If
+                        ' CBool(objMsg) is evaluated only when SendMsgToSvc returns True. The bot is
+                        ' marked Connected_Idle only when the send succeeds and the service reports
+                        ' itself alive. Any other outcome marks it Disconnected_ServiceNotRunning.
+                        If (Me.mobjServiceClient.SendMsgToSvc(objBot.BotComputerName, genmServiceTransactionEventType.ClientRequest_CheckServiceAlive, objMsg, Nothing) AndAlso CBool(objMsg) = True) Then
+                            objBot.BotRunState = genmBotRunState.Connected
+                            objBot.BotRunState_Detail = genmBotRunState_Detail.Connected_Idle
+                        Else
+                            objBot.BotRunState = genmBotRunState.Disconnected
+                            objBot.BotRunState_Detail = genmBotRunState_Detail.Disconnected_ServiceNotRunning
+                            If (mobjDiag IsNot Nothing) Then
+                                If (mobjDiag.IsTraceOn = True) Then
+                                    mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Aft -> SendMsgToSvc(" & objBot.BotComputerName & ", ServerRequest_CheckServiceAlive) -> Returned False -> Machine is OFFLINE", 0, , False, , , , -1)
+                                End If
+                            End If
+                        End If
+
                     End If
 
                     If (objBot IsNot Nothing) Then
