@@ -213,6 +213,7 @@ PROC_ERR:
         Dim fntNameMain As Font = New Font("Segoe UI", 13, FontStyle.Bold)
         ' Width is taken before the panel is touched so the failure branch can restore it.
         Dim intWidth As Integer = pnlActivationMessages.Width
+        Dim blnUserRead As Boolean = False
 
 
         On Error GoTo PROC_ERR
@@ -239,16 +240,16 @@ PROC_ERR:
             ' throws, and Resume Next still runs the Add below.
             .Controls.Remove(.Controls(0))
             .Controls.Add(lblPleaseWait)
-            .Controls(0).Left = ((pnlActivationMessages.Width - lblLoginFailed.Width) / 2)
+            .Controls(0).Left = ((pnlActivationMessages.Width - lblPleaseWait.Width) / 2)
         End With
 
         ' Shown before the authentication result is acted on, in both the success and failure
         ' cases.
         ShowStep(genmManagerStartupStep.CurrentUserCheck)
-        If blnAuthenticated Then
-            ' The profile ID is only meaningful when authenticated, so it is read only in this
-            ' branch.
-            mobjUsers.ReadUser(intAuthenticatedProfileID)
+        ' The profile ID is only meaningful when authenticated, so it is read only then. A user
+        ' whose record cannot be read is not signed in; the login fails as a wrong password does.
+        If blnAuthenticated Then blnUserRead = mobjUsers.ReadUser(intAuthenticatedProfileID)
+        If blnAuthenticated AndAlso blnUserRead Then
             mobjSession.CurrentUser = mobjUsers.CurrentUser
 
             ' This call will update the database record.    
@@ -575,6 +576,7 @@ PROC_ERR:
         ' Runs on both OK and Cancel.
         ucQueueItemView_FTMgr1.SetQueueItem(objQueueItem)
         On Error Resume Next
+        objFrmAddBot.Dispose()
         Exit Sub
 
 PROC_ERR:
