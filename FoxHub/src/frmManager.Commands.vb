@@ -418,10 +418,9 @@ L0:
 
             mblnSuppressMessages = True
 
-            ' The parentheses around intAddedThreadID pass a copy of its value, so AddQueueItem
-            ' cannot write back into it even through a ByRef parameter. The trace below reports
-            ' the value it held before the call.
-            ucJobView_FTMgr1.AddQueueItem(objJob, objDataEng, objProject, (intAddedThreadID), False, blnUnmarkRecords, blnRunAfterTask, genmMgrSourceType.Schedule, Nothing, objScheduleItem)
+            ' intAddedThreadID is passed as a variable, so AddQueueItem can write the created ID
+            ' back into it through a ByRef parameter. The trace below reports that value.
+            ucJobView_FTMgr1.AddQueueItem(objJob, objDataEng, objProject, intAddedThreadID, False, blnUnmarkRecords, blnRunAfterTask, genmMgrSourceType.Schedule, Nothing, objScheduleItem)
 
             'Optimization:[TASK]2647, [Defect]2573
             'Restore visibility of statistics message.
