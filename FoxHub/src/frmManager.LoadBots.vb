@@ -96,14 +96,14 @@ ExitPoint:
         On Error Resume Next
         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceExit(System.Reflection.MethodBase.GetCurrentMethod, 0, genmTraceLineColor.enmTLC_Normal, -1)
         Exit Function
-' Resume Next continues at the statement after the one that failed. Later steps, including setting
-' the result to True, can still run after an error.
+' After an error the remaining steps are skipped and the function returns False.
 ErrorHandler:
         Dim lngErrNumber As Integer = Err.Number
         Dim strErrDescription As String = Err.Description
         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNumber, strErrDescription, 0, genmTraceLineColor.enmTLC_Error, -1)
         MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNumber, strErrDescription)
-        Resume Next
+        LoadBots = False
+        Resume ExitPoint
     End Function
 
     ''' <summary>
@@ -264,10 +264,10 @@ ErrorHandler:
 
             'Determine the job's database details.
             strDatabase = String.Empty
-            ' Matching is a substring test on the whole upper-cased path, with DBF checked first,
-            ' so "DBF" anywhere in a folder name wins over the file extension. A path that matches
+            ' Matching is a substring test on the whole upper-cased path, with DBF checked first
+            ' for paths that carry no "!" table suffix. A path that matches
             ' none of the three leaves strDatabase empty and SourceDatabaseType unset here.
-            If InStr(objLoadedJob.FullDatabasePath.ToUpper, "DBF") > 0 Then
+            If InStr(objLoadedJob.FullDatabasePath.ToUpper, "DBF") > 0 AndAlso InStr(objLoadedJob.FullDatabasePath, "!") = 0 Then
                 'Is a DBF file.
                 objLoadedJob.SourceDatabaseType = genmDataSourceType.enmDST_DBF
                 strDatabase = objLoadedJob.FullDatabasePath
