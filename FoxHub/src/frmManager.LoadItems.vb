@@ -190,7 +190,15 @@ Partial Public Class frmManager
                         objProject.CloseProject(False, True, False, True)
                         objProject = Nothing
 
-                        objJob = mobjSession.Jobs.Job(objQueueItem.JobID)
+                        objJob = mobjSession.Jobs.Job(objQueueItem.JobID.ToString)
+                        If objJob Is Nothing Then
+                            objJob = New DraroRa.CJob
+                            objJob.JobName = "Unknown"
+                            objJob.BotIDs = New List(Of Integer)
+                            objJob.FullProjectPath = objQueueItem.ProjectPath
+                            objJob.FullDatabasePath = objQueueItem.FullDataPath
+                            objJob.JobType = objQueueItem.JobType
+                        End If
                         CreateCancelledHistoryEntry(objJob, objQueueItem.SourceType)
 
                         'create an Alert
@@ -255,6 +263,10 @@ Partial Public Class frmManager
                                       MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2,
                                       "Warning") = vbYes Then
                             Else
+                                If objProject IsNot Nothing Then
+                                    objProject.CloseProject(False, True, False, True)
+                                    objProject = Nothing
+                                End If
                                 Continue For
                             End If
                         End If
