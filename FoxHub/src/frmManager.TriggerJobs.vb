@@ -14,7 +14,7 @@ Partial Public Class frmManager
     Inherits Form
 
 #Region "Class Variables.."
-
+    Private ReadOnly mobjRunTriggerJobsLock As New Object
 #End Region
 
 #Region "Controls.."
@@ -33,7 +33,7 @@ Partial Public Class frmManager
         Dim objJob As CJob = Nothing
         Dim strJobID As String = String.Empty
         Dim intCount As Integer = 0
-        Dim syncObject As New Object
+        Dim syncObject As Object = mobjRunTriggerJobsLock
         Dim delagateGetDB As Func(Of String, genmDataSourceType, CEngine_Database) = Nothing
         Dim objEngine_Database As CEngine_Database = Nothing
         Dim blnRunAfterTask As Boolean = False
@@ -85,7 +85,7 @@ Partial Public Class frmManager
                     If objJob Is Nothing Then
                         If mobjDiag IsNot Nothing Then
                             If mobjDiag.IsTraceOn Then
-                                mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod, "Failed to get a reference to the job Object with ID -> " & strJobID.ToString & " Exit!", 0, 0, True, genmTraceLineColor.Error, True, False, -1)
+                                mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod, "Failed to get a reference to the job Object with ID -> " & intQueueItemIndex.ToString & " Exit!", 0, 0, True, genmTraceLineColor.Error, True, False, -1)
                             End If
                         End If
                     Else
@@ -268,8 +268,8 @@ Partial Public Class frmManager
 
                             ' Check to see if we add an "After" task.
                             If objProject IsNot Nothing AndAlso objProject.AfterTask IsNot Nothing Then
-                                ' This flag is passed to AddQueueItem. It is cleared only after
-                                ' the queue item carrying it has been added.
+                                ' This flag is passed to AddQueueItem. It is cleared once the
+                                ' queue item carrying it has been added or the job is skipped.
                                 blnRunAfterTask = True
                                 If mobjDiag IsNot Nothing Then
                                     If mobjDiag.IsTraceOn Then
@@ -319,6 +319,9 @@ Partial Public Class frmManager
                                         mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod, "Database FAILED TO load Job name -> " & objJob.JobName, 0, 0, False, genmTraceLineColor.Info, True, False, intCurrentThreadID)
                                     End If
                                 End If
+                                blnRunAfterTask = False
+                                objProject.CloseProject(False, True, False, True, True)
+                                objProject = Nothing
                                 Continue For
                             End If
                         End If
@@ -332,6 +335,8 @@ Partial Public Class frmManager
                                     mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod, "FAILED to add the QueueItem '" & objJob.JobName & "' to mobjQueueItems! ", 0, 0, True, genmTraceLineColor.Info, True, False, intCurrentThreadID)
                                 End If
                             End If
+                            objProject.CloseProject(False, True, False, True, True)
+                            objProject = Nothing
                             ' Leaves the loop entirely, so jobs after this one in the trigger are
                             ' not queued.
                             GoTo ExitRtn
