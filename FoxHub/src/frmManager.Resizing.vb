@@ -532,7 +532,7 @@ ErrorHandler:
         Dim strErrDesc As String
         ' DefaultButton2 makes "No" the default, so pressing Enter on this prompt does not close
         ' the console. Nothing below runs unless the answer is Yes.
-        If MsgBox("Closing FoxHub means bots will stop receiving work." & vbCrLf & "Are you sure you would like to exit?", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "Warning") = MsgBoxResult.Yes Then
+        If MsgBox("Closing FoxHub means bots will stop receiving work." & vbCrLf & "Are you sure you would like to exit?", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.DefaultButton2, "Warning") = MsgBoxResult.Yes Then
             lstCompletedItems = New List(Of CQueueItem)
             If mobjQueueItems.Count > 0 Then
                 If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then
