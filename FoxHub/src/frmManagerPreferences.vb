@@ -210,6 +210,8 @@ Public Class frmManagerPreferences
 			' Edits go into mobjTempUser; the session user's prefs are replaced only in SaveAll.
 			mobjTempUser.FTOPrefs.Copy(mobjSession.CurrentUser.FTOPrefs)
 
+			mobjDataImportFromDB = New FOXCore.CDataImportDBServices(mobjSession.DLLChecker)
+
 			With mobjFormLayoutEngine
 				.ControlCore = mobjSession
 			End With
@@ -264,8 +266,6 @@ Public Class frmManagerPreferences
 		mobjTempUser.InitializePrefs(genmProduct.defProd_FoxHub)
 		' The real values are copied in later, when Session or ControlCore is set.
 		mobjTempUser.FTOPrefs.Clear()
-
-		mobjDataImportFromDB = New FOXCore.CDataImportDBServices(mobjSession.DLLChecker)
 
 		Me.ClientSize = New Size(900, 660)
 		Me.FormBorderStyle = Windows.Forms.FormBorderStyle.FixedDialog
@@ -493,16 +493,16 @@ Public Class frmManagerPreferences
 				.AddHeader(mstrRUNNINGVIEW_HEADER, mobjControlCore.Lang("FORM_MGR_PREFS_RUNNING_RUNNING"))
 				' Adds the check, amount box and unit combo as one row. Their keys must match the
 				' constants tested in the layout engine event handlers.
-				.AddCheckTextboxCombo(mstrRUNNINGVIEW_CHECK_AUTOARCH, mobjSession.Lang("FORM_MGR_PREFS_RUNNING_AUTOARCH"), mstrRUNNINGVIEW_TEXTBOX_VALUE, CType(101, CLayoutControl.genmLayoutWidth_Textbox), , mstrRUNNINGVIEW_COMBO_TIME, CType(102, CLayoutControl.genmLayoutWidth_Combo), 100)
+				.AddCheckTextboxCombo(mstrRUNNINGVIEW_CHECK_AUTOARCH, mobjControlCore.Lang("FORM_MGR_PREFS_RUNNING_AUTOARCH"), mstrRUNNINGVIEW_TEXTBOX_VALUE, CType(101, CLayoutControl.genmLayoutWidth_Textbox), , mstrRUNNINGVIEW_COMBO_TIME, CType(102, CLayoutControl.genmLayoutWidth_Combo), 100)
 				' The combo is fetched back by key after the row is added, so its items can be
 				' filled.
 				With CType(mobjFormLayoutEngine.Control(mstrRUNNINGVIEW_COMBO_TIME), CCCombo)
 					' Tags are the integer values of genmMgrTimeUnit. HandleRunningViewTimeChange
 					' and the saved preference both read these tags.
-					.AddItem(mobjSession.Lang("GENERAL_TIME_IMMEDIATE"), CInt(genmMgrTimeUnit.defMgrTimeUnit_Immediate))
-					.AddItem(mobjSession.Lang("GENERAL_TIME_DAYS"), CInt(genmMgrTimeUnit.defMgrTimeUnit_Days))
-					.AddItem(mobjSession.Lang("GENERAL_TIME_HOURS"), CInt(genmMgrTimeUnit.defMgrTimeUnit_Hours))
-					.AddItem(mobjSession.Lang("GENERAL_TIME_MINUTES"), CInt(genmMgrTimeUnit.defMgrTimeUnit_Minutes))
+					.AddItem(mobjControlCore.Lang("GENERAL_TIME_IMMEDIATE"), CInt(genmMgrTimeUnit.defMgrTimeUnit_Immediate))
+					.AddItem(mobjControlCore.Lang("GENERAL_TIME_DAYS"), CInt(genmMgrTimeUnit.defMgrTimeUnit_Days))
+					.AddItem(mobjControlCore.Lang("GENERAL_TIME_HOURS"), CInt(genmMgrTimeUnit.defMgrTimeUnit_Hours))
+					.AddItem(mobjControlCore.Lang("GENERAL_TIME_MINUTES"), CInt(genmMgrTimeUnit.defMgrTimeUnit_Minutes))
 				End With
 			End With
 
@@ -810,6 +810,7 @@ Public Class frmManagerPreferences
 			mobjFormLayoutEngine.SetCellVisibility(mstrDATAVIEW_TEXTBOX_SQLPORTMYSQL, False)
 			mobjFormLayoutEngine.SetCellVisibility(mstrDATAVIEW_TEXTBOX_SQLSERVER, True)
 			mobjFormLayoutEngine.SetCellVisibility(mstrDATAVIEW_TEXTBOX_SQLSERVER_NODROPDOWN, False)
+			If CType(mobjFormLayoutEngine.Control(mstrDATAVIEW_COMBO_SQLAUTHENTICATION), CCCombo).SelectedItemTag.ToString() = mstrDATAVIEW_COMBO_SQLAUTHENTICATION_SQLSERVER Then blnState = True
 		End If
 
 		' HANDLE COMBO CHANGE
