@@ -217,7 +217,7 @@ RaiseError:
 		On Error GoTo RaiseError
 
 		If mobjFormLayoutEngine.BottomButtonBar IsNot Nothing Then
-			If (mobjFormLayoutEngine.BottomButtonBar.HandleHotkeys(keyData)) Then Exit Function
+			If (mobjFormLayoutEngine.BottomButtonBar.HandleHotkeys(keyData)) Then Return True
 		End If
 		Return MyBase.ProcessCmdKey(msg, keyData)
 		On Error Resume Next
@@ -327,7 +327,6 @@ RaiseError:
 		objStrFormat.LineAlignment = StringAlignment.Near
 
 		Using g As Graphics = Me.CreateGraphics
-			g.Clear(Color.Black)	' Make sure the screen resets
 			g.PageUnit = GraphicsUnit.Pixel
 
 			' Figure out how high one line of text is
@@ -343,7 +342,9 @@ RaiseError:
 		End Using
 
 		intWidth = CInt(objSize.Width)
-		intHeight = CInt(objSize.Height * intLinesFilled)
+		intHeight = CInt(objSize.Height)
+		objStrFormat.Dispose()
+		objFont.Dispose()
 
 		On Error Resume Next
 		Exit Function
