@@ -131,6 +131,9 @@ Public Class frmScan
         ' Must exist before the scan thread starts, because ScanForBots passes it to ScanDomain.
         mobjScanBotsThread = New CScanBotsThread
 
+        ' The first status text is set here on the UI thread, before the scan thread starts.
+        UpdateDisplayedText("Scanning...")
+
         ' The scan starts here in the constructor, before ControlCore or Session is set. mobjDiag
         ' can still be Nothing while it runs, which is why every trace call checks it first.
         mobjScanThread = New Thread(AddressOf ThreadWorker_Scan)
@@ -195,7 +198,7 @@ ErrorHandler:
             .Width = .StandardWidth
             .Height = Me.bbrStopOKCancel.Height
             ' btnStop sits over the left end of the button bar at the same height.
-            .Location = New Point(0, Me.ClientSize.Height - .StandardHeight)
+            .Location = New Point(0, Me.ClientSize.Height - Me.bbrStopOKCancel.StandardHeight)
         End With
 
 CleanExit:
@@ -286,7 +289,7 @@ ErrorHandler:
             .ShowDialog()
 
             'mod 20190224 - Updated handling of DialogResult when clicking the red X.
-            If .DialogResult <> Windows.Forms.DialogResult.OK Then Exit Sub
+            If .DialogResult <> Windows.Forms.DialogResult.OK Then GoTo CleanExit
         End With
 
         'Set the new values
@@ -310,6 +313,7 @@ ErrorHandler:
 
 CleanExit:
         On Error Resume Next
+        If frmFoxbot IsNot Nothing Then frmFoxbot.Dispose()
         Exit Sub
 ErrorHandler:
         Dim lngErrNum As Integer = Err.Number
@@ -568,8 +572,6 @@ ErrorHandler:
                 mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod)
             End If
         End If
-
-        UpdateDisplayedText("Scanning...")
 
         ' Reset before scanning so a stale stop flag does not end this scan. After a failure, this
         ' flag is also what tells a user stop apart from a general error.
