@@ -173,8 +173,7 @@ PROC_ERR:
         Resume Next
     End Sub
     ''' <summary>
-    ''' When the button bar handles the key, the function leaves through PROC_EXIT without calling
-    ''' the base. The return value is then the default False.
+    ''' When the button bar handles the key, the function returns True without calling the base.
     ''' </summary>
     Protected Overrides Function ProcessCmdKey(ByRef msg As System.Windows.Forms.Message, keyData As System.Windows.Forms.Keys) As Boolean
         On Error GoTo PROC_ERR
@@ -182,7 +181,7 @@ PROC_ERR:
         ' straight to the base form.
         If mobjFormLayoutEngine.BottomButtonBar IsNot Nothing Then
             If mobjFormLayoutEngine.bottombuttonbar.handlehotkeys(keyData) Then
-                GoTo PROC_EXIT
+                Return True
             End If
         End If
 
@@ -780,7 +779,7 @@ PROC_ERR:
 
                             End If
 
-                            mobjFormLayoutEngine.SetCellVisibility(mstrKEY_TEXTBOX_ENDDATE, blnVisible)
+                            mobjFormLayoutEngine.SetCellVisibility(mstrKEY_TEXTBOX_ENDTIME, blnVisible)
                         End With
                     End If
 
@@ -866,7 +865,7 @@ PROC_ERR:
                             Else
                                 blnVisible = False
                             End If
-                            mobjFormLayoutEngine.SetCellVisibility(mstrKEY_TEXTBOX_ENDDATE, blnVisible)
+                            mobjFormLayoutEngine.SetCellVisibility(mstrKEY_TEXTBOX_ENDTIME, blnVisible)
                         End With
                     End If
 
@@ -949,7 +948,7 @@ PROC_ERR:
                             Else
                                 blnVisible = False
                             End If
-                            mobjFormLayoutEngine.SetCellVisibility(mstrKEY_TEXTBOX_ENDDATE, blnVisible)
+                            mobjFormLayoutEngine.SetCellVisibility(mstrKEY_TEXTBOX_ENDTIME, blnVisible)
                         End With
                     End If
 
@@ -1408,7 +1407,7 @@ PROC_ERR:
                 With .Column(3)
                     .AddCheckbox(mstrKEY_CHECKBOX_THURSDAY, mobjSession.Lang("FORM_SCHEDULEITEMJOB_RECURRENCE_WEEKDAY_THURDSAY"))
                     .AddCheckbox(mstrKEY_CHECKBOX_FRIDAY, mobjSession.Lang("FORM_SCHEDULEITEMJOB_RECURRENCE_WEEKDAY_FRIDAY"))
-                    .AddCheckbox(mstrKEY_CHECKBOX_SATURDAY, mobjSession.Lang("FORM_SCHEDULEITEMJOB_RECURRENCE_WEEKDAY_SUNDAY"))
+                    .AddCheckbox(mstrKEY_CHECKBOX_SATURDAY, mobjSession.Lang("FORM_SCHEDULEITEMJOB_RECURRENCE_WEEKDAY_SATURDAY"))
                 End With
                 .RealSectionPanel.Visible = False
             End With
@@ -1501,17 +1500,21 @@ PROC_ERR:
                 With CType(.Control(mstrKEY_TEXTBOX_STARTTIME), ucTextbox)
                     '<Schedule Edit Form> 
                     If mvenmFormMode = genmFormMode.Add Then
-                        ' The date textbox is filled from mdtCurDate, not from this value.
-                        ' Rounding from 23:45 to 00:00 therefore does not move the date forward.
+                        ' The date textbox is filled from mdtCurDate. If that is today and rounding
+                        ' moves the time past midnight, the date text is moved forward to match.
                         Dim dtmTime As Date = Now
                         ' This rounds the current time up to the next half hour. For example,
                         ' 10:17 gets 13 minutes and becomes 10:30, and 10:45 gets 15 minutes and
-                        ' becomes 11:00. Minutes 0 and 30 are left unchanged.
-                        If dtmTime.Minute > 0 AndAlso dtmTime.Minute <= 29 Then
+                        ' becomes 11:00. Minutes 0 and 30 move on by a full half hour.
+                        If dtmTime.Minute >= 0 AndAlso dtmTime.Minute <= 29 Then
                             dtmTime = dtmTime.AddMinutes(30 - dtmTime.Minute)
 
-                        ElseIf dtmTime.Minute > 30 AndAlso dtmTime.Minute <= 59 Then
+                        ElseIf dtmTime.Minute >= 30 AndAlso dtmTime.Minute <= 59 Then
                             dtmTime = dtmTime.AddMinutes(60 - dtmTime.Minute)
+                        End If
+
+                        If dtmTime.Date > mdtCurDate.Date AndAlso mdtCurDate.Date = Now.Date AndAlso mobjFormLayoutEngine.Control(mstrKEY_TEXTBOX_STARTDATE) IsNot Nothing Then
+                            CType(mobjFormLayoutEngine.Control(mstrKEY_TEXTBOX_STARTDATE), ucTextbox).Text = dtmTime.ToShortDateString
                         End If
 
                         ' ToShortTimeString drops the seconds that Now carries. The text therefore
