@@ -1142,7 +1142,7 @@ PROC_ERR:
         If Not Me.mobjFormLayoutEngine.BottomButtonBar Is Nothing Then
             ' A key the bar handles is not passed on to the base ProcessCmdKey.
             If Me.mobjFormLayoutEngine.BottomButtonBar.HandleHotkeys( keyData ) = True Then
-                Exit Function
+                Return True
             End If
         End If
 
