@@ -134,7 +134,7 @@ MyError:
       ' handler is skipped.
       If mobjFormLayoutEngine.BottomButtonBar IsNot Nothing Then
          If mobjFormLayoutEngine.BottomButtonBar.HandleHotkeys(keyData) = True Then
-            Exit Function
+            Return True
          End If
       End If
 
