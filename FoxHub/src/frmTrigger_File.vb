@@ -1193,16 +1193,16 @@ ErrTrap:
                             ' mstrTriggerName. An edited trigger that keeps its loaded name
                             ' therefore does not match itself.
                             If .Text.Trim() <> mstrTriggerName.ToString() Then
-                                mstrTriggerName = .Text.Trim()
 
                                 'Mantis 0005016: Duplicate trigger name validation applies to all triggers.
                                 For Each trig As CTriggerItem In mobjTriggerItems.Values
-                                    If trig.TriggerItemName = mstrTriggerName Then
-                                        MsgBox(mobjSession.Lang("FORM_FILETRIGGER_VALIDATION_NAMEDUPLICATE") & " '" & mstrTriggerName & "' " & mobjSession.Lang("FORM_FILETRIGGER_VALIDATION_NAMEDUPLICATE_1"), MsgBoxStyle.Exclamation, mobjSession.Lang("GENERAL_MSGBOX_TITLEBARTEXT_WARNING"))
+                                    If trig.TriggerItemName = .Text.Trim() Then
+                                        MsgBox(mobjSession.Lang("FORM_FILETRIGGER_VALIDATION_NAMEDUPLICATE") & " '" & .Text.Trim() & "' " & mobjSession.Lang("FORM_FILETRIGGER_VALIDATION_NAMEDUPLICATE_1"), MsgBoxStyle.Exclamation, mobjSession.Lang("GENERAL_MSGBOX_TITLEBARTEXT_WARNING"))
                                         .Focus()
                                         Exit Try
                                     End If
                                 Next
+                                mstrTriggerName = .Text.Trim()
                             End If
 
                         End If
