@@ -294,7 +294,7 @@ ErrorHandler:
                 .IdleTriggerTime = mintIdleTime
                 .IdleTriggerTimeType = mvenmIdleTimeType
                 ' The returned item takes its jobs from mlstJobIDs, which is only assigned by the
-                ' JobIDs property or by SaveIdleTriggerInfo. It must not be Nothing when this
+                ' JobIDs or TriggerItem property or by SaveIdleTriggerInfo. It must not be Nothing when this
                 ' getter runs. A new CTriggerItem is built on every read.
                 For Each JobID As KeyValuePair(Of Integer, String) In mlstJobIDs
                     objTriggerItem.JobIDs.Add(JobID.Key, JobID.Value)
@@ -315,11 +315,10 @@ ErrorHandler:
                 mvenmTriggerType = .TriggerType
                 mintIdleTime = .IdleTriggerTime
                 mvenmIdleTimeType = .IdleTriggerTimeType
+                mlstJobIDs = New Dictionary(Of Integer, String)
                 For Each JobID As KeyValuePair(Of Integer, String) In objTriggerItem.JobIDs
-                    ' The setter fills mdicJobID, not mlstJobIDs, and does not clear it first.
-                    ' Assigning an item whose job keys are already present raises a duplicate-key
-                    ' error.
-                    mdicJobID.Add(JobID.Key, JobID.Value)
+                    ' The setter fills mlstJobIDs with a fresh copy of the item's jobs.
+                    mlstJobIDs.Add(JobID.Key, JobID.Value)
                 Next
                 mstrNotes = .Notes
                 mstrTriggerName = .TriggerItemName
@@ -368,10 +367,9 @@ ErrorHandler:
 
         '1. Check the buttonbar first
         If (Not Me.mobjFormLayoutEngine.BottomButtonBar Is Nothing) Then
-            ' Exit Function returns the default False here. The hotkey is not passed on to the
-            ' base class, yet it is reported as not processed.
+            ' A handled hotkey is reported as processed and is not passed on to the base class.
             If Me.mobjFormLayoutEngine.BottomButtonBar.HandleHotkeys(keyData) = True Then
-                Exit Function
+                Return True
             End If
         End If
 
@@ -642,8 +640,7 @@ ErrorHandler:
                             End If
                         Next
                         ' SaveIdleTriggerInfo and HandleOKClick read the name textbox again
-                        ' afterwards, so the name kept after OK is the text as typed, not this
-                        ' trimmed copy.
+                        ' afterwards and keep the same trimmed text.
                         mstrTriggerName = .Text.Trim
                     End If
                 End With
@@ -731,7 +728,7 @@ ErrorHandler:
         With mobjFormLayoutEngine
 
             If Not .Control(mstrKEY_TEXTBOX_NAME) Is Nothing Then
-                mstrTriggerName = CType(.Control(mstrKEY_TEXTBOX_NAME), ucTextbox).Text
+                mstrTriggerName = CType(.Control(mstrKEY_TEXTBOX_NAME), ucTextbox).Text.Trim
             End If
 
             'Disabled
@@ -1091,7 +1088,7 @@ ErrorHandler:
             'Get the Name of the Trigger Item
             '--------------------------------
             If Not .Control(mstrKEY_TEXTBOX_NAME) Is Nothing Then
-                Me.mstrTriggerName = CType(.Control(mstrKEY_TEXTBOX_NAME), ucTextbox).Text
+                Me.mstrTriggerName = CType(.Control(mstrKEY_TEXTBOX_NAME), ucTextbox).Text.Trim
             End If
 
             Me.mstrNotes = .NotesText
