@@ -76,10 +76,10 @@ L0:
                 End With
             Case menmBotViewMode.QueueItem_Bots
                 With ucQueueItemView1
-                    .SetBounds(0, 82, .StandardWidth, Me.ClientSize.Height - mintHEADER_HEIGHT)
+                    .SetBounds(0, 82, .StandardWidth, Me.ClientSize.Height - 82)
                 End With
                 With UcGrid1
-                    .SetBounds(ucQueueItemView1.Width, 82, Me.ClientSize.Width - ucQueueItemView1.Width, Me.ClientSize.Height - mintHEADER_HEIGHT)
+                    .SetBounds(ucQueueItemView1.Width, 82, Me.ClientSize.Width - ucQueueItemView1.Width, Me.ClientSize.Height - 82)
                 End With
             Case Else
                 With ucQueueItemView1
@@ -139,6 +139,9 @@ L0:
         mobjMgrConfig = Nothing
         mobjBots = Nothing
         mobjQueueItems = Nothing
+        If mobjScanBotsThread IsNot Nothing Then
+            mobjScanBotsThread.StopScan()
+        End If
         mobjScanBotsThread = Nothing
         mobjServiceClient = Nothing
         ' The reset thread is aborted before the bots in mlstBotsToReset are disposed, so the
@@ -204,6 +207,8 @@ L0:
         Dim intTextTop As Integer = 0
 
         On Error GoTo L0
+        Dim objFont10 As New Font("Segoe UI", 10)
+        Dim objFont11 As New Font("Segoe UI", 11)
         ' When mblnRedraw is False, nothing is painted at all, not even the base paint.
         If mblnRedraw = False Then
         Else
@@ -269,7 +274,7 @@ L0:
                     ' Queue item mode header. This branch reads mobjSession without a null
                     ' check, so Session must be set before switching to this view. If it is
                     ' not, the error is logged and each failing statement is skipped.
-                    Dim objRunTextSize As New SizeF(.MeasureString(mobjSession.Lang("UC_RUNNINGVIEW_HEADER_TEXT", genmLanguage.English), New Font("Segoe UI", 10)))
+                    Dim objRunTextSize As New SizeF(.MeasureString(mobjSession.Lang("UC_RUNNINGVIEW_HEADER_TEXT", genmLanguage.English), objFont10))
                     Dim intRunIconWidth As Integer = 0
                     Dim intHotSpotWidth As Integer = 0
                     Dim intRunIconIndex As Integer
@@ -317,15 +322,15 @@ L0:
 
                 If mvenmBotViewMode = menmBotViewMode.All_Bots Then
                     mobjBrush.Color = Color.White
-                    Dim objTextSize As New SizeF(.MeasureString(strHeaderText, New Font("Segoe UI", 10)))
+                    Dim objTextSize As New SizeF(.MeasureString(strHeaderText, objFont10))
                     intTextTop = CInt(Math.Ceiling(41 - objTextSize.Height) / 2)
-                    .DrawString(strHeaderText, New Font("Segoe UI", 10), mobjBrush, New Rectangle(intTextLeft, intTextTop, intTextWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+                    .DrawString(strHeaderText, objFont10, mobjBrush, New Rectangle(intTextLeft, intTextTop, intTextWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
                 Else
                     mobjBrush.Color = Color.White
                     strHeaderText = mobjSession.Lang("UC_RUNNINGVIEW_HEADER_TEXT", genmLanguage.English)
-                    Dim objTextSize As New SizeF(.MeasureString(strHeaderText, New Font("Segoe UI", 10)))
+                    Dim objTextSize As New SizeF(.MeasureString(strHeaderText, objFont10))
                     intTextTop = CInt(Math.Ceiling(41 - objTextSize.Height) / 2)
-                    .DrawString(strHeaderText, New Font("Segoe UI", 10), mobjBrush, New Rectangle(intTextLeft, intTextTop, intTextWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+                    .DrawString(strHeaderText, objFont10, mobjBrush, New Rectangle(intTextLeft, intTextTop, intTextWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
                     ' Breadcrumb layout: the arrow sits 16 pixels after the running view
                     ' caption, and the queue item text sits 16 pixels after the arrow.
                     ' Example: text left 40 and caption width 100 put the arrow at 156.
@@ -341,12 +346,12 @@ L0:
                         intTextLeft = intIconLeft + .Images(intImageIndex).Width + 8 + 8
                     End With
                     mobjBrush.Color = Color.White
-                    objTextSize = New SizeF(.MeasureString(mstrQueueItemHeaderText, New Font("Segoe UI", 10)))
+                    objTextSize = New SizeF(.MeasureString(mstrQueueItemHeaderText, objFont10))
                     intTextTop = CInt(Math.Ceiling(41 - objTextSize.Height) / 2)
                     ' The queue item text gets only the width that is left to the right of the
                     ' arrow.
-                    intTextWidth = intWidth - intTextLeft - CInt(objTextSize.Width)
-                    .DrawString(mstrQueueItemHeaderText, New Font("Segoe UI", 10), mobjBrush, New Rectangle(intTextLeft, intTextTop, intTextWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+                    intTextWidth = intWidth - intTextLeft
+                    .DrawString(mstrQueueItemHeaderText, objFont10, mobjBrush, New Rectangle(intTextLeft, intTextTop, intTextWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
                 End If
 
                 If mvenmBotViewMode = menmBotViewMode.QueueItem_Bots Then
@@ -362,11 +367,11 @@ L0:
 
                 If mvenmBotViewMode = menmBotViewMode.QueueItem_Bots Then
                     mobjBrush.Color = Color.Black
-                    Dim objQueueTextSize As New SizeF(.MeasureString(mstrQueueItemHeaderText, New Font("Segoe UI", 11)))
+                    Dim objQueueTextSize As New SizeF(.MeasureString(mstrQueueItemHeaderText, objFont11))
                     intTextTop = CInt(Math.Ceiling(41 - objQueueTextSize.Height) / 2) + mintHEADER_HEIGHT
                     intTextLeft = mintHEADERICONLEFT
                     intTextWidth = Me.ClientSize.Width
-                    .DrawString(mstrQueueItemHeaderText, New Font("Segoe UI", 11), mobjBrush, New Rectangle(intTextLeft, intTextTop, intTextWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+                    .DrawString(mstrQueueItemHeaderText, objFont11, mobjBrush, New Rectangle(intTextLeft, intTextTop, intTextWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
                 End If
 
                 If mblnShowAddButton Then
@@ -395,10 +400,11 @@ L0:
                     End With
                     .SmoothingMode = SmoothingMode.HighSpeed
                     intTextWidth = intTextWidth - mrectAddButtonHotspot.Width
+                    bmpAddIcon.Dispose()
                     bmpAddIcon = Nothing
                 End If
 
-                If mblnAddCustomButton Then
+                If mblnAddCustomButton AndAlso Not mlstbuttonHotSpots.Contains(rectCustomButton) Then
                     mlstbuttonHotSpots.Add(rectCustomButton)
                 End If
 
@@ -417,7 +423,11 @@ L0:
                 ' Blackout covers the header as well and also pushes the state to the grid.
                 ' This paint path only ever sets the grid's BlackedOut to True.
                 If mblnBlackedOut Then
-                    mobjBrush.Color = mobjTheme.BlackoutColor
+                    If mobjTheme Is Nothing Then
+                        mobjBrush.Color = Color.FromArgb(128, Color.Black)
+                    Else
+                        mobjBrush.Color = mobjTheme.BlackoutColor
+                    End If
                     .FillRectangle(mobjBrush, Me.ClientRectangle)
                     With UcGrid1
                         .BlackedOut = True
@@ -427,6 +437,8 @@ L0:
         End If
         On Error Resume Next
         rectCustomButton = Nothing
+        objFont10.Dispose()
+        objFont11.Dispose()
         Exit Sub
 L0:
         Dim intErrNum As Integer = Err.Number
