@@ -109,6 +109,7 @@ PROC_ERR:
 PROC_EXIT:
         On Error Resume Next
 
+        objFont.Dispose()
         objFont = Nothing
 
         Exit Function
@@ -185,7 +186,9 @@ PROC_ERR:
 PROC_EXIT:
         On Error Resume Next
 
+        If Not blnByGraphics Then objFont.Dispose()
         objFont = Nothing
+        graphicsUserControl.Dispose()
         graphicsUserControl = Nothing
 
         Exit Function
@@ -248,6 +251,7 @@ PROC_ERR:
 PROC_EXIT:
         On Error Resume Next
 
+        objFont.Dispose()
         objFont = Nothing
 
         Exit Function
@@ -306,6 +310,7 @@ PROC_ERR:
 PROC_EXIT:
         On Error Resume Next
 
+        objFont.Dispose()
         objFont = Nothing
 
         Exit Function
@@ -374,6 +379,7 @@ PROC_ERR:
 PROC_EXIT:
         On Error Resume Next
 
+        objFont.Dispose()
         objFont = Nothing
 
         Exit Function
