@@ -301,9 +301,9 @@ PROC_EXIT:
 	On Error Resume Next
 #End If
 
-		' Reached on cancel and on success alike, so the form is always closed after the dialog.
+		' Reached on cancel and on success alike, so the form is always disposed after the dialog.
 		If Not frmBot Is Nothing Then
-			frmBot.Close()
+			frmBot.Dispose()
 			frmBot = Nothing
 		End If
 
@@ -394,7 +394,7 @@ PROC_EXIT:
 	On Error Resume Next
 #End If
 
-		If Not objBot Is Nothing Then
+		If Not objBot Is Nothing AndAlso Not mobjBots.ContainsKey(intBotID) Then
 			objBot.Dispose()
 			objBot = Nothing
 		End If
@@ -441,7 +441,7 @@ PROC_ERR:
 			End With
 
 			Dim Result = MsgBox("Are you sure you want to pause the """ & strBotComputerName & """ bot?",
-													MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "Warning")
+													MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "Warning")
 			If Result <> vbYes Then
 				GoTo PROC_EXIT
 			End If
@@ -459,7 +459,7 @@ PROC_EXIT:
 	On Error Resume Next
 #End If
 
-		If Not objBot Is Nothing Then
+		If Not objBot Is Nothing AndAlso Not mobjBots.ContainsKey(intBotID) Then
 			objBot.Dispose()
 			objBot = Nothing
 		End If
@@ -504,7 +504,7 @@ PROC_ERR:
 			End With
 
 			Dim Result = MsgBox("Are you sure you want to resume the """ & strBotComputerName & """ bot?",
-													MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "Warning")
+													MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "Warning")
 			If Result <> vbYes Then
 				GoTo PROC_EXIT
 			End If
@@ -522,7 +522,7 @@ PROC_EXIT:
 	On Error Resume Next
 #End If
 
-		If Not objBot Is Nothing Then
+		If Not objBot Is Nothing AndAlso Not mobjBots.ContainsKey(intBotID) Then
 			objBot.Dispose()
 			objBot = Nothing
 		End If
@@ -673,12 +673,12 @@ PROC_ERR:
 										mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod,
 																														"Successuly Deleted the port for BotID(" & intBotID.ToString & ")", 1)
 
-									mdicUserDefinedPorts(mobjBots(intBotID).BotComputerName.ToUpper.Trim()).Remove(mobjBots(intBotID).BotID)
+									mdicUserDefinedPorts(strOriginalBotComputerName.ToUpper.Trim()).Remove(mobjBots(intBotID).BotID)
 
 									' The machine key is removed when its last port goes, keeping
 									' the rule that a present key has at least one port.
-									If mdicUserDefinedPorts(mobjBots(intBotID).BotComputerName.ToUpper.Trim()).Count = 0 Then
-										mdicUserDefinedPorts.Remove(mobjBots(intBotID).BotComputerName.ToUpper.Trim())
+									If mdicUserDefinedPorts(strOriginalBotComputerName.ToUpper.Trim()).Count = 0 Then
+										mdicUserDefinedPorts.Remove(strOriginalBotComputerName.ToUpper.Trim())
 									End If
 								End If
 						End Select
@@ -692,6 +692,9 @@ PROC_ERR:
 									mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod,
 													"Successuly Updated the port for BotID(" & intBotID.ToString & ")", 1)
 
+								If mdicUserDefinedPorts.ContainsKey(strOriginalBotComputerName.ToUpper.Trim()) Then
+									mdicUserDefinedPorts(strOriginalBotComputerName.ToUpper.Trim())(intBotID) = .PortNumber
+								End If
 							End If
 						End If
 					End If
@@ -722,7 +725,7 @@ PROC_ERR:
 	On Error Resume Next
 #End If
 
-		' The edit form is disposed, while the add prompt only closes its form.
+		' The edit form is disposed, as is the add prompt's form.
 		If Not frmBot Is Nothing Then
 			frmBot.Dispose()
 			frmBot = Nothing
