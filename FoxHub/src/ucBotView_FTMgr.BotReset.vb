@@ -271,11 +271,12 @@ ERROR_Renamed:
     End Sub
 
     ''' <summary>
-    ''' Runs once per call over mlstBotsToReset. A bot already Ready with no detail is skipped.
+    ''' Runs once per call over the list it is handed. A bot already Ready with no detail is skipped.
     ''' Every other bot gets ResetErroredBot, including one whose state query failed. Bots still not
     ''' Ready at the end are marked Stopped, and the list is cleared on every exit path.
     ''' </summary>
-    Private Sub ThreadWorker_ResetStoppedBots()
+    Private Sub ThreadWorker_ResetStoppedBots(ByVal objBotsToReset As Object)
+        Dim lstBotsToReset As List(Of CBot) = CType(objBotsToReset, List(Of CBot))
         Dim objErrBot As CBot = Nothing
         Dim objBotClient As CBotClient = Nothing
         Dim intBotCount As Integer = 0
@@ -288,7 +289,7 @@ ERROR_Renamed:
         End If
         ' A Nothing or empty list still goes through EXIT_SUB, so the client cleanup, list clear
         ' and exit trace always run.
-        If mlstBotsToReset Is Nothing OrElse mlstBotsToReset.Count = 0 Then
+        If lstBotsToReset Is Nothing OrElse lstBotsToReset.Count = 0 Then
             If Not mobjDiag Is Nothing Then
                 If mobjDiag.IsTraceOn Then
                     mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Either mlstBotsToReset is NOTHING or the count -> 0 Exit!", 0, 0, True, genmTraceLineColor.Red)
@@ -304,14 +305,14 @@ ERROR_Renamed:
 
         If Not mobjDiag Is Nothing Then
             If mobjDiag.IsTraceOn Then
-                mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Resetting " & mlstBotsToReset.Count.ToString() & " Bots")
+                mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Resetting " & lstBotsToReset.Count.ToString() & " Bots")
             End If
         End If
 
         SyncLock objThreadLock
 
-            With mlstBotsToReset
-                For Each objErrBot In mlstBotsToReset
+            With lstBotsToReset
+                For Each objErrBot In lstBotsToReset
 
                     intBotCount += 1
 
@@ -456,7 +457,7 @@ ERROR_Renamed:
 
         End If
 
-        For Each objErrBot In mlstBotsToReset
+        For Each objErrBot In lstBotsToReset
             If Not mobjDiag Is Nothing Then
                 If mobjDiag.IsTraceOn Then
                     mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Aft restting " & intBotCount.ToString & " bots: [" & objErrBot.BotComputerName & "] BotRunStare -> " & objErrBot.BotRunState.ToString & ", BotRunState_Detail -> " & objErrBot.BotRunState_Detail.ToString & "")
@@ -480,10 +481,10 @@ EXIT_SUB:
             objBotClient = Nothing
         End If
         objErrBot = Nothing
-        If Not mlstBotsToReset Is Nothing Then
-            ' Runs on every path, including the early exit for an empty list. Callers must refill
-            ' the list before the next run.
-            mlstBotsToReset.Clear()
+        If Not lstBotsToReset Is Nothing Then
+            ' Runs on every path, including the early exit for an empty list. Each run is handed
+            ' a new list.
+            lstBotsToReset.Clear()
         End If
         If mobjDiag Is Nothing Then
             Exit Sub

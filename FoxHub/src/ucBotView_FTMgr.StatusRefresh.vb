@@ -106,6 +106,7 @@ PROC_CLOSE:
       If objFrmScan IsNot Nothing Then
          ' The scan form is closed on both the OK path and the cancel path.
          objFrmScan.Close()
+         objFrmScan.Dispose()
          objFrmScan = Nothing
       End If
       If mobjDiag IsNot Nothing Then
@@ -262,13 +263,9 @@ PROC_ERR:
          End If
          Exit Sub
       End If
-      ' The list is a field because ThreadWorker_ResetStoppedBots reads it instead of taking a
-      ' parameter. It is emptied on each call so it holds only the current selection.
-      If mlstBotsToReset Is Nothing Then
-         mlstBotsToReset = New List(Of CBot)
-      Else
-         mlstBotsToReset.Clear()
-      End If
+      ' Each call gets a new list that only its own worker reads, so a reset that is still
+      ' running keeps its list while this selection is gathered.
+      mlstBotsToReset = New List(Of CBot)
 
       'Change all of the selected Bots to BotRunState.Resetting.
       With UcGrid1
@@ -292,36 +289,29 @@ PROC_ERR:
          Next intIndex
          UpdateGrid(False, -1)
 
+         If .SelectedRows.Count <> 0 Then  'CodeRepair:  10/8/2021:  __COUNT__CHANGED
+            .SelectedRows.Clear()
+         End If
          For i = 0 To lstSelectedRows.Count - 1
-            If .SelectedRows.Count <> 0 Then  'CodeRepair:  10/8/2021:  __COUNT__CHANGED
-               .SelectedRows.Clear()
-            End If
             .AddToSelectedRowList(lstSelectedRows(i), True)
             If mobjDiag IsNot Nothing Then
                If mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod,
-                                                                       "Aft ucItemsView_FTMgr1.RefreshView(True) Selected Bot " & i.ToString & " = " & .SelectedRows(i).ToString)
+                                                                       "Aft ucItemsView_FTMgr1.RefreshView(True) Selected Bot " & i.ToString & " = " & lstSelectedRows(i).ToString)
             End If
          Next i
       End With
 
       'Bot View is highly likely to show a Queue Item or 2 in the Stopped state.
-      If (mobjResetBotThread Is Nothing OrElse
-               mobjResetBotThread.ThreadState <> System.Threading.ThreadState.Running) Then 'CodeRepair:  2/14/2019
-
-         mobjResetBotThread = New Thread(AddressOf ThreadWorker_ResetStoppedBots)
-         'CodeTrace 10/16/2018
-         mobjResetBotThread.Name = "UcBotsView_mobjResetBotThread"
-         ' As a background thread it does not keep the process alive when the hub exits.
-         mobjResetBotThread.IsBackground = True
-         ' The apartment state must be set before Start; setting it afterwards throws.
-         mobjResetBotThread.SetApartmentState(ApartmentState.STA)
-
-      End If
-
-      ' This guards against calling Start on a thread that is already running, which throws.
-      If mobjResetBotThread.ThreadState <> System.Threading.ThreadState.Running Then
-         mobjResetBotThread.Start()
-      End If
+      ' Each selection is reset by a worker of its own, which is handed this call's list; a
+      ' worker that is still running goes on with its own bots.
+      mobjResetBotThread = New Thread(AddressOf ThreadWorker_ResetStoppedBots)
+      'CodeTrace 10/16/2018
+      mobjResetBotThread.Name = "UcBotsView_mobjResetBotThread"
+      ' As a background thread it does not keep the process alive when the hub exits.
+      mobjResetBotThread.IsBackground = True
+      ' The apartment state must be set before Start; setting it afterwards throws.
+      mobjResetBotThread.SetApartmentState(ApartmentState.STA)
+      mobjResetBotThread.Start(mlstBotsToReset)
 
 PROC_CLOSE:
       On Error Resume Next
@@ -773,14 +763,14 @@ PROC_ERR:
          ' Answering No jumps to PROC_CLOSE with the result still False.
          If MsgBox("This bot is currently set to handle upcoming work." & vbCrLf &
                    "Are you sure you want to delete bot named " & Chr(34) & objBot.BotComputerName & Chr(34) & "?",
-                   vbYesNo + vbCritical + vbQuestion + vbDefaultButton2,
+                   vbYesNo + vbCritical + vbDefaultButton2,
                    "Warning") <> vbYes Then
             'We are NOT going to delete the Bot, therefore exit this test...
             GoTo PROC_CLOSE
          End If
       Else
          If MsgBox("Are you sure you want to delete bot named " & Chr(34) & objBot.BotComputerName & Chr(34) & "?",
-                   vbYesNo + vbCritical + vbQuestion + vbDefaultButton2,
+                   vbYesNo + vbCritical + vbDefaultButton2,
                    "Warning") <> vbYes Then
             GoTo PROC_CLOSE
          End If
