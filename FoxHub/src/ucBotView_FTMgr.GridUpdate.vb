@@ -576,6 +576,7 @@ L0:
             mrectActiveButton_HotSpot = mrectAddButtonHotspot
             blnHovered = True
         Else
+            mblnAddButtonHovered = False
             For Each rectTest As Rectangle In Me.mlstbuttonHotSpots
                 If rectTest.Contains(e.Location) Then
                     blnHovered = True
