@@ -242,13 +242,15 @@ Cleanup:
                 End With
 
                 mobjBrush.Color = Color.White
-                Dim lsizHeader As SizeF = New SizeF(.MeasureString(lstrHeader, New Font("Segoe UI", 10)))
+                Dim lfntHeader As New Font("Segoe UI", 10)
+                Dim lsizHeader As SizeF = New SizeF(.MeasureString(lstrHeader, lfntHeader))
                 ' Ceiling is applied before halving, and CInt then rounds the half with banker's
                 ' rounding: a text height of 17.3 gives Ceiling(23.7) = 24, so 12; a height of
                 ' 18.0 gives 23 / 2 = 11.5, which CInt turns into 12.
                 lintHeaderTextTop = CInt(Math.Ceiling(CDbl(mintHEADER_HEIGHT - lsizHeader.Height)) / 2)
 
-                .DrawString(lstrHeader, New Font("Segoe UI", 10), mobjBrush, New Rectangle(lintStepX, lintHeaderTextTop, lintViewableGridWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+                .DrawString(lstrHeader, lfntHeader, mobjBrush, New Rectangle(lintStepX, lintHeaderTextTop, lintViewableGridWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+                lfntHeader.Dispose()
 
                 ' The add button hotspot is a header-height square at the right edge, recomputed
                 ' on every paint so it follows resizes. A 300-pixel-wide control gives (259, 0,
@@ -282,13 +284,18 @@ Cleanup:
                 End With
                 .SmoothingMode = SmoothingMode.HighSpeed
                 lintViewableGridWidth = lintViewableGridWidth - mrectAddButtonHotspot.Width
+                lbmpAddIcon.Dispose()
                 lbmpAddIcon = Nothing
 
 
                 ' The disabled overlay is 200 of 255 alpha and covers only the area below the
                 ' header, so the header keeps its full colour.
                 If Me.Enabled = False Then
-                    mobjBrush.Color = Color.FromArgb(200, mobjTheme.SideBarBackcolor)
+                    If mobjTheme Is Nothing Then
+                        mobjBrush.Color = Color.FromArgb(200, Me.BackColor)
+                    Else
+                        mobjBrush.Color = Color.FromArgb(200, mobjTheme.SideBarBackcolor)
+                    End If
                     .FillRectangle(mobjBrush, 0, mintHEADER_HEIGHT, lintClientWidth, lintClientHeight)
                 End If
 
@@ -343,6 +350,7 @@ ErrorHandler:
         Set(ByVal Value As Boolean)
             ' Setting this does not invalidate, so the change shows on the next paint.
             mblnBlackedOut = Value
+            If Value = False Then ucGrid1.BlackedOut = False
 
         End Set
     End Property
