@@ -306,13 +306,15 @@ ErrorHandler:
 
             'Add Text to Header..
             mobjBrush.Color = Color.White
+            Dim objHeaderFont As New Font("Segoe UI", 10)
 
-            With .MeasureString(strCaption, New Font("Segoe UI", 10))
+            With .MeasureString(strCaption, objHeaderFont)
                 ' Ceiling is applied before the halving, and CInt then rounds to even. For a
                 ' measured height of 18.6: Ceiling(22.4) = 23, 23 / 2 = 11.5, which rounds to 12.
                 intHeaderTextVOffset = CInt(System.Math.Ceiling(mintHEADER_HEIGHT - .Height) / 2)
             End With
-            .DrawString(strCaption, New Font("Segoe UI", 10), Me.mobjBrush, New Rectangle(intHeaderTextIndent, intHeaderTextVOffset, (intFormWidth - 4), mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+            .DrawString(strCaption, objHeaderFont, Me.mobjBrush, New Rectangle(intHeaderTextIndent, intHeaderTextVOffset, (intFormWidth - 4), mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+            objHeaderFont.Dispose()
 
 
             If mblnShowClearButton = True Then
@@ -340,9 +342,9 @@ ErrorHandler:
                 ' High quality is used only while the icon is drawn; the line after the draw
                 ' switches back to HighSpeed.
                 .SmoothingMode = SmoothingMode.HighQuality
-                ' This needs a "CLEAR_LIGHT" image in MainImageList. The bitmap copy is used only
-                ' for its size.
-                Dim obj As Bitmap = New Bitmap(mobjMainImageList.Images.Item("CLEAR_LIGHT"))
+                ' This needs a "CLEAR_LIGHT" image in MainImageList. The list's image size is used
+                ' for centering.
+                Dim obj As Size = mobjMainImageList.ImageSize
 
                 With mobjMainImageList
                     ' Centers the icon in the square. For a 16-pixel icon the offset is
@@ -367,6 +369,8 @@ ErrorHandler:
                 mobjBrush.Color = mobjTheme.BlackoutColor
                 .FillRectangle(mobjBrush, Me.ClientRectangle)
                 ucGrid1.BlackedOut = True
+            Else
+                ucGrid1.BlackedOut = False
             End If
 
 
@@ -792,7 +796,7 @@ ErrorHandler:
         ' vbDefaultButton2 makes No the default, so pressing Enter cancels. Any answer other than
         ' Yes cancels.
         If MsgBox("Are you sure you would like to clear the history?",
-                  vbYesNo + vbCritical + vbQuestion + vbDefaultButton2,
+                  vbYesNo + vbQuestion + vbDefaultButton2,
                   "Warning") <> vbYes Then
 
             GoTo ExitHere
@@ -945,7 +949,7 @@ ErrorHandler:
         If ucGrid1.RowCount = 0 Then Exit Sub
 
         If MsgBox("Are you sure you want to delete all history items?",
-                  vbYesNo + vbCritical + vbQuestion + vbDefaultButton2,
+                  vbYesNo + vbQuestion + vbDefaultButton2,
                   "Warning") <> vbYes Then
             Exit Sub
         End If
@@ -1041,7 +1045,7 @@ ErrorHandler:
         On Error GoTo ErrorHandler
 
         If MsgBox("Are you sure you want to delete the selected history item(s)?",
-                vbYesNo + vbCritical + vbQuestion + vbDefaultButton2,
+                vbYesNo + vbQuestion + vbDefaultButton2,
                           "Warning") <> vbYes Then
             Exit Sub
         End If
