@@ -501,8 +501,8 @@ ErrorHandler:
         End If
 
         ' Only the guard checks route to ExitProc with False. An error raised in a later step is
-        ' logged by ErrorHandler, and execution resumes at the next statement, so the remaining
-        ' steps still run.
+        ' logged by ErrorHandler, and execution resumes at ExitProc, so the function returns
+        ' False.
         AddQueueItem = False
 
         If objJobToRun Is Nothing Then GoTo ExitProc
@@ -707,7 +707,7 @@ ErrorHandler:
         End If
 
         MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod(), intErrNumber, strErrDescription)
-        Resume Next
+        Resume ExitProc
     End Function
 
     Public Sub ClearItems()
@@ -751,6 +751,7 @@ ExitProc:
 
         If Not objfrmBot Is Nothing Then
             objfrmBot.Close()
+            objfrmBot.Dispose()
             objfrmBot = Nothing
         End If
 
@@ -927,11 +928,13 @@ ExitProc:
 
         If Not (objfrmSoloJob Is Nothing) Then
             Call objfrmSoloJob.Close()
+            Call objfrmSoloJob.Dispose()
             objfrmSoloJob = Nothing
         End If
 
         If Not (objfrmDataJob Is Nothing) Then
             Call objfrmDataJob.Close()
+            Call objfrmDataJob.Dispose()
             objfrmDataJob = Nothing
         End If
 
