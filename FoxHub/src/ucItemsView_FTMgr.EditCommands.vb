@@ -160,9 +160,12 @@ PROC_ERR:
         objScheduleItem.Copy(frmEditSchedule.ScheduleItem)
 
         With mobjSession.ScheduleItems
-            ' The new ID is the current count plus one. With 3 entries the new one gets ScheduleID
-            ' 4, stored under key 4.
+            ' The new ID starts at the current count plus one and moves past any key in use. With 3
+            ' entries the new one gets ScheduleID 4, stored under key 4.
             intNextAutoID = .Count + 1
+            Do While .Schedule(intNextAutoID) IsNot Nothing
+                intNextAutoID += 1
+            Loop
             objScheduleItem.ScheduleID = intNextAutoID
             .Add(intNextAutoID, objScheduleItem)
         End With
@@ -171,7 +174,7 @@ PROC_ERR:
 
 PROC_EXIT:
         On Error Resume Next
-        If Not frmEditSchedule Is Nothing Then frmEditSchedule.Close() : frmEditSchedule = Nothing
+        If Not frmEditSchedule Is Nothing Then frmEditSchedule.Dispose() : frmEditSchedule = Nothing
         objScheduleItem = Nothing
         Exit Sub
 
@@ -264,11 +267,13 @@ PROC_ERR:
             'Redisplay items
             RefreshBotDisplay(True, True, intSelectedBotGridRow, False, 0, False)
 
+            objSelectedBot.Dispose()
+
         End If
 
 PROC_EXIT:
         On Error Resume Next
-        If Not objSelectedBot Is Nothing Then objSelectedBot.Dispose() : objSelectedBot = Nothing
+        objSelectedBot = Nothing
         Exit Sub
 
 PROC_ERR:
@@ -294,7 +299,7 @@ PROC_ERR:
             objSelectedJob = CType(.GetRowTag(.SelectedRows.Item(0)), CJob)
         End With
 
-        If MsgBox("Are you sure you want to delete the " & Chr(34) & objSelectedJob.JobName & Chr(34) & " job?", MsgBoxStyle.Critical + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2 + MsgBoxStyle.Question, "Warning") <> MsgBoxResult.Yes Then GoTo PROC_EXIT
+        If MsgBox("Are you sure you want to delete the " & Chr(34) & objSelectedJob.JobName & Chr(34) & " job?", MsgBoxStyle.Critical + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, "Warning") <> MsgBoxResult.Yes Then GoTo PROC_EXIT
 
         If Not mobjSession.MgrConfig.RemoveJob(objSelectedJob) Then
 
@@ -308,11 +313,13 @@ PROC_ERR:
             'Redisplay items
             LoadJobs(True, True, 1, False, 0, False)
 
+            objSelectedJob.Dispose()
+
         End If
 
 PROC_EXIT:
         On Error Resume Next
-        If Not objSelectedJob Is Nothing Then objSelectedJob.Dispose() : objSelectedJob = Nothing
+        objSelectedJob = Nothing
         Exit Sub
 
 PROC_ERR:
@@ -658,7 +665,7 @@ PROC_EXIT:
         On Error Resume Next
 
         If Not frmEditSchedule Is Nothing Then
-            frmEditSchedule.Close()
+            frmEditSchedule.Dispose()
             frmEditSchedule = Nothing
         End If
 
@@ -717,7 +724,7 @@ PROC_EXIT:
 
         If Not mobjDiag Is Nothing Then If mobjDiag.IsTraceOn Then mobjDiag.AddTraceExit(MethodInfo.GetCurrentMethod, 0)
 
-        If Not frmScan Is Nothing Then frmScan.Close() : frmScan = Nothing
+        If Not frmScan Is Nothing Then frmScan.Dispose() : frmScan = Nothing
 
         Exit Sub
 
