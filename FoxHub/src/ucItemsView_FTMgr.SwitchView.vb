@@ -368,7 +368,9 @@ Partial Public Class ucItemsView_FTMgr
                             End If
                             .AddColumn(Me.mobjSession.Lang("CONTROL_ITEMSVIEW_SCHEDULEITEM_SCHEDULETYPE"), intScheduleItemsScheduleTypeColumnWidth, 10, True, blnAllowSorting, False, 0, Me.mstrCOLUMN_KEY_SCHEDULEITEM_SCHEDULETYPE)
                             .AddColumn(Me.mobjSession.Lang("CONTROL_ITEMSVIEW_SCHEDULEITEM_SCHEDULEITEMTYPE"), intScheduleItemsScheduleTypeColumnWidth, 10, True, blnAllowSorting, False, 0, Me.mstrCOLUMN_KEY_SCHEDULEITEM_SCHEDULEITEMTYPE)
-                            .AddColumn(Me.mobjSession.Lang("CONTROL_ITEMSVIEW_SCHEDULEITEM_NAME"), Me.GetLenthOfLongestScheduleItemName(), 10, True, blnAllowSorting, False, 0, Me.mstrCOLUMN_KEY_SCHEDULEITEM_NAME)
+                            Dim intScheduleItemNameColumnWidth As Integer = Me.GetLenthOfLongestScheduleItemName()
+                            If intScheduleItemNameColumnWidth = 0 Then intScheduleItemNameColumnWidth = intScheduleItemsScheduleTypeColumnWidth
+                            .AddColumn(Me.mobjSession.Lang("CONTROL_ITEMSVIEW_SCHEDULEITEM_NAME"), intScheduleItemNameColumnWidth, 10, True, blnAllowSorting, False, 0, Me.mstrCOLUMN_KEY_SCHEDULEITEM_NAME)
                             .AddColumn(Me.mobjSession.Lang("CONTROL_ITEMSVIEW_SCHEDULEITEM_RECURRENCE"), intScheduleItemsScheduleTypeColumnWidth, 10, True, blnAllowSorting, False, 0, Me.mstrCOLUMN_KEY_SCHEDULEITEM_RECURRENCE)
                             .AddColumn(Me.mobjSession.Lang("CONTROL_ITEMSVIEW_SCHEDULEITEM_START_DATE"), intScheduleItemsScheduleTypeColumnWidth, 10, True, blnAllowSorting, False, 0, Me.mstrCOLUMN_KEY_SCHEDULEITEM_START_DATE)
                             .AddColumn(Me.mobjSession.Lang("CONTROL_ITEMSVIEW_SCHEDULEITEM_START_TIME"), intScheduleItemsScheduleTypeColumnWidth, 10, True, blnAllowSorting, False, 0, Me.mstrCOLUMN_KEY_SCHEDULEITEM_START_TIME)
@@ -393,9 +395,9 @@ Partial Public Class ucItemsView_FTMgr
                                     End If
                                     .RefreshRowSort()
                                 ElseIf .ColumnCount > intCurrentColumnCount Then
-                                    ' Uses the same fixed bound of 2 as the jobs view. A sort on
-                                    ' any later column is not shifted when a column is added.
-                                    If intCurrentSortColumn >= 0 AndAlso intCurrentSortColumn < 2 Then
+                                    ' The bound keeps index + 1 inside the new column count, so a
+                                    ' sort on any column is shifted when a column is added.
+                                    If intCurrentSortColumn >= 0 AndAlso intCurrentSortColumn < .ColumnCount - 1 Then
                                         .SortedColumnIndex = intCurrentSortColumn + 1
                                         .RefreshRowSort()
                                     End If
@@ -466,8 +468,8 @@ ErrorHandler:
 
         ' Switching away and back forces the target view to be rebuilt or reloaded from session
         ' data, then restores the previous view from its cache. If venmView is already the current
-        ' view, both calls return at once and nothing is refreshed.
-        SwitchView(venmView, False)
+        ' view, the forced first call refreshes it and the second call returns at once.
+        SwitchView(venmView, True)
         SwitchView(venmPreviousView, False)
 
         On Error Resume Next
@@ -602,7 +604,9 @@ ErrorHandler:
             .SmoothingMode = Drawing2D.SmoothingMode.HighSpeed
 
             'paint the background...
-            If Me.Enabled Then
+            If mobjTheme Is Nothing Then
+                mobjBrush.Color = Me.BackColor
+            ElseIf Me.Enabled Then
                 mobjBrush.Color = mobjTheme.BackgroundColor_Enabled
             Else
                 mobjBrush.Color = mobjTheme.BackgroundColor_Disabled
@@ -668,7 +672,9 @@ ErrorHandler:
             End Select
 
             mobjBrush.Color = Color.White
-            .DrawString(strText, New Font("Segoe UI", 10.0!), mobjBrush, New Rectangle(7, 6, intAvailableWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+            Dim fntHeader As New Font("Segoe UI", 10.0!)
+            .DrawString(strText, fntHeader, mobjBrush, New Rectangle(7, 6, intAvailableWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+            fntHeader.Dispose()
 
             ' The blackout overlay is painted last so it covers the header and button as well.
             If mblnBlackedOut Then
@@ -722,6 +728,7 @@ ErrorHandler:
 
 Exit_GetTextWidth:
         On Error Resume Next
+        fntItem.Dispose()
         fntItem = Nothing
         Exit Function
 
@@ -764,6 +771,7 @@ ErrorHandler:
 
 Exit_GetTextWidth:
         On Error Resume Next
+        fntItem.Dispose()
         fntItem = Nothing
         Exit Function
 
@@ -777,8 +785,8 @@ ErrorHandler:
     End Function
 
     ''' <summary>
-    ''' Uses the same longest-by-length rule, applied to schedule item names. The result becomes the
-    ''' name column width directly, with no minimum.
+    ''' Uses the same longest-by-length rule, applied to schedule item names. The caller uses the
+    ''' result as the name column width, falling back to the default width when it is 0.
     ''' </summary>
     Private Function GetLenthOfLongestScheduleItemName() As Integer
 
@@ -804,6 +812,7 @@ ErrorHandler:
 
 Exit_GetTextWidth:
         On Error Resume Next
+        fntItem.Dispose()
         fntItem = Nothing
         Exit Function
 
