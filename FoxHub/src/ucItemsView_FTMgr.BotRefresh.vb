@@ -61,6 +61,7 @@ Partial Public Class ucItemsView_FTMgr
 
         On Error Resume Next
         fnt = Nothing
+        g.Dispose()
         g = Nothing
 
         Exit Function
@@ -143,6 +144,7 @@ ErrorHandler:
         GetLenthOfLongestStatus = sizMeasure.Width + 10
 
         On Error Resume Next
+        fnt.Dispose()
         fnt = Nothing
 
         Exit Function
@@ -574,6 +576,8 @@ ErrorHandler:
                                 End If
                             End If
                         End If
+                    ElseIf objBot.BotRunState = genmBotRunState.STILL_ALIVE_BOT_SHUTDOWN_RESET_AFTER_SHUTDOWN Then
+                        strStatus = "RESETTING"
                     End If
 
                     .Cell(intBotRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_STATUS)).Text = strStatus
@@ -587,7 +591,7 @@ ErrorHandler:
                     End If
 
                     .Cell(intBotRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_DETAILS)).Text =
-                        mobjSession.FriendlyBotRunState_DetailText(objBot.BotRunState_Detail)
+                        If(objBot.BotRunState = genmBotRunState.STILL_ALIVE_BOT_SHUTDOWN_RESET_AFTER_SHUTDOWN, "", mobjSession.FriendlyBotRunState_DetailText(objBot.BotRunState_Detail))
                     If .Cell(intBotRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_DETAILS)).Text <> "" Then
                         ' The details width is measured in the grid's own font through GDI+, while
                         ' the status width above uses Segoe UI 10 through TextRenderer.
@@ -654,6 +658,7 @@ ErrorHandler:
                                             Optional ByVal blnSuppressMessages As Boolean = False)
         Dim objImport As New FOXControls.CImport
         Dim csrPointer As Cursor
+        Dim blnDbError As Boolean = False
         ' The cursor is saved before anything can fail, so CleanUp can always restore it,
         ' including after the early exits.
         csrPointer = Cursor.Current
@@ -676,7 +681,7 @@ ErrorHandler:
             End If
             '= RESET all completed records in args.dataEng ?
             '= Automatically set so that the user is NOT prompted for unmarking.
-            If mobjDiag IsNot Nothing AndAlso Not mobjDiag.UnmarkQueueItemRecords Then
+            If mobjDiag Is Nothing OrElse Not mobjDiag.UnmarkQueueItemRecords Then
 
                 If mobjDiag IsNot Nothing Then
                     If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "mobjDiag.UnmarkQueueItemRecords = " & mobjDiag.UnmarkQueueItemRecords & " -> Do NOT automatically Unmark all records in the Queue Item's Database")
@@ -686,7 +691,7 @@ ErrorHandler:
                 If Not blnSuppressMessages Then
                     ' DefaultButton2 makes No the default, so pressing Enter keeps the records
                     ' marked. Any answer other than Yes leaves the database untouched.
-                    If MsgBox("Some records have been run '" & objQueueItem.DataEng.DatabaseName & "'." & vbCrLf & "Would you like to unmark all records?", MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "Warning") <> MsgBoxResult.Yes Then
+                    If MsgBox("Some records have been run '" & objQueueItem.DataEng.DatabaseName & "'." & vbCrLf & "Would you like to unmark all records?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "Warning") <> MsgBoxResult.Yes Then
                         If mobjDiag IsNot Nothing Then
                             If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "The User has chosen to Not unmark Records after being prompted")
                         End If
@@ -726,13 +731,14 @@ ErrorHandler:
                 End With
                 ' If the database cannot be opened, nothing is unmarked and
                 ' CompletedRecordsOnStartUp keeps its startup value.
+                blnDbError = False
                 If objImport.OpenDatabase(mobjSession.FTWin32Helper.FinishPath(objQueueItem.DataEng.DatabasePath, objQueueItem.DataEng.DatabaseName)) Then
                     With objQueueItem.DataEng
                         .UnmarkRecords()
                         .ClearRPA_Result()
                         .CloseDatabase()
                     End With
-                    objQueueItem.CompletedRecordsOnStartUp = 0
+                    If Not blnDbError Then objQueueItem.CompletedRecordsOnStartUp = 0
                     If objQueueItem.CompletedRecordsOnStartUp = 0 Then
                         If mobjDiag IsNot Nothing Then
                             If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "SUCCESSFULLY unmarked All records!")
@@ -752,11 +758,12 @@ ErrorHandler:
                     If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "The database '" & objQueueItem.FullDataPath & "' is OPEN!")
                 End If
                 '= Unmark all records.
+                blnDbError = False
                 With objQueueItem.DataEng
                     .UnmarkRecords()
                     .ClearRPA_Result()
                 End With
-                objQueueItem.CompletedRecordsOnStartUp = 0
+                If Not blnDbError Then objQueueItem.CompletedRecordsOnStartUp = 0
 
                 If objQueueItem.CompletedRecordsOnStartUp = 0 Then
                     If mobjDiag IsNot Nothing Then
@@ -796,9 +803,10 @@ ErrorHandler:
             If mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod, lngErrNum, strErrMsg, 0, genmTraceLineColor.RedBrush)
         End If
         MyPrintErr(MethodBase.GetCurrentMethod(), lngErrNum, strErrMsg)
+        blnDbError = True
         ' Resume Next continues after the failed statement. For example, if UnmarkRecords raises
-        ' an error, ClearRPA_Result and CloseDatabase still run and CompletedRecordsOnStartUp is
-        ' still set to 0.
+        ' an error, ClearRPA_Result and CloseDatabase still run and CompletedRecordsOnStartUp
+        ' keeps its value.
         Resume Next
 
     End Sub
