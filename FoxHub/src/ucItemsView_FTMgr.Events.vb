@@ -24,6 +24,7 @@ Partial Public Class ucItemsView_FTMgr
     'Member Variables
 
     'Private objects
+    Private ReadOnly mobjBotViewLockObj As Object = New Object()
 
 
 #Region "Load Items to Grids"
@@ -708,7 +709,7 @@ ErrorHandler:
         Dim MyDelegateFunct_BotView As Func(Of genmBotRunState, Boolean)
         Dim objBotRunState As genmBotRunState = genmBotRunState.venmBotRunStateNoScanYet
         Dim intCurrentThreadId As Integer = Thread.CurrentThread.ManagedThreadId
-        Dim objBotViewLockObj As Object = New Object()
+        Dim objBotViewLockObj As Object = mobjBotViewLockObj
         Dim strBotComputerName As String = String.Empty
         Dim objBotRunState_Detail As genmBotRunState_Detail = genmBotRunState_Detail.venmBotRunState_DetailNothing
 
@@ -735,54 +736,54 @@ ErrorHandler:
                 End With
             End If
 
-            'Make sure only one thread is accessing this at a time.
+            'Trace the BefRefreshBotDisplay
+            If Not mobjDiag Is Nothing AndAlso mobjDiag.IsTraceOn Then
+                mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, _
+                                        "Bef -> RefreshBotDisplay() -> Bot(" & intBotID & IIf(Not mobjBots.Bot(intBotID) Is Nothing, ", " & mobjBots.Bot(intBotID).BotComputerName, "").ToString & ")", , , , , , , intCurrentThreadId)
+            End If
+
+            'Set the Status and progress bar depending on the current status
+            'Create the required delegate instance
+            MyDelegateFunct_BotView = AddressOf RefreshBotView
+
+            'Invoke the delegate instance MyDelegateFunct_BotView
+            'Only update the screen if there needs to be an update
+            If Me.InvokeRequired Then
+
+                ' Invoke blocks until RefreshBotView returns on the UI thread and hands its
+                ' Boolean back. Only a False result triggers the full Event_RefreshBotDisplay
+                ' for this bot.
+                If Me.Invoke(MyDelegateFunct_BotView, New Object() {objBotRunState}) = False Then
+                    'Create the required delegate instance
+                    MyDelegateEvent_RefreshBotDisplay = New Action(Of Integer)(AddressOf Event_RefreshBotDisplay)
+
+                    'Invoke the delegate instance
+                    Me.Invoke(MyDelegateEvent_RefreshBotDisplay, New Object() {intBotID})
+                End If
+            Else
+
+                If RefreshBotView(objBotRunState) = False Then
+                    Event_RefreshBotDisplay(intBotID)
+                End If
+            End If
+
+            'Trace the AftRefreshBotDisplay
+            If Not mobjDiag Is Nothing AndAlso mobjDiag.IsTraceOn Then
+                mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, _
+                                        "Aft -> RefreshBotDisplay() -> Bot(" & intBotID & IIf(Not mobjBots.Bot(intBotID) Is Nothing, ", " & mobjBots.Bot(intBotID).BotComputerName, "").ToString & ")", , , , , , , intCurrentThreadId)
+            End If
+
+            ' Alerts go out only for CompleteWithErrors and only when the session has
+            ' SendAlerts set. They run after the view refresh, using the state, detail and
+            ' computer name read from sender at the start. One thread at a time sends them; the
+            ' lock is not held across the Invoke calls above, so a bot state set on the UI thread
+            ' never waits on a worker that waits on the UI thread.
             SyncLock objBotViewLockObj
-                'Trace the BefRefreshBotDisplay
-                If Not mobjDiag Is Nothing AndAlso mobjDiag.IsTraceOn Then
-                    mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, _
-                                            "Bef -> RefreshBotDisplay() -> Bot(" & intBotID & IIf(Not mobjBots.Bot(intBotID) Is Nothing, ", " & mobjBots.Bot(intBotID).BotComputerName, "").ToString & ")", , , , , , , intCurrentThreadId)
-                End If
-
-                'Set the Status and progress bar depending on the current status
-                'Create the required delegate instance
-                MyDelegateFunct_BotView = AddressOf RefreshBotView
-
-                'Invoke the delegate instance MyDelegateFunct_BotView
-                'Only update the screen if there needs to be an update
-                If Me.InvokeRequired Then
-
-                    ' Invoke blocks until RefreshBotView returns on the UI thread and hands its
-                    ' Boolean back. Only a False result triggers the full Event_RefreshBotDisplay
-                    ' for this bot.
-                    If Me.Invoke(MyDelegateFunct_BotView, New Object() {objBotRunState}) = False Then
-                        'Create the required delegate instance
-                        MyDelegateEvent_RefreshBotDisplay = New Action(Of Integer)(AddressOf Event_RefreshBotDisplay)
-
-                        'Invoke the delegate instance
-                        Me.Invoke(MyDelegateEvent_RefreshBotDisplay, New Object() {intBotID})
-                    End If
-                Else
-
-                    If RefreshBotView(objBotRunState) = False Then
-                        Event_RefreshBotDisplay(intBotID)
-                    End If
-                End If
-
-                'Trace the AftRefreshBotDisplay
-                If Not mobjDiag Is Nothing AndAlso mobjDiag.IsTraceOn Then
-                    mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, _
-                                            "Aft -> RefreshBotDisplay() -> Bot(" & intBotID & IIf(Not mobjBots.Bot(intBotID) Is Nothing, ", " & mobjBots.Bot(intBotID).BotComputerName, "").ToString & ")", , , , , , , intCurrentThreadId)
-                End If
-
-                ' Alerts go out only for CompleteWithErrors and only when the session has
-                ' SendAlerts set. They run after the view refresh, using the state, detail and
-                ' computer name read from sender at the start.
                 If objBotRunState = genmBotRunState.venmBotRunStateCompleteWithErrors Then
                     If Not mobjSession Is Nothing AndAlso mobjSession.SendAlerts = True Then
                         mobjSession.HandleBotAlerts(objBotRunState, objBotRunState_Detail, strBotComputerName, intBotID)
                     End If
                 End If
-
             End SyncLock
 
         Catch ex As Exception
