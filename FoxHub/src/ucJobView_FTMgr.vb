@@ -229,6 +229,7 @@ Error_Handler:
         Dim intCurrentOriginY_Header_Title As Integer = 0
         Dim intCurrentOriginX_Header_Extra As Integer = 0
         Dim xSize As SizeF
+        Dim xFont As Font = Nothing
 
         On Error GoTo Error_Handler
 
@@ -313,13 +314,14 @@ Error_Handler:
 
             mobjBrush.Color = Color.White
 
-            xSize = .MeasureString(strText, New Font("Segoe UI", 10))
+            xFont = New Font("Segoe UI", 10)
+            xSize = .MeasureString(strText, xFont)
 
             ' Ceiling is applied to the difference before halving, and CInt then rounds. Example:
             ' text 18.2 high gives Ceiling(22.8) = 23, then 23 / 2 = 11.5, and CInt gives 12.
             intCurrentOriginY_Header_Title = CInt(Math.Ceiling(mintHEADER_HEIGHT - xSize.Height) / 2)
 
-            .DrawString(strText, New Font("Segoe UI", 10), mobjBrush, New Rectangle(intCurrentOriginX_Header_Title, intCurrentOriginY_Header_Title, intAvailableWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+            .DrawString(strText, xFont, mobjBrush, New Rectangle(intCurrentOriginX_Header_Title, intCurrentOriginY_Header_Title, intAvailableWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
 
             If mblnShowAddButton Then
                 ' The add button is a square as tall as the header at the right edge. Example: a
@@ -359,6 +361,7 @@ Error_Handler:
             End If
 
             If mblnAddCustomButton Then
+                mlstbuttonHotSpots.Clear()
                 mlstbuttonHotSpots.Add(rectBackFillsilver)
 
             End If
@@ -389,6 +392,11 @@ Error_Handler:
         On Error Resume Next
 
         rectBackFillsilver = Nothing
+
+        If xFont IsNot Nothing Then xFont.Dispose()
+        xFont = Nothing
+        If xImageAdd IsNot Nothing Then xImageAdd.Dispose()
+        xImageAdd = Nothing
 
         Exit Sub
 Error_Handler:
@@ -813,11 +821,13 @@ Error_Handler:
         On Error Resume Next
         If frmSolo IsNot Nothing Then
             Call frmSolo.Close()
+            frmSolo.Dispose()
 
             frmSolo = Nothing
         End If
         If frmData IsNot Nothing Then
             frmData.Close()
+            frmData.Dispose()
 
             frmData = Nothing
         End If
@@ -840,6 +850,7 @@ Error_Handler:
         Dim objJob As CJob = Nothing
         Dim lstItems As List(Of CScheduleItem) = Nothing
         Dim blnUsingInSchedule As Boolean = False
+        Dim blnJobRemoved As Boolean = False
 
         On Error GoTo Error_Handler
 
@@ -876,6 +887,7 @@ Error_Handler:
             If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Job with jobID " & objJob.JobID.ToString() & " Failed to be removed from FTManager.mdb.", , , True)
         Else
             mobjSession.Jobs.Remove(objJob.JobID.ToString())
+            blnJobRemoved = True
             If blnUsingInSchedule Then
                 For Each objScheduleItem As CScheduleItem In lstItems
                     ' Each schedule item is removed from the collection and then from the
@@ -897,7 +909,7 @@ Error_Handler:
 Exit_Handler:
         On Error Resume Next
         If objJob IsNot Nothing Then
-            objJob.Dispose()
+            If blnJobRemoved Then objJob.Dispose()
             objJob = Nothing
         End If
 
@@ -1062,8 +1074,8 @@ Error_Handler:
         Cursor.Current = Cursors.WaitCursor
 
         ' There are three cases. With no list yet, one is created. An empty list drops the old
-        ' thread reference. A non-empty list is appended to when the worker thread reports
-        ' Running, and otherwise cleared as left over from an earlier run.
+        ' thread reference. A non-empty list is appended to when the worker thread is still
+        ' alive, and otherwise cleared as left over from an earlier run.
         If mlstJobsToBeRun Is Nothing Then
             mlstJobsToBeRun = New List(Of CJob)
 
@@ -1073,7 +1085,7 @@ Error_Handler:
                     mobjRunJobThread = Nothing
                 End If
             Else
-                If mobjRunJobThread IsNot Nothing AndAlso mobjRunJobThread.ThreadState = System.Threading.ThreadState.Running Then
+                If mobjRunJobThread IsNot Nothing AndAlso mobjRunJobThread.IsAlive Then
                     blnRunJobThreadAlreadyRunning = True
                 Else
                     mlstJobsToBeRun.Clear()
@@ -1191,6 +1203,7 @@ Exit_Handler:
         On Error Resume Next
         If frmTypeSelection IsNot Nothing Then
             frmTypeSelection.Close()
+            frmTypeSelection.Dispose()
             frmTypeSelection = Nothing
         End If
 
@@ -1535,8 +1548,8 @@ Exit_Handler:
             objImport = Nothing
         End If
 
-        objCursor = Nothing
         Cursor.Current = objCursor
+        objCursor = Nothing
 
         If mobjDiag Is Nothing Then Exit Sub
         If mobjDiag.IsTraceOn Then mobjDiag.AddTraceExit(System.Reflection.MethodBase.GetCurrentMethod)
@@ -1717,13 +1730,13 @@ Error_Handler:
         With Me.ucGrid1
 
             If mblnShowId Then
-                .AddColumn(mobjSession.Lang("UC_JOB_GRID_ID"), mintCOLUMN_WIDTH_JOB, 100, True, True, False,
+                .AddColumn(mobjSession.Lang("UC_JOB_GRID_ID"), mintCOLUMN_WIDTH_JOBID, 100, True, True, False,
                    0, mstrCOLUMN_KEY_JOBID)
             End If
 
             .AddColumn(mobjSession.Lang("UC_JOB_GRID_JOB"), mintCOLUMN_WIDTH_JOB, 100, True, True, False,
                       0, mstrCOLUMN_KEY_JOB)
-            .AddColumn(mobjSession.Lang("UC_JOB_GRID_TYPE"), mintCOLUMN_WIDTH_JOB, 100, True, True, False,
+            .AddColumn(mobjSession.Lang("UC_JOB_GRID_TYPE"), mintCOLUMN_WIDTH_JOBTYPE, 100, True, True, False,
                       0, mstrCOLUMN_KEY_JOBTYPE)
         End With
 
