@@ -385,7 +385,11 @@ ErrorHandler:
 
         objGraphics = e.Graphics
 
-        If Not mblnRedraw OrElse mobjQueueItem Is Nothing Then Exit Sub
+        If Not mblnRedraw OrElse mobjQueueItem Is Nothing Then
+            objSmallFont.Dispose()
+            objLargeFont.Dispose()
+            Exit Sub
+        End If
 
         MyBase.OnPaint(e)
 
@@ -508,6 +512,9 @@ ErrorHandler:
             .DrawString(strFullJobName, objLargeFont, mobjBrush, CType(intJobNameLeft, Single), CType(intJobNameTop, Single))
 
         End With
+
+        objSmallFont.Dispose()
+        objLargeFont.Dispose()
 
         On Error GoTo 0
         Exit Sub
