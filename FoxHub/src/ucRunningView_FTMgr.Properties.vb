@@ -110,7 +110,8 @@ Partial Public Class ucRunningView_FTMgr
             End With
 
             mobjBrush.Color = Color.White
-            Dim sizeText As SizeF = New SizeF(.MeasureString(strHeaderText, New Font("Segoe UI", 10)))
+            Dim fntHeaderText As New Font("Segoe UI", 10)
+            Dim sizeText As SizeF = New SizeF(.MeasureString(strHeaderText, fntHeaderText))
             ' The text is centred in a fixed 41 pixel band, not in mintHEADER_HEIGHT. The ceiling
             ' is taken before halving and CInt then rounds to even: a height of 18.6 gives 22.4,
             ' then 23, then 11.5, which becomes 12.
@@ -118,7 +119,8 @@ Partial Public Class ucRunningView_FTMgr
 
             ' intLeftEdge is still the full client width here, because the button deductions below
             ' are applied after the text is drawn.
-            .DrawString(strHeaderText, New Font("Segoe UI", 10), mobjBrush, New Rectangle(intHeaderTextLeft, intHeaderTextTop, (intLeftEdge - 4), mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+            .DrawString(strHeaderText, fntHeaderText, mobjBrush, New Rectangle(intHeaderTextLeft, intHeaderTextTop, (intLeftEdge - 4), mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+            fntHeaderText.Dispose()
 
             'Draw the add button
             If mblnShowAddButton Then
@@ -157,6 +159,7 @@ Partial Public Class ucRunningView_FTMgr
                 End With
                 .SmoothingMode = Drawing2D.SmoothingMode.HighSpeed
                 intLeftEdge -= mrectAddButtonHotspot.Width
+                bmpButton.Dispose()
                 bmpButton = Nothing
             End If
 
@@ -166,7 +169,7 @@ Partial Public Class ucRunningView_FTMgr
                 ' button's square has moved, for example after a resize or after the add button is
                 ' toggled, its old rectangle is removed from both before the new one is added, so
                 ' the dictionary Add does not meet a duplicate key.
-                If mlstButtonHotSpots.Contains(rectDraw) = False Then
+                If Not (mdicButtonNames.ContainsKey(rectDraw) AndAlso mdicButtonNames(rectDraw) = mstrMOVE_UP) Then
                     Dim rectButtonToMove As New Rectangle
                     Dim blnButtonFound As Boolean = False
                     Dim rectCurrentHotspot As Rectangle = New Rectangle
@@ -192,6 +195,10 @@ Partial Public Class ucRunningView_FTMgr
                         Next
                     End If
 
+                    If mdicButtonNames.ContainsKey(rectDraw) Then
+                        mlstButtonHotSpots.Remove(rectDraw)
+                        mdicButtonNames.Remove(rectDraw)
+                    End If
                     mlstButtonHotSpots.Add(rectDraw)
                     mdicButtonNames.Add(rectDraw, mstrMOVE_UP)
                 End If
@@ -218,6 +225,7 @@ Partial Public Class ucRunningView_FTMgr
                 With mobjMainImageList
                     .Draw(e.Graphics, rectDraw.Left + CInt(CDbl(mintHEADER_HEIGHT - bmpButton.Width) / 2.0), rectDraw.Top + CInt(CDbl(mintHEADER_HEIGHT - bmpButton.Height) / 2.0), .Images.IndexOfKey(mstrMOVE_UP))
                 End With
+                bmpButton.Dispose()
                 .SmoothingMode = Drawing2D.SmoothingMode.HighSpeed
                 intButtonHotspotRight -= rectDraw.Width
                 intLeftEdge -= rectDraw.Width
@@ -277,16 +285,17 @@ Partial Public Class ucRunningView_FTMgr
                 With mobjMainImageList
                     .Draw(e.Graphics, rectDraw.Left + CInt(CDbl(mintHEADER_HEIGHT - bmpButton.Width) / 2.0), rectDraw.Top + CInt(CDbl(mintHEADER_HEIGHT - bmpButton.Height) / 2.0), .Images.IndexOfKey(mstrMOVE_DOWN))
                 End With
+                bmpButton.Dispose()
                 .SmoothingMode = Drawing2D.SmoothingMode.HighSpeed
                 intButtonHotspotRight -= rectDraw.Width
                 intLeftEdge -= rectDraw.Width
             End If
 
-            If mblnAddCustomButton = True Then
+            If mblnAddCustomButton = True AndAlso mlstButtonHotSpots.Contains(rectDraw) = False Then
                 mlstButtonHotSpots.Add(rectDraw)
             End If
 
-            If Me.Enabled = False Then
+            If Me.Enabled = False AndAlso mobjTheme Is Nothing = False Then
                 mobjBrush.Color = Color.FromArgb(200, mobjTheme.SideBarBackcolor)
                 ' The overlay is 200 alpha over the sidebar colour. With a header it starts below
                 ' mintHEADER_HEIGHT, so the header stays readable while disabled.
@@ -300,8 +309,10 @@ Partial Public Class ucRunningView_FTMgr
             ' Blackout covers the whole control, header included, and also sets the grid's
             ' BlackedOut flag on every paint.
             If mblnBlackedOut = True Then
-                mobjBrush.Color = mobjTheme.BlackoutColor
-                .FillRectangle(mobjBrush, Me.ClientRectangle)
+                If mobjTheme Is Nothing = False Then
+                    mobjBrush.Color = mobjTheme.BlackoutColor
+                    .FillRectangle(mobjBrush, Me.ClientRectangle)
+                End If
                 With ucGrid1
                     .BlackedOut = True
                 End With
@@ -354,6 +365,8 @@ L0:
         End Get
         Set(value As Boolean)
             mblnBlackedOut = value
+            ucGrid1.BlackedOut = value
+            Me.Invalidate()
         End Set
     End Property
 
@@ -658,11 +671,13 @@ L0:
     Public Sub FinalizeLoadingQueueItems()
         Dim intManagedThreadId As Integer = Thread.CurrentThread.ManagedThreadId
         Try
+            If mobjDiag Is Nothing = False AndAlso mobjDiag.IsTraceOn Then
+                mobjDiag.AddTraceEnter(MethodInfo.GetCurrentMethod(), 0, FOXEnum.genmTraceLineColor.recBlack, -1)
+            End If
             ' If mobjQueueItems is Nothing, the exception goes to the Catch below, where it is
-            ' only traced and the view is not refreshed.
+            ' traced and passed on to the caller, and the view is not refreshed.
             For Each objQueueItem As CQueueItem In mobjQueueItems.Values
                 If mobjDiag Is Nothing = False AndAlso mobjDiag.IsTraceOn Then
-                    mobjDiag.AddTraceEnter(MethodInfo.GetCurrentMethod(), 0, FOXEnum.genmTraceLineColor.recBlack, -1)
                     mobjDiag.AddTraceItem(MethodInfo.GetCurrentMethod(), "Updating QueueItem [" & objQueueItem.Nickname & "]", 0, 0, False, FOXEnum.genmTraceLineColor.recBlack, True, False, -1)
                 End If
 
@@ -695,6 +710,7 @@ L0:
             If mobjDiag Is Nothing = False AndAlso mobjDiag.IsTraceOn Then
                 mobjDiag.AddTraceItem(MethodInfo.GetCurrentMethod(), "Error = '" & ex.ToString & "'", 0, 0, False, FOXEnum.genmTraceLineColor.recBlack, True, False, -1)
             End If
+            Throw
 
         Finally
             If mobjDiag Is Nothing = False AndAlso mobjDiag.IsTraceOn Then
@@ -715,7 +731,7 @@ L0:
         On Error GoTo L0
         ' No grid or no rows returns 0, since intReturn starts as Nothing, which is 0 for an
         ' Integer.
-        If ucGrid1 Is Nothing OrElse ucGrid1.RowCount = 0 Then Exit Function
+        If ucGrid1 Is Nothing OrElse ucGrid1.RowCount = 0 Then GoTo L1
 
         intReturn = 0
         ' Grid rows are numbered from 1 to RowCount.
@@ -737,7 +753,9 @@ L0:
         sizeLongest = TextRenderer.MeasureText(strLongest, fntCalc)
         intReturn = sizeLongest.Width
 
+L1:
         On Error Resume Next
+        fntCalc.Dispose()
         fntCalc = Nothing
         Return intReturn
 L0:
@@ -763,7 +781,7 @@ L0:
 
         On Error GoTo L0
         ' A missing session or job collection returns 0.
-        If mobjSession Is Nothing OrElse mobjSession.Jobs Is Nothing Then Exit Function
+        If mobjSession Is Nothing OrElse mobjSession.Jobs Is Nothing Then GoTo L1
 
         intReturn = 0
         For Each objJob As CJob In mobjSession.Jobs.Values
@@ -775,7 +793,9 @@ L0:
         sizeLongest = TextRenderer.MeasureText(strLongest, fntCalc)
         intReturn = sizeLongest.Width
 
+L1:
         On Error Resume Next
+        fntCalc.Dispose()
         fntCalc = Nothing
         Return intReturn
 L0:
@@ -803,7 +823,7 @@ L0:
         On Error GoTo L0
         ' A missing queue item collection returns 0. Otherwise the width of the nickname with the
         ' most characters is returned.
-        If mobjQueueItems Is Nothing Then Exit Function
+        If mobjQueueItems Is Nothing Then GoTo L1
 
         intReturn = 0
         For Each objQI As CQueueItem In mobjQueueItems.Values
@@ -815,7 +835,9 @@ L0:
         sizeLongest = TextRenderer.MeasureText(strLongest, fntCalc)
         intReturn = sizeLongest.Width
 
+L1:
         On Error Resume Next
+        fntCalc.Dispose()
         fntCalc = Nothing
         Return intReturn
 L0:
