@@ -387,6 +387,7 @@ ErrorHandler:
         Dim lngThreadID As Integer = Thread.CurrentThread.ManagedThreadId
         Dim intQueueItemId As Integer = 0
         Dim intIndex As Integer = 0
+        Dim intUpdated As Integer = 0
         Dim objLock As New Object
 
         On Error GoTo ErrorHandler
@@ -404,25 +405,40 @@ ErrorHandler:
         'Write SyncLock blocks.
         'These guarantee that only one thread can lock the object at a time.
         'Any other threads will block, until the lock is released.
-        SyncLock objLock
-            For Each intQueueItemId In mlstQueueItemToPause
-                ' intIndex is 1-based and counts the requests sent. With three IDs, the lines read
-                ' (1) to (3) and the closing trace reports 3.
-                intIndex += 1
-                If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "(" & intIndex.ToString() & ") Pause QueueItem -> [" & intQueueItemId.ToString & "]", , , , , , , lngThreadID)
-                mobjSession.QueueItemsThread.PauseQueueItem(intQueueItemId)
-            Next intQueueItemId
+        ' The list is read by index, as DoCmd_PauseSelectedQueueItem adds the IDs of later clicks
+        ' while this worker is alive; they are sent in a further pass. The worker gives up its
+        ' place only under the list's lock, with every ID sent.
+        Do
+            SyncLock objLock
+                Do While intIndex < mlstQueueItemToPause.Count
+                    intQueueItemId = mlstQueueItemToPause(intIndex)
+                    ' intIndex is 1-based and counts the requests sent. With three IDs, the lines read
+                    ' (1) to (3) and the closing trace reports 3.
+                    intIndex += 1
+                    If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "(" & intIndex.ToString() & ") Pause QueueItem -> [" & intQueueItemId.ToString & "]", , , , , , , lngThreadID)
+                    mobjSession.QueueItemsThread.PauseQueueItem(intQueueItemId)
+                Loop
 
-            'We need to Set the correct runstate
-            mblnStoppingQueueItem = False
-            ' Run states are updated only after every pause request has been sent, in a second
-            ' pass over the same IDs.
-            For Each intQueueItemId In mlstQueueItemToPause
-                ' The collection is keyed by the ID as a string. An ID with no matching item is
-                ' skipped by the null-conditional call.
-                mobjSession.QueueItems.QueueItem(intQueueItemId.ToString)?.UpDateQueueItemRunstate()
-            Next intQueueItemId
-        End SyncLock
+                'We need to Set the correct runstate
+                mblnStoppingQueueItem = False
+                ' Run states are updated only after every pause request of the pass has been sent,
+                ' in a second pass over the same IDs.
+                For Each intQueueItemId In mlstQueueItemToPause.GetRange(intUpdated, intIndex - intUpdated)
+                    ' The collection is keyed by the ID as a string. An ID with no matching item is
+                    ' skipped by the null-conditional call.
+                    mobjSession.QueueItems.QueueItem(intQueueItemId.ToString)?.UpDateQueueItemRunstate()
+                Next intQueueItemId
+                intUpdated = intIndex
+            End SyncLock
+
+            SyncLock mlstQueueItemToPause
+                If intIndex >= mlstQueueItemToPause.Count Then
+                    mlstQueueItemToPause.Clear()
+                    mobjPauseQueueItemsThread = Nothing
+                    Exit Do
+                End If
+            End SyncLock
+        Loop
 
         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Aft Pausing  " & intIndex.ToString & "objQueueItems", , , , , , , lngThreadID)
 
@@ -430,9 +446,9 @@ ExitSub:
         ' Cleanup runs with errors ignored, so a failure here cannot loop back into ErrorHandler.
         On Error Resume Next
         If objLock IsNot Nothing Then objLock = Nothing
-        ' Clearing happens on every exit path, including the empty-list path and the path after a
-        ' logged error.
-        If mlstQueueItemToPause IsNot Nothing Then mlstQueueItemToPause.Clear()
+        ' Clearing happens on the empty-list path too. A worker that gave up its place above
+        ' leaves the list to the next one.
+        If mlstQueueItemToPause IsNot Nothing AndAlso mobjPauseQueueItemsThread Is Thread.CurrentThread Then mlstQueueItemToPause.Clear()
         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceExit(System.Reflection.MethodBase.GetCurrentMethod)
 
         Exit Sub
@@ -456,6 +472,7 @@ ErrorHandler:
         Dim lngThreadID As Integer = Thread.CurrentThread.ManagedThreadId
         Dim intQueueItemId As Integer = 0
         Dim intIndex As Integer = 0
+        Dim intUpdated As Integer = 0
         Dim objLock As New Object
 
         On Error GoTo ErrorHandler
@@ -471,29 +488,42 @@ ErrorHandler:
         'Write SyncLock blocks.
         'These guarantee that only one thread can lock the object at a time.
         'Any other threads will block, until the lock is released.
-        SyncLock objLock
-            For Each intQueueItemId In mlstQueueItemToStop
-                intIndex += 1
-                If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "(" & intIndex.ToString & ") Stop QueueItem -> [" & intQueueItemId.ToString & "]", , , , , , , lngThreadID)
-                mobjSession.QueueItemsThread.StopQueueItem(intQueueItemId)
-            Next intQueueItemId
+        ' Read by index and given up under the list's lock, as in the pause worker.
+        Do
+            SyncLock objLock
+                Do While intIndex < mlstQueueItemToStop.Count
+                    intQueueItemId = mlstQueueItemToStop(intIndex)
+                    intIndex += 1
+                    If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "(" & intIndex.ToString & ") Stop QueueItem -> [" & intQueueItemId.ToString & "]", , , , , , , lngThreadID)
+                    mobjSession.QueueItemsThread.StopQueueItem(intQueueItemId)
+                Loop
 
-            'We need to Set the correct runstate
-            mblnStoppingQueueItem = False
-            ' Run states are updated only after every stop request has been sent. An ID that is
-            ' not found in QueueItems is skipped.
-            For Each intQueueItemId In mlstQueueItemToStop
-                mobjSession.QueueItems.QueueItem(intQueueItemId.ToString)?.UpDateQueueItemRunstate()
-            Next intQueueItemId
-        End SyncLock
+                'We need to Set the correct runstate
+                mblnStoppingQueueItem = False
+                ' Run states are updated only after every stop request of the pass has been sent. An
+                ' ID that is not found in QueueItems is skipped.
+                For Each intQueueItemId In mlstQueueItemToStop.GetRange(intUpdated, intIndex - intUpdated)
+                    mobjSession.QueueItems.QueueItem(intQueueItemId.ToString)?.UpDateQueueItemRunstate()
+                Next intQueueItemId
+                intUpdated = intIndex
+            End SyncLock
+
+            SyncLock mlstQueueItemToStop
+                If intIndex >= mlstQueueItemToStop.Count Then
+                    mlstQueueItemToStop.Clear()
+                    mobjStopQueueItemsThread = Nothing
+                    Exit Do
+                End If
+            End SyncLock
+        Loop
 
         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Aft Stopping  " & intIndex.ToString & "objQueueItems", , , , , , , lngThreadID)
 
 ExitSub:
         On Error Resume Next
         If objLock IsNot Nothing Then objLock = Nothing
-        ' Emptied on every exit path, as in the pause worker.
-        If mlstQueueItemToStop IsNot Nothing Then mlstQueueItemToStop.Clear()
+        ' Emptied as in the pause worker.
+        If mlstQueueItemToStop IsNot Nothing AndAlso mobjStopQueueItemsThread Is Thread.CurrentThread Then mlstQueueItemToStop.Clear()
         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceExit(System.Reflection.MethodBase.GetCurrentMethod)
 
         Exit Sub

@@ -66,6 +66,9 @@ Partial Public Class ucRunningView_FTMgr
                 ' A fresh instance for each item, so no field set for the previous item carries
                 ' into this row.
                 udtQueueItemProgress = New structQueueItemProgress()
+                intTotalRecords = 0
+                intUnMarkedRecords = 0
+                intMarkedRecords = 0
 
                 If objQueueItem.JobType = genmMgrJobType.BOT Then
                     If objQueueItem.QueueItemRunState = genmMgrQueueItemRunState.COMPLETE Then
@@ -389,9 +392,9 @@ ErrHandler:
                 End If
             Else
 
-                ' Only the exact Running state counts. A worker that is sleeping or blocked
-                ' reports WaitSleepJoin and takes the Else branch.
-                If Not mobjPauseQueueItemsThread Is Nothing AndAlso mobjPauseQueueItemsThread.ThreadState = System.Threading.ThreadState.Running Then
+                ' Any live worker counts, including one that is sleeping or blocked, and it
+                ' picks up the new IDs.
+                If Not mobjPauseQueueItemsThread Is Nothing AndAlso mobjPauseQueueItemsThread.IsAlive Then
                     blnPauseQueueItemThreadAlreadyRunning = True
                 Else
                     'Just in case we have a left over row selection let's clear those event is they are a mirage.
@@ -414,7 +417,9 @@ ErrHandler:
                     If intRowNumber <= .RowCount Then
                         ' The row tag must be a CQueueItem. A row whose tag is Nothing raises an
                         ' error, and the handler skips that row.
-                        mlstQueueItemToPause.Add(CType(.GetRowTag(intRowNumber), DraroRa.CQueueItem).QueueItemID)
+                        SyncLock mlstQueueItemToPause
+                            mlstQueueItemToPause.Add(CType(.GetRowTag(intRowNumber), DraroRa.CQueueItem).QueueItemID)
+                        End SyncLock
                     End If
                 Next
 
@@ -426,12 +431,19 @@ ErrHandler:
             End With
         Else
             'Add the objQueueItem.QueueItemID to the list of QueueItems to Pause.
-            mlstQueueItemToPause.Add(objQueueItem.QueueItemID)
+            SyncLock mlstQueueItemToPause
+                mlstQueueItemToPause.Add(objQueueItem.QueueItemID)
+            End SyncLock
             mblnStoppingQueueItem = True
         End If
 
         ' A new worker is created only when none is running. It is a background thread, so it does
         ' not keep the process alive at exit, and it runs in a single threaded apartment.
+        ' A worker that gave up its place (see ThreadWorker_PauseQueueItems) after the check above
+        ' takes none of the new IDs, so a new one is started.
+        SyncLock mlstQueueItemToPause
+            If mobjPauseQueueItemsThread Is Nothing OrElse Not mobjPauseQueueItemsThread.IsAlive Then blnPauseQueueItemThreadAlreadyRunning = False
+        End SyncLock
         If Not blnPauseQueueItemThreadAlreadyRunning Then
             mobjPauseQueueItemsThread = New Thread(AddressOf ThreadWorker_PauseQueueItems)
             mobjPauseQueueItemsThread.Name = "mobjPauseQueueItemsThread"
@@ -691,9 +703,9 @@ ErrHandler:
                 mobjStopQueueItemsThread = Nothing
             Else
 
-                ' Only the exact Running state counts. A worker that is sleeping or blocked
-                ' reports WaitSleepJoin, so its queued IDs are cleared.
-                If Not mobjStopQueueItemsThread Is Nothing AndAlso mobjStopQueueItemsThread.ThreadState = System.Threading.ThreadState.Running Then
+                ' Any live worker counts, including one that is sleeping or blocked, so its
+                ' queued IDs are kept.
+                If Not mobjStopQueueItemsThread Is Nothing AndAlso mobjStopQueueItemsThread.IsAlive Then
                     blnStopQueueItemThreadAlreadyRunning = True
                 Else
                     'Just in case we have a left over row selection let's clear those event is they are a mirage.
@@ -713,7 +725,9 @@ ErrHandler:
                     ' Only row numbers up to RowCount are taken, and a row whose tag is Nothing
                     ' raises an error that the handler skips.
                     If intRowNumber <= .RowCount Then
-                        mlstQueueItemToStop.Add(CType(.GetRowTag(intRowNumber), DraroRa.CQueueItem).QueueItemID)
+                        SyncLock mlstQueueItemToStop
+                            mlstQueueItemToStop.Add(CType(.GetRowTag(intRowNumber), DraroRa.CQueueItem).QueueItemID)
+                        End SyncLock
                     End If
                 Next
 
@@ -725,12 +739,19 @@ ErrHandler:
             End With
         Else
             'Add the objQueueItem.QueueItemID to the list of QueueItems to Stop.
-            mlstQueueItemToStop.Add(objQueueItem.QueueItemID)
+            SyncLock mlstQueueItemToStop
+                mlstQueueItemToStop.Add(objQueueItem.QueueItemID)
+            End SyncLock
             mblnStoppingQueueItem = True
         End If
 
         ' A new stop worker is created only when none is running. It is a background thread in a
         ' single threaded apartment.
+        ' A worker that gave up its place (see ThreadWorker_StopQueueItems) after the check above
+        ' takes none of the new IDs, so a new one is started.
+        SyncLock mlstQueueItemToStop
+            If mobjStopQueueItemsThread Is Nothing OrElse Not mobjStopQueueItemsThread.IsAlive Then blnStopQueueItemThreadAlreadyRunning = False
+        End SyncLock
         If Not blnStopQueueItemThreadAlreadyRunning Then
             'Get the ThreadWorker going!
             mobjStopQueueItemsThread = New Thread(AddressOf ThreadWorker_StopQueueItems)
