@@ -115,7 +115,7 @@ Partial Public Class ucRunningView_FTMgr
 
                     '-- Close the DAtabase if, Bot QueueItem
                     If (objQueueItem.JobType = genmMgrJobType.BotRunner) Then
-                        If (objQueueItem.DataEng.IsOpen = True) Then objQueueItem.DataEng.CloseDatabase()
+                        If (Not (objQueueItem.DataEng Is Nothing)) AndAlso (objQueueItem.DataEng.IsOpen = True) Then objQueueItem.DataEng.CloseDatabase()
                     End If
 
                     '-- Delete the QueueItem from CONFIG Database
