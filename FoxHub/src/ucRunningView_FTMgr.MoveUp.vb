@@ -172,12 +172,12 @@ Partial Public Class ucRunningView_FTMgr
                                     'Start and Reset the Timer
                                     objHighPerformanceTimer.StartTimer()
 
-                                    ' Bounded at 100 passes, each calling Pause with
-                                    ' mintCOLUMN_WIDTH_MINIMUM. After the last pass the loop
+                                    ' Bounded at 100 passes, each sleeping 100 ms, about 10
+                                    ' seconds in all. After the last pass the loop
                                     ' exits, and the steps below run whether or not the wait state
                                     ' was reached.
                                     Do While mobjSession.QueueItemsThread.QueueItemThreadByQueueItemID(objQueueItem.QueueItemID).QueueItemBotThreads.QueueItemBotThread(intBotThreadIndex).BotEnteredWaitState = False
-                                        objHighPerformanceTimer.Pause(mintCOLUMN_WIDTH_MINIMUM, 0)
+                                        System.Threading.Thread.Sleep(100)
                                         lngCounter += 1
                                         If lngCounter = 100 Then
                                             If Not (mobjDiag Is Nothing) Then
