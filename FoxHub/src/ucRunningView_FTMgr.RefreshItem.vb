@@ -243,8 +243,8 @@ Partial Public Class ucRunningView_FTMgr
                             Case genmMgrQueueItemRunState.genmMgrQueueItemRunStatePausing
                                 .SetCellInfoButton(intRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_STATUS), CGridCell.menmInfoButtonType.genmInfoButtonTypePausing)
                             Case genmMgrQueueItemRunState.genmMgrQueueItemRunStateStopping
-                                ' this ones is not correct, it needs icon [STOPPING], not [STOP]
-                                .SetCellInfoButton(intRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_STATUS), CGridCell.menmInfoButtonType.genmInfoButtonTypeQueued)
+                                ' Same [STOPPING] icon as a queue item being stopped above
+                                .SetCellInfoButton(intRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_STATUS), CGridCell.menmInfoButtonType.genmInfoButtonTypeUndoing)
                             Case genmMgrQueueItemRunState.genmMgrQueueItemRunStateStopped
                                 ' this ones is not correct, it needs icon [STOPPING], not [STOP]
                                 .SetCellInfoButton(intRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_STATUS), CGridCell.menmInfoButtonType.genmInfoButtonTypeQueued)
