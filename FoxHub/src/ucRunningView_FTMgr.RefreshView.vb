@@ -81,6 +81,7 @@ Partial Public Class ucRunningView_FTMgr
                 .AddRow()
                 ' Each new row is added at the end, so the row count is its 1-based row number.
                 Dim lngRowNumber As Integer = .RowCount
+                lstQueueItemToInterrupt = Nothing
 
                 If Me.mblnShowId Then .SetCellText(lngRowNumber, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_ID), udtQueueItemProgressRead.strQueueItemID)
                 .SetCellText(lngRowNumber, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_NAME), udtQueueItemProgressRead.strName)
@@ -243,12 +244,11 @@ Partial Public Class ucRunningView_FTMgr
                         If blnFound Then
                             .Redraw = True
                             .Refresh()
-                            ' When a row is marked as stopping, the refresh ends here. The rows
-                            ' after it are never added, and this row skips the status button and
-                            ' row tag steps below. The saved selection is not restored either.
-                            ' Jumping out is also what keeps the Stopping button from being
+                            ' When a row is marked as stopping, it skips the status button and
+                            ' row tag steps below and the loop moves on to the next row.
+                            ' Skipping is also what keeps the Stopping button from being
                             ' overwritten.
-                            GoTo NormalExit
+                            Continue For
                         Else
                             If mobjDiag IsNot Nothing Then
                                 If mobjDiag.IsTraceOn Then
@@ -288,7 +288,7 @@ Partial Public Class ucRunningView_FTMgr
                     Case genmMgrQueueItemRunState.Interrupted
                         .SetCellInfoButton(lngRowNumber, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_STATUS), CGridCell.menmInfoButtonType.Pause)
                     Case genmMgrQueueItemRunState.Ready
-                        .SetCellInfoButton(lngRowNumber, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_STATUS), CGridCell.menmInfoButtonType.Error)
+                        .SetCellInfoButton(lngRowNumber, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_STATUS), CGridCell.menmInfoButtonType.Ok)
                 End Select
 
                 ' Every row is tagged with its CQueueItem. The selection loop below casts the tag
@@ -418,8 +418,8 @@ ErrorHandler:
 
             End If
 
-            ' The status button is always set to Ok here, whatever the item's run state.
-            .SetCellInfoButton(intRowNumber, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_STATUS), CGridCell.menmInfoButtonType.Ok)
+            ' The status button is Cancel for items stopped with errors and Ok for every other run state.
+            .SetCellInfoButton(intRowNumber, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_STATUS), If(objQueueItem.QueueItemRunState = genmMgrQueueItemRunState.StoppedWithErrors, CGridCell.menmInfoButtonType.Cancel, CGridCell.menmInfoButtonType.Ok))
 
             .SetCellMainIcon(intRowNumber, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_SOURCE), objQueueItem.GetSourceTypeIconKey)
             .SetRowTag(intRowNumber, objQueueItem)
