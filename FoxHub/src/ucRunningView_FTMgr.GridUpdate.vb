@@ -339,7 +339,7 @@ ErrorHandler:
                         ' Untagged rows are matched by the nickname in the name cell, using an
                         ' ordinal, case-sensitive comparison. Every untagged row showing that
                         ' nickname gets the loading layout.
-                        If String.CompareOrdinal(objQueueItem.Nickname, .GetCellText(i, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_NAME))) = 0 Then
+                        If objQueueItem IsNot Nothing AndAlso String.CompareOrdinal(objQueueItem.Nickname, .GetCellText(i, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_NAME))) = 0 Then
                             blnQueueItemFound = True
                             UpdateLoadingQueueItem(i, intThreadId, objQueueItem)
                         End If
