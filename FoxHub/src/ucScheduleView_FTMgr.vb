@@ -407,6 +407,7 @@ Err_Handler:
     Private Sub ucScheduleView_FTMgr_MouseDown(sender As Object, e As MouseEventArgs) Handles MyBase.MouseDown
         On Error GoTo Err_Handler
         If Not Me.Enabled Then Exit Sub
+        If mblnBlackedOut Then Exit Sub
 
         'If we clicked in the top bar
         If e.Y < mintHEADER_HEIGHT Then
@@ -605,7 +606,9 @@ Err_Handler:
         objcgfx.SmoothingMode = Drawing2D.SmoothingMode.HighSpeed
 
         'Draw the background
-        If Me.Enabled Then
+        If mobjTheme Is Nothing Then
+            mobjBrush.Color = Me.BackColor
+        ElseIf Me.Enabled Then
             mobjBrush.Color = mobjTheme.BackgroundColor_Enabled
         Else
             mobjBrush.Color = mobjTheme.BackgroundColor_Disabled
@@ -633,17 +636,19 @@ Err_Handler:
         End With
 
         'Draw the Header Text
+        Dim fntHeader As New Font("Segoe UI", 10)
         mobjBrush.Color = Color.White
-        sizText = objcgfx.MeasureString(strHeaderText, New Font("Segoe UI", 10))
+        sizText = objcgfx.MeasureString(strHeaderText, fntHeader)
         intTextTop = CInt(Math.Ceiling(mintHEADER_HEIGHT - sizText.Height) / 2)
-        objcgfx.DrawString(strHeaderText, New Font("Segoe UI", 10), mobjBrush, New Rectangle(intIcontTextLeft, intTextTop, intControlWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+        objcgfx.DrawString(strHeaderText, fntHeader, mobjBrush, New Rectangle(intIcontTextLeft, intTextTop, intControlWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
 
         '''Draw the header date
         mobjBrush.Color = Color.White
-        sizText = objcgfx.MeasureString(strHeaderDate, New Font("Segoe UI", 10))
+        sizText = objcgfx.MeasureString(strHeaderDate, fntHeader)
         intTextTop = CInt(Math.Ceiling(mintHEADER_HEIGHT - sizText.Height) / 2)
         intIcontTextLeft = pnlScheduleDivider.Left + 16 - 2
-        objcgfx.DrawString(strHeaderDate, New Font("Segoe UI", 10), mobjBrush, New Rectangle(intIcontTextLeft, intTextTop, intControlWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+        objcgfx.DrawString(strHeaderDate, fntHeader, mobjBrush, New Rectangle(intIcontTextLeft, intTextTop, intControlWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+        fntHeader.Dispose()
 
         'Draw the Add new item button in the top right corner
         If mblnShowAddButton Then
@@ -660,17 +665,19 @@ Err_Handler:
             If mobjBrush.Color <> Color.Transparent Then objcgfx.FillRectangle(mobjBrush, mrectAddButtonHotspot)
 
             objcgfx.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
-            Dim bmp As New Bitmap(mobjMainImageList.Images("ADD_LIGHT"))
+            Dim bmp As Image = mobjMainImageList.Images("ADD_LIGHT")
             With mobjMainImageList
                 .Draw(e.Graphics, CInt(mrectAddButtonHotspot.Left + Math.Ceiling((mintHEADER_HEIGHT - bmp.Width) / 2)), CInt(mrectAddButtonHotspot.Top + Math.Ceiling((mintHEADER_HEIGHT - bmp.Height) / 2)), .Images.IndexOfKey("ADD_LIGHT"))
             End With
             objcgfx.SmoothingMode = Drawing2D.SmoothingMode.HighSpeed
             intControlWidth -= mrectAddButtonHotspot.Width
+            bmp.Dispose()
             bmp = Nothing
         End If
 
         ''Draw the buttons
         If mblnAddCustomButton Then
+            mlstbuttonHotSpots.Clear()
             mlstbuttonHotSpots.Add(rectAddButtonBounds)
         End If
 
@@ -875,7 +882,7 @@ Err_Handler:
                 strMessage = mobjSession.Lang("UC_SCHEDULEVIEW_WARNING_DELETEALLOCCURENCES")
         End Select
 
-        If MsgBox(strMessage, vbYesNo + vbCritical + vbQuestion, mobjSession.Lang("GENERAL_MSGBOX_TITLEBARTEXT_WARNING")) <> MsgBoxResult.Yes Then GoTo Finally_Exit
+        If MsgBox(strMessage, vbYesNo + vbQuestion, mobjSession.Lang("GENERAL_MSGBOX_TITLEBARTEXT_WARNING")) <> MsgBoxResult.Yes Then GoTo Finally_Exit
 
         'Remove from our schedule item collection
         If Not mobjScheduleItems.RemoveByKey(objScheduleItem.ScheduleID) Then
@@ -890,6 +897,7 @@ Err_Handler:
             If Not mobjDiag Is Nothing AndAlso mobjDiag.IsTraceOn Then
                 mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "FAILED to Remove the Schedule Item (""" & objScheduleItem.ScheduleID & """) From the Database!", 0, 0, True, FOXEnum.genmTraceLineColor.Black)
             End If
+            mobjScheduleItems.Add(objScheduleItem.ScheduleID, objScheduleItem)
             GoTo Finally_Exit
         End If
 
@@ -945,9 +953,6 @@ Err_Handler:
                 'Stash our ScheduleID so we can hightlight the cell when the view is refreshed
                 intScheduleItemID = objScheduleItem.ScheduleID
 
-                ' Remove from our objSession.ScheduleItems
-                mobjScheduleItems.Remove(intScheduleItemID)
-
                 'Cache our new object for the rest of the sub
                 objScheduleItem = objUser.ScheduleItem
 
@@ -956,6 +961,9 @@ Err_Handler:
                     mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "FAILED to save Schedule Item: {" & objScheduleItem.ScheduleItemName & "}", 0, 0, True, FOXEnum.genmTraceLineColor.Black, True, False)
                     GoTo Finally_Exit
                 End If
+
+                ' Remove from our objSession.ScheduleItems
+                mobjScheduleItems.Remove(intScheduleItemID)
 
                 'Retrieve the new ScheduleID.
                 intScheduleItemID = objScheduleItem.ScheduleID
@@ -1121,6 +1129,8 @@ Err_Handler:
             End If
 
             'Get our Job information
+            strJobType = String.Empty
+            strBotCount = String.Empty
             For Each objJob In mobjSession.Jobs.Values
                 If CInt(objSchedule.JobIDs.Item(1)) = objJob.JobID Then
                     strJobType = objJob.JobType.ToString
@@ -1157,7 +1167,7 @@ Err_Handler:
 
                     Select Case objSchedule.EndType
                         Case FOXEnum.genmScheduleEndType.NumberOfIterations
-                            If IsNumeric(objSchedule.NumberOfRuns) AndAlso CInt(objSchedule.NumberOfRuns) >= objSchedule.RunsPerformed Then
+                            If IsNumeric(objSchedule.NumberOfRuns) AndAlso CInt(objSchedule.NumberOfRuns) > objSchedule.RunsPerformed Then
                                 'Set Countdown and proceed
                                 If datDate < dtCurrent Then
                                     'Job is Past, no need to countdown until its tomorrow
@@ -1221,7 +1231,7 @@ Err_Handler:
             If objSchedule.Active Then
                 Select Case objSchedule.EndType
                     Case FOXEnum.genmScheduleEndType.NumberOfIterations
-                        If IsNumeric(objSchedule.NumberOfRuns) AndAlso CInt(objSchedule.NumberOfRuns) >= objSchedule.RunsPerformed Then
+                        If IsNumeric(objSchedule.NumberOfRuns) AndAlso CInt(objSchedule.NumberOfRuns) > objSchedule.RunsPerformed Then
                             'Set Countdown and proceed
                             strCountDown = GetNextScheduleOccurrence(objSchedule, blnExpired)
                         Else
@@ -1496,6 +1506,7 @@ Err_Handler:
         GetStringLength = sizString.Width + 10
 
         On Error Resume Next
+        objFont.Dispose()
         objFont = Nothing
         Exit Function
 
@@ -1586,6 +1597,7 @@ Err_Handler:
         End With
 
         On Error Resume Next
+        fntTextFont.Dispose()
         Exit Function
 
 Err_Handler:
@@ -1823,7 +1835,7 @@ Err_Handler:
 
                 ''Step #3 Time/Date
                 strDaysOfDos = mobjSession.LanguageEngine.Culture.DateTimeFormat.ShortDatePattern
-                strDaysOfDos = strDaysOfDos.Substring(0, strDaysOfDos.Length - 5)
+                strDaysOfDos = System.Text.RegularExpressions.Regex.Replace(strDaysOfDos, "[^dM]*y+[^dM]*", "")
                 strTemp = datTime.ToString(strDaysOfDos) & " " & datTime.ToString(mobjSession.LanguageEngine.Culture.DateTimeFormat.ShortTimePattern).ToLower
                 .SetCellText(lngRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_SCHEDULEITEM_TIME), strTemp, False)
 
@@ -1962,6 +1974,10 @@ Err_Handler:
         Dim blnHighlightRow As Boolean = False
         Dim intRowToHighlight As Integer = 0
         Try
+            If Me.InvokeRequired Then
+                Me.Invoke(New Action(AddressOf mobjSchedulerThread_TimerElapsed))
+                Exit Sub
+            End If
             With grdScheduledItems
                 If .SelectedRows.Count > 0 Then
                     blnSelectedRowsCount = False
