@@ -254,10 +254,12 @@ ErrorHandler:
             End With
 
             mobjBrush.Color = Color.White
-            Dim sizFont As New SizeF(.MeasureString(strTitle, New Font("Segoe UI", 10)))
+            Dim objTitleFont As New Font("Segoe UI", 10)
+            Dim sizFont As New SizeF(.MeasureString(strTitle, objTitleFont))
             ' Vertical centring of the title. A measured height of 19 gives (41 - 19) / 2 = 11.
             intTopOfText = Math.Ceiling(mintHEADER_HEIGHT - sizFont.Height) / 2
-            .DrawString(strTitle, New Font("Segoe UI", 10), mobjBrush, New Rectangle(intIconLeft, intTopOfText, intWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+            .DrawString(strTitle, objTitleFont, mobjBrush, New Rectangle(intIconLeft, intTopOfText, intWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+            objTitleFont.Dispose()
 
             ' The add button is a square of header height at the right end of the band. With a
             ' client width of 500 it is Rectangle(459, 0, 41, 41). It is recomputed on every
@@ -296,6 +298,7 @@ ErrorHandler:
             End With
             .SmoothingMode = SmoothingMode.HighSpeed
             intWidth = intWidth - mrectAddButtonHotspot.Width
+            objHomeButton.Dispose()
             objHomeButton = Nothing
 
             If Not Me.Enabled Then
@@ -640,13 +643,15 @@ ErrorHandler:
             .Triggers = mobjTriggerItems
             .ShowDialog(Me)
 
-            If Not .DialogResult = Windows.Forms.DialogResult.OK Then Exit Function
+            If Not .DialogResult = Windows.Forms.DialogResult.OK Then GoTo ExitHere
             objTriggerItem = frmTrigger.TriggerItem
             ShowAddFileTriggerForm = True
 
         End With
 
+ExitHere:
         On Error Resume Next
+        If frmTrigger IsNot Nothing Then frmTrigger.Dispose() : frmTrigger = Nothing
         Exit Function
 ErrorHandler:
         Dim intErrNum As Integer = Err.Number
@@ -676,13 +681,15 @@ ErrorHandler:
             .Triggers = mobjTriggerItems
             .ShowDialog(Me)
 
-            If Not .DialogResult = Windows.Forms.DialogResult.OK Then Exit Function
+            If Not .DialogResult = Windows.Forms.DialogResult.OK Then GoTo ExitHere
             objTriggerItem = frmTrigger.TriggerItem
             ShowAddIdleTriggerForm = True
 
         End With
 
+ExitHere:
         On Error Resume Next
+        If frmTrigger IsNot Nothing Then frmTrigger.Dispose() : frmTrigger = Nothing
         Exit Function
 ErrorHandler:
         Dim intErrNum As Integer = Err.Number
@@ -718,7 +725,7 @@ ErrorHandler:
                 If mobjDiag IsNot Nothing Then
                     If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(Reflection.MethodBase.GetCurrentMethod(), "Trigger(" & objNewTrigger.TriggerItemName & ") already EXISTS in the current list of available Triggers.", intTRACE_INDENT)
                 End If
-                RefreshView(True, False, 0, True, objNewTrigger.TriggerItemID, False)
+                RefreshView(True, False, 0, True, objExistingTrigger.TriggerItemID, False)
                 Exit Sub
             End If
         Next
@@ -813,7 +820,7 @@ ErrorHandler:
         End With
 
         ' DefaultButton2 makes No the default answer.
-        If MsgBox("Are you sure you want to delete the """ & strTriggerName & """ trigger?", MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, "Warning") <> MsgBoxResult.Yes Then GoTo ExitHere
+        If MsgBox("Are you sure you want to delete the """ & strTriggerName & """ trigger?", MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, "Warning") <> MsgBoxResult.Yes Then Exit Sub
 
         'Not sure when this is supposed to happen, but ok...
         Me.DoCmd_SetTriggerStatus(True)
@@ -891,6 +898,7 @@ ErrorHandler:
                 mobjTriggerItems.RaiseEvent_AddedTriggerItem()
             Else
                 ' Disabling leaves it to the host, through this event, to stop the trigger.
+                RemoveHandler objSelectedTrigger.RunTriggerItemJobs, AddressOf HandleTriggerItemRunJobs
                 RaiseEvent TriggerItemDisabled(objSelectedTrigger)
             End If
             RefreshView(True, False, 0, True, intTriggerID, False)
@@ -1205,7 +1213,7 @@ ErrorHandler:
 
 ExitHere:
         On Error Resume Next
-        If frmTriggerType IsNot Nothing Then frmTriggerType.Close() : frmTriggerType = Nothing
+        If frmTriggerType IsNot Nothing Then frmTriggerType.Dispose() : frmTriggerType = Nothing
         Exit Sub
 ErrorHandler:
         Dim intErrNum As Integer = Err.Number
@@ -1706,7 +1714,7 @@ ErrorHandler:
 
         ' Without a collection the result is 0. With an empty collection the empty string measures
         ' 0 wide.
-        If mobjTriggerItems Is Nothing Then Exit Function
+        If mobjTriggerItems Is Nothing Then GoTo ExitHere
 
         GetLenthOfLongestTriggerItemName = 0
         For Each objTriggerItem As CTriggerItem In mobjTriggerItems.Values
@@ -1720,7 +1728,9 @@ ErrorHandler:
         objSize = TextRenderer.MeasureText(strLongestTriggerItemName, objFont)
         GetLenthOfLongestTriggerItemName = objSize.Width
 
+ExitHere:
         On Error Resume Next
+        If objFont IsNot Nothing Then objFont.Dispose()
         objFont = Nothing
         Exit Function
 ErrorHandler:
@@ -1846,7 +1856,7 @@ ErrorHandler:
                 .AddColumn(mobjSession.Lang("UC_BOTVIEW_GRID_BOTID"), mintCOLUMN_WIDTH_ID, 10, False, , , , mstrCOLUMN_KEY_TRIGGERVIEW_ID)
             End If
 
-            .AddColumn(mobjSession.Lang("UC_TRIGGERITEM_NAME"), mintCOLUMN_WIDTH_NAME, mintCOLUMN_WIDTH_MINIMUM, False, , , , mstrCOLUMN_KEY_TRIGGERVIEW_NAME)
+            .AddColumn(mobjSession.Lang("UC_TRIGGERITEM_NAME"), intGroupNameColumnWidth, mintCOLUMN_WIDTH_MINIMUM, False, , , , mstrCOLUMN_KEY_TRIGGERVIEW_NAME)
             .AddColumn(mobjSession.Lang("UC_TRIGGERITEM_TRIGGERTYPE"), mintCOLUMN_WIDTH_TYPE, mintCOLUMN_WIDTH_MINIMUM, False, , , , mstrCOLUMN_KEY_TRIGGERVIEW_TYPE)
             .AddColumn(mobjSession.Lang("UC_TRIGGERITEM_CREATED"), mintCOLUMN_WIDTH_CREATED, mintCOLUMN_WIDTH_MINIMUM, False, , , , mstrCOLUMN_KEY_TRIGGERVIEW_CREATED)
 
