@@ -195,6 +195,7 @@ ErrHandler1:
     ''' </summary>
     Public Function ProcessBotRecord(ByRef objRecord As CRecord) As Object()
         Dim intThreadID As Integer = CurrentThread.ManagedThreadId
+        Dim blnRecordFailed As Boolean = False
 
         On Error GoTo ErrHandler
 
@@ -317,7 +318,7 @@ ErrHandler1:
                 ' Set the session RPABotRecord, to be passed back to the Botmanager...
                 objErrArray(1) = mobjCurrentRecord
 
-                If mobjRun.RunSettings.Error_Action.ErrorOccurred = False Then
+                If mobjRun.RunSettings.Error_Action.ErrorOccurred = False AndAlso Not blnRecordFailed Then
                     mobjBotRunState.BotRunState = genmBotRunState.CloseToMgrSuccess
                     mobjBotRunState.BotRunState_Detail = genmBotRunState_Detail.BotViewOffload
                 Else
@@ -369,6 +370,7 @@ ErrHandler:
         ' Resume Next carries on with the statement after the one that failed, so a failure part
         ' way through does not stop the method. Slots that no branch has overwritten keep their
         ' error defaults.
+        blnRecordFailed = True
         Resume Next
     End Function
 
