@@ -223,8 +223,11 @@ procError:
             End If
         End If
         MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod(), intErrNumber, strErrDescription)
-        ' The remaining steps of the run sequence are skipped. Flags already set keep their
-        ' values, and the caller still gets the array with the current state.
+        ' The remaining steps of the run sequence are skipped. The state is set to error and the
+        ' solo-job flag is cleared, and the caller still gets the array with that state.
+        mobjBotRunState.BotRunState = genmBotRunState.Error_RunTab
+        mobjBotRunState.BotRunState_Detail = genmBotRunState_Detail.ErrorState_Detail_RunTab
+        mobjRun.RunSettings.IsRunningSoloJob = False
         GoTo procExit
     End Function
     ''' <summary>
@@ -563,7 +566,7 @@ procError:
 
         ' If no passed filter then default to showing all files
         If strFileFilter = "" OrElse strFileFilter = "*.*" Then
-            r_OFN.lpstrFilter = "All Files (*.*)" & vbNullChar & "*.*"
+            r_OFN.lpstrFilter = "All Files (*.*)" & vbNullChar & "*.*" & vbNullChar
         Else
             r_OFN.lpstrFilter = strFileFilter
         End If
