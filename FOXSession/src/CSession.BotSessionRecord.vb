@@ -105,8 +105,6 @@ Partial Public Class CSession
                             While .RecordCount > mobjLicActivationHelper.TotalFoxBotLicenses
                                 .MoveLast()
                                 .Delete()
-                                .Edit()
-                                .Update()
                             End While
                         ElseIf .RecordCount < mobjLicActivationHelper.TotalFoxBotLicenses Then
                             ' Add the extra License Numbers
