@@ -245,8 +245,6 @@ ErrorHandler:
                     While .RecordCount > mobjLicActivationHelper.TotalSuiteLicenses
                         .MoveLast()
                         .Delete()
-                        .Edit()
-                        .Update() 'Must be called BEFORE moving to another record!!!
                     End While
                 ElseIf .RecordCount() < mobjLicActivationHelper.TotalSuiteLicenses Then
                     'We need to ADD new records...
