@@ -102,6 +102,7 @@ Imports FOXLanguage
             mobjTheme.SwitchTheme(FOXEnum.genmAppThemes.genmAppTheme_Tronic, True)
 
         Catch ex As Exception
+            Call modDiag.MyPrintErr(System.Reflection.MethodInfo.GetCurrentMethod, Err.Number, Err.Description)
 
         Finally
             objResourceSet = Nothing
@@ -209,7 +210,9 @@ errHandler:
         End With 'objForm
 
         On Error Resume Next
+        If Not objNativeWindow Is Nothing Then objNativeWindow.ReleaseHandle()
         objNativeWindow = Nothing
+        If Not objForm Is Nothing Then objForm.Dispose()
         objForm = Nothing
         objEdition = Nothing
 
@@ -268,7 +271,9 @@ errHandler:
         End With 'objForm
 
         On Error Resume Next
+        If Not objNativeWindow Is Nothing Then objNativeWindow.ReleaseHandle()
         objNativeWindow = Nothing
+        If Not objForm Is Nothing Then objForm.Dispose()
         objForm = Nothing
 
         ' Disposes only the temporary engine. A caller-supplied mobjLanguage is left alone.
@@ -320,7 +325,9 @@ errHandler:
         End With 'objForm
 
         On Error Resume Next
+        If Not objNativeWindow Is Nothing Then objNativeWindow.ReleaseHandle()
         objNativeWindow = Nothing
+        If Not objForm Is Nothing Then objForm.Dispose()
         objForm = Nothing
 
         Exit Sub
@@ -394,9 +401,13 @@ errHandler:
             objEdition = Nothing
         End If
 
-        ' ShowDialog leaves the form open as an object, so it is closed explicitly.
+        If Not objNativeWindow Is Nothing Then objNativeWindow.ReleaseHandle()
+        objNativeWindow = Nothing
+
+        ' ShowDialog leaves the form open as an object, so it is closed and disposed explicitly.
         If Not objForm Is Nothing Then
             objForm.Close()
+            objForm.Dispose()
             objForm = Nothing
         End If
 
@@ -454,10 +465,14 @@ errHandler:
 
         On Error Resume Next
 
-        ' The form is closed here after the dialog returns. Only the form is closed; the key info
+        If Not objNativeWindow Is Nothing Then objNativeWindow.ReleaseHandle()
+        objNativeWindow = Nothing
+
+        ' The form is closed and disposed here after the dialog returns. Only the form is released; the key info
         ' belongs to the caller and is left alone.
         If Not objForm Is Nothing Then
             objForm.Close()
+            objForm.Dispose()
             objForm = Nothing
         End If
 
