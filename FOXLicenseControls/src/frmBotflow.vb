@@ -506,6 +506,11 @@ ErrorHandler:
                 MsgBox("Please enter a Date last modified.", MsgBoxStyle.Exclamation, "Warning")
                 Exit Function
             End If
+            If Not IsDate(.Text.Trim()) Then
+                .Focus()
+                MsgBox("Please enter a valid Date last modified.", MsgBoxStyle.Exclamation, "Warning")
+                Exit Function
+            End If
         End With
 
 
