@@ -136,9 +136,8 @@ Partial Public Class CTarget_NoTarget
                 If mobjDiag IsNot Nothing Then
                     If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "BEFORE .objProcess complete.")
                 End If
-                ' WaitForExit returns False when the wait runs out. The process is not stopped
-                ' here, and Close in the cleanup only releases this object's handle to it, so a
-                ' timed-out command can still be running after this method returns.
+                ' WaitForExit returns False when the wait runs out. The process is then stopped
+                ' here, and Close in the cleanup only releases this object's handle to it.
                 If Not .WaitForExit(intTimeOut) Then
                     'log the fact that it is an error
                     If mobjDiag IsNot Nothing Then
@@ -146,6 +145,7 @@ Partial Public Class CTarget_NoTarget
                     End If
                     'change the execution status to indicate the error found
                     Call mobjRunSettings.Error_Action.SetError(GenmActionErrorType.mintErrorWarning_GeneralError, System.Reflection.MethodBase.GetCurrentMethod, "The execution timed out as it took more than " & CType(intTimeOut / 1000.0#, String) & " seconds.", False)
+                    .Kill()
                     GoTo TidyUpAndExit
                 End If
                 If mobjDiag IsNot Nothing Then
@@ -294,6 +294,8 @@ ErrorHandler:
                 strOutput = ""
             Finally
                 'now we just have to check if the object has been set to nothing or not
+                If objStreamReader IsNot Nothing Then objStreamReader.Close()
+                If objHTTPResponse IsNot Nothing Then objHTTPResponse.Close()
                 objHTTPResponse = Nothing
             End Try
 
@@ -380,6 +382,7 @@ ErrorHandler:
         Finally
             ' Finally also runs on every Exit Sub above, so the exit trace is written on each
             ' path.
+            If objStreamWriter IsNot Nothing Then objStreamWriter.Close()
             objHTTPResponse = Nothing
             strOutput = Nothing
             If mobjDiag IsNot Nothing Then
