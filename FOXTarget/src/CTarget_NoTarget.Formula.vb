@@ -377,7 +377,7 @@ PROC_EXIT:
 		If enumFormulaType = genmFormatListColumnFormulaType.genNumber Then
 			Dim decValue As Decimal = 0
 			' Verify that first textbox value is decimal
-			If Not Decimal.TryParse(strTextBox1, decValue) Then
+			If enumFormula <> genmFormatListColumnFormulaMethod.genGroupingDelimiter AndAlso enumFormula <> genmFormatListColumnFormulaMethod.genThousandsSeparator AndAlso Not Decimal.TryParse(strTextBox1, decValue) Then
 				If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod(), 0, "The first textbox field is not numeric", 0, genmTraceLineColor.clrError, -1)
 				' Throw error if not decimal
 				mobjRunSettings.Error_Action.SetError(genmActionErrorType.general_failure, MethodBase.GetCurrentMethod(), "The first textbox field is not numeric.", False)
@@ -530,6 +530,7 @@ PROC_ERR:
 				Else
 					If Not mobjDataEng.FieldExists(strDestinationField) Then
 						mobjRunSettings.Error_Action.SetError(genmActionErrorType.field_notfound, MethodBase.GetCurrentMethod(), strDestinationField, False)
+						GoTo PROC_EXIT
 					Else
 						If mobjDataEng.IsProtectedField(strDestinationField) Then
 							mobjRunSettings.Error_Action.SetError(genmActionErrorType.general_failure, MethodBase.GetCurrentMethod(), mobjLanguage.Lang("TARGET_GENERAL_ERROR_PROTECTEDFIELD", genmLanguage.genLanguageDefault).Replace("~#1", strDestinationField), False)
