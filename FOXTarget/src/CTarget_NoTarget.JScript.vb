@@ -226,6 +226,8 @@ Partial Public Class CTarget_NoTarget : Implements IDisposable
 
         ' Execute the code
         strResult = Me.CompileExecuteCode(strCode, intTimeout, "JScript")
+        ' A compile error or a timeout is recorded through Error_Action and returns False.
+        Execute_JScriptNET = Not mobjRunSettings.Error_Action.ErrorOccurred
 
 CleanUp:
         ' Errors in cleanup are ignored so the status reset and the exit trace still happen.
@@ -709,6 +711,8 @@ ErrorHandler:
                 ' Report the error
                 mobjRunSettings.Error_Action.SetError(genmActionErrorType.ActionError_BadValue, MethodBase.GetCurrentMethod(), strError, False)
 
+            Else
+                Execute_MapDrive = True
             End If
         End With
 
@@ -1012,9 +1016,9 @@ ErrorHandler:
 
         MyPrintErr(MethodBase.GetCurrentMethod(), intErrNumber, strErrDescription)
 
-        ' Continues with the statement after the one that failed, so later steps still run once
-        ' the error has been traced.
-        Resume Next
+        ' Records the error and stops, so no partly merged list is saved.
+        mobjRunSettings.Error_Action.SetError(genmActionErrorType.ActionError_BadValue, MethodBase.GetCurrentMethod(), strErrDescription, False)
+        Exit Sub
 
     End Sub
 
