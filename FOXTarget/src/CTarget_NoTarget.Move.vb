@@ -285,9 +285,9 @@ trap:
             mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, intError, strError, 0, genmTraceLineColor.genmTraceLineColorRed, genmTraceLineType.genmTraceLineAlways)
         End If
         FOXDiag.modDiag.MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, intError, strError)
-        ' Resume Next continues with the statement after the one that failed, so the steps that
-        ' follow still run once the error is logged.
-        Resume Next
+        ' Once the error is logged, execution goes to trap_exit, so the steps that follow do not
+        ' run.
+        Resume trap_exit
     End Sub
     ''' <summary>
     ''' Move row action
@@ -477,7 +477,7 @@ trap:
             mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, lngError, strError, 0, genmTraceLineColor.genmTraceLineColorRed, genmTraceLineType.genmTraceLineAlways)
         End If
         FOXDiag.modDiag.MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngError, strError)
-        Resume Next
+        Resume trap_exit
     End Sub
     ''' <summary>
     ''' Mute Unmute action - to control the muting and unmuting of the sound card
@@ -518,6 +518,7 @@ trap:
             End Select
         End With
         Execute_MuteUnmute = True
+trap_exit:
         On Error Resume Next
         Exit Function
 trap:
@@ -529,7 +530,7 @@ trap:
             mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, ErrorNumber, ErrorDescription, 0, genmTraceLineColor.genmTraceLineColorRed, genmTraceLineType.genmTraceLineAlways)
         End If
         FOXDiag.modDiag.MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, ErrorNumber, ErrorDescription)
-        Resume Next
+        Resume trap_exit
     End Function
     ''' <summary>
     ''' Open the CD tray if there is a CD player
@@ -684,6 +685,6 @@ trap:
             mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, lngError, strError, 0, genmTraceLineColor.genmTraceLineColorRed, genmTraceLineType.genmTraceLineAlways)
         End If
         FOXDiag.modDiag.MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngError, strError)
-        Resume Next
+        Resume trap_exit
     End Function
 End Class
