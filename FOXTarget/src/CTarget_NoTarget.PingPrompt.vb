@@ -188,9 +188,9 @@ ErrorHandler:
         If mobjDiag Is Nothing = False AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNum, strErrDesc, intErl)
         Call MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNum, strErrDesc)
 
-        ' Resume Next continues with the statement after the one that raised the error. The method
-        ' keeps running, and the return value is whatever was last assigned.
-        Resume Next
+        ' An error ends the method through SafeExit, and the return value is False.
+        Execute_OpenList = False
+        Resume SafeExit
 
     End Function
 
@@ -304,6 +304,8 @@ ErrorHandler:
 
         'Set procedure defaults.
         On Error GoTo ErrorHandler
+        mvenmPingResult = genmPingResult.None
+        mstrPingErrMsg = String.Empty
         If mobjDiag Is Nothing = False AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceEnter(System.Reflection.MethodBase.GetCurrentMethod, 0, genmTraceLineColor.LevelFour)
 
         'Go get the host entered by the user.
@@ -642,10 +644,12 @@ ErrorHandler:
             ' Variables are written only when the prompt reports success. Otherwise they keep
             ' their earlier values.
             Call mobjVariables.SetVariableValue(strInputDest, strPrompt, True)
-            If enmClickedButton = genmMsgBoxResult.OK Then
-                Call mobjVariables.SetVariableValue(strButtonDest, True, True)
-            Else
-                Call mobjVariables.SetVariableValue(strButtonDest, False, True)
+            If strButtonDest <> "" Then
+                If enmClickedButton = genmMsgBoxResult.OK Then
+                    Call mobjVariables.SetVariableValue(strButtonDest, True, True)
+                Else
+                    Call mobjVariables.SetVariableValue(strButtonDest, False, True)
+                End If
             End If
         End If
 
