@@ -341,7 +341,7 @@ On Error GoTo Err_Handler
 
 
                     'add the group columns
-                    For lngLoopCol = 1 To (lngTotalNbrOfInfoColumns + (objMatches(0).Groups.Count - 1))
+                    For lngLoopCol = 1 To (lngTotalNbrOfInfoColumns + (New Regex(strRegularExpressionExpression).GetGroupNumbers().Length - 1))
                         objColumn = New DataColumn
                         If lngLoopCol = 1 Then
                             'this is column 1, we always have item name value
