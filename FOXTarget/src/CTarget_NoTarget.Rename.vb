@@ -138,10 +138,13 @@ ErrorHandler:
         ' tracing is active.
         MyPrintErr(MethodBase.GetCurrentMethod(), lngErrNum, strErrDesc)
 
-        ' Resume Next continues at the statement after the one that raised, so the action carries
-        ' on instead of stopping. Any later validation or rename step still runs after an
-        ' unexpected error.
-        Resume Next
+        mobjRunSettings.Error_Action.SetError(genmActionErrorType.genmActionError,
+                                                MethodBase.GetCurrentMethod(),
+                                                strErrDesc)
+
+        ' Resume ExitSub leaves the action through cleanup, so no later validation or rename
+        ' step runs after an unexpected error.
+        Resume ExitSub
     End Sub
 #End Region
 #Region "Variables"
@@ -261,9 +264,13 @@ ErrorHandler:
         If mobjDiag?.IsTraceOn Then mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod(), lngErrNum, strErrDesc)
         MyPrintErr(MethodBase.GetCurrentMethod(), lngErrNum, strErrDesc)
 
-        ' Resume Next continues at the statement after the one that raised, so a failed delete or
-        ' copy does not stop the remaining rename steps.
-        Resume Next
+        mobjRunSettings.Error_Action.SetError(genmActionErrorType.genmActionError,
+                                                MethodBase.GetCurrentMethod(),
+                                                strErrDesc)
+
+        ' Resume ExitSub leaves the action through cleanup, so a failed delete or copy stops the
+        ' remaining rename steps.
+        Resume ExitSub
     End Sub
 #End Region
 #End Region
