@@ -44,7 +44,7 @@ Partial Public Class CTarget_NoTarget
         'EVALUATE NUMBER VS "F"
         Dim strSpeedValue As String = String.Empty
         ' Every "F" is removed before validating. "F5" checks as 5 and passes, while "F" alone
-        ' leaves nothing and is reported as empty.
+        ' leaves nothing and is accepted as 12.
         strSpeedValue = CStr(strSpeed.ToUpper.Replace("F", ""))
         If strSpeedValue <> "" Then
             If IsNumeric(strSpeedValue) = False Then
@@ -56,7 +56,7 @@ Partial Public Class CTarget_NoTarget
                 mobjRunSettings.Error_Action.SetError(genmActionErrorType.genmActionErrorTypeClient, MethodBase.GetCurrentMethod, "The speed value " & Chr(34) & strSpeed & Chr(34) & " is not valid.", False)
                 GoTo Function_Exit
             End If
-        Else
+        ElseIf Not strSpeed.StartsWith("F") Then
             If Not mobjDiag Is Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod, 0, "The speed field is empty", 0, genmTraceLineColor.genmTraceLineColorError, -1)
             mobjRunSettings.Error_Action.SetError(genmActionErrorType.genmActionErrorTypeClient, MethodBase.GetCurrentMethod, "The speed field is empty.", False)
             GoTo Function_Exit
