@@ -501,8 +501,10 @@ ErrorHandler:
         ' Any failure in the three Win32 calls sets booError in the handler, and because of Resume
         ' Next the remaining calls still run before this managed Clipboard.Clear fallback.
         If booError = True Then
+            booError = False
             Clipboard.Clear()
         End If
+        Execute_ClearClipboard = Not booError
         Exit Function
 
 NewErrorHandler:
@@ -555,7 +557,8 @@ ErrorHandler:
                 mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNum, strErrDesc, , genmTraceLineColor.blkError)
             End If
             MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNum, strErrDesc)
-            Resume Next
+            Execute_ClearDataFile = False
+            Resume ExitFunction
     End Function
 
 
