@@ -181,8 +181,7 @@ ErrorHandler:
 
 #Region " Remove Old List And Add New Reversed List "
         ' The old list is deleted before the new one is added because both share the same name.
-        ' Because of Resume Next in the handler, a failure during the copy above does not stop
-        ' this replacement.
+        ' A failure during the copy above jumps to ExitSub and skips this replacement.
         mobjProject.LookupLists.DeleteLookupList(lListName, True)
 
 
@@ -210,8 +209,8 @@ ErrorHandler:
             End If
         End If
         MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNum, strErrDesc)
-        ' Execution continues after the failing statement rather than jumping to ExitSub.
-        Resume Next
+        ' Execution jumps to ExitSub rather than continuing after the failing statement.
+        Resume ExitSub
 
     End Sub
 
@@ -504,9 +503,9 @@ ErrorHandler:
             End If
         End If
         MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNum, strErrDesc)
-        ' Execution continues with the statement after the one that failed rather than leaving the
-        ' function, so later steps, including the start call, can still run.
-        Resume Next
+        ' Execution leaves the function through ExitPoint, so later steps, including the start
+        ' call, do not run.
+        Resume ExitPoint
 
     End Function
 #End Region
