@@ -285,7 +285,10 @@ Partial Public Class CTarget_NoTarget : Implements IDisposable
                         Next intRowCounter
 
                     End With
-                    mobjVariables.SetVariableValue(strSaveTo, sbCsv.ToString, True)
+                    If Not mobjVariables.SetVariableValue(strSaveTo, sbCsv.ToString, True) Then
+                        mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.emACT_OtherError, System.Reflection.MethodBase.GetCurrentMethod(), "FAILED to save the list to the Variable.", False)
+                        GoTo ExitHere
+                    End If
 
 
             End Select
@@ -329,6 +332,7 @@ ErrorHandler:
         '
         '********************************************************************************
         Dim blnExecute As Boolean = False
+        Dim blnFunction As Boolean = False
 
         On Error GoTo ErrorHandler
 
@@ -356,12 +360,14 @@ ErrorHandler:
             mobjRunSettings.UpdateExecutionStatus("Saving botflow ... please wait.")
             mobjProject.SaveProject(False, False, False)
         End If
+        blnFunction = True
 
 ExitHere:
         On Error Resume Next
         ' This runs on every exit, so the status text is cleared even when nothing was saved or an
         ' error occurred.
         mobjRunSettings.UpdateExecutionStatus("")
+        Execute_SaveBotflow = blnFunction
         Exit Function
 ErrorHandler:
         Dim intErrNumber As Integer = Err.Number
@@ -732,7 +738,11 @@ ErrorHandler:
 
         strText = CStr(objAction.ExtProp.Value(mobjConst.GetConst(FOXConstants.CConstants.genm.emPROP_Field_Value)))
         strText = mobjEngine_Tokens.TranslateEntireString(strText, False, False)
-        mobjDataEng.SetFieldVal(strField, strText, True, False)
+        If Not mobjDataEng.SetFieldVal(strField, strText, True, False) Then
+            ' An error that SetFieldVal has already recorded is kept.
+            If Not mobjRunSettings.Error_Action.ErrorOccurred Then mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.emACT_OtherError, System.Reflection.MethodBase.GetCurrentMethod(), "Failed to set the value of the database field """ & strField & """.", False)
+            GoTo ExitHere
+        End If
         blnFunction = True
 
 ExitHere:
