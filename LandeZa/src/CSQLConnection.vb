@@ -1037,7 +1037,7 @@ ErrHnd:
 
         ' A connection is made only when no connection object exists. An existing object is reused
         ' in whatever state it is in.
-        If mobjMySqlConnection Is Nothing Then
+        If mobjMySqlConnection Is Nothing OrElse CType(mobjMySqlConnection, MySqlConnection).State = ConnectionState.Closed Then
             If Not ConnectToServer() Then
                 strErrMsg = "Could not connect to the My SQL Server"
                 If Not mobjDiag Is Nothing Then
@@ -1127,8 +1127,8 @@ ErrHnd:
 
         ExecuteStoredProcedure = False
 
-        ' A connection is made only when no ADO connection object exists.
-        If mobjDBConnection Is Nothing Then
+        ' A connection is made when no ADO connection object exists or the last one did not open.
+        If mobjDBConnection Is Nothing OrElse mobjDBConnection.State = ADODB.ObjectStateEnum.adStateClosed Then
             If Not ConnectToServer() Then
                 strErrMsg = "Could not connect to the SQL Server"
                 If Not mobjDiag Is Nothing Then
@@ -1237,7 +1237,7 @@ ErrHnd:
 
         ExecuteMySqlQuery = False
 
-        If mobjMySqlConnection Is Nothing Then
+        If mobjMySqlConnection Is Nothing OrElse CType(mobjMySqlConnection, MySqlConnection).State = ConnectionState.Closed Then
             If Not ConnectToServer() Then
                 strErrMsg = "Could not connect to the MySql Server"
                 If Not mobjDiag Is Nothing Then
@@ -1381,7 +1381,7 @@ ErrHnd:
 
         QueryMySqlStoredProcedures = False
 
-        If mobjMySqlConnection Is Nothing Then
+        If mobjMySqlConnection Is Nothing OrElse CType(mobjMySqlConnection, MySqlConnection).State = ConnectionState.Closed Then
             If Not ConnectToServer() Then
                 GoTo Cleanup
             End If
@@ -1442,7 +1442,7 @@ ErrHnd:
 
         QueryStoredProcedures = False
 
-        If mobjDBConnection Is Nothing Then
+        If mobjDBConnection Is Nothing OrElse mobjDBConnection.State = ADODB.ObjectStateEnum.adStateClosed Then
             If Not ConnectToServer() Then
                 GoTo Cleanup
             End If
@@ -1516,7 +1516,7 @@ ErrHnd:
 
         QueryMySqlStoredProcedureParameters = False
 
-        If mobjMySqlConnection Is Nothing Then
+        If mobjMySqlConnection Is Nothing OrElse CType(mobjMySqlConnection, MySqlConnection).State = ConnectionState.Closed Then
             If Not ConnectToServer() Then
                 GoTo Cleanup
             End If
@@ -1591,7 +1591,7 @@ ErrHnd:
 
         QueryStoredProcedureParameters = False
 
-        If mobjDBConnection Is Nothing Then
+        If mobjDBConnection Is Nothing OrElse mobjDBConnection.State = ADODB.ObjectStateEnum.adStateClosed Then
             If Not ConnectToServer() Then
                 GoTo Cleanup
             End If
