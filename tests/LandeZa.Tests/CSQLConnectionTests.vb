@@ -12,7 +12,7 @@ Public Class CSQLConnectionTests
     Public Sub New()
         Using objSetup As New MySqlConnection("server=127.0.0.1;port=3306;User Id=fox;Password=fox;")
             objSetup.Open()
-            For Each strSQL As String In {"DROP DATABASE IF EXISTS " & mstrDB, "DROP DATABASE IF EXISTS landeza_other", "CREATE DATABASE " & mstrDB, "CREATE DATABASE landeza_other",
+            For Each strSQL As String In {"DROP DATABASE IF EXISTS " & mstrDB, "DROP DATABASE IF EXISTS landeza_other", "DROP DATABASE IF EXISTS landeza_late", "CREATE DATABASE " & mstrDB, "CREATE DATABASE landeza_other",
                     "CREATE TABLE " & mstrDB & ".customers (id INT, name VARCHAR(40), city VARCHAR(40))",
                     "INSERT INTO " & mstrDB & ".customers VALUES (1, 'Ann', 'Oslo'), (2, 'Bob', 'Rome'), (3, 'Cy', 'Oslo')",
                     "CREATE PROCEDURE " & mstrDB & ".customers_in(IN p_city VARCHAR(40), IN p_min INT) SELECT name FROM customers WHERE city = p_city AND id >= p_min ORDER BY id",
@@ -29,6 +29,8 @@ Public Class CSQLConnectionTests
         mobjConnections.DLLChecker = New CDLLChecker
         mobjConnections.AddSQLConnection("M", "127.0.0.1", FOXEnum.genmSQLServerType.MySQL, "3306", 0, objCredential.GUID, mstrDB, "", "30")
         mobjConnections.AddSQLConnection("S", "127.0.0.1", 0, "3306", 0, objCredential.GUID, mstrDB, "", "30")
+        mobjConnections.AddSQLConnection("L", "127.0.0.1", 0, "3306", 0, objCredential.GUID, "landeza_late", "", "30")
+        mobjConnections.AddSQLConnection("K", "127.0.0.1", FOXEnum.genmSQLServerType.MySQL, "3306", 0, objCredential.GUID, "landeza_late", "", "30")
     End Sub
 
     Private Shared Function Cell(ByVal objList As CLookupList, ByVal intRow As Integer, ByVal intColumn As Integer) As String
@@ -77,6 +79,20 @@ Public Class CSQLConnectionTests
         Assert.Equal("Bob", Cell(objList, 1, 2))
         Assert.False(objConnection.ExecuteStoredProcedure("customers_in", objList, New List(Of String) From {"Rome"}, strErr, 30, "List", "L"))
         Assert.StartsWith("Parameters do not match up", strErr)
+    End Sub
+
+    ''' <summary>A first connect that fails (its database is not there yet) leaves a closed connection; the next query connects again.</summary>
+    <Fact>
+    Public Sub QueryConnectsAgainOnceItsDatabaseIsThere()
+        Dim objList As New CLookupList, strErr As String = ""
+        Assert.False(mobjConnections.SQLConnection("L").ExecuteQuery("SELECT 1", objList, "Q", strErr, 30))
+        Assert.False(mobjConnections.SQLConnection("K").ExecuteMySqlQuery("SELECT 1", objList, "Q", strErr, 30))
+        Using objSetup As New MySqlConnection("server=127.0.0.1;port=3306;User Id=fox;Password=fox;")
+            objSetup.Open()
+            Call New MySqlCommand("CREATE DATABASE landeza_late", objSetup).ExecuteNonQuery()
+        End Using
+        Assert.True(mobjConnections.SQLConnection("L").ExecuteQuery("SELECT 1", objList, "Q", strErr, 30), strErr)
+        Assert.True(mobjConnections.SQLConnection("K").ExecuteMySqlQuery("SELECT 1", objList, "Q", strErr, 30), strErr)
     End Sub
 
     <Fact>
