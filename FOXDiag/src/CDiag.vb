@@ -2025,7 +2025,9 @@ EndSub:
         End With
 
         On Error Resume Next
+        If Not objNativeWindow Is Nothing Then objNativeWindow.ReleaseHandle()
         objNativeWindow = Nothing
+        objSaveFileDialog.Dispose()
         objSaveFileDialog = Nothing
         Exit Function
 
