@@ -117,7 +117,7 @@ Public Class LicenseControlsTests
     End Sub
 
     <Fact>
-    Public Sub BotflowFormRefusesEmptyFieldsAndTakesFilledOnes()
+    Public Sub BotflowFormRefusesEmptyFieldsOrABadDateAndTakesFilledOnes()
         Using frm As New frmBotflow With {.FormMode = genmFormMode.Creation}
             frm.Show()
             Dim lstSeen = WindowsOpenedBy(Sub() frm.btnOkCancel.Item("OK").PerformClick())
@@ -128,6 +128,10 @@ Public Class LicenseControlsTests
             frm.txtSignature.Text = "ABC123"
             frm.txtDomain.Text = "CORP"
             frm.txtMachineName.Text = "PC1"
+            frm.txtDateLastModified.Text = "soon"
+            lstSeen = WindowsOpenedBy(Sub() frm.btnOkCancel.Item("OK").PerformClick())
+            Assert.Contains(lstSeen, Function(s) s.EndsWith(":Warning"))
+            Assert.NotEqual(DialogResult.OK, frm.DialogResult)
             frm.txtDateLastModified.Text = "2026-01-02"
             lstSeen = WindowsOpenedBy(Sub() frm.btnOkCancel.Item("OK").PerformClick())
             Assert.DoesNotContain(lstSeen, Function(s) s.EndsWith(":Warning"))
