@@ -60,6 +60,7 @@ Partial Public Class ucItemsView_FTMgr
         End If
 
         On Error Resume Next
+        If Not blnByGraphics Then fnt.Dispose()
         fnt = Nothing
         g.Dispose()
         g = Nothing
@@ -104,6 +105,7 @@ ErrorHandler:
         GetLenthOfLongestJobName = sizMeasure.Width
 
         On Error Resume Next
+        fnt.Dispose()
         fnt = Nothing
 
         Exit Function
