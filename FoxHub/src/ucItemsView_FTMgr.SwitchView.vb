@@ -678,7 +678,11 @@ ErrorHandler:
 
             ' The blackout overlay is painted last so it covers the header and button as well.
             If mblnBlackedOut Then
-                mobjBrush.Color = mobjTheme.BlackoutColor
+                If mobjTheme Is Nothing Then
+                    mobjBrush.Color = Color.FromArgb(128, Color.Black)
+                Else
+                    mobjBrush.Color = mobjTheme.BlackoutColor
+                End If
                 .FillRectangle(mobjBrush, Me.ClientRectangle)
             End If
 
