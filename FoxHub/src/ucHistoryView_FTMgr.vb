@@ -359,7 +359,7 @@ ErrorHandler:
                 obj = Nothing
             End If
 
-            If mblnAddCustomButton = True Then
+            If mblnAddCustomButton = True AndAlso Not Me.mlstbuttonHotSpots.Contains(rectButton) Then
                 Me.mlstbuttonHotSpots.Add(rectButton)
             End If
 
