@@ -63,6 +63,28 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Edit in the Bots view's popup on a bot with its own user: the port given in frmBot is the one the view's ports keep.</summary>
+    <Fact>
+    Public Sub BotsViewEditKeepsTheBotsNewPort()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strBot As String = "FOXBOT-" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper()
+            Dim objBotView As Object = GetMember(frm, "ucBotView_FTMgr1")
+            objBotView.DoCmd_AddBot(strBot, "", "botuser", genmWindowsUser.SPECIFY_USER, 5001)
+            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.BotScreen)
+            Pump()
+            Dim objGrid As Object = objBotView.GetType().GetProperty("UcGrid1", menmFLAGS).GetValue(objBotView)
+            objGrid.SetSelectedRow(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CStr(objGrid.GetRowTag(i).BotComputerName) = strBot), False, True)
+            Dim intBotID As Integer = CInt(CType(GetMember(frm, "mobjSession").Bots.Values, IEnumerable).Cast(Of Object).Single(Function(b) CStr(b.BotComputerName) = strBot).BotID)
+            WithModalsClosed(frm, Sub() ClickPopup(frm, "mnuPopupBotsEdit"),
+                             Sub(frmSeen)
+                                 If Not TypeOf frmSeen Is frmBot OrElse frmSeen.DialogResult = DialogResult.OK Then Exit Sub
+                                 GetType(frmBot).GetProperty("mobjFormLayoutEngine", menmFLAGS).GetValue(frmSeen).Control("cboPort").Text = "5002"
+                                 GetType(frmBot).GetMethod("HandleOKClick", menmFLAGS).Invoke(frmSeen, Nothing)
+                             End Sub)
+            Assert.Equal(5002, CInt(objBotView.Ports(strBot)(intBotID)))
+        End Using
+    End Sub
+
     ''' <summary>Delete in the Bots view's popup, confirmed: the bot leaves the session and FTManager.mdb.</summary>
     <Fact>
     Public Sub BotsViewDeleteRemovesTheBot()
@@ -258,6 +280,22 @@ Partial Public Class ManagerTests
             ' The runs stored before the test are stored again.
             For Each objEntry As CDataProjectHistory.CDataProjectHistoricalEntry In objBefore.HistoryList.ToList() : objBefore.AddHistoryEntry(objEntry) : Next
             Assert.Equal(0, CInt(objGrid.RowCount))
+        End Using
+    End Sub
+
+    ''' <summary>The History view blacked out and then restored, as the hub does around a modal step: its grid follows.</summary>
+    <Fact>
+    Public Sub HistoryViewGridLeavesTheBlackout()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objView As Object = GetMember(frm, "ucHistoryView_FTMgr1")
+            Dim objGrid As Object = objView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objView)
+            Using bmp As New Drawing.Bitmap(300, 200), g As Drawing.Graphics = Drawing.Graphics.FromImage(bmp)
+                For Each blnBlackedOut As Boolean In {True, False}
+                    objView.Blackedout = blnBlackedOut
+                    objView.GetType().GetMethod("OnPaint", menmFLAGS).Invoke(objView, {New PaintEventArgs(g, New Drawing.Rectangle(0, 0, 300, 200))})
+                    Assert.Equal(blnBlackedOut, CBool(objGrid.BlackedOut))
+                Next
+            End Using
         End Using
     End Sub
 
