@@ -302,7 +302,11 @@ Cleanup:
                 ' Blackout covers the whole control, header included, and is passed on to the grid
                 ' only when painting.
                 If mblnBlackedOut = True Then
-                    mobjBrush.Color = mobjTheme.BlackoutColor
+                    If mobjTheme Is Nothing Then
+                        mobjBrush.Color = Color.FromArgb(128, Color.Black)
+                    Else
+                        mobjBrush.Color = mobjTheme.BlackoutColor
+                    End If
                     .FillRectangle(mobjBrush, Me.ClientRectangle)
                     ucGrid1.BlackedOut = True
                 End If

@@ -363,10 +363,14 @@ ErrorHandler:
                 Me.mlstbuttonHotSpots.Add(rectButton)
             End If
 
-            ' BlackoutColor comes from the theme, so a theme should be set before Blackedout is
-            ' turned on. The grid is flagged separately because it paints itself.
+            ' BlackoutColor comes from the theme; without one, the theme's default half-black is
+            ' used. The grid is flagged separately because it paints itself.
             If mblnBlackedOut Then
-                mobjBrush.Color = mobjTheme.BlackoutColor
+                If mobjTheme Is Nothing Then
+                    mobjBrush.Color = Color.FromArgb(128, Color.Black)
+                Else
+                    mobjBrush.Color = mobjTheme.BlackoutColor
+                End If
                 .FillRectangle(mobjBrush, Me.ClientRectangle)
                 ucGrid1.BlackedOut = True
             Else
