@@ -200,6 +200,20 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Delete in the Jobs view's popup, answered No: the job stays in the session with its botflow.</summary>
+    <Fact>
+    Public Sub JobsViewDeleteAnsweredNoKeepsTheJob()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strJob As String = "Keep " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim objProject As FOXProject.CProject = NewProject(strJob)
+            GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer), genmMgrJobType.Solo, CType(0, genmDataSourceType), "", 0)
+            SelectJob(frm, strJob)
+            WithModalsClosed(frm, Sub() ClickPopup(frm, "mnuPopupJobsDelete"), Sub(frmSeen) If frmSeen.DialogResult = DialogResult.None Then frmSeen.DialogResult = DialogResult.No)
+            Dim objJob As Object = CType(GetMember(frm, "mobjSession").Jobs.Values, IEnumerable).Cast(Of Object).Single(Function(j) CStr(j.JobName) = strJob)
+            Assert.Same(objProject, objJob.Project)
+        End Using
+    End Sub
+
     ''' <summary>Run in the Jobs view's popup on a job whose botflow file is gone: the hub warns with the job's name and queues nothing.</summary>
     <Fact>
     Public Sub RunningAJobWithoutItsProjectWarns()

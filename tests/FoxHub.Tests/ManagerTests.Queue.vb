@@ -124,6 +124,19 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>A queue item ready to run shows the Ok status button, as the other waiting states do.</summary>
+    <Fact>
+    Public Sub RunningViewShowsAReadyItemAsOk()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objItem As DraroRa.CQueueItem = RunNewJob(frm, "Ready " & Guid.NewGuid().ToString("N").Substring(0, 6))
+            objItem.QueueItemRunState = genmMgrQueueItemRunState.Ready
+            Dim objView As Object = ShowRunningView(frm)
+            Dim objGrid As Object = objView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objView)
+            Dim objCell As Object = objGrid.Cell(RowOf(objView, objItem), objGrid.ColumnNoByColumnKey("COLUMN_RUNVIEW_STATUS"))
+            Assert.Equal(ValleMex.CGridCell.menmInfoButtonType.Ok, CType(objCell.InfoButtonType, ValleMex.CGridCell.menmInfoButtonType))
+        End Using
+    End Sub
+
     ''' <summary>A queue item stopped and then deleted through the Running view's popup is gone from the queue and from FTManager.mdb.</summary>
     <Fact>
     Public Sub RunningViewStopsAndDeletesAQueueItem()
