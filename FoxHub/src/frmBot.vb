@@ -867,7 +867,7 @@ Err_Renamed:
                                     GoTo Cleanreturn
                                 ElseIf enmBotUserType = genmWindowsUser.menmWindowsUser_Exact AndAlso itemBot.WindowsUser = genmWindowsUser.menmWindowsUser_Exact Then
                                     .Focus()
-                                    MsgBox("Bot """ & .Text.Trim & """ is already added as " & itemBot.BotComputerName.Trim.ToUpper & " to start under an 'Exact' session for the user name " & mstrUserName & ".", MsgBoxStyle.Exclamation, "Warning")
+                                    MsgBox("Bot """ & .Text.Trim & """ is already added as " & itemBot.BotComputerName.Trim.ToUpper & " to start under an 'Exact' session for the user name " & strBotUsername & ".", MsgBoxStyle.Exclamation, "Warning")
                                     GoTo Cleanreturn
                                 End If
                             End If
@@ -894,7 +894,7 @@ Err_Renamed:
                                 ElseIf enmBotUserType = genmWindowsUser.menmWindowsUser_Exact AndAlso itemBot.WindowsUser = genmWindowsUser.menmWindowsUser_Exact Then
                                     If [String].CompareOrdinal(itemBot.WindowsUsername.ToLower.Trim, strBotUsername.ToLower.Trim) = 0 Then
                                         .Focus()
-                                        MsgBox("Bot """ & .Text.Trim & """ is already added to start under an 'Exact' session for the user name " & mstrUserName & ".", MsgBoxStyle.Exclamation, "Warning")
+                                        MsgBox("Bot """ & .Text.Trim & """ is already added to start under an 'Exact' session for the user name " & strBotUsername & ".", MsgBoxStyle.Exclamation, "Warning")
                                         GoTo Cleanreturn
                                     End If
                                 End If
