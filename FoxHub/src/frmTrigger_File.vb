@@ -441,11 +441,11 @@ ErrorHandler:
 
         Try
             If Not mobjFormLayoutEngine.BottomButtonBar Is Nothing Then
-                ' A hotkey the button bar handles (Enter for OK, Escape for Cancel) ends here with
-                ' the default return value False, and the key is not passed to the base class. An
-                ' exception also returns False.
+                ' A hotkey the button bar handles (Enter for OK, Escape for Cancel) ends here as
+                ' processed, and the key is not passed to the base class. An exception returns
+                ' False.
                 If mobjFormLayoutEngine.BottomButtonBar.HandleHotkeys(keyData) Then
-                    Exit Function
+                    Return True
                 End If
             End If
 
