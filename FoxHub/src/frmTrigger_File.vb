@@ -912,7 +912,7 @@ ErrTrap:
 
             With mobjFormLayoutEngine
                 If Not .Control(mstrKEY_TEXTBOX_NAME) Is Nothing Then
-                    mstrTriggerName = CType(.Control(mstrKEY_TEXTBOX_NAME), ucTextbox).Text
+                    mstrTriggerName = CType(.Control(mstrKEY_TEXTBOX_NAME), ucTextbox).Text.Trim
                 End If
 
                 mstrNotes = .NotesText
@@ -1317,7 +1317,7 @@ ErrTrap:
             With mobjFormLayoutEngine
 
                 If .Control(mstrKEY_TEXTBOX_NAME) IsNot Nothing Then
-                    mstrTriggerName = CType(.Control(mstrKEY_TEXTBOX_NAME), ucTextbox).Text
+                    mstrTriggerName = CType(.Control(mstrKEY_TEXTBOX_NAME), ucTextbox).Text.Trim
                 End If
 
                 If .Control(mstrKEY_TEXTBOX_FILE) IsNot Nothing Then
