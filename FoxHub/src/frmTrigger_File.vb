@@ -356,11 +356,10 @@ ErrorHandler:
                 mstrLookIn = .FolderToLookIn
                 mstrMoveTo = .FolderToMoveTo
                 mvenmTriggerType = .TriggerType
+                mlstJobIDs = New Dictionary(Of Integer, String)
                 For Each j As KeyValuePair(Of Integer, String) In .JobIDs
-                    ' Entries are added to whatever mdicJobID already holds. Dictionary.Add throws
-                    ' ArgumentException on a key that is already present, for example when this
-                    ' setter runs twice with the same job keys.
-                    mdicJobID.Add(j.Key, j.Value)
+                    ' The setter fills mlstJobIDs with a fresh copy of the item's jobs.
+                    mlstJobIDs.Add(j.Key, j.Value)
                 Next
                 mstrNotes = .Notes
                 mstrTriggerName = .TriggerItemName
@@ -1082,10 +1081,10 @@ ErrTrap:
                     With CType(.Control(mstrKEY_COMBO_JOB), ccCombo)
                         If mvenmFormMode = genmFormMode._Edit Then
                             ' Edit mode needs JobIDs, FilesToLookFor, FolderToLookIn,
-                            ' FolderToMoveTo and Disabled set beforehand. The TriggerItem setter
-                            ' fills mdicJobID but not mlstJobIDs. If mlstJobIDs or mstrFiles is
-                            ' Nothing, the exception is caught at the end of this method and the
-                            ' remaining fields stay unfilled.
+                            ' FolderToMoveTo and Disabled set beforehand, by those properties or
+                            ' by the TriggerItem setter. If mlstJobIDs or mstrFiles is Nothing, the
+                            ' exception is caught at the end of this method and the remaining
+                            ' fields stay unfilled.
                             If mlstJobIDs.Count > 0 Then
                                 For Each word As KeyValuePair(Of Integer, String) In mlstJobIDs
                                     .SelectItemByTag(CStr(word.Key))
