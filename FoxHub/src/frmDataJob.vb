@@ -320,7 +320,7 @@ ErrorHandler:
 		' it does not handle go on to the base form.
 		If mobjFormLayoutEngine.BottomButtonBar IsNot Nothing Then
 			If mobjFormLayoutEngine.BottomButtonBar.HandleHotkeys(keyData) Then
-				GoTo ExitFunction
+				Return True
 			End If
 		End If
 

@@ -135,7 +135,7 @@ eh:
         ' hotkey, base key processing is skipped.
         If Not mobjFormLayoutEngine.BottomButtonBar Is Nothing Then
             If mobjFormLayoutEngine.BottomButtonBar.HandleHotkeys(keyData) Then
-                Exit Function
+                Return True
             End If
         End If
         Return MyBase.ProcessCmdKey(msg, keyData)
