@@ -41,6 +41,26 @@ Partial Public Class ManagerTests
         Return CStr(frmSeen.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(frmSeen))
     End Function
 
+    ''' <summary>
+    ''' Runs the call while a timer of its own closes the message boxes that it shows and keeps their
+    ''' texts; unlike WithModalsClosed's timer, it also ticks while that timer's tick runs the call.
+    ''' </summary>
+    Private Shared Function MessagesShownBy(ByVal objCall As Action) As List(Of String)
+        Dim lstMessages As New List(Of String)
+        Using tmrClose As New Timer With {.Interval = 200}
+            AddHandler tmrClose.Tick, Sub()
+                                          For Each frmOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                              If MessageText(frmOpen) Is Nothing Then Continue For
+                                              lstMessages.Add(MessageText(frmOpen))
+                                              frmOpen.Close()
+                                          Next
+                                      End Sub
+            tmrClose.Start()
+            objCall()
+        End Using
+        Return lstMessages
+    End Function
+
     Private Shared Function StoredBots(ByVal frm As frmManager) As IEnumerable(Of DraroRa.CBot)
         Dim objStore As New FOXSession.CMgrConfig With {.Bots = New DraroRa.CBots}
         objStore.ConfigPath = GetMember(frm, "mobjMgrConfig").ConfigPath
@@ -82,6 +102,30 @@ Partial Public Class ManagerTests
                                  GetType(frmBot).GetMethod("HandleOKClick", menmFLAGS).Invoke(frmSeen, Nothing)
                              End Sub)
             Assert.Equal(5002, CInt(objBotView.Ports(strBot)(intBotID)))
+        End Using
+    End Sub
+
+    ''' <summary>Add in the Bots view refuses, with a warning, a bot of the computer and Exact user that a stored bot already has.</summary>
+    <Fact>
+    Public Sub BotsViewAddRefusesTheSameExactBotTwice()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strBot As String = "FOXBOT-" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper()
+            Dim objBotView As Object = GetMember(frm, "ucBotView_FTMgr1")
+            objBotView.DoCmd_AddBot(strBot, "", "alice", genmWindowsUser.menmWindowsUser_Exact, 12700)
+            Dim lstMessages As New List(Of String)
+            Dim blnFilled As Boolean = False
+            WithModalsClosed(frm, Sub() objBotView.DoCmd_AddBotPrompt(),
+                             Sub(frmSeen)
+                                 If blnFilled OrElse Not TypeOf frmSeen Is frmBot Then Exit Sub
+                                 blnFilled = True
+                                 Dim objLayout As Object = GetType(frmBot).GetProperty("mobjFormLayoutEngine", menmFLAGS).GetValue(frmSeen)
+                                 objLayout.Control("txtBot").Text = strBot
+                                 objLayout.Control("cboWindowsUser").SelectItemByTag(genmWindowsUser.menmWindowsUser_Exact, True)
+                                 objLayout.Control("txtUerName").Text = "alice"
+                                 lstMessages.AddRange(MessagesShownBy(Sub() GetType(frmBot).GetMethod("HandleOKClick", menmFLAGS).Invoke(frmSeen, Nothing)))
+                             End Sub)
+            Assert.Contains("Bot """ & strBot & """ is already added to start under an 'Exact' session for the user name alice.", lstMessages)
+            Assert.Equal(1, StoredBots(frm).Count(Function(b) b.BotComputerName = strBot))
         End Using
     End Sub
 

@@ -223,6 +223,28 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Email settings refuse an SMTP server of spaces only, which the save would store empty.</summary>
+    <Fact>
+    Public Sub EmailSettingsRefuseABlankSMTPServer()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim lstMessages As New List(Of String)
+            Dim blnFilled As Boolean = False
+            WithModalsClosed(frm, Sub() CallMember(frm, "HandleMainNavBar_Click", genmMgrView.Email_Settings),
+                             Sub(frmSeen)
+                                 If blnFilled OrElse Not TypeOf frmSeen Is frmHubEmailAccount Then Exit Sub
+                                 blnFilled = True
+                                 Dim objLayout As Object = GetType(frmHubEmailAccount).GetProperty("mobjFormLayoutEngine", menmFLAGS).GetValue(frmSeen)
+                                 objLayout.Control("txtEmail").Text = "hub@localhost"
+                                 objLayout.Control("cboPurpose").SelectItemByTag(genmEmailAccountPurpose.ENUM_EMAILACCOUNT_PURPOSE_SEND, True)
+                                 objLayout.Control("txtSMTPServer").Text = "   "
+                                 objLayout.Control("txtSMTPPort").Text = "25"
+                                 objLayout.Control("cboSMTPSSL").SelectItemByTag("No", True)
+                                 lstMessages.AddRange(MessagesShownBy(Sub() GetType(frmHubEmailAccount).GetMethod("HandleOKClick", menmFLAGS).Invoke(frmSeen, Nothing)))
+                             End Sub)
+            Assert.Contains("Please enter the SMTP server.", lstMessages)
+        End Using
+    End Sub
+
     ''' <summary>Diag View 1: its log shows the hub's trace lines live.</summary>
     <Fact>
     Public Sub DiagView1ShowsTheLiveTrace()
