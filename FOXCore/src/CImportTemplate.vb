@@ -2558,9 +2558,9 @@ Err_:
             On Error GoTo Err_
             If rs.State = ADODB.ObjectStateEnum.adStateClosed Then
                 If venmQueryType = genmQueryType.qtSelectSpecificRecords OrElse venmQueryType = genmQueryType.qtUseQueryBuilder Then
-                    ' The retry uses the record source unqualified and unquoted. Query mode
-                    ' retries the same text.
-                    strSQL = "SELECT * FROM " & strRecordSource
+                    ' The retry uses the record source unqualified, bracket-quoted as above. Query
+                    ' mode retries the same text.
+                    strSQL = "SELECT * FROM [" & strRecordSource.Replace("]", "]]") & "]"
                 End If
                 objCmd = New ADODB.Command
                 rs = New ADODB.Recordset
