@@ -2214,7 +2214,7 @@ Err_:
                     ' Creating the temporary table from the query with LIMIT 0 copies its column
                     ' definitions without any rows. DESCRIBE then returns one row per column, with
                     ' Field and Type.
-                    .CommandText = "use " & strDatabasename & ";" & _
+                    .CommandText = "use `" & strDatabasename.Replace("`", "``") & "`;" & _
                         "DROP TABLE IF EXISTS `" & strTempTable & "`;" & _
                         "CREATE TEMPORARY TABLE `" & strTempTable & "` " & strSQL & " limit 0;" & _
                         "Describe `" & strTempTable & "`;"
