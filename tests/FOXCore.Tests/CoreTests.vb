@@ -60,6 +60,15 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub ACredentialWithoutEncryptionNeitherStoresNorAcceptsAPassword()
+        Dim objCredential As CCredential = New CCredentials().CreateNewCredentialObject("Mail")
+        Assert.True(objCredential.SetPassword("pa55"))
+        objCredential.Encryption = Nothing
+        Assert.False(objCredential.SetPassword("new"))
+        Assert.False(objCredential.ValidatePassword("other"))
+    End Sub
+
+    <Fact>
     Public Sub VariablesKeepTypedValues()
         Dim objDirty As New CDirty
         Dim objVariables As New CVariables

@@ -85,6 +85,20 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
+    Public Sub SetFieldValKeepsTheTimeOfADate()
+        Dim strFile As String = Path.Combine(mstrFolder, "visits.mdb")
+        CCorePrep.CreateEmptyDatabase(strFile)
+        Dim objDB As DAO.Database = New DAO.DBEngine().OpenDatabase(strFile)
+        objDB.Execute("CREATE TABLE Visits (Customer VARCHAR(20), Seen DATETIME)")
+        objDB.Execute("INSERT INTO Visits (Customer) VALUES ('Ann')")
+        objDB.Close()
+        mobjEngine.GetDatabase(strFile & "!Visits", genmDataSourceType.ACCDB, True)
+        Assert.True(mobjEngine.SetFieldVal("Seen", "2024-01-05 14:30:00"))
+        Assert.Equal(New Date(2024, 1, 5, 14, 30, 0), CDate(mobjEngine.FieldVal("Seen")))
+        mobjEngine.CloseDatabase()
+    End Sub
+
+    <Fact>
     Public Sub AnEmptyTableIsReportedAndNotOpened()
         mobjEngine.GetDatabase(NewAccessFile() & "!Orders", genmDataSourceType.ACCDB, True)
         Assert.Equal("There are no records to import.", mobjRunSettings.Error_Action.ErrorDesc)

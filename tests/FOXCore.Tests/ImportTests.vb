@@ -118,6 +118,14 @@ Public Class ImportTests
         End Try
     End Sub
     <Fact>
+    Public Sub ListingTablesOverAClosedConnectionEnds()
+        Dim objServices As New CDataImportDBServices(New CDLLChecker)
+        Dim objTask As Threading.Tasks.Task(Of String()) = Threading.Tasks.Task.Run(Function() objServices.Get_ListOfTableNames(New ADODB.Connection, "127.0.0.1", "sales"))
+        Assert.True(objTask.Wait(10000))
+        Assert.Null(objTask.Result)
+    End Sub
+
+    <Fact>
     Public Sub ATemplateReadAndSavedAgainKeepsItsOutput()
         Dim strFile As String = Path.Combine(Path.GetTempPath(), "foxcore-" & Guid.NewGuid.ToString("N") & ".foxdata")
         Dim strOutput As String = Path.Combine(Path.GetTempPath(), "orders.accdb")
