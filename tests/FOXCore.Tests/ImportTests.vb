@@ -81,6 +81,15 @@ Public Class ImportTests
     End Sub
 
     <Fact>
+    Public Sub ReadingAFixedWidthFileAgainKeepsItsColumns()
+        Dim objTemplate As CImportTemplate = NewTemplate(genmDataSourceType.dstSDF, "Name  City  Zip" & vbCrLf & "Ann   Paris 75001" & vbCrLf & "Bob   Rome  00100" & vbCrLf, ".txt")
+        objTemplate.GetData()
+        objTemplate.GetData()
+        Assert.True(objTemplate.ParseData(objTemplate.OutData))
+        Assert.Equal("Ann|Paris|75001/Bob|Rome|00100", Cells(objTemplate.RecordSet))
+    End Sub
+
+    <Fact>
     Public Sub ImportsAnXmlTable()
         Dim objTemplate As CImportTemplate = NewTemplate(genmDataSourceType.dstXML, "<Orders><Order><Customer>Ann</Customer><Amount>10</Amount></Order>" &
                                                          "<Order><Customer>Bob</Customer><Amount>20</Amount></Order></Orders>", ".xml")
