@@ -435,10 +435,11 @@ ErrorHandler:
         'check if process threw an error
         If Not mobjDiag Is Nothing Then If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodInfo.GetCurrentMethod, "BEFORE .objProcess complete.")
         ' intTimeout is in milliseconds, so 30000 is reported as 30 seconds. A value of -1 waits
-        ' without limit. On timeout the result stays empty.
+        ' without limit. On timeout the script is stopped and the result stays empty.
         If objProcess.WaitForExit(intTimeout) = False Then
             If Not mobjDiag Is Nothing Then If mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodInfo.GetCurrentMethod(), 0, "The execution timed out as it took more than " & intTimeout / 1000.0 & " seconds.")
             mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.ErrAlert, MethodInfo.GetCurrentMethod, "The execution timed out as it took more than " & intTimeout / 1000.0 & " seconds.")
+            objProcess.Kill()
             GoTo Cleanup
         Else
             If Not mobjDiag Is Nothing Then If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodInfo.GetCurrentMethod, "AFTER .objProcess complete.")
