@@ -51,8 +51,8 @@ Partial Public Class CTarget_NoTarget
         Dim objNewList As CLookupList = Nothing
         Dim objExistingList As CLookupList = Nothing
 
-        ' Errors jump to ErrorHandler, which logs them and resumes at the next statement, so a
-        ' runtime error does not stop the action.
+        ' Errors jump to ErrorHandler, which logs them and leaves through ExitSub, so a runtime
+        ' error stops the action before the list is replaced.
         On Error GoTo ErrorHandler
 
         With objAction.ExtProp
@@ -557,9 +557,8 @@ ErrorHandler:
             End If
         End If
         MyPrintErr(MethodBase.GetCurrentMethod(), returnCode, ErrorString)
-        ' Execution continues at the statement after the failing one, for example the next column
-        ' or row in the loops above.
-        Resume Next
+        ' Execution leaves through ExitSub, so a partly built list never replaces the old one.
+        Resume ExitSub
     End Sub
 
     ''' <summary>
