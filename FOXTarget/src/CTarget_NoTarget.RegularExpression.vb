@@ -686,9 +686,8 @@ Err_Handler:
             End If
 
             MyPrintErr(MethodBase.GetCurrentMethod(), ERR_NUMBER, ERR_DESC)
-            ' Resume Next continues with the statement after the failing one, so the routine goes
-            ' on after an error is logged.
-            Resume Next
+            ' Execution leaves through Exit_Sub, so a partly built list never replaces the old one.
+            Resume Exit_Sub
 
         End With
     End Sub
@@ -813,9 +812,8 @@ Err_Handler:
             End If
 
             MyPrintErr(MethodBase.GetCurrentMethod(), ERR_NUMBER, ERR_DESC)
-            ' Resume Next continues with the statement after the failing one, so the routine goes
-            ' on after an error is logged.
-            Resume Next
+            ' Execution leaves through Exit_Sub, so a partly built list never replaces the old one.
+            Resume Exit_Sub
 
         End With
     End Sub
