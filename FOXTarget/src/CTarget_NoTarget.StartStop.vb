@@ -685,8 +685,8 @@ HandleErr:
             If mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, intErrNumber, strErrDescription, 0, genmTraceLineColor.genmTraceLineColorRed, -1)
         End If
         MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, intErrNumber, strErrDescription)
-        ' After a resumed error the remaining steps still run, and the method ends through
-        ' HandleErrResume, which releases the list references.
-        Resume Next
+        ' Execution leaves through HandleErrResume, which releases the list references, so a
+        ' partly built list never replaces the old one.
+        Resume HandleErrResume
     End Sub
 End Class
