@@ -4,8 +4,7 @@ Imports DAO = Microsoft.Office.Interop.Access.Dao
 
 Public Class SeatTableTests
     ''' <summary>
-    ''' The seat table holds one row per suite licence: extra rows are deleted from the end (the
-    ''' edit of each deleted row fails, is logged, and the trim carries on).
+    ''' The seat table holds one row per suite licence: extra rows are deleted from the end.
     ''' </summary>
     <Fact>
     Public Sub SeatTableIsTrimmedToTheLicenceCount()
