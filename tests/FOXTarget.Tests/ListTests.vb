@@ -115,4 +115,22 @@ Public Class ListTests
         Assert.True(objSession.Target.Target_None.Execute_Calculate(NewAction("CALCULATEDESTINATION", "[%Result]", "CALCULATEEQUATION", "2 ^ [%N] * 5 - 1")))
         Assert.Equal("39", Value(objSession, "Result"))
     End Sub
+
+    <Fact>
+    Public Sub FormatListColumn_ThousandsSeparatorNeedsNoTextboxValue()
+        Dim objSession = NewSession()
+        Dim objTable As New DataTable
+        objTable.Columns.Add("Amount")
+        objTable.Rows.Add("1234567")
+        objSession.Project.LookupLists.CreateAndAddLookupList(objTable, "Sales", True)
+
+        objSession.Target.Target_None.Execute_FormatListColumn(NewAction("FORMATLISTCOLUMN_LIST", "Sales", "FORMATLISTCOLUMN_COLUMNSTRING", "Amount",
+            "FORMATLISTCOLUMN_FORMULATYPE", FOXEnum.genmFormatListColumnFormulaType.genNumber,
+            "FORMATLISTCOLUMN_FORMULAMETHOD", FOXEnum.genmFormatListColumnFormulaMethod.genThousandsSeparator))
+
+        Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
+        Dim strValue As String = ""
+        objSession.Project.LookupLists.LookupList("Sales").GetLookupValueRowColumn(1, 2, strValue)
+        Assert.Equal((1234567D).ToString("#,##0"), strValue)
+    End Sub
 End Class

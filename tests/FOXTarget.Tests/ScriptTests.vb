@@ -59,4 +59,18 @@ Public Class DOSCommandTests
         Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
         Assert.Equal("quick fox", Value(objSession, "Output"))
     End Sub
+
+    <Fact>
+    Public Sub DOSCommand_ACommandPastItsTimeoutIsStopped()
+        Dim objSession = NewSession()
+        Dim strLate As String = IO.Path.Combine(NewFolder(), "late.txt")
+        Dim objAction = NewAction("DOSCOMMANDCOMMAND", "sleep 3; echo late > " & strLate, "DOSCOMMANDTIMEOUT", "1")
+        objAction.ActionType = CType(GenmActionType.mintActionType_DOSCommand, genmAction)
+
+        objSession.Target.Target_None.Execute_DOSCommand(objAction)
+        Threading.Thread.Sleep(4000)
+
+        Assert.True(objSession.Run.RunSettings.Error_Action.ErrorOccurred)
+        Assert.False(IO.File.Exists(strLate))
+    End Sub
 End Class

@@ -19,4 +19,16 @@ Public Class TargetTests
 
         Assert.Equal("Warning: 3 rows done", strShown)
     End Sub
+
+    <Fact>
+    Public Sub SetSpeed_FullSpeedLetterAloneSetsTheSpeed()
+        Dim objSession = NewSession()
+        Dim strSpeed As String = Nothing
+        AddHandler objSession.Target.Target_None.ChangeSpeed, Sub(strNewSpeed) strSpeed = strNewSpeed
+
+        Assert.True(objSession.Target.Target_None.Execute_SetSpeed(NewAction("genmConstActionValue", "F")))
+        Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
+        ' The speed sent is capped by the licence's speed limit.
+        Assert.NotNull(strSpeed)
+    End Sub
 End Class

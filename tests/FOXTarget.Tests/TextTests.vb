@@ -19,6 +19,25 @@ Public Class TextTests
     End Sub
 
     <Fact>
+    Public Sub RegularExpression_ListAllWithNoMatchSavesAnEmptyList()
+        Dim objSession = NewSession()
+        Dim objAction = NewAction("REGULAREXPRESSIONVALUE", "no digits here",
+            "REGULAREXPRESSIONMETHOD", genmRegularExpressionMethod.genmRegularExpressionMethodMatch,
+            "REGULAREXPRESSIONMETHODSUB", genmRegularExpressionMethodSub.genmRegularExpressionMethodSubListAll,
+            "REGULAREXPRESSIONEXPRESSION", "(\d)(\d)",
+            "REGULAREXPRESSIONSAVETO", genmRegularExpressionSaveTo.genmRegularExpressionSaveToList,
+            "REGULAREXPRESSIONSAVETOSTRING", "Pairs")
+
+        objSession.Target.Target_None.Execute_RegularExpression(objAction)
+
+        Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
+        Assert.True(objSession.Project.LookupLists.LookupListExists("Pairs"))
+        Assert.Equal(0, objSession.Project.LookupLists.LookupList("Pairs").RowCount)
+        ' Item No, the value, start, length and end columns, and one column per group.
+        Assert.Equal(7, objSession.Project.LookupLists.LookupList("Pairs").Columns.Count)
+    End Sub
+
+    <Fact>
     Public Sub ConvertVariable_RewritesADateInTheDestinationsCulture()
         Dim objSession = NewSession()
         AddVariable(objSession, "UsDate", "12/31/2024", genmVariableDataType.genmVariableDataTypeDate, genmLanguage.EnglishUSA)
