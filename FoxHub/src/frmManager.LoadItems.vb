@@ -225,10 +225,11 @@ Partial Public Class frmManager
                         .SessionSettings = mobjSession.SessionSettings
 
                         ' The tests look for the text anywhere in the upper-cased full path, not
-                        ' only in the extension, and the first match wins. For example
+                        ' only in the extension, and the first match wins; DBF only counts for a
+                        ' path without a "!" table suffix. For example
                         ' "C:\Data\ORDERS.ACCDB" contains only ACCDB, so it opens as Access. MDB
                         ' and ACCDB both map to the same Access type.
-                        If InStr(objQueueItem.FullDataPath.ToUpper, "DBF") > 0 Then
+                        If InStr(objQueueItem.FullDataPath.ToUpper, "DBF") > 0 AndAlso InStr(objQueueItem.FullDataPath, "!") = 0 Then
                             If intDataMDBType <> FOXEnum.genmDataSourceType.DATASOURCE_DBF Then
                                 intDataMDBType = FOXEnum.genmDataSourceType.DATASOURCE_DBF
                             End If
