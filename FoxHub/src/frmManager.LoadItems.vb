@@ -261,7 +261,7 @@ Partial Public Class frmManager
                         ' the item for this run without removing it from the stored queue.
                         If .IsOpen = False Then
                             If MsgBox("The Data job Database """ & objQueueItem.FullDataPath & """ failed to open. Do you want to load this botflow?",
-                                      MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2,
+                                      MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.DefaultButton2,
                                       "Warning") = vbYes Then
                             Else
                                 If objProject IsNot Nothing Then

@@ -450,13 +450,13 @@ L0:
           If mobjQueueItem.JobType = genmMgrJobType.Solo Then
             ' For a Solo job, the only action offered while Running is a pause, behind a Yes/No
             ' confirmation that defaults to No.
-            If MsgBox("Are you sure you want to interrupt and stop this Solo job?", vbCritical + vbYesNo + vbDefaultButton2 + vbQuestion, "Warning") = vbYes Then
+            If MsgBox("Are you sure you want to interrupt and stop this Solo job?", vbCritical + vbYesNo + vbDefaultButton2, "Warning") = vbYes Then
               Call Me.DoCmd_PauseQueueItem()
             End If
           Else
             ' For other job types, any answer other than Yes calls DoCmd_StopQueueItem, and Yes
             ' calls DoCmd_PauseQueueItem.
-            If MsgBox("You can stop the job immediately or after the currently running records are complete. Do you want to stop immediately?", vbCritical + vbYesNo + vbDefaultButton2 + vbQuestion, "Warning") <> vbYes Then
+            If MsgBox("You can stop the job immediately or after the currently running records are complete. Do you want to stop immediately?", vbCritical + vbYesNo + vbDefaultButton2, "Warning") <> vbYes Then
               Call Me.DoCmd_StopQueueItem()
             Else
               Call DoCmd_PauseQueueItem()
