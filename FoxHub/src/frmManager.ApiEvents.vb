@@ -898,6 +898,7 @@ Exit_QueueAJob:
                                     End If
                                     mblnSuppressMessages = False
                                     mobjSession.SuppressMessages = False
+                                    objTempProject.CloseProject(False, True, False, True, True)
                                     GoTo Exit_AddNewJob
                                 End If
                                 lngQueueItemID = mobjQueueItems.Values.First(Function(q) q.Project Is objTempJob.Project).QueueItemID
