@@ -420,7 +420,8 @@ L0:
 
             ' intAddedThreadID is passed as a variable, so AddQueueItem can write the created ID
             ' back into it through a ByRef parameter. The trace below reports that value.
-            ucJobView_FTMgr1.AddQueueItem(objJob, objDataEng, objProject, intAddedThreadID, False, blnUnmarkRecords, blnRunAfterTask, genmMgrSourceType.Schedule, Nothing, objScheduleItem)
+            ' A job the queue refuses closes the project opened for it.
+            If Not ucJobView_FTMgr1.AddQueueItem(objJob, objDataEng, objProject, intAddedThreadID, False, blnUnmarkRecords, blnRunAfterTask, genmMgrSourceType.Schedule, Nothing, objScheduleItem) Then objProject.CloseProject(False, True, False, True, True)
 
             'Optimization:[TASK]2647, [Defect]2573
             'Restore visibility of statistics message.
