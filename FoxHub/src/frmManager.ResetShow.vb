@@ -643,6 +643,7 @@ Err_Placeholder:
         End With
 
         On Error Resume Next
+        FrmEmailAcc.Dispose()
         Exit Sub 'success
 
 Err_Placeholder:
