@@ -45,6 +45,25 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Asking the status of a job queued through the API leaves it as it was: a job waiting for its delete date keeps it and is not run again.</summary>
+    <Fact>
+    Public Sub APIStatusCheckLeavesTheQueuedJobAsItWas()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objQueue As DraroRa.CQueueItems = QueueBehindLicence(frm)
+            Dim strJob As String = "API " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim objProject As FOXProject.CProject = NewProject(strJob)
+            SetMember(frm, "mobjAPIListener", New CHubAPIListener)
+            Try
+                Dim intID As Integer = CInt(SendAPIRequest(genmFoxHubAPITransactionEventType.AddNewJobToQueue, New Object() {"1.0.0.0", strJob, objProject.FullPath, New List(Of Integer)})(1))
+                objQueue.QueueItem(CStr(intID)).DeletQueueItemAfterTimeSpan = True
+                Assert.True(CBool(SendAPIRequest(genmFoxHubAPITransactionEventType.CheckQueueItemStatus, New Object() {"1.0.0.0", intID})(1)))
+                Assert.True(objQueue.QueueItem(CStr(intID)).DeletQueueItemAfterTimeSpan)
+            Finally
+                CType(GetMember(frm, "mobjAPIListener"), CHubAPIListener).Dispose()
+            End Try
+        End Using
+    End Sub
+
     ''' <summary>The records a queue item hands to its bots are stored: the start's re-read finds those still out, not those returned.</summary>
     <Fact>
     Public Sub AssignedRecordsSurviveARead()

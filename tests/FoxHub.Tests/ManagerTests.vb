@@ -394,6 +394,42 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>A bot asking to start with an ID the hub does not know is answered, with False.</summary>
+    <Fact>
+    Public Sub HubListenerRefusesTheStartOfAnUnknownBot()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim e As New DraroRa.HubEventArgs With {.TransactionType = genmHubTransactionEventType.ClientRequest_StartClient, .Parameters = New Object() {"1.0.0.0", 987654321}}
+            CallMember(frm, "mobjHubListener_BotEvent", Nothing, e)
+            Assert.NotNull(e.Response)
+            Assert.False(CBool(CType(e.Response, Object())(1)))
+        End Using
+    End Sub
+
+    ''' <summary>A login whose user record cannot be read (no such profile) leaves the locked hub locked and its user signed in.</summary>
+    <Fact>
+    Public Sub LoginWithAnUnreadableUserKeepsTheHubLocked()
+        Using frm As frmManager = StartHubBehindLicence()
+            CallMember(frm, "DoCmd_LockHub")
+            Pump()
+            CallMember(frm, "mobjStartupMsg_Login_UserLogon", True, "nobody", 987654321)
+            Pump()
+            Assert.True(CBool(GetMember(frm, "mblnHubLocked")))
+            Assert.Equal("tester", CStr(GetMember(frm, "mobjSession").CurrentUser.UserName))
+        End Using
+    End Sub
+
+    ''' <summary>The Triggers view, once switched to, is shown with the main panel it sits in.</summary>
+    <Fact>
+    Public Sub TriggersViewIsShownWhenSwitchedTo()
+        Using frm As frmManager = StartHubBehindLicence()
+            SetMember(frm, "mvenmCurrentMgrView", genmMgrView.TriggersView)
+            CallMember(frm, "SwitchView_Trigger")
+            Pump()
+            Assert.True(CType(GetMember(frm, "pnlMain"), Control).Visible)
+            Assert.True(CType(GetMember(frm, "ucTriggerView_FTMgr1"), Control).Visible)
+        End Using
+    End Sub
+
     ''' <summary>A user of the hub's users database (FTConfiguration.mdb, where the session's security looks) with that password; returns the name.</summary>
     Private Shared Function AddHubUser(ByVal frm As frmManager, ByVal strPassword As String) As String
         Dim strConfig As String = IO.Path.Combine(CStr(GetMember(frm, "mobjSessionStarter").Workstation.UserCfgPath).Replace("\"c, "/"c), "FTConfiguration.mdb")
