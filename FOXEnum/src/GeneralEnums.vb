@@ -2885,8 +2885,8 @@ Public Enum genmMgrView
     Trigger_FTMgr = Triggers
     TriggerScreen = Triggers
     TriggersView = Triggers
+    genmMgrViewDispatching = Triggers
     eRunningView = RunningView
-    genmMgrViewDispatching = RunningView
     genmMgrViewExecution = RunningView
     genmMgrViewRunning = RunningView
     mgrView_RunningView = RunningView
