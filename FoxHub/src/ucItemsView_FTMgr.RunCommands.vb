@@ -287,7 +287,7 @@ LocalErr:
                     ' selected one. The style adds up to 4 + 16 + 32 + 256 = 308, and
                     ' DefaultButton2 makes No the default.
                     If MsgBox("The botflow """ & objSelJob.FullProjectPath & """ " & "Failed to open, do you want to load this botflow?",
-                              CType(CInt(MsgBoxStyle.YesNo) + CInt(MsgBoxStyle.Critical) + CInt(MsgBoxStyle.Question) + CInt(MsgBoxStyle.DefaultButton2), MsgBoxStyle),
+                              CType(CInt(MsgBoxStyle.YesNo) + CInt(MsgBoxStyle.Critical) + CInt(MsgBoxStyle.DefaultButton2), MsgBoxStyle),
                               "Warning") <> MsgBoxResult.Yes Then
                         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then _
                         mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod(), "User chose to CANCEL running current Job(" & objSelJob.JobID & ") -> " &
@@ -350,7 +350,7 @@ LocalErr:
                     ' Answering Yes queues the job with a database whose IsOpen is False. No skips
                     ' this job only.
                     If MsgBox("The Database " & """" & objSelJob.FullDatabasePath & """" & " " & "Failed to open, do you want to Run this job?",
-                              CType(CInt(MsgBoxStyle.YesNo) + CInt(MsgBoxStyle.Critical) + CInt(MsgBoxStyle.Question) + CInt(MsgBoxStyle.DefaultButton2), MsgBoxStyle),
+                              CType(CInt(MsgBoxStyle.YesNo) + CInt(MsgBoxStyle.Critical) + CInt(MsgBoxStyle.DefaultButton2), MsgBoxStyle),
                               "Warning") <> MsgBoxResult.Yes Then
                         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then _
                         mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod(), "User chose to CANCEL running current Job(" & objSelJob.JobID & ") -> " &

@@ -879,7 +879,7 @@ Error_Handler:
         End If
 
         ' No is the default button.
-        If MsgBox(strMsg, vbQuestion + vbCritical + vbYesNo + vbDefaultButton2, mobjSession.Lang("GENERAL_MSGBOX_TITLEBARTEXT_WARNING")) <> vbYes Then GoTo Exit_Handler
+        If MsgBox(strMsg, vbCritical + vbYesNo + vbDefaultButton2, mobjSession.Lang("GENERAL_MSGBOX_TITLEBARTEXT_WARNING")) <> vbYes Then GoTo Exit_Handler
 
         ' The database row is removed first. The job leaves the collection only when that
         ' succeeds.
@@ -1475,7 +1475,7 @@ Error_Handler:
                 If blnSuppressMessages Then
                 Else
 
-                    If MsgBox($"Some records have been run '{objQueueItem.DataEng.DatabaseName}'.{ControlChars.NewLine}Would you like to unmark all records?", MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2 + MsgBoxStyle.YesNo, "Warning") <> vbYes Then
+                    If MsgBox($"Some records have been run '{objQueueItem.DataEng.DatabaseName}'.{ControlChars.NewLine}Would you like to unmark all records?", MsgBoxStyle.Critical + MsgBoxStyle.DefaultButton2 + MsgBoxStyle.YesNo, "Warning") <> vbYes Then
                         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "The User has chosen to Not unmark Records after being prompted")
                         GoTo Exit_Handler
                     Else
@@ -1786,7 +1786,7 @@ Error_Handler:
                 ' Hub API calls never show message boxes.
                 If blnCalledByHubAPI Then
                 Else
-                    MsgBox("The QueueItem " & objQueueItem.Nickname & " is currently using the Database " & Chr(34) & strFullDatabasePath & Chr(34) & ".", vbQuestion + vbCritical + vbDefaultButton2, "Warning")
+                    MsgBox("The QueueItem " & objQueueItem.Nickname & " is currently using the Database " & Chr(34) & strFullDatabasePath & Chr(34) & ".", vbCritical + vbDefaultButton2, "Warning")
                 End If
                 Exit Function
             Else
@@ -1824,7 +1824,7 @@ Error_Handler:
                     objDatabase_Current = Nothing
                     Exit Function
                 Else
-                    If MsgBox("The Database " & Chr(34) & strFullDatabasePath & Chr(34) & " Failed to open, do you want to Run this job?", vbQuestion + vbCritical + vbYesNo + vbDefaultButton2, "Warning") <> vbYes Then
+                    If MsgBox("The Database " & Chr(34) & strFullDatabasePath & Chr(34) & " Failed to open, do you want to Run this job?", vbCritical + vbYesNo + vbDefaultButton2, "Warning") <> vbYes Then
                         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "User chose to CANCEL running current Job() -> Skip the current Job for running", , , , , , , intThreadID)
                         Exit Function
                     End If

@@ -387,13 +387,13 @@ CleanUp:
                 'End a Solo Job...
                 If objQueueItem.JobType = FOXEnum.genmMgrJobType.Solo Then
                     'Requires user verification...
-                    Dim intResponse As Integer = MsgBox("Are you sure you want to interrupt and stop this Solo job?", MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2, "Warning")
+                    Dim intResponse As Integer = MsgBox("Are you sure you want to interrupt and stop this Solo job?", MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.DefaultButton2, "Warning")
                     ' Only a Yes answer pauses the Solo job, and No leaves it running.
                     If intResponse = vbYes Then
                         Call DoCmd_PauseSelectedQueueItem(objQueueItem, blnRunningViewMode)
                     End If
                 Else
-                    Dim intResponse As Integer = MsgBox("You can stop the job immediately or after the currently running records are complete. Do you want to stop immediately?", MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2, "Warning")
+                    Dim intResponse As Integer = MsgBox("You can stop the job immediately or after the currently running records are complete. Do you want to stop immediately?", MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.DefaultButton2, "Warning")
                     ' Yes pauses the job; No, or any other answer, stops it.
                     If intResponse <> vbYes Then
                         Call DoCmd_StopSelectedQueueItem(objQueueItem, blnRunningViewMode)
