@@ -153,18 +153,9 @@ Partial Public Class frmManager
                     ' written, an alert is sent, and the item is removed from the stored queue, so
                     ' it is not picked up again on the next start.
                     If .OpenProject(Me.Handle, objQueueItem.ProjectPath, , , , True, True, , , , False) = False Then
-                        ' The job may no longer exist. A substitute job named Unknown is built
-                        ' from the queue item's paths and type, so the history entry and the alert
-                        ' still carry the paths.
-                        objJob = mobjSession.Jobs.Job(objQueueItem.JobID.ToString)
-                        If objJob Is Nothing Then
-                            objJob = New DraroRa.CJob
-                            objJob.JobName = "Unknown"
-                            objJob.BotIDs = New List(Of Integer)
-                            objJob.FullProjectPath = objQueueItem.ProjectPath
-                            objJob.FullDatabasePath = objQueueItem.FullDataPath
-                            objJob.JobType = objQueueItem.JobType
-                        End If
+                        ' The job may no longer exist; JobOrUnknown then builds a substitute, so
+                        ' the history entry and the alert still carry the paths.
+                        objJob = JobOrUnknown(objQueueItem)
                         CreateCancelledHistoryEntry(objJob, objQueueItem.SourceType)
                         'create and send an Alert
                         strMessage = mobjLanguage.Lang("ALERT_QUEUE_ITEM_MISSING_BOTFLOW", FOXEnum.genmLanguage.English)
@@ -190,15 +181,7 @@ Partial Public Class frmManager
                         objProject.CloseProject(False, True, False, True)
                         objProject = Nothing
 
-                        objJob = mobjSession.Jobs.Job(objQueueItem.JobID.ToString)
-                        If objJob Is Nothing Then
-                            objJob = New DraroRa.CJob
-                            objJob.JobName = "Unknown"
-                            objJob.BotIDs = New List(Of Integer)
-                            objJob.FullProjectPath = objQueueItem.ProjectPath
-                            objJob.FullDatabasePath = objQueueItem.FullDataPath
-                            objJob.JobType = objQueueItem.JobType
-                        End If
+                        objJob = JobOrUnknown(objQueueItem)
                         CreateCancelledHistoryEntry(objJob, objQueueItem.SourceType)
 
                         'create an Alert
@@ -333,6 +316,22 @@ Error_Handler:
 
         modDiag.MyPrintErr(MethodBase.GetCurrentMethod(), ErrNum, ErrDescription)
         Resume Next
+    End Function
+
+    ''' <summary>
+    ''' The queue item's job or, when the job no longer exists, a substitute job named Unknown built
+    ''' from the queue item's paths and type.
+    ''' </summary>
+    Private Function JobOrUnknown(ByVal objQueueItem As DraroRa.CQueueItem) As DraroRa.CJob
+        JobOrUnknown = mobjSession.Jobs.Job(objQueueItem.JobID.ToString)
+        If JobOrUnknown Is Nothing Then
+            JobOrUnknown = New DraroRa.CJob
+            JobOrUnknown.JobName = "Unknown"
+            JobOrUnknown.BotIDs = New List(Of Integer)
+            JobOrUnknown.FullProjectPath = objQueueItem.ProjectPath
+            JobOrUnknown.FullDatabasePath = objQueueItem.FullDataPath
+            JobOrUnknown.JobType = objQueueItem.JobType
+        End If
     End Function
 
     ''' <summary>
