@@ -423,11 +423,7 @@ L0:
                 ' Blackout covers the header as well and also pushes the state to the grid.
                 ' This paint path only ever sets the grid's BlackedOut to True.
                 If mblnBlackedOut Then
-                    If mobjTheme Is Nothing Then
-                        mobjBrush.Color = Color.FromArgb(128, Color.Black)
-                    Else
-                        mobjBrush.Color = mobjTheme.BlackoutColor
-                    End If
+                    mobjBrush.Color = If(mobjTheme Is Nothing, Color.FromArgb(128, Color.Black), mobjTheme.BlackoutColor)
                     .FillRectangle(mobjBrush, Me.ClientRectangle)
                     With UcGrid1
                         .BlackedOut = True

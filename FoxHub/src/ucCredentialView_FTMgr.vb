@@ -302,11 +302,7 @@ Cleanup:
                 ' Blackout covers the whole control, header included, and is passed on to the grid
                 ' only when painting.
                 If mblnBlackedOut = True Then
-                    If mobjTheme Is Nothing Then
-                        mobjBrush.Color = Color.FromArgb(128, Color.Black)
-                    Else
-                        mobjBrush.Color = mobjTheme.BlackoutColor
-                    End If
+                    mobjBrush.Color = If(mobjTheme Is Nothing, Color.FromArgb(128, Color.Black), mobjTheme.BlackoutColor)
                     .FillRectangle(mobjBrush, Me.ClientRectangle)
                     ucGrid1.BlackedOut = True
                 End If

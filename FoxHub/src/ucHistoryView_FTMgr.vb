@@ -366,11 +366,7 @@ ErrorHandler:
             ' BlackoutColor comes from the theme; without one, the theme's default half-black is
             ' used. The grid is flagged separately because it paints itself.
             If mblnBlackedOut Then
-                If mobjTheme Is Nothing Then
-                    mobjBrush.Color = Color.FromArgb(128, Color.Black)
-                Else
-                    mobjBrush.Color = mobjTheme.BlackoutColor
-                End If
+                mobjBrush.Color = If(mobjTheme Is Nothing, Color.FromArgb(128, Color.Black), mobjTheme.BlackoutColor)
                 .FillRectangle(mobjBrush, Me.ClientRectangle)
                 ucGrid1.BlackedOut = True
             Else

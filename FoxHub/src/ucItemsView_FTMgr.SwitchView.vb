@@ -678,11 +678,7 @@ ErrorHandler:
 
             ' The blackout overlay is painted last so it covers the header and button as well.
             If mblnBlackedOut Then
-                If mobjTheme Is Nothing Then
-                    mobjBrush.Color = Color.FromArgb(128, Color.Black)
-                Else
-                    mobjBrush.Color = mobjTheme.BlackoutColor
-                End If
+                mobjBrush.Color = If(mobjTheme Is Nothing, Color.FromArgb(128, Color.Black), mobjTheme.BlackoutColor)
                 .FillRectangle(mobjBrush, Me.ClientRectangle)
             End If
 
