@@ -5,10 +5,10 @@ Imports FOXEnum
 Partial Public Class ManagerTests
 
     ''' <summary>Adds a bot in the Bots view, shows the view and selects the bot's row; returns the bot.</summary>
-    Private Shared Function SelectNewBot(ByVal frm As frmManager) As Object
+    Private Shared Function SelectNewBot(ByVal frm As frmManager, Optional ByVal strUser As String = "", Optional ByVal venmUser As genmWindowsUser = genmWindowsUser.NONE, Optional ByVal intPort As Integer = 0) As Object
         Dim strBot As String = "FOXBOT-" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper()
         Dim objBotView As Object = GetMember(frm, "ucBotView_FTMgr1")
-        objBotView.DoCmd_AddBot(strBot, "", "", genmWindowsUser.NONE, 0)
+        objBotView.DoCmd_AddBot(strBot, "", strUser, venmUser, intPort)
         CallMember(frm, "HandleMainNavBar_Click", genmMgrView.BotScreen)
         Pump()
         Dim objGrid As Object = objBotView.GetType().GetProperty("UcGrid1", menmFLAGS).GetValue(objBotView)
@@ -87,21 +87,14 @@ Partial Public Class ManagerTests
     <Fact>
     Public Sub BotsViewEditKeepsTheBotsNewPort()
         Using frm As frmManager = StartHubBehindLicence()
-            Dim strBot As String = "FOXBOT-" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper()
-            Dim objBotView As Object = GetMember(frm, "ucBotView_FTMgr1")
-            objBotView.DoCmd_AddBot(strBot, "", "botuser", genmWindowsUser.SPECIFY_USER, 5001)
-            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.BotScreen)
-            Pump()
-            Dim objGrid As Object = objBotView.GetType().GetProperty("UcGrid1", menmFLAGS).GetValue(objBotView)
-            objGrid.SetSelectedRow(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CStr(objGrid.GetRowTag(i).BotComputerName) = strBot), False, True)
-            Dim intBotID As Integer = CInt(CType(GetMember(frm, "mobjSession").Bots.Values, IEnumerable).Cast(Of Object).Single(Function(b) CStr(b.BotComputerName) = strBot).BotID)
+            Dim objBot As Object = SelectNewBot(frm, "botuser", genmWindowsUser.SPECIFY_USER, 5001)
             WithModalsClosed(frm, Sub() ClickPopup(frm, "mnuPopupBotsEdit"),
                              Sub(frmSeen)
                                  If Not TypeOf frmSeen Is frmBot OrElse frmSeen.DialogResult = DialogResult.OK Then Exit Sub
                                  GetType(frmBot).GetProperty("mobjFormLayoutEngine", menmFLAGS).GetValue(frmSeen).Control("cboPort").Text = "5002"
                                  GetType(frmBot).GetMethod("HandleOKClick", menmFLAGS).Invoke(frmSeen, Nothing)
                              End Sub)
-            Assert.Equal(5002, CInt(objBotView.Ports(strBot)(intBotID)))
+            Assert.Equal(5002, CInt(GetMember(frm, "ucBotView_FTMgr1").Ports(CStr(objBot.BotComputerName))(CInt(objBot.BotID))))
         End Using
     End Sub
 
