@@ -40,8 +40,8 @@ Partial Public Class CTarget_NoTarget
         Dim objScreen As System.Windows.Forms.Screen
         Dim blnExactMonitorFound As Boolean = False
 
-        ' The handler traces the error and resumes at the next statement, so a failing line is
-        ' skipped and the routine still reaches one of its labels.
+        ' The handler traces the error and resumes at Function_Exit, so a failing line fails the
+        ' action with the error description.
         On Error GoTo ErrorHandler
         aryMonitors = New List(Of String)
         objTimer = New CHighPerformanceTimer
@@ -177,7 +177,9 @@ ErrorHandler:
         Dim strErrDesc2 As String = Err.Description
         If Not mobjDiag Is Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod, lngErrNum, strErrDesc2, 0, genmTraceLineColor.genmTraceLineColorError, -1)
         MyPrintErr(MethodBase.GetCurrentMethod, lngErrNum, strErrDesc2)
-        Resume Next
+        strErrDesc = strErrDesc2
+        blnSet = False
+        Resume Function_Exit
     End Function
 
 End Class
