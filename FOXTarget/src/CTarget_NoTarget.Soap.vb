@@ -312,7 +312,7 @@ PROC_ERR:
                     strSOAPProtocol = "http://"
                 Else
                     strSOAPProtocol = strSOAPURL.Substring(0, strSOAPURL.IndexOf("//")) & "//"
-                    strSOAPURL = strSOAPURL.ToString.Replace(strSOAPProtocol, "")
+                    strSOAPURL = strSOAPURL.Substring(strSOAPProtocol.Length)
                 End If
                 'trace if required
                 If Not mobjDiag Is Nothing Then
@@ -653,8 +653,8 @@ PROC_ERR:
                 Dim myStream = objRequest.GetRequestStream()
                 myStream.Write(byte1, 0, byte1.Length)
                 ' Closing the stream ends the body. GetResponse then throws a WebException for 4xx
-                ' and 5xx statuses, so those land in the inner Catch with sStatusCode still empty
-                ' and the response body unread.
+                ' and 5xx statuses, so those land in the inner Catch, which reads the status from
+                ' the error response and leaves the response body unread.
                 myStream.Close()
 
                 objBodyEncoding = Nothing
@@ -674,7 +674,14 @@ PROC_ERR:
 
                 'Add Output to Request
                 objEncoding = System.Text.Encoding.GetEncoding(1252)
-                ' Decodes the body as code page 1252, whatever charset the response declares.
+                If objResponse.ContentType IsNot Nothing AndAlso objResponse.ContentType.ToLower.Contains("charset") AndAlso objResponse.CharacterSet <> "" Then
+                    Try
+                        objEncoding = System.Text.Encoding.GetEncoding(objResponse.CharacterSet)
+                    Catch exCharset As ArgumentException
+                    End Try
+                End If
+                ' Decodes the body with the charset the response declares, or as code page 1252
+                ' when none is declared or it is not recognised.
                 Dim objStreamReader As New StreamReader(objResponse.GetResponseStream, objEncoding)
                 sOutput = objStreamReader.ReadToEnd
                 objStreamReader.Close()
@@ -689,6 +696,18 @@ PROC_ERR:
             Catch ex As Exception
                 Dim strErrNumber As Integer = Err.Number()
                 Dim strErrDes As String = Err.Description()
+                Dim objWebEx As WebException = TryCast(ex, WebException)
+                If objWebEx IsNot Nothing AndAlso objWebEx.Response IsNot Nothing Then
+                    Dim objErrResponse As HttpWebResponse = TryCast(objWebEx.Response, HttpWebResponse)
+                    If objErrResponse IsNot Nothing Then
+                        If objErrResponse.StatusDescription <> "" Then
+                            sStatusCode = objErrResponse.StatusCode & ": " & objErrResponse.StatusDescription
+                        Else
+                            sStatusCode = CStr(objErrResponse.StatusCode)
+                        End If
+                    End If
+                    objWebEx.Response.Close()
+                End If
                 'trace if required
                 If Not mobjDiag Is Nothing Then
                     If mobjDiag.IsTraceOn Then
@@ -712,9 +731,9 @@ PROC_ERR:
                     mobjVariables.SetVariableValue(strSOAPSaveToString, "err nbr = " & strErrNumber & " err desc = " & strErrDes, True)
                 End If
 
-                ' The status variable is written from here only when Err.Number is 5. sStatusCode
-                ' is then empty unless the failure came after the response status was read.
-                If strErrNumber = 5 Then
+                ' The status variable is written from here when Err.Number is 5 or a status was
+                ' read, from the response or from the error response.
+                If strErrNumber = 5 OrElse sStatusCode <> "" Then
                     If blnSOAPStatusCode Then
                         mobjVariables.SetVariableValue(strSOAPStatusCodeString, sStatusCode, True)
                     End If
@@ -743,8 +762,8 @@ PROC_ERR:
 
         Catch ex As Exception
             ' Reached by failures outside the request block, such as a bad property cast or a
-            ' failed file write. No SetError is raised here, so the error appears only in the
-            ' trace and the debug pane.
+            ' failed file write. The error is traced, sent to the debug pane and set as the
+            ' action error.
             Dim lngErr As Integer = Err.Number()
             Dim strErr As String = Err.Description()
 
@@ -757,6 +776,9 @@ PROC_ERR:
 
             'always error notice to debug pane for any Err with this class or CVariables
             MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod(), lngErr, strErr)
+
+            mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.genmActionErrorTypeRunTime, System.Reflection.MethodBase.GetCurrentMethod,
+                                                  strErr, False)
 
             'don't raise back to caller b/c will interfere with run
             'of testplan/businessflow
