@@ -282,6 +282,8 @@ L1:
                 ' message.
                 If Not .UnmapDrive(strDriveLetter, blnUnForceDisconnect, strErrorText) Then
                     mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.genmErrorFailed, System.Reflection.MethodBase.GetCurrentMethod, strErrorText, False)
+                Else
+                    Execute_UnmapDrive = True
                 End If
             End With
         End If
@@ -526,8 +528,9 @@ L1:
 
         End With
 
-        ' The GoTo L0 failure paths skip this line and return the default of False.
-        Execute_VariousShutdownRoutines = True
+        ' The GoTo L0 failure paths skip this line, and an error traced in L1 sets intErrNumber,
+        ' so both return the default of False.
+        If intErrNumber = 0 Then Execute_VariousShutdownRoutines = True
 
 L0:
         On Error Resume Next
