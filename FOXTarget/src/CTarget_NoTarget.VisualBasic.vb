@@ -47,7 +47,7 @@ Partial Public Class CTarget_NoTarget
     If objAction Is Nothing Then GoTo CleanUp
     If mobjSound Is Nothing Then GoTo CleanUp
 
-    ' CleanUp puts back this saved cursor on every exit.
+    ' CleanUp puts back this saved cursor on every later exit.
     objCursor = Cursor.Current
     Cursor.Current = Cursors.WaitCursor
 
@@ -127,7 +127,7 @@ Partial Public Class CTarget_NoTarget
 CleanUp:
     On Error Resume Next
 
-    Cursor.Current = objCursor
+    If Not objCursor Is Nothing Then Cursor.Current = objCursor
 
     If Not mobjDiag Is Nothing Then
       If mobjDiag.IsTraceOn Then mobjDiag.AddTraceExit(System.Reflection.MethodBase.GetCurrentMethod, 0)
@@ -372,6 +372,8 @@ ErrorHandler:
     Next
 
     vbNETResult = Me.CompileExecuteCode(vbNETCode, intNETTimeout, "VisualBasic")
+    ' A compile error or a timeout is recorded through Error_Action and returns False.
+    Execute_VBNET = Not mobjRunSettings.Error_Action.ErrorOccurred
 
 CleanUp:
     On Error Resume Next
@@ -402,6 +404,8 @@ ErrorHandler:
     End If
 
     MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNum, strErrDesc)
+
+    mobjRunSettings.Error_Action.SetUnexpectedError(lngErrNum, strErrDesc, System.Reflection.MethodBase.GetCurrentMethod)
 
     GoTo CleanUp
 
