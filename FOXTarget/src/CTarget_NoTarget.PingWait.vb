@@ -474,8 +474,8 @@ ExitFunctionNow:
             End If
         End If
 
-        ' Only the validation failures above set mblnError. A wait that ends without the awaited
-        ' result does not fail the script here.
+        ' Only the validation failures above and ErrHandler set mblnError. A wait that ends
+        ' without the awaited result does not fail the script here.
         If (mblnError = True) Then
             mobjRunSettings.Error_Action.SetError(genmActionErrorType.FailScript, System.Reflection.MethodBase.GetCurrentMethod, mstrErrMsg, )
         End If
@@ -499,8 +499,8 @@ ExitFunctionNow:
         End If
         Exit Function
 
-' The error is logged and execution resumes at the statement after the one that failed, so the
-' method continues with whatever values were already set.
+' The error is logged and execution resumes at ExitFunctionNow, so the cleanup runs, the error
+' is set as the action error and the method returns False.
 ErrHandler:
 
         Dim num As Integer = Err.Number
@@ -513,7 +513,9 @@ ErrHandler:
 
         FOXDiag.modDiag.MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, num, Desc)
 
-        Resume Next
+        mstrErrMsg = Desc
+        mblnError = True
+        Resume ExitFunctionNow
 
     End Function
 
