@@ -267,7 +267,7 @@ ErrHandler:
 
         With objAction.ExtProp
             If .PropertyExists("WAITFORSERVICE_SERVICE") Then strService = .Value("WAITFORSERVICE_SERVICE")
-            If .PropertyExists("WAITFORSERVICE_SERVICE") Then eWaitForServiceWaitFor = DirectCast(.Value("WAITFORSERVICE_WAITFOR"), FOXEnum.genmWaitForServiceWaitFor)
+            If .PropertyExists("WAITFORSERVICE_WAITFOR") Then eWaitForServiceWaitFor = DirectCast(.Value("WAITFORSERVICE_WAITFOR"), FOXEnum.genmWaitForServiceWaitFor)
             If .PropertyExists("TIMING") Then eTiming = DirectCast(.Value("TIMING"), FOXEnum.genmTiming)
             If eTiming = FOXEnum.genmTiming.TIMING_CUSTOM Then
                 If .PropertyExists("CUSTOMWAITTIME") Then dblCustomWaitTime = .Value("CUSTOMWAITTIME")
