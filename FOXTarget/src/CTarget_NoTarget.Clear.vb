@@ -297,9 +297,9 @@ ERROR_HANDLER:
         ' Display Diag message if necessary
         MyPrintErr(MethodBase.GetCurrentMethod(), lngErrNum, strErrDescription)
 
-        ' Resume Next continues with the statement after the one that raised the error, so the
-        ' remaining steps run once the error has been traced.
-        Resume Next
+        ' Resuming at CLEAN_UP skips the remaining steps once the error has been traced, so the
+        ' result stays False.
+        Resume CLEAN_UP
 
     End Function
 
@@ -770,9 +770,9 @@ ERROR_HANDLER:
         ' Display Diag message if necessary
         MyPrintErr(MethodBase.GetCurrentMethod(), intErrNum, strErrDesc)
 
-        ' Resume Next continues after the failing statement, so the loops carry on and the return
-        ' value depends on whether the end of the Select is reached.
-        Resume Next
+        ' Resuming at CLEAN_UP stops the loops once the error has been traced, so the return
+        ' value stays False.
+        Resume CLEAN_UP
 
     End Function
 
