@@ -46,7 +46,7 @@ ErrorHandler:
         Dim strErrDesc As String = Err.Description
         If Not mobjDiag Is Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod, lngErrNum, strErrDesc, 0, genmTraceLineColor.genmTraceLineColorError, -1)
         MyPrintErr(MethodBase.GetCurrentMethod, lngErrNum, strErrDesc)
-        Resume Next
+        Resume Function_Exit
     End Function
 
 End Class
