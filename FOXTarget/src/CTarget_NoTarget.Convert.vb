@@ -564,7 +564,8 @@ Error_Handler:
             End If
         End If
         Call MyPrintErr(MethodBase.GetCurrentMethod(), lngErrorNumber, strErrorDescription)
-        Resume Next
+        mobjRunSettings.Error_Action.SetError(genmActionErrorTypeInvalidParameter, MethodBase.GetCurrentMethod(), strErrorDescription, False)
+        Resume Clean_Up
     End Sub
 
     ''' <summary>
@@ -736,7 +737,8 @@ Error_Handler:
             End If
         End If
         Call MyPrintErr(MethodBase.GetCurrentMethod(), lngErrorNumber, strErrorDescription)
-        Resume Next
+        mobjRunSettings.Error_Action.SetError(genmActionErrorTypeInvalidParameter, MethodBase.GetCurrentMethod(), strErrorDescription, False)
+        Resume Clean_Up
     End Sub
 
     ''' <summary>
