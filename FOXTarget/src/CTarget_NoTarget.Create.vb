@@ -611,7 +611,7 @@ EH:
             Application.DoEvents()
 
             'Must still be allowed to run and the break button must not be clicked
-            If mobjRunSettings.RunState <> genmRunState.DESIGNMODE AndAlso mobjRunSettings.RunState <> genmRunState.IDLE OrElse mobjRunSettings.BreakButtonClicked Then
+            If mobjRunSettings.RunState = genmRunState.DESIGNMODE OrElse mobjRunSettings.RunState = genmRunState.IDLE OrElse mobjRunSettings.BreakButtonClicked Then
                If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "ABORT: Record Processing Halted by User", 1, 0, True, genmTraceLineColor.FORCE_RED, True, False, -1)
                Exit For
             End If
