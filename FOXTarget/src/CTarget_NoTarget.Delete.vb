@@ -214,7 +214,7 @@ ErrorHandler:
                 ' Column 1 is never examined or deleted. A column counts as empty only when every
                 ' row holds "". Example: with 4 columns and 3 rows where only column 3 is blank in
                 ' every row, the list gets that one column name. With no rows at all, every column
-                ' from 2 up is collected.
+                ' from 2 up counts as empty. Collecting stops once only two columns would remain.
                 For lngColumn = 2 To lngColumns
                     blnFoundEmptyCell = True
                     For lngRow = 1 To lngRows
@@ -224,7 +224,7 @@ ErrorHandler:
                             Exit For
                         End If
                     Next
-                    If blnFoundEmptyCell = True Then
+                    If blnFoundEmptyCell = True AndAlso lngColumns - colColumns.Count > 2 Then
                         ' Names are only collected here and deleted in one call after the scan, so
                         ' the column indexes stay valid while scanning.
                         colColumns.Add(objList.Columns(lngColumn).ColumnName)
