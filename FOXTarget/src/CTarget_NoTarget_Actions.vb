@@ -168,6 +168,7 @@ Partial Public Class CTarget_NoTarget
                 strPhoneNumberAccount = Replace(strFormat, objPhoneCarrierDefs.PHONE_NUMBER_TOKEN, strPhoneNumberAccount)
                 If Trim(strPhoneNumberAccount) = "" Then
                     strTranslatedTo = "At least one email address must be entered in the 'To' field."
+                    booAllAccountsFoundAndLoggedIn = False
                 Else
                     'Get the message text
                     strMessageTranslatedText = .Value(mobjConst.GetConst(genm.ACTION_TEXT_TEXTMESSAGE_GENERALESSAGE))
