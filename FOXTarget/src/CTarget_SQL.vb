@@ -609,7 +609,7 @@ L1:
                                 venmListWriteType = genmListWriteType.ACCDB
                             ElseIf strFile.ToUpper.EndsWith(".CSV") = True Then
                                 venmListWriteType = genmListWriteType.CSV
-                            ElseIf strFile.ToUpper.EndsWith("XLS") = True OrElse strFile.ToUpper.EndsWith(".XLSX") = True Then
+                            ElseIf strFile.ToUpper.EndsWith(".XLS") = True OrElse strFile.ToUpper.EndsWith(".XLSX") = True Then
                                 venmListWriteType = genmListWriteType.EXCEL
                             End If
                             If objList.WriteListToFile(venmListWriteType, strFile, blnOverwrite,,, strSheetName) = False Then
@@ -636,7 +636,7 @@ L1:
         Dim lngErrNum As Integer = Err.Number
         Dim strErrDesc As String = Err.Description
         MyPrintErr(Reflection.MethodBase.GetCurrentMethod, lngErrNum, strErrDesc)
-        mobjDiag.AddTraceErr(Reflection.MethodBase.GetCurrentMethod, lngErrNum, strErrDesc)
+        If mobjDiag IsNot Nothing Then mobjDiag.AddTraceErr(Reflection.MethodBase.GetCurrentMethod, lngErrNum, strErrDesc)
         Resume Next
     End Function
 
