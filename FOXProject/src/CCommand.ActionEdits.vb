@@ -85,7 +85,7 @@ ErrorHandler:
                 objClonedProject.Copy(objLinkedProject)
                 ' The entry is re-added before the import runs again, which reverses Execute's
                 ' order.
-                mobjProject.LinkedProjects.AddLinkedProjectByObject(objLinkedProject, True)
+                mobjProject.LinkedProjects.AddLinkedProjectByObject(objClonedProject, True)
                 objLinkedProject.OpenProject()
                 Dim objProjectImport As New CProjectImport(objLinkedProject.Project, objLinkedProject.ImportInfo, mobjProject, True)
                 objProjectImport.Execute()
@@ -356,15 +356,14 @@ ErrorHandler:
             mobjTask = objTask
 
             mdictActionInfo = New Dictionary(Of structActionInfo, CAction)
-            'virtual undo
-            mintLastSelected = SelectedActionsIndexes.Item(SelectedActionsIndexes.Count - 1)
-
             ' Sort reorders the caller's own list, and mlstSelectedIndexes is that same list.
             ' Ascending order matters for Undo, which reinserts each copy at its recorded index in
             ' the order the copies were added. Deleting 3 and 5 and then reinserting at 3 and then
             ' 5 puts both back where they were.
             SelectedActionsIndexes.Sort()
             mlstSelectedIndexes = SelectedActionsIndexes
+            'virtual undo
+            mintLastSelected = SelectedActionsIndexes.Item(SelectedActionsIndexes.Count - 1)
 
             Dim objActionInfo As structActionInfo
             Dim objAction As CAction
