@@ -751,8 +751,8 @@ Partial Public Class CCommand
             ElseIf intDiff < 0 Then
                 mobjProject.LiveStack.AdjustActionPtrsAfterMoveUp(mobjTask.TaskName, intStartIndexForv, intEndIndexForv, mlstActionIndexesToBeSelected.Count(), intDiff * -1)
                 mobjProject.TestStack.AdjustActionPtrsAfterMoveUp(mobjTask.TaskName, intStartIndexForv, intEndIndexForv, mlstActionIndexesToBeSelected.Count(), intDiff * -1)
+                mobjProject.LoopTrackers.HandleResetLoop(mlstActionIndexesToBeSelected, intStartIndexForv, intEndIndexForv, intDiff, mobjTask.TaskName, mdicOrignalLoop, genmClipboardActionType.genmClipboardUndoMoveActions)
             End If
-            mobjProject.LoopTrackers.HandleResetLoop(mlstActionIndexesToBeSelected, intStartIndexForv, intEndIndexForv, intDiff, mobjTask.TaskName, mdicOrignalLoop, genmClipboardActionType.genmClipboardUndoMoveActions)
 
             On Error Resume Next
             llstClipboard = Nothing
