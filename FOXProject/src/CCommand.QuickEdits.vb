@@ -23,13 +23,13 @@ Partial Public Class CCommand
         Dim mstrNewEmulatorConnectionID As String = String.Empty
         ''' <summary>
         ''' Maps a step position to the letter it had before Execute. It is filled only by Execute
-        ''' and read by Undo, and nothing in this class clears it, so entries accumulate across
-        ''' calls.
+        ''' and read by Undo, and Execute clears it before filling it, so it holds only the latest
+        ''' call's entries.
         ''' </summary>
         Dim mdicOrignalEmulatorConnectionID As Dictionary(Of Integer, String)
         ''' <summary>
         ''' Positions that Execute actually changed, in the order they appear in mlstActionIndexes.
-        ''' The list is empty when nothing changed, and nothing in this class clears it.
+        ''' The list is empty when nothing changed, and Execute clears it before filling it.
         ''' </summary>
         Dim mlstActionIndexesToBeSelected As List(Of Integer)
         Friend Function ItemType() As genmUndoItemType
@@ -120,6 +120,8 @@ L1:
             Dim strExistingEmulatorConnectionID As String = String.Empty
             Dim objAction As CAction = Nothing
             On Error GoTo L0
+            mdicOrignalEmulatorConnectionID.Clear()
+            mlstActionIndexesToBeSelected.Clear()
 
             ' Indexes are positions in mobjTask. Steps of any other technology are passed over
             ' without being recorded or selected. An empty index list changes nothing, leaves the
@@ -271,6 +273,8 @@ L1:
             Dim strExistingExcelConnectionID As String = String.Empty
             Dim objAction As CAction = Nothing
             On Error GoTo L0
+            mdicOrignalExcelConnectionID.Clear()
+            mlstActionIndexesToBeSelected.Clear()
 
             For Each ActionIndex As Integer In mlstActionIndexes
                 objAction = mobjTask(ActionIndex)
@@ -408,6 +412,8 @@ L1:
             Dim strExistingFtpConnectionID As String = String.Empty
             Dim objAction As CAction = Nothing
             On Error GoTo L0
+            mdicOrignalFtpConnectionID.Clear()
+            mlstActionIndexesToBeSelected.Clear()
 
             For Each ActionIndex As Integer In mlstActionIndexes
                 objAction = mobjTask(ActionIndex)
@@ -542,6 +548,8 @@ L1:
             Dim strExistingNWCConnectionID As String = String.Empty
             Dim objAction As CAction = Nothing
             On Error GoTo L0
+            mdicOrignalNWCConnectionID.Clear()
+            mlstActionIndexesToBeSelected.Clear()
 
             For Each ActionIndex As Integer In mlstActionIndexes
                 objAction = mobjTask(ActionIndex)
@@ -676,6 +684,8 @@ L1:
             Dim strExistingPdfConnectionID As String = String.Empty
             Dim objAction As CAction = Nothing
             On Error GoTo L0
+            mdicOrignalPdfConnectionID.Clear()
+            mlstActionIndexesToBeSelected.Clear()
 
             For Each ActionIndex As Integer In mlstActionIndexes
                 objAction = mobjTask(ActionIndex)
@@ -809,6 +819,8 @@ L1:
             Dim strExistingSlackConnectionID As String = String.Empty
             Dim objAction As CAction = Nothing
             On Error GoTo L0
+            mdicOrignalSlackConnectionID.Clear()
+            mlstActionIndexesToBeSelected.Clear()
 
             For Each ActionIndex As Integer In mlstActionIndexes
                 objAction = mobjTask(ActionIndex)
