@@ -147,6 +147,8 @@ Procedure_Error:
 			Dim strLetter As String = String.Empty
 			Dim objAction As CAction = Nothing
 			On Error GoTo Procedure_Error
+			mdicOrignalSQLConnectionID.Clear()
+			mlstActionIndexesToBeSelected.Clear()
 			' Indexes are positions in mobjTask at the time of Execute. Undo reuses the same
 			' positions, so they only line up while the task's actions keep their order.
 			For Each intIndex As Integer In mlstActionIndexes
