@@ -456,6 +456,15 @@ ERROR_HANDLER:
 								Else
 									mobjToProject.SQLConnections.DeleteSQLConnection(mobjFromProject.SQLConnections.SQLConnection(CType(item, String)).Letter)
 								End If
+							Case genmViewCenterView.genmvwNWCConnections
+								If mblnLinkedProject Then
+									Dim objNWCConnection = mobjToProject.NWCConnections.NWCConnection(CType(item, String))
+									If objNWCConnection.LinkedToProject AndAlso objNWCConnection.LinkedProject = mobjFromProject.ProjectName & ".rpa" Then
+										mobjToProject.NWCConnections.DeleteNWCConnection(CType(item, String))
+									End If
+								Else
+									mobjToProject.NWCConnections.DeleteNWCConnection(mobjFromProject.NWCConnections.NWCConnection(CType(item, String)).Letter)
+								End If
 							' Undo removes only the picked tasks. Called tasks that Execute copied
 							' along with them stay in the target project.
 							Case genmViewCenterView.genmvwTasksView
