@@ -241,8 +241,9 @@ ErrorHandler:
 
 #Region "Edit Command Class"
     ''' <summary>
-    ''' Undo step for an edit of one deployment button. Execute and Undo set which button text
-    ''' GetSelection reports: the new text after Execute, the original text after Undo.
+    ''' Undo step for an edit of one deployment button. Undo puts the original values back on the
+    ''' live button and a later Execute the edited ones. GetSelection reports the new text after
+    ''' Execute, the original text after Undo.
     ''' </summary>
     Friend Class CDeploymentButton_Edit
         Implements ICommand
@@ -252,6 +253,8 @@ ErrorHandler:
         Private mobjProject As CProject
         Private mobjOriginalButton As CPackage_Button
         Private mobjNewButton As CPackage_Button
+        Private mstrOriginalButtonGUID As String = ""
+        Private mobjEditedButton As CPackage_Button
         ''' <summary>
         ''' Starts empty, so GetSelection before any Execute or Undo returns a single empty string.
         ''' </summary>
@@ -267,6 +270,7 @@ ErrorHandler:
             On Error GoTo ErrorHandler
 
             mobjProject = objProject
+            mstrOriginalButtonGUID = objOriginalButtonGUID
             ' The snapshot is a fresh instance filled by Copy, so it is a separate object from the
             ' live button found by GUID.
             mobjOriginalButton = New CPackage_Button()
@@ -296,6 +300,11 @@ ErrorHandler:
         Friend Sub Execute() Implements ICommand.Execute
             On Error GoTo ErrorHandler
 
+            ' Puts back the edited values that Undo replaced, if Undo has run.
+            If mobjEditedButton IsNot Nothing Then
+                mobjProject.IntegrationPackage.PackageButtons.ItemByGUID(mstrOriginalButtonGUID).Copy(mobjEditedButton)
+            End If
+
             ' CCommand.Execute calls this before RaiseEvents, so the refresh sees the new text.
             mstrSelectionName = mobjNewButton.ButtonText
 
@@ -307,6 +316,13 @@ ErrorHandler:
 
         Friend Sub Undo() Implements ICommand.Undo
             On Error GoTo ErrorHandler
+
+            Dim objLiveButton As CPackage_Button = mobjProject.IntegrationPackage.PackageButtons.ItemByGUID(mstrOriginalButtonGUID)
+
+            ' Keeps the edited values for a later Execute, then restores the original values.
+            mobjEditedButton = New CPackage_Button()
+            mobjEditedButton.Copy(objLiveButton)
+            objLiveButton.Copy(mobjOriginalButton)
 
             ' CCommand.Undo calls this before RaiseEvents, so the refresh sees the original text.
             mstrSelectionName = mobjOriginalButton.ButtonText
