@@ -329,6 +329,8 @@ ErrorHandler:
 
             mobjProject.Variables.UpdateVariable(mstrNewName, mstrOldName, mvenmOldVariableType, mobjOldValue, mstrOldNote, mvenmOldCulture, True)
 
+            mstrVariableToSelect = mstrOldName
+
             On Error Resume Next
             Exit Sub
 
@@ -466,7 +468,7 @@ ErrorHandler:
                 'esta linea es necesaria para destruir la referencia que hay actualmente con el objeto miembro del FOXViewers y FOXViewer
                 objNewVariable.Copy(objVariable)
 
-                mobjProject.Variables.AddVariableByObject(objVariable, True)
+                mobjProject.Variables.AddVariableByObject(objNewVariable, True)
             Next
 
             On Error Resume Next
