@@ -512,10 +512,13 @@ ERROR_HANDLER:
       On Error GoTo ERROR_HANDLER
       Me.mlstActionIndexesToBeSelected = New List(Of Integer)()
       ' All before actions are removed first, so the after indexes refer to the task without them.
-      ' Each pointer shift runs before its deletion, while the index still names that action.
+      ' Each pointer shift runs before its deletion, at the line the action holds once the earlier
+      ' before actions, which sit on lower lines, are gone.
+      Dim intDeletedCount As Integer = 0
       For Each thisKvp In Me.mdictBeforeActionInfo
-        Me.mobjProject.LiveStack.AdjustActionPtrsAfterDelete(mobjTask, New List(Of Integer)({thisKvp.Key.intIndex}), False)
+        Me.mobjProject.LiveStack.AdjustActionPtrsAfterDelete(mobjTask, New List(Of Integer)({thisKvp.Key.intIndex - intDeletedCount}), False)
         mobjTask.DeleteSpecificAction(thisKvp.Value.GUID)
+        intDeletedCount += 1
       Next
       For Each thisAfterKvp As KeyValuePair(Of CAction, CCommand.structActionInfo) In Me.mdictAfterActions
         Me.mobjTask.AddAction(thisAfterKvp.Key, thisAfterKvp.Value.intIndex, False)
@@ -684,6 +687,8 @@ ERROR_HANDLER:
       Dim objAction As CAction = Nothing
 
       On Error GoTo ERROR_HANDLER
+      mlstActionIndexesToBeSelected = New List(Of Integer)()
+      mdicOrignalEmailConnectionID = New Dictionary(Of Integer, String)
 
       ' Actions are identified by index, not GUID, so the task's order must not change between
       ' Execute and Undo.
