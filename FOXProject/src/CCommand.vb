@@ -174,9 +174,9 @@ ErrorHandler:
         Cursor.Show()
 
         'Execute command, restore cursor == execute command should be in charge of resetting cursor
+        On Error GoTo CommandError
         objCurrentCommand.Execute()
-        ' The handler resumes at the next statement. A command that raises therefore still gets
-        ' the cursor restored and is still pushed onto the undo stack.
+        On Error GoTo ErrorHandler
         Cursor.Current = objCursor
 
         'Empty portions of stack that box become too big
@@ -215,6 +215,13 @@ ErrorHandler:
         'Fire events
         RaiseEvents(objCurrentCommand)
 
+        Exit Sub
+CommandError:
+        ' A command that raises gets the cursor restored and goes back on the execute stack; it is
+        ' not pushed onto the undo stack.
+        MyPrintErr(MethodBase.GetCurrentMethod, Err.Number, Err.Description)
+        Cursor.Current = objCursor
+        mobjExecuteStack.Push(objCurrentCommand)
         Exit Sub
 ErrorHandler:
         MyPrintErr(MethodBase.GetCurrentMethod, Err.Number, Err.Description) ' On Error: An unaccounted for error has occurred.
@@ -279,6 +286,12 @@ ErrorHandler:
 
         'Execute command
         Execute()
+        ' Execute puts a command that raised back on the execute stack. A new command was never
+        ' done, so it is not kept there for redo.
+        If mobjExecuteStack.Count > 0 Then
+            mobjExecuteStack.Clear()
+            RaiseEvent EnableRedoButton(False)
+        End If
 
         Exit Sub
 ErrorHandler:
@@ -307,10 +320,10 @@ ErrorHandler:
         Cursor.Show()
 
         'Undo command
+        On Error GoTo CommandError
         objCurrentCommand.Undo()
+        On Error GoTo ErrorHandler
 
-        ' As in Execute, an error in the command's Undo still moves it to the execute stack,
-        ' because the handler resumes here.
         Cursor.Current = objCursor
 
         'Push into execute stack
@@ -330,6 +343,13 @@ ErrorHandler:
         'Fire events
         RaiseEvents(objCurrentCommand)
 
+        Exit Sub
+CommandError:
+        ' As in Execute, an error in the command's Undo restores the cursor and puts the command
+        ' back on the undo stack instead of moving it to the execute stack.
+        MyPrintErr(MethodBase.GetCurrentMethod, Err.Number, Err.Description)
+        Cursor.Current = objCursor
+        mobjUndoStack.Push(objCurrentCommand)
         Exit Sub
 ErrorHandler:
         MyPrintErr(MethodBase.GetCurrentMethod, Err.Number, Err.Description) ' On Error: An unaccounted for error has occurred.
