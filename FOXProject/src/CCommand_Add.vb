@@ -492,9 +492,11 @@ ErrorHandler:
 
         ''' <summary>
         ''' This is the same list reference the caller passed in. Later changes the caller makes to
-        ''' that list are seen by Execute, Undo and GetSelection.
+        ''' that list are seen by Execute and GetSelection. Undo walks only the connections the last
+        ''' Execute added.
         ''' </summary>
         Private mlstNWCConnections As List(Of IxsaZo.CNWCConnection)
+        Private mlstAddedNWCConnections As New List(Of IxsaZo.CNWCConnection)
 
         Friend Function ItemType() As genmUndoItemType Implements ICommand.ItemType
             On Error GoTo ErrorHandler
@@ -530,12 +532,14 @@ ErrorHandler:
         Friend Sub Execute() Implements ICommand.Execute
             On Error GoTo ErrorHandler
 
+            mlstAddedNWCConnections.Clear()
             For Each objNWCConnection In mlstNWCConnections
                 With mobjProject.NWCConnections
                     ' A connection is added only when GetNextAvailableLetter returns True for its
                     ' letter. Otherwise it is skipped, and the loop moves on to the next one.
                     If .GetNextAvailableLetter(objNWCConnection.Letter, "") = True Then
                         mobjProject.NWCConnections.AddNWCConnectionByObject(objNWCConnection)
+                        mlstAddedNWCConnections.Add(objNWCConnection)
                     End If
                 End With
             Next objNWCConnection
@@ -552,8 +556,8 @@ ErrorHandler:
         Friend Sub Undo() Implements ICommand.Undo
             On Error GoTo ErrorHandler
 
-            For Each objNWCConnection In mlstNWCConnections
-                ' Deletes by each stored letter, in list order.
+            For Each objNWCConnection In mlstAddedNWCConnections
+                ' Deletes by the letter of each connection Execute added, in list order.
                 mobjProject.NWCConnections.DeleteNWCConnection(objNWCConnection.Letter)
             Next objNWCConnection
 
