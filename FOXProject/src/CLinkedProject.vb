@@ -363,9 +363,12 @@ LOCAL_ERROR:
             ' The dictionary and both lists are rebuilt, so changing this copy's flags or
             ' lists leaves the source unchanged. The module entries themselves are added as
             ' they are, not cloned.
+            ' A source without an import map gives a copy without one. Other errors are logged
+            ' and execution resumes at the next statement, so Copy returns True whenever the
+            ' source is not Nothing, even if a step here raised.
+            Me.ImportInfo = Nothing
+            If .ImportInfo IsNot Nothing Then
             Me.ImportInfo = New Dictionary(Of genmViewCenterView, Tuple(Of List(Of Object), List(Of Boolean)))
-            ' Errors are logged and execution resumes at the next statement, so Copy returns
-            ' True whenever the source is not Nothing, even if a step here raised.
             For Each eVC In .ImportInfo.Keys
                 Dim objTuple2 As New Tuple(Of List(Of Object), List(Of Boolean))(New List(Of Object), New List(Of Boolean))
                 For intMODULE As Integer = 0 To .ImportInfo(eVC).Item1.Count - 1
@@ -374,6 +377,7 @@ LOCAL_ERROR:
                 Next intMODULE
                 Me.ImportInfo.Add(eVC, objTuple2)
             Next eVC
+            End If
             ' These objects and LanguageEngine are shared with the source, not duplicated.
             ' Diag is not copied.
             Me.Dirty = objSourceLinkedProject.Dirty
