@@ -267,6 +267,7 @@ Err_Handler:
             mobjPublish.RequiresPublishing = True
         End If
 
+Exit_Handler:
         Exit Function
 
 Err_Handler:
@@ -275,9 +276,9 @@ Err_Handler:
 
         Call MyPrintErr(Reflection.MethodBase.GetCurrentMethod, intErrNum, strErrDescription)
 
-        ' Execution carries on after a logged error, so the event, the dirty flag and a True
-        ' result can still follow a failed add.
-        Resume Next
+        ' A logged error ends the add, so no event or flag follows it and the result stays
+        ' False.
+        Resume Exit_Handler
 
     End Function
 
