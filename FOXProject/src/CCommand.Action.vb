@@ -545,10 +545,13 @@ ERROR_HANDLER:
       On Error GoTo ERROR_HANDLER
       Me.mlstActionIndexesToBeSelected = New List(Of Integer)()
       ' Undo mirrors Execute: the after actions leave by GUID, then the saved before copies go
-      ' back at their original lines.
+      ' back at their original lines. As in Execute, each pointer shift allows for the after
+      ' actions already deleted from lower lines.
+      Dim intDeletedCount As Integer = 0
       For Each thisKvp In Me.mdictAfterActions
-        Me.mobjProject.LiveStack.AdjustActionPtrsAfterDelete(mobjTask, New List(Of Integer)({thisKvp.Value.intIndex}), False)
+        Me.mobjProject.LiveStack.AdjustActionPtrsAfterDelete(mobjTask, New List(Of Integer)({thisKvp.Value.intIndex - intDeletedCount}), False)
         mobjTask.DeleteSpecificAction(thisKvp.Key.GUID)
+        intDeletedCount += 1
       Next
       For Each thisBeforeKvp As KeyValuePair(Of CCommand.structActionInfo, CAction) In Me.mdictBeforeActionInfo
         Me.mobjTask.AddAction(thisBeforeKvp.Value, thisBeforeKvp.Key.intIndex, False)
