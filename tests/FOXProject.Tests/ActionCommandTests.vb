@@ -83,6 +83,33 @@ Public Class ActionCommandTests
     End Sub
 
     <Fact>
+    Public Sub EditingAnIfKeepsTheRunPointerOnItsAction()
+        Dim objProject As CProject = NewProject()
+        Dim objTask As CTask = objProject.CurrentTask
+        Dim objIf As CAction = NewAction("if", genmAction.actIf)
+        objIf.ExtProp.SetValue("IFGUID", "G1")
+        Dim objNext As CAction = NewAction("y")
+        objTask.AddAction(NewAction("x"), 1, False)
+        objTask.AddAction(objIf, 2, False)
+        objTask.AddAction(objNext, 3, False)
+        objProject.LiveStack.ResetToTopOfStartupTask()
+        objProject.LiveStack.GetTopStackItem.ActionPointer = 3
+        Dim fnPointerOnNext As Action = Sub() Assert.Equal(objTask.GetLineNoFromActionGUID(objNext.GUID), objProject.LiveStack.GetTopStackItem.ActionPointer)
+        For Each blnComplex As Boolean In {True, False}
+            Dim objEdited As New CAction
+            objEdited.Copy(objTask(2), True, True, False)
+            objEdited.ExtProp.SetValue("COMPLEX", blnComplex)
+            objProject.Command.RunNewCommand(New CCommand.CEditActionCommand(objProject, objTask, objEdited))
+            fnPointerOnNext()
+            objProject.Command.Undo()
+            fnPointerOnNext()
+            objProject.Command.Execute()
+        Next
+        Assert.Equal("x,if,y", Names(objTask))
+        fnPointerOnNext()
+    End Sub
+
+    <Fact>
     Public Sub MoveActionsDownAndBack()
         Dim objProject As CProject = NewProject()
         Paste(objProject, 0, "a", "b", "c", "d", "e")
