@@ -129,8 +129,11 @@ Public Class ActionCommandTests
         Dim objProject As CProject = NewProject()
         Paste(objProject, 0, "a", "b", "c", "d")
         Dim objTask As CTask = objProject.CurrentTask
+        Dim lstSelected As List(Of Integer) = Nothing
+        AddHandler objProject.ActionsInTaskModified, Sub(strGUID, lst) lstSelected = lst
         objProject.Command.RunNewCommand(New CCommand.CDeleteCommand(objProject, objTask, New List(Of Integer) From {3, 1}))
         Assert.Equal("b,d", Names(objTask))
+        Assert.Equal({2}, lstSelected)
         objProject.Command.Undo()
         Assert.Equal("a,b,c,d", Names(objTask))
     End Sub
