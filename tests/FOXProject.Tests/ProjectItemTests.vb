@@ -73,6 +73,8 @@ Public Class ProjectItemTests
     Public Sub VariablesAndCredentialsWithUndo()
         Dim objProject As CProject = ActionCommandTests.NewProject()
         Dim objCredential As FOXCore.CCredential = objProject.Credentials.CreateNewCredentialObject("Login")
+        Dim lstSelected As List(Of String) = Nothing
+        AddHandler objProject.ItemsViewModified, Sub(venmView, lst) lstSelected = lst
         With objProject.Command
             .RunNewCommand(New CCommand.CVariables_Add(objProject, "V1", genmVariableDataType.gintVTypeText, "one", "", genmLanguage.English))
             .RunNewCommand(New CCommand.CVariables_Edit(objProject, "V1", "V2", genmVariableDataType.gintVTypeText, "two", "", genmLanguage.English))
@@ -83,6 +85,7 @@ Public Class ProjectItemTests
             Assert.False(objProject.Credentials.ExistsByName("Login"))
             .Undo()
             Assert.Equal("one", objProject.Variables.VariableByName("V1").Value)
+            Assert.Equal({"V1"}, lstSelected)
             .RunNewCommand(New CCommand.CVariables_Delete(objProject, "V1"))
             Assert.False(objProject.Variables.VariableExists("V1"))
             .Undo()
