@@ -608,9 +608,11 @@ ErrorHandler:
         Private mobjProject As CProject
         ''' <summary>
         ''' This is the caller's list itself, not a copy. Later changes the caller makes to that
-        ''' list also change what Execute, Undo and GetSelection act on.
+        ''' list also change what Execute and GetSelection act on. Undo acts on the connections the
+        ''' last Execute added.
         ''' </summary>
         Private lstExcelConnections As List(Of MibeVik.CExcelConnection)
+        Private mlstAddedExcelConnections As New List(Of MibeVik.CExcelConnection)
 
         Friend Function ItemType() As genmUndoItemType Implements ICommand.ItemType
             On Error GoTo ErrorHandler
@@ -655,11 +657,13 @@ ErrorHandler:
 
             On Error GoTo ErrorHandler
 
+            mlstAddedExcelConnections.Clear()
             For Each ExcelConnection In lstExcelConnections
                 ' A connection is added only when GetNextAvailableLetter returns True for its
                 ' letter; the others are skipped without a log entry.
                 If mobjProject.ExcelConnections.GetNextAvailableLetter(ExcelConnection.Letter) Then
                     mobjProject.ExcelConnections.AddExcelConnectionByObject(ExcelConnection)
+                    mlstAddedExcelConnections.Add(ExcelConnection)
                 End If
             Next
 
@@ -681,8 +685,8 @@ ErrorHandler:
 
             On Error GoTo ErrorHandler
 
-            ' Deletes by every letter in the list, in list order.
-            For Each ExcelConnection In lstExcelConnections
+            ' Deletes by the letter of each connection Execute added, in list order.
+            For Each ExcelConnection In mlstAddedExcelConnections
                 mobjProject.ExcelConnections.DeleteExcelConnection(ExcelConnection.Letter)
             Next
 
