@@ -136,14 +136,15 @@ ErrorHandler:
 
     ''' <summary>
     ''' Adds a batch of existing account objects. The list is kept by reference, not copied.
-    ''' Execute, Undo and GetSelection all walk it again, so later changes the caller makes to the
-    ''' list change what they act on.
+    ''' Execute and GetSelection walk it again, so later changes the caller makes to the list
+    ''' change what they act on. Undo walks only the accounts the last Execute added.
     ''' </summary>
     Friend Class CEmailAccount_AddMultiple
         Implements IViewsCommand
 
         Private mobjProject As CProject
         Private mlstEmailAccounts As List(Of CEmailAccount)
+        Private mlstAddedEmailAccounts As New List(Of CEmailAccount)
 
         Friend Function ItemType() As genmUndoItemType Implements ICommand.ItemType
             On Error GoTo ErrorHandler
@@ -172,12 +173,14 @@ ErrorHandler:
 
         Friend Sub Execute() Implements ICommand.Execute
             On Error GoTo ErrorHandler
+            mlstAddedEmailAccounts.Clear()
             For Each objAccount As CEmailAccount In mlstEmailAccounts
                 ' An account for which this returns False is skipped but stays in the list. Undo
-                ' still deletes by its letter, and GetSelection still lists it.
+                ' leaves its letter alone, and GetSelection still lists it.
                 Dim blnFound As Boolean = mobjProject.EmailAccounts.GetNextAvailableLetter(objAccount.Letter)
                 If blnFound Then
                     mobjProject.EmailAccounts.AddEmailAccountByObject(objAccount)
+                    mlstAddedEmailAccounts.Add(objAccount)
                 End If
             Next
 
@@ -191,9 +194,9 @@ ErrorHandler:
 
         Friend Sub Undo() Implements ICommand.Undo
             On Error GoTo ErrorHandler
-            ' Letter is read when Undo runs, so whatever each object holds after Execute is the
-            ' letter that gets deleted.
-            For Each objEmailAccount In mlstEmailAccounts
+            ' Letter is read when Undo runs, so whatever each added object holds after Execute
+            ' is the letter that gets deleted.
+            For Each objEmailAccount In mlstAddedEmailAccounts
                 mobjProject.EmailAccounts.DeleteEmailAccount(objEmailAccount.Letter)
             Next
 
@@ -592,10 +595,11 @@ ErrorHandler:
 
         ''' <summary>
         ''' Adds a batch of existing connection objects. The list is kept by reference as given, and
-        ''' Execute and Undo both walk that same list.
+        ''' Execute walks that same list. Undo walks only the connections the last Execute added.
         ''' </summary>
         Private mobjProject As CProject
         Private mlstEmulatorConnections As List(Of CEmulatorConnection)
+        Private mlstAddedEmulatorConnections As New List(Of CEmulatorConnection)
 
 
         Friend Function ItemType() As genmUndoItemType Implements ICommand.ItemType
@@ -622,11 +626,13 @@ ErrorHandler:
 
         Friend Sub Execute() Implements ICommand.Execute
             On Error GoTo ErrorHandler
+            mlstAddedEmulatorConnections.Clear()
             For Each objEmulatorConnection In mlstEmulatorConnections
                 ' A connection for which this returns False is not added but stays in the list.
-                ' Undo still deletes by its letter.
+                ' Undo leaves its letter alone.
                 If mobjProject.EmulatorConnections.GetNextAvailableLetter(objEmulatorConnection.Letter) Then
                     mobjProject.EmulatorConnections.AddEmulatorConnectionByObject(objEmulatorConnection)
+                    mlstAddedEmulatorConnections.Add(objEmulatorConnection)
                 End If
 
             Next
@@ -641,7 +647,7 @@ ErrorHandler:
 
         Friend Sub Undo() Implements ICommand.Undo
             On Error GoTo ErrorHandler
-            For Each objEmulatorConnection As CEmulatorConnection In mlstEmulatorConnections
+            For Each objEmulatorConnection As CEmulatorConnection In mlstAddedEmulatorConnections
                 mobjProject.EmulatorConnections.DeleteEmulatorConnection(objEmulatorConnection.Letter)
             Next
 
