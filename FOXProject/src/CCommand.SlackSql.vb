@@ -18,14 +18,16 @@ Partial Public Class CCommand
 
     ''' <summary>
     ''' Undo entry for adding a batch of Slack connections at once. The list is kept by reference,
-    ''' not copied. Execute, Undo and GetSelection therefore act on whatever that list holds when
-    ''' they run, including changes the caller makes later.
+    ''' not copied. Execute and GetSelection therefore act on whatever that list holds when they
+    ''' run, including changes the caller makes later. Undo acts on the connections the last
+    ''' Execute added.
     ''' </summary>
     Friend Class CSlackConnection_AddMultiple
         Implements IViewsCommand
 
         Private mobjProject As CProject
         Private mlstSlackConnections As List (Of FOXTechSlack.CSlackConnection)
+        Private mlstAddedSlackConnections As New List (Of FOXTechSlack.CSlackConnection)
 
         Friend Function ItemType() As FOXEnum.genmUndoItemType _
             Implements ICommand.ItemType
@@ -72,10 +74,12 @@ Partial Public Class CCommand
             ' A connection is added only when GetNextAvailableLetter returns True for its letter.
             ' When it returns False the connection is skipped without any log entry. An empty list
             ' adds nothing.
+            mlstAddedSlackConnections.Clear()
             For Each objSlackConnection As FOXTechSlack.CSlackConnection In mlstSlackConnections
                 If mobjProject.SlackConnections. _
                         GetNextAvailableLetter(objSlackConnection.Letter, "") Then
                     mobjProject.SlackConnections.AddSlackConnectionByObject(objSlackConnection)
+                    mlstAddedSlackConnections.Add(objSlackConnection)
                 End If
             Next objSlackConnection
 
@@ -93,9 +97,9 @@ Partial Public Class CCommand
 
             On Error GoTo HandleError
 
-            ' Every entry in the list is deleted by its Letter as read at undo time, so the
-            ' objects' letters must match the ones they were added under.
-            For Each objSlackConnection As FOXTechSlack.CSlackConnection In mlstSlackConnections
+            ' Every entry that Execute added is deleted by its Letter as read at undo time, so
+            ' the objects' letters must match the ones they were added under.
+            For Each objSlackConnection As FOXTechSlack.CSlackConnection In mlstAddedSlackConnections
                 mobjProject.SlackConnections.DeleteSlackConnection(objSlackConnection.Letter)
             Next objSlackConnection
 
@@ -606,13 +610,15 @@ Partial Public Class CCommand
 
     ''' <summary>
     ''' Undo entry for adding a batch of SQL connections at once. The list is kept by reference, not
-    ''' copied, so later changes to the caller's list change what this command acts on.
+    ''' copied, so later changes to the caller's list change what this command acts on. Undo acts
+    ''' on the connections the last Execute added.
     ''' </summary>
     Friend Class CSQLConnection_AddMultiple
         Implements IViewsCommand
 
         Private mobjProject As CProject
         Private mlstSQLConnections As List (Of LandeZa.CSQLConnection)
+        Private mlstAddedSQLConnections As New List (Of LandeZa.CSQLConnection)
 
         Friend Function ItemType() As FOXEnum.genmUndoItemType _
             Implements ICommand.ItemType
@@ -654,10 +660,12 @@ Partial Public Class CCommand
 
             ' A connection is added only when GetNextAvailableLetter returns True for its letter.
             ' Otherwise it is skipped without any log entry.
+            mlstAddedSQLConnections.Clear()
             For Each objSQLConnection As LandeZa.CSQLConnection In mlstSQLConnections
                 If mobjProject.SQLConnections. _
                         GetNextAvailableLetter(objSQLConnection.Letter, "") Then
                     mobjProject.SQLConnections.AddSQLConnectionByObject(objSQLConnection)
+                    mlstAddedSQLConnections.Add(objSQLConnection)
                 End If
             Next objSQLConnection
 
@@ -675,8 +683,8 @@ Partial Public Class CCommand
 
             On Error GoTo HandleError
 
-            ' Every entry in the list is deleted by its Letter as read at undo time.
-            For Each objSQLConnection As LandeZa.CSQLConnection In mlstSQLConnections
+            ' Every entry that Execute added is deleted by its Letter as read at undo time.
+            For Each objSQLConnection As LandeZa.CSQLConnection In mlstAddedSQLConnections
                 mobjProject.SQLConnections.DeleteSQLConnection(objSQLConnection.Letter)
             Next objSQLConnection
 
