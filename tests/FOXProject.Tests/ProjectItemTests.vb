@@ -209,10 +209,13 @@ Public Class ProjectItemTests
         End With
     End Sub
 
+    ''' <summary>A quick edit repoints only its technology's steps; undo puts them back, and redo selects each changed step once.</summary>
     <Fact>
     Public Sub QuickEditRepointsOnlyTheConnectionsActions()
         Dim objProject As CProject = ActionCommandTests.NewProject()
         Dim objTask As CTask = objProject.CurrentTask
+        Dim lstSelected As List(Of Integer) = Nothing
+        AddHandler objProject.ActionsInTaskModified, Sub(strGUID, lst) lstSelected = lst
         For Each venmTechnology As genmTechnology In {genmTechnology.gentSQL, genmTechnology.actExcel}
             Dim objAction As New CAction With {.TargetTechnology = venmTechnology}
             objAction.ExtProp.SetValue("SQL_LETTER", "A")
@@ -222,6 +225,13 @@ Public Class ProjectItemTests
         Assert.Equal({"B", "A"}, objTask.Actions.Select(Function(objAction) CStr(objAction.ExtProp.Value("SQL_LETTER"))))
         objProject.Command.Undo()
         Assert.Equal("A", objTask(1).ExtProp.Value("SQL_LETTER"))
+        objProject.Command.Execute()
+        Assert.Equal({1}, lstSelected)
+        objProject.Command.RunNewCommand(New CCommand.CExcel_QuickEditConnection(objProject, "C", New List(Of Integer) From {1, 2}, objTask))
+        objProject.Command.Undo()
+        objProject.Command.Execute()
+        Assert.Equal({2}, lstSelected)
+        Assert.Equal("C", objTask(2).ExtProp.Value("EXCELLETTER"))
     End Sub
 
     <Fact>

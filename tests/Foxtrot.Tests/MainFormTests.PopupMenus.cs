@@ -243,7 +243,7 @@ namespace Foxtrot.Tests
             Directory.Delete(strFolder, true);
         }
 
-        /// <summary>The buttons popup adds a deployment button through its settings and edits its text; another Add gets its own GUID.</summary>
+        /// <summary>The buttons popup adds a deployment button through its settings and edits its text, which undo and redo take back and put again; another Add gets its own GUID.</summary>
         [Fact]
         public void ButtonsPopupAddsAndEditsADeploymentButton()
         {
@@ -258,6 +258,10 @@ namespace Foxtrot.Tests
                 AnswerDialog(frmDialog => Settings<CPackage_Button>(frmDialog).ButtonText = "Go");
                 Menu(frm, "mnuPopupButtonsEdit");
                 Assert.Equal("Go", colButtons.ItemByGUID(objButton.GUID).ButtonText);
+                Call(frm, "tbrMain_ItemClicked", ValleMex.ccToolbar.genmToolbarItemType.Button, "btnUndo", default(System.Drawing.Rectangle));
+                Assert.Equal("Start", objButton.ButtonText);
+                Call(frm, "tbrMain_ItemClicked", ValleMex.ccToolbar.genmToolbarItemType.Button, "btnRedo", default(System.Drawing.Rectangle));
+                Assert.Equal("Go", objButton.ButtonText);
                 AnswerDialog(frmDialog => { });
                 Menu(frm, "mnuPopupButtonsAdd");
                 Assert.Equal(2, colButtons.Cast<CPackage_Button>().Select(o => o.GUID).Distinct().Count());
