@@ -361,7 +361,7 @@ L0:
                 Case Else
                     mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.genmErrorFailed, System.Reflection.MethodBase.GetCurrentMethod, "Unknown Error.", False)
             End Select
-        Else
+        ElseIf intErrNumber = 0 Then
             blnReturn = True
         End If
 
@@ -376,7 +376,8 @@ L1:
         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, intErrNumber, strErrDescription, 0, FOXEnum.genmTraceLineColor.genmTraceLineColorError, -1)
         MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, intErrNumber, strErrDescription)
         ' Resume Next continues after the failing statement, so later steps run with whatever
-        ' values the variables already hold. blnReturn starts as False.
+        ' values the variables already hold. blnReturn starts as False and, once intErrNumber is
+        ' set here, stays False.
         Resume Next
 
     End Function
