@@ -35,8 +35,8 @@ Partial Public Class CTarget_NoTarget
 
     ''' <summary>
     ''' Zips each ";"-separated entry of the ZIP property, file or folder, into one archive. Returns
-    ''' True when the loop finishes or is stopped by the user. Any reported status error leaves it
-    ''' False.
+    ''' True when the loop finishes or is stopped by the user. Any reported status error or runtime
+    ''' error leaves it False.
     ''' </summary>
     Public Function Execute_Zip(ByRef objAction As FOXProject.CAction) As Boolean
         On Error Goto ErrorHandler
@@ -169,9 +169,10 @@ ErrorHandler:
         'Log Error and raise Alert
         If Not mobjDiag Is Nothing Then If mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodInfo.GetCurrentMethod(), intErrNumber, strErrDescription)
         modDiag.MyPrintErr(MethodInfo.GetCurrentMethod(), intErrNumber, strErrDescription)
-        ' Resume Next continues at the statement after the one that raised, so the loop and the
-        ' success assignment can still run.
-        Resume Next
+        mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.ErrAlert, MethodInfo.GetCurrentMethod(), strErrDescription)
+        ' Resume Cleanup skips the rest of the loop and the success assignment, so the result
+        ' stays False.
+        Resume Cleanup
     End Function
 
 #End Region
@@ -381,12 +382,13 @@ ErrorHandler:
         If objCompilerResults.Errors.Count > 0 Then
             'failed to compile
             For Each objError As System.CodeDom.Compiler.CompilerError In objCompilerResults.Errors
+                If objError.IsWarning Then Continue For
                 mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.ErrAlert, MethodInfo.GetCurrentMethod, _
                     "Line number " & ChrW(34) & objError.Line & ChrW(34) & " failed to compile, error number: " & ChrW(34) & _
                     objError.ErrorNumber & ChrW(34) & Environment.NewLine & Environment.NewLine & _
                         "Error message: " & ChrW(34) & objError.ErrorText & ChrW(34))
                 ' Leaving the loop here means only the first compiler error is reported. The
-                ' function then returns an empty string.
+                ' function then returns an empty string. Warnings alone let the script run.
                 GoTo Cleanup
             Next
         End If
@@ -411,7 +413,7 @@ ErrorHandler:
         With objProcess
             ' Both streams share one handler and one builder, so the returned text mixes stdout
             ' and stderr in the order the events arrive. These events are raised on threads other
-            ' than the caller's.
+            ' than the caller's, so the handler locks the builder while it appends.
             AddHandler .OutputDataReceived, AddressOf HandleDOSCommandOutput
             AddHandler .ErrorDataReceived, AddressOf HandleDOSCommandOutput
         End With
@@ -440,6 +442,7 @@ ErrorHandler:
             If Not mobjDiag Is Nothing Then If mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodInfo.GetCurrentMethod(), 0, "The execution timed out as it took more than " & intTimeout / 1000.0 & " seconds.")
             mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.ErrAlert, MethodInfo.GetCurrentMethod, "The execution timed out as it took more than " & intTimeout / 1000.0 & " seconds.")
             objProcess.Kill()
+            objProcess.WaitForExit()
             GoTo Cleanup
         Else
             If Not mobjDiag Is Nothing Then If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodInfo.GetCurrentMethod, "AFTER .objProcess complete.")
@@ -547,13 +550,17 @@ ErrorHandler:
             ' An unknown variable is not created. The message goes into the captured output that
             ' CompileExecuteCode returns, not into an action error.
             If mobjVariables.VariableExists(strVariable) = False Then
+                System.Threading.Monitor.Enter(mobjStringBuilder)
                 mobjStringBuilder.AppendLine("ERROR! The specified variable does not exist: " + strVariable)
+                System.Threading.Monitor.Exit(mobjStringBuilder)
             Else
                 mobjVariables.SetVariableValue(strVariable, strValue, True)
             End If
             intStart = Nothing : strVariable = Nothing : strValue = Nothing
         Else
+            System.Threading.Monitor.Enter(mobjStringBuilder)
             mobjStringBuilder.AppendLine(objOutput.Data)
+            System.Threading.Monitor.Exit(mobjStringBuilder)
         End If
 Cleanup:
         'log
