@@ -191,7 +191,7 @@ Partial Public Class CTarget_NoTarget
                     mstrProtocol = "http://"
                 Else
                     mstrProtocol = mstrURL.Substring(0, mstrURL.IndexOf("//")) & "//"
-                    mstrURL = mstrURL.ToString.Replace(mstrProtocol, "")
+                    mstrURL = mstrURL.Substring(mstrProtocol.Length)
                 End If
                 If mobjDiag IsNot Nothing Then If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "Aft -> Parsing URL")
 
