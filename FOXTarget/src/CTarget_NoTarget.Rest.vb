@@ -476,6 +476,17 @@ Partial Public Class CTarget_NoTarget
                 ' Err is read at once, before any further call can reset it.
                 Dim mintErrNum As Integer = Err.Number
                 Dim mstrErrDesc As String = Err.Description
+                ' A 4xx or 5xx answer comes as a WebException whose response holds the status; it
+                ' is read and the response closed.
+                Dim mobjErrResponse As System.Net.HttpWebResponse = TryCast(TryCast(reqErr, System.Net.WebException)?.Response, System.Net.HttpWebResponse)
+                If mobjErrResponse IsNot Nothing Then
+                    If mobjErrResponse.StatusDescription <> "" Then
+                        mstrStatusCode = mobjErrResponse.StatusCode & ": " & mobjErrResponse.StatusDescription
+                    Else
+                        mstrStatusCode = mobjErrResponse.StatusCode
+                    End If
+                    mobjErrResponse.Close()
+                End If
                 If mobjDiag IsNot Nothing Then If mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod(), 0, "err nbr = " & mintErrNum & " err desc = " & mstrErrDesc)
                 ' Request failures are reported through the save target, not as an action error.
                 ' The file gets an appended line, or the variable is overwritten, with the same
@@ -489,10 +500,10 @@ Partial Public Class CTarget_NoTarget
                 ElseIf menmRESTSaveTo = genmRESTSaveTo.genmRESTSaveTo_Variable Then
                     mobjVariables.SetVariableValue(mstrRESTSaveTo, "err nbr = " & mintErrNum & " err desc = " & mstrErrDesc)
                 End If
-                ' The status text is captured only after GetResponse returns. When the request
-                ' itself fails, this writes an empty status. It holds text only if the failure
-                ' came while reading the response.
-                If mintErrNum = 5 Then
+                ' The status variable is written when Err.Number is 5 or a status was read, from
+                ' the response or from the error response. A request that got no answer writes an
+                ' empty status.
+                If mintErrNum = 5 OrElse mstrStatusCode <> "" Then
                     If mblnRESTStatusCode Then
                         mobjVariables.SetVariableValue(mstrRESTStatusCode, mstrStatusCode)
                     End If
