@@ -458,9 +458,15 @@ Partial Public Class CTarget_NoTarget
                 Else
                     mstrStatusCode = mobjHttpWebResponse.StatusCode
                 End If
-                ' The response is always decoded as code page 1252, whatever charset the server
-                ' declares. A UTF-8 "é" arrives as two bytes and reads back as two characters.
+                ' The response is decoded with the charset the server declares, or as code page
+                ' 1252 when none is declared or it is not recognised.
                 mobjEncoding = System.Text.Encoding.GetEncoding(1252)
+                If mobjHttpWebResponse.ContentType IsNot Nothing AndAlso mobjHttpWebResponse.ContentType.ToLower.Contains("charset") AndAlso mobjHttpWebResponse.CharacterSet <> "" Then
+                    Try
+                        mobjEncoding = System.Text.Encoding.GetEncoding(mobjHttpWebResponse.CharacterSet)
+                    Catch exCharset As ArgumentException
+                    End Try
+                End If
                 Dim mobjStreamReaderObject As New System.IO.StreamReader(mobjHttpWebResponse.GetResponseStream, mobjEncoding)
                 mstrResponse = mobjStreamReaderObject.ReadToEnd
                 mobjStreamReaderObject.Close()
