@@ -541,11 +541,12 @@ Partial Public Class CTarget_NoTarget
             'Code Block:        Main Catch
             '****************************************************************************************************
         Catch ex As System.Exception
-            ' This only logs and prints; no action error is set here.
+            ' This logs, prints and sets the action error.
             Dim mintErrNum As Integer = Err.Number
             Dim mstrErrDesc As String = Err.Description
             If mobjDiag IsNot Nothing Then If mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod(), mintErrNum, mstrErrDesc)
             MyPrintErr(MethodBase.GetCurrentMethod(), mintErrNum, mstrErrDesc)
+            mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.genmActionErrorType_General, MethodBase.GetCurrentMethod(), mstrErrDesc)
             '****************************************************************************************************
             'End Code Block:    Main Catch
             '****************************************************************************************************
