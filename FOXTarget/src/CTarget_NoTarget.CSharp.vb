@@ -145,6 +145,8 @@ Partial Public Class CTarget_NoTarget
         Next
 
         strResult = CompileExecuteCode(strCSharpCode, intTimerValue, "CSharp")
+        ' A compile error or a timeout is recorded through Error_Action and returns False.
+        Execute_CSharp = Not mobjRunSettings.Error_Action.ErrorOccurred
 
         ' Storing the result
 Finish:
