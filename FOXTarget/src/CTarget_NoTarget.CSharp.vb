@@ -167,6 +167,7 @@ ErrHandler:
         strResult = "Error " + CStr(Err.Number) + ": " + Err.Description
         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod(), intErrNumber, strErrDescription, 0, FOXEnum.genmTraceLineColor.Red, -1)
         FOXDiag.MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod(), intErrNumber, strErrDescription)
+        mobjRunSettings.Error_Action.SetUnexpectedError(intErrNumber, strErrDescription, System.Reflection.MethodBase.GetCurrentMethod())
         GoTo Finish
 
     End Function

@@ -265,6 +265,8 @@ ErrorHandler:
 
         MyPrintErr(MethodBase.GetCurrentMethod(), intErrNumber, strErrDescription)
 
+        mobjRunSettings.Error_Action.SetUnexpectedError(intErrNumber, strErrDescription, MethodBase.GetCurrentMethod())
+
         GoTo CleanUp
 
     End Function
