@@ -31,6 +31,17 @@ Public Class ScriptTests
         Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
         Assert.Equal("sum 42", Value(objSession, "Output"))
     End Sub
+
+    <Fact>
+    Public Sub CSharp_ACompilerWarningLetsTheCodeRun()
+        Dim objSession = NewSession()
+        AddVariable(objSession, "Output")
+        Dim strCode As String = "class Script { static void Main() { int unused; System.Console.WriteLine(""ran""); } }"
+
+        Assert.True(objSession.Target.Target_None.Execute_CSharp(NewAction("CSHARPMETHOD", genmCSharpMethod.Code, "CSHARPTIMEOUT", "60",
+            "CSHARPCODE", strCode, "CSHARPSAVERESULT", True, "CSHARPSAVERESULTTO", "Output")), objSession.Run.RunSettings.Error_Action.ErrorDesc)
+        Assert.Equal("ran", Value(objSession, "Output"))
+    End Sub
     <Fact>
     Public Sub VBScript_RunsTheCodeAndReportsItsRuntimeError()
         Dim objSession = NewSession()
