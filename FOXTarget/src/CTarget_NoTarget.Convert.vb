@@ -250,8 +250,8 @@ ExitFunction:
 
         Exit Function
 
-' Resume Next continues with the statement after the one that failed. A traced error therefore
-' does not stop the action, and execution can still reach blnHandled = True.
+' Resuming at ExitFunction skips blnHandled = True once the error has been traced, so the
+' result stays False.
 Error_Handler:
 
         lngErrorNumber = Err.Number
@@ -264,7 +264,7 @@ Error_Handler:
         End If
 
         Call MyPrintErr(MethodBase.GetCurrentMethod(), lngErrorNumber, strErrorDescription)
-        Resume Next
+        Resume ExitFunction
 
     End Function
 
