@@ -11,7 +11,7 @@ Public Class EmailTests
     <Fact>
     Public Sub TextMessage_GoesThroughTheProjectsEmailAccountToTheCarriersGateway()
         Dim objSession = NewSession()
-        IO.File.WriteAllText(New FOXWin32.CWin32Helper().GetFoxtrotProgramDataFolder() & "PhoneCarriers.txt", "local|~PHONENUMBER~@localhost" & vbLf)
+        IO.File.WriteAllText(New FOXWin32.CWin32Helper().GetFoxtrotProgramDataFolder() & "PhoneCarriers.txt", "local|~PHONENUMBER~@localhost" & vbLf & "blank|" & vbLf)
         Dim objCredential As CCredential = objSession.Project.Credentials.CreateNewCredentialObject("Mail")
         objCredential.Username = "foxmail@localhost"
         objCredential.SetPassword("FoxMail-Pass1")
@@ -37,5 +37,11 @@ Public Class EmailTests
             Next
             Assert.Equal(1, intFound)
         End Using
+
+        ' A carrier whose format gives no address fails the action.
+        Assert.False(objSession.Target.Target_None.Execute_TextMessage(NewAction("EMAIL_LETTER", "M",
+            "ACTION_TEXT_PHONEDEFINDEXES", "0", "ACTION_TEXT_PHONENUMBERS", "blank", "ACTION_TEXT_PHONEEXTENSIONS", "foxmail",
+            "ACTION_TEXT_ENTIREPHONEFORMATS", "", "ACTION_TEXT_TEXTMESSAGE_GENERALESSAGE", "Run [%Mark] done")))
+        Assert.True(objSession.Run.RunSettings.Error_Action.ErrorOccurred)
     End Sub
 End Class

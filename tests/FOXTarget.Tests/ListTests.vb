@@ -133,4 +133,35 @@ Public Class ListTests
         objSession.Project.LookupLists.LookupList("Sales").GetLookupValueRowColumn(1, 2, strValue)
         Assert.Equal((1234567D).ToString("#,##0"), strValue)
     End Sub
+
+    <Fact>
+    Public Sub CreateListRow_AddsEveryAskedRowInARun()
+        Dim objSession = NewSession()
+        Dim objTable As New DataTable
+        objTable.Columns.Add("Name")
+        objSession.Project.LookupLists.CreateAndAddLookupList(objTable, "People", True)
+
+        Dim objAction = NewAction("CREATELISTROWLIST", "People", "CREATELISTROWROWAMOUNT", "3")
+        objAction.ActionType = FOXEnum.genmAction.CreateListRow
+        objSession.Project.AddTask("Main", FOXEnum.genmTaskType.taskNormal, "", "", "", False, False, False, False, False)
+        objSession.Project.CurrentTask.AddAction(objAction, 1, False)
+        objSession.Run.RunScriptProject()
+
+        Assert.Equal(3, objSession.Project.LookupLists.LookupList("People").RowCount)
+    End Sub
+
+    <Fact>
+    Public Sub DeleteListColumn_EmptyColumnsLeaveTheTwoColumnMinimum()
+        Dim objSession = NewSession()
+        Dim objTable As New DataTable
+        objTable.Columns.Add("A")
+        objTable.Columns.Add("B")
+        objTable.Rows.Add("", "")
+        objSession.Project.LookupLists.CreateAndAddLookupList(objTable, "Blank", True)
+
+        objSession.Target.Target_None.Execute_DeleteListColumn(NewAction("DELETELISTCOLUMNLIST", "Blank",
+            "DELETELISTCOLUMNPOSITION", FOXEnum.genmDeleteListColumnPosition.AllEmpty))
+
+        Assert.Equal(2, objSession.Project.LookupLists.LookupList("Blank").Columns.Count)
+    End Sub
 End Class
