@@ -450,23 +450,8 @@ Partial Public Class CTarget_NoTarget
 
                 'GET RESPONSE
                 mobjHttpWebResponse = TryCast(mobjHTTPRequest.GetResponse, System.Net.HttpWebResponse)
-                mstrStatusCode = String.Empty
-                If mobjHttpWebResponse.StatusDescription <> "" Then
-                    ' StatusCode joins as its number, giving for example "200: OK", or just "200"
-                    ' when the description is empty.
-                    mstrStatusCode = mobjHttpWebResponse.StatusCode & ": " & mobjHttpWebResponse.StatusDescription
-                Else
-                    mstrStatusCode = mobjHttpWebResponse.StatusCode
-                End If
-                ' The response is decoded with the charset the server declares, or as code page
-                ' 1252 when none is declared or it is not recognised.
-                mobjEncoding = System.Text.Encoding.GetEncoding(1252)
-                If mobjHttpWebResponse.ContentType IsNot Nothing AndAlso mobjHttpWebResponse.ContentType.ToLower.Contains("charset") AndAlso mobjHttpWebResponse.CharacterSet <> "" Then
-                    Try
-                        mobjEncoding = System.Text.Encoding.GetEncoding(mobjHttpWebResponse.CharacterSet)
-                    Catch exCharset As ArgumentException
-                    End Try
-                End If
+                mstrStatusCode = ResponseStatusText(mobjHttpWebResponse)
+                mobjEncoding = ResponseEncoding(mobjHttpWebResponse)
                 Dim mobjStreamReaderObject As New System.IO.StreamReader(mobjHttpWebResponse.GetResponseStream, mobjEncoding)
                 mstrResponse = mobjStreamReaderObject.ReadToEnd
                 mobjStreamReaderObject.Close()
@@ -486,11 +471,7 @@ Partial Public Class CTarget_NoTarget
                 ' is read and the response closed.
                 Dim mobjErrResponse As System.Net.HttpWebResponse = TryCast(TryCast(reqErr, System.Net.WebException)?.Response, System.Net.HttpWebResponse)
                 If mobjErrResponse IsNot Nothing Then
-                    If mobjErrResponse.StatusDescription <> "" Then
-                        mstrStatusCode = mobjErrResponse.StatusCode & ": " & mobjErrResponse.StatusDescription
-                    Else
-                        mstrStatusCode = mobjErrResponse.StatusCode
-                    End If
+                    mstrStatusCode = ResponseStatusText(mobjErrResponse)
                     mobjErrResponse.Close()
                 End If
                 If mobjDiag IsNot Nothing Then If mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod(), 0, "err nbr = " & mintErrNum & " err desc = " & mstrErrDesc)

@@ -663,25 +663,10 @@ PROC_ERR:
                 objResponse = TryCast(objRequest.GetResponse(), HttpWebResponse)
 
                 'Status Description Required?
-                sStatusCode = String.Empty
-                If objResponse.StatusDescription <> "" Then
-                    ' E.g. "200: OK". Converting the status enum to text yields its number, not
-                    ' its name, so a blank description gives just "200".
-                    sStatusCode = objResponse.StatusCode & ": " & objResponse.StatusDescription
-                Else
-                    sStatusCode = CStr(objResponse.StatusCode)
-                End If
+                sStatusCode = ResponseStatusText(objResponse)
 
                 'Add Output to Request
-                objEncoding = System.Text.Encoding.GetEncoding(1252)
-                If objResponse.ContentType IsNot Nothing AndAlso objResponse.ContentType.ToLower.Contains("charset") AndAlso objResponse.CharacterSet <> "" Then
-                    Try
-                        objEncoding = System.Text.Encoding.GetEncoding(objResponse.CharacterSet)
-                    Catch exCharset As ArgumentException
-                    End Try
-                End If
-                ' Decodes the body with the charset the response declares, or as code page 1252
-                ' when none is declared or it is not recognised.
+                objEncoding = ResponseEncoding(objResponse)
                 Dim objStreamReader As New StreamReader(objResponse.GetResponseStream, objEncoding)
                 sOutput = objStreamReader.ReadToEnd
                 objStreamReader.Close()
@@ -696,17 +681,12 @@ PROC_ERR:
             Catch ex As Exception
                 Dim strErrNumber As Integer = Err.Number()
                 Dim strErrDes As String = Err.Description()
-                Dim objWebEx As WebException = TryCast(ex, WebException)
-                If objWebEx IsNot Nothing AndAlso objWebEx.Response IsNot Nothing Then
-                    Dim objErrResponse As HttpWebResponse = TryCast(objWebEx.Response, HttpWebResponse)
-                    If objErrResponse IsNot Nothing Then
-                        If objErrResponse.StatusDescription <> "" Then
-                            sStatusCode = objErrResponse.StatusCode & ": " & objErrResponse.StatusDescription
-                        Else
-                            sStatusCode = CStr(objErrResponse.StatusCode)
-                        End If
-                    End If
-                    objWebEx.Response.Close()
+                ' A 4xx or 5xx answer comes as a WebException whose response holds the status; it
+                ' is read and the response closed.
+                Dim objErrResponse As HttpWebResponse = TryCast(TryCast(ex, WebException)?.Response, HttpWebResponse)
+                If objErrResponse IsNot Nothing Then
+                    sStatusCode = ResponseStatusText(objErrResponse)
+                    objErrResponse.Close()
                 End If
                 'trace if required
                 If Not mobjDiag Is Nothing Then
@@ -792,5 +772,28 @@ PROC_ERR:
 
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The status of a SOAP or REST response as text, e.g. "200: OK". Converting the status enum
+    ''' to text yields its number, not its name, so a blank description gives just "200".
+    ''' </summary>
+    Private Function ResponseStatusText(ByVal objResponse As HttpWebResponse) As String
+        If objResponse.StatusDescription <> "" Then Return objResponse.StatusCode & ": " & objResponse.StatusDescription
+        Return CStr(objResponse.StatusCode)
+    End Function
+
+    ''' <summary>
+    ''' The encoding for a SOAP or REST response body: the charset the response declares, or code
+    ''' page 1252 when none is declared or it is not recognised.
+    ''' </summary>
+    Private Function ResponseEncoding(ByVal objResponse As HttpWebResponse) As Encoding
+        If objResponse.ContentType IsNot Nothing AndAlso objResponse.ContentType.ToLower.Contains("charset") AndAlso objResponse.CharacterSet <> "" Then
+            Try
+                Return Encoding.GetEncoding(objResponse.CharacterSet)
+            Catch exCharset As ArgumentException
+            End Try
+        End If
+        Return Encoding.GetEncoding(1252)
+    End Function
 
 End Class
