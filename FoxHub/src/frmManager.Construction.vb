@@ -333,7 +333,7 @@ MyErrorHandler:
                     Case genmMgrView.Bot
                         DoResize_BotView()
                     Case genmMgrView.Credentials
-                        DoResize_CredentailView()
+                        DoResize_CredentialView()
                     Case genmMgrView.History
                         DoResize_HistoryView()
                     Case genmMgrView.Jobs

@@ -31,20 +31,20 @@ Partial Public Class frmManager
     ''' nothing when no panel is shown.
     ''' </summary>
     Private Sub HideThemePanel()
-        Static blnIsHidding As Boolean = False
+        Static blnIsHiding As Boolean = False
         Const strPROCNAME As String = "HideThemePanel"
 
         On Error GoTo procError
         ' The Static flag keeps its value across calls, so a nested call made while removal or
         ' disposal is still running returns at once instead of disposing the panel twice.
-        If blnIsHidding Then Exit Sub
-        blnIsHidding = True
+        If blnIsHiding Then Exit Sub
+        blnIsHiding = True
         If mobjThemePanel IsNot Nothing Then
             pnlMaster.Controls.Remove(mobjThemePanel)
             mobjThemePanel.Dispose()
             mobjThemePanel = Nothing
         End If
-        blnIsHidding = False
+        blnIsHiding = False
 
         On Error Resume Next
         Exit Sub

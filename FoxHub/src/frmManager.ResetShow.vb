@@ -43,7 +43,7 @@ Partial Public Class frmManager
         Dim strOriginalFileNameWithOutExtension As String = String.Empty
         Dim strRenameOutPutFileName As String = String.Empty
         Dim strFileSuffix As String = String.Empty
-        Dim strFileNameWithouSuffix As String = String.Empty
+        Dim strFileNameWithoutSuffix As String = String.Empty
         Dim strOriginalFileExtension As String = String.Empty
         Dim blnSuffixExists As Boolean = False
         If mobjDiag Is Nothing Then
@@ -86,7 +86,7 @@ Partial Public Class frmManager
                         ' intFileNameCount is 3 here, so Substring(0, 8 - 2) gives "Report"
                         ' without the underscore. For a name like "_5", this line is never reached
                         ' and the base name stays empty, giving "_6".
-                        strFileNameWithouSuffix = strOriginalFileNameWithOutExtension.Substring(0, strOriginalFileNameWithOutExtension.Length - (intFileNameCount - 1))
+                        strFileNameWithoutSuffix = strOriginalFileNameWithOutExtension.Substring(0, strOriginalFileNameWithOutExtension.Length - (intFileNameCount - 1))
                         Exit For
                     End If
                 Next intCount
@@ -97,7 +97,7 @@ Partial Public Class frmManager
                     intCount = CInt(strFileSuffix)
                     intCount = intCount + 1
                     strFileSuffix = CStr(intCount)
-                    strRenameOutPutFileName = strFileNameWithouSuffix & "_" & strFileSuffix & strOriginalFileExtension
+                    strRenameOutPutFileName = strFileNameWithoutSuffix & "_" & strFileSuffix & strOriginalFileExtension
                 Else
                     strRenameOutPutFileName = strOriginalFileNameWithOutExtension & "_1" & strOriginalFileExtension
                 End If

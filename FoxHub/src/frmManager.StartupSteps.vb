@@ -336,7 +336,7 @@ ErrorHandler:
         Resume Next
     End Sub
 
-    Private Sub SnapFillDividerContent(Optional ByVal blnTriggerredByDividerMove As Boolean = False)
+    Private Sub SnapFillDividerContent(Optional ByVal blnTriggeredByDividerMove As Boolean = False)
         On Error GoTo ErrorHandler
 
         With Me.ucRunningView_FTMgr1
@@ -344,13 +344,13 @@ ErrorHandler:
             ' the divider's Top and Height.
             .SetBounds(Me.ucMainNavBar1.Right, Me.pnlDivider_Tracking.Top, Me.pnlDivider_Tracking.Left - Me.ucMainNavBar1.Right, Me.pnlDivider_Tracking.Height)
             ' A repaint is forced only when the divider moved.
-            If blnTriggerredByDividerMove Then .Refresh()
+            If blnTriggeredByDividerMove Then .Refresh()
         End With
         With Me.ucBotView_FTMgr1
             ' The bot view fills from the divider's right edge to pnlMain's right edge. Example:
             ' width 1000 with the divider's Right at 610 gives 390.
             .SetBounds(Me.pnlDivider_Tracking.Right, Me.pnlDivider_Tracking.Top, Me.pnlMain.Width - Me.pnlDivider_Tracking.Right, Me.pnlDivider_Tracking.Height)
-            If blnTriggerredByDividerMove Then .Refresh()
+            If blnTriggeredByDividerMove Then .Refresh()
         End With
 
         On Error Resume Next

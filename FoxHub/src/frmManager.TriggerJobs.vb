@@ -34,7 +34,7 @@ Partial Public Class frmManager
         Dim strJobID As String = String.Empty
         Dim intCount As Integer = 0
         Dim syncObject As Object = mobjRunTriggerJobsLock
-        Dim delagateGetDB As Func(Of String, genmDataSourceType, CEngine_Database) = Nothing
+        Dim delegateGetDB As Func(Of String, genmDataSourceType, CEngine_Database) = Nothing
         Dim objEngine_Database As CEngine_Database = Nothing
         Dim blnRunAfterTask As Boolean = False
         Dim intQueueItemIndex As Integer = 0
@@ -306,8 +306,8 @@ Partial Public Class frmManager
                                 ' GetDatabase belongs to a control and must run on the UI thread.
                                 ' When this runs on a worker thread, Invoke marshals the call and
                                 ' blocks until the database is returned.
-                                delagateGetDB = AddressOf Me.ucTriggerView_FTMgr1.GetDatabase
-                                objEngine_Database = CType(Me.Invoke(delagateGetDB, objJob.FullDatabasePath, objJob.SourceDatabaseType), CEngine_Database)
+                                delegateGetDB = AddressOf Me.ucTriggerView_FTMgr1.GetDatabase
+                                objEngine_Database = CType(Me.Invoke(delegateGetDB, objJob.FullDatabasePath, objJob.SourceDatabaseType), CEngine_Database)
                             Else
                                 objEngine_Database = ucTriggerView_FTMgr1.GetDatabase(objJob.FullDatabasePath, objJob.SourceDatabaseType)
                             End If
@@ -364,8 +364,8 @@ ExitRtn:
         ' into ErrorRtn.
         On Error Resume Next
         objJob = Nothing
-        If delagateGetDB IsNot Nothing Then
-            delagateGetDB = Nothing
+        If delegateGetDB IsNot Nothing Then
+            delegateGetDB = Nothing
         End If
         If syncObject IsNot Nothing Then
             syncObject = Nothing
@@ -601,7 +601,7 @@ ErrorRtn:
     ''' <summary>
     ''' Same layout as the queue item view, with the credential view in the content area.
     ''' </summary>
-    Private Sub DoResize_CredentailView()
+    Private Sub DoResize_CredentialView()
         Dim intTop As Integer = 0
         On Error GoTo ErrorRtn
         SuspendLayout()
