@@ -379,7 +379,7 @@ ErrorHandler:
 
     End Sub
 
-    Private Sub frmfrmAbout_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
+    Private Sub frmAbout_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
         On Error GoTo ErrorHandler
 
         On Error Resume Next

@@ -32,7 +32,7 @@ Public Class frmBot
     Private Const mstrKEY_LABEL_USERNAME As String = "lblUserName"
     Private Const mstrKEY_TEXTBOX_USERNAME As String = "txtUerName"
     Private Const mstrKEY_LABEL_WINDOWSUSER As String = "lblWindowsUser"
-    Private Const mstrKEY_COMOB_WINDOWSUSER As String = "cboWindowsUser"
+    Private Const mstrKEY_COMBO_WINDOWSUSER As String = "cboWindowsUser"
     Private Const mstrKEY_LABEL_PORT As String = "lblPort"
     Private Const mstrKEY_TEXTBOX_PORT As String = "cboPort"
 
@@ -457,10 +457,10 @@ Err_Renamed:
         'CHANGED: 02/23/2016 - Adjusted to prevent missing value on validation when windows user has changed
         mblnComboUserChanged = True
 
-        If (mobjFormLayoutEngine Is Nothing = False) AndAlso (mobjFormLayoutEngine.Control(mstrKEY_COMOB_WINDOWSUSER) Is Nothing = False) AndAlso (CType(mobjFormLayoutEngine.Control(mstrKEY_COMOB_WINDOWSUSER), ValleMex.ccCombo).SelectedItemTag Is Nothing = False) Then
+        If (mobjFormLayoutEngine Is Nothing = False) AndAlso (mobjFormLayoutEngine.Control(mstrKEY_COMBO_WINDOWSUSER) Is Nothing = False) AndAlso (CType(mobjFormLayoutEngine.Control(mstrKEY_COMBO_WINDOWSUSER), ValleMex.ccCombo).SelectedItemTag Is Nothing = False) Then
             If (mobjFormLayoutEngine.Control(mstrKEY_TEXTBOX_USERNAME) Is Nothing = False) Then
                 With mobjFormLayoutEngine
-                    Select Case DirectCast(CType(.Control(mstrKEY_COMOB_WINDOWSUSER), ValleMex.ccCombo).SelectedItemTag, genmWindowsUser)
+                    Select Case DirectCast(CType(.Control(mstrKEY_COMBO_WINDOWSUSER), ValleMex.ccCombo).SelectedItemTag, genmWindowsUser)
                         Case genmWindowsUser.menmWindowsUser_Active
                             .SetCellVisibility(mstrKEY_TEXTBOX_USERNAME, False)
                             .SetCellVisibility(mstrKEY_TEXTBOX_PORT, False)
@@ -548,7 +548,7 @@ Err_Renamed:
     End Sub
 
     Private Sub HandleOKClick()
-        Dim objEncrytion As FOXEncrypt.CEncryption = New FOXEncrypt.CEncryption
+        Dim objEncryption As FOXEncrypt.CEncryption = New FOXEncrypt.CEncryption
         On Error GoTo Err_Renamed
 
         ' Validation is skipped when editing a find form, so the values below are taken as typed.
@@ -563,9 +563,9 @@ Err_Renamed:
             If (.Control(mstrKEY_TEXTBOX_BOT) Is Nothing = False) Then
                 mstrBotComputerName = (CType(.Control(mstrKEY_TEXTBOX_BOT), ValleMex.ucTextbox).Text.Trim)
             End If
-            If (.Control(mstrKEY_COMOB_WINDOWSUSER) Is Nothing = False) AndAlso (CType(.Control(mstrKEY_COMOB_WINDOWSUSER), ValleMex.ccCombo).SelectedItemTag Is Nothing = False) Then
+            If (.Control(mstrKEY_COMBO_WINDOWSUSER) Is Nothing = False) AndAlso (CType(.Control(mstrKEY_COMBO_WINDOWSUSER), ValleMex.ccCombo).SelectedItemTag Is Nothing = False) Then
                 If (.Control(mstrKEY_TEXTBOX_USERNAME) Is Nothing = False) Then
-                    Select Case DirectCast(CType(.Control(mstrKEY_COMOB_WINDOWSUSER), ValleMex.ccCombo).SelectedItemTag, genmWindowsUser)
+                    Select Case DirectCast(CType(.Control(mstrKEY_COMBO_WINDOWSUSER), ValleMex.ccCombo).SelectedItemTag, genmWindowsUser)
                         ' The Active session stores no user name and port 0, whatever the hidden
                         ' textboxes still hold.
                         Case genmWindowsUser.menmWindowsUser_Active
@@ -631,7 +631,7 @@ Err_Renamed:
 
 
                     'Add a windows user label and combo to the column
-                    objCombo = .AddLabelCombo(mstrKEY_LABEL_WINDOWSUSER, (mobjControlCore.Lang("BOTFORM_WINDOWSUSER", genmLanguage.menmLanguage_English) & ":"), mstrKEY_COMOB_WINDOWSUSER, False, CLayoutControl.genmLayoutWidth_Combo.menmLayoutWidth_Combo_Full, 0, 1, 1, False, False)
+                    objCombo = .AddLabelCombo(mstrKEY_LABEL_WINDOWSUSER, (mobjControlCore.Lang("BOTFORM_WINDOWSUSER", genmLanguage.menmLanguage_English) & ":"), mstrKEY_COMBO_WINDOWSUSER, False, CLayoutControl.genmLayoutWidth_Combo.menmLayoutWidth_Combo_Full, 0, 1, 1, False, False)
 
                     ' The Active option is added first, and with these flags it appears to be the
                     ' default selection.
@@ -725,11 +725,11 @@ Err_Renamed:
                     CType(.Control(mstrKEY_TEXTBOX_USERNAME), ValleMex.ucTextbox).Text = objfind.WindowsUsername
                 End If
 
-                If (.Control(mstrKEY_COMOB_WINDOWSUSER) Is Nothing = False) Then
+                If (.Control(mstrKEY_COMBO_WINDOWSUSER) Is Nothing = False) Then
                     ' The combo is selected before the port text is written. That way the stored
                     ' port below is what remains, even if the combo handler wrote the suggested
                     ' port.
-                    CType(.Control(mstrKEY_COMOB_WINDOWSUSER), ValleMex.ccCombo).SelectItemByTag(objfind.WindowsUser, True)
+                    CType(.Control(mstrKEY_COMBO_WINDOWSUSER), ValleMex.ccCombo).SelectItemByTag(objfind.WindowsUser, True)
                 End If
 
                 If (mvenmFormMode = menmFormMode_Text_Edit) Then
@@ -787,9 +787,9 @@ Err_Renamed:
                 End If
             End With
             'Find the user type of WindowsUser
-            If (.Control(mstrKEY_COMOB_WINDOWSUSER) Is Nothing = False) AndAlso (CType(.Control(mstrKEY_COMOB_WINDOWSUSER), ValleMex.ccCombo).SelectedItemTag Is Nothing = False) Then
+            If (.Control(mstrKEY_COMBO_WINDOWSUSER) Is Nothing = False) AndAlso (CType(.Control(mstrKEY_COMBO_WINDOWSUSER), ValleMex.ccCombo).SelectedItemTag Is Nothing = False) Then
                 If (.Control(mstrKEY_TEXTBOX_USERNAME) Is Nothing = False) Then
-                    Select Case DirectCast(CType(.Control(mstrKEY_COMOB_WINDOWSUSER), ValleMex.ccCombo).SelectedItemTag, genmWindowsUser)
+                    Select Case DirectCast(CType(.Control(mstrKEY_COMBO_WINDOWSUSER), ValleMex.ccCombo).SelectedItemTag, genmWindowsUser)
                         Case genmWindowsUser.menmWindowsUser_Active
                             enmBotUserType = genmWindowsUser.menmWindowsUser_Active
                         Case genmWindowsUser.menmWindowsUser_Exact

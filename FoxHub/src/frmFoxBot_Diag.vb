@@ -14,7 +14,7 @@ Public Class frmFoxBot_Diag
    ''' <summary>
    ''' Also serves as the width of the wider grid columns in the Load handler.
    ''' </summary>
-   Private Const mintMULTLINEBOX_HEIGHT = 200
+   Private Const mintMULTILINEBOX_HEIGHT = 200
    Private Const mintTEXTBOX_INDENT = 130
    Private Const mstrConfig As String = ""
    Private mobjSession As CMgrSession = Nothing
@@ -174,15 +174,15 @@ eh:      MyPrintErr(System.Reflection.MethodInfo.GetCurrentMethod(), Err.Number,
       On Error GoTo eh
 
       With grdRunningFoxBots
-         .AddColumn("Computer Name", mintMULTLINEBOX_HEIGHT, 10)
+         .AddColumn("Computer Name", mintMULTILINEBOX_HEIGHT, 10)
       End With
 
       ' The column order here must match the columns 1, 2 and 3 written by RefreshBotIDGrid: ID,
       ' computer name, status.
       With grdActiveClients
          .AddColumn("Bot ID", 150, 10)
-         .AddColumn("Computer Name", mintMULTLINEBOX_HEIGHT, 10)
-         .AddColumn("Status", mintMULTLINEBOX_HEIGHT, 10)
+         .AddColumn("Computer Name", mintMULTILINEBOX_HEIGHT, 10)
+         .AddColumn("Status", mintMULTILINEBOX_HEIGHT, 10)
          .AddColumn("Ping Status", 150, 10)
       End With
 

@@ -314,7 +314,7 @@ ErrorHandler:
 
     End Sub
 
-    Private Sub frmfrmAbout_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Resize
+    Private Sub frmJobType_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Resize
         On Error GoTo ErrorHandler ' #ErrorHandler#
 
         On Error Resume Next ' #ErrorHandler#

@@ -80,7 +80,7 @@ Public Class frmManagerPreferences
 	Private Const mstrEMAILVIEW_COMBO_USESSL As String = "cboEmailView_UseSSL"
 	Private Const mstrEMAILVIEW_COMBO_USESSL_NO As String = "No"
 	Private Const mstrEMAILVIEW_COMBO_USESSL_YES As String = "Yes"
-	Private Const mstrEMAILVIEW_LABEL_AUTHENICATION As String = "lblEmailView_Authentication"
+	Private Const mstrEMAILVIEW_LABEL_AUTHENTICATION As String = "lblEmailView_Authentication"
 	Private Const mstrEMAILVIEW_COMBO_AUTHENTICATION As String = "cboEmailView_Authentication"
 	Private Const mstrEMAILVIEW_COMBO_AUTHENTICATION_NO As String = "No"
 	Private Const mstrEMAILVIEW_COMBO_AUTHENTICATION_YES As String = "Yes"
@@ -392,7 +392,7 @@ Public Class frmManagerPreferences
 				' ACCOUNT
 				.AddHeader(mstrEMAILVIEW_HEADER_GENERAL, mobjControlCore.Lang("PREFSFORM_EMAIL_ACCOUNT"))
 				.AddLabelTextbox(mstrEMAILVIEW_LABEL_EMAILADDRESS, mobjControlCore.Lang("PREFSFORM_EMAIL_EMAIL") & ":", mstrEMAILVIEW_TEXTBOX_EMAILADDRESS, , , , CType(3, FOXControls.CLayoutControl.genmLayoutWidth_Textbox), , , , , , True)
-				With .AddLabelCombo(mstrEMAILVIEW_LABEL_AUTHENICATION, mobjControlCore.Lang("PREFSFORM_EMAIL_AUTHENICATION") & ":", mstrEMAILVIEW_COMBO_AUTHENTICATION, , CType(101, FOXControls.CLayoutControl.genmLayoutWidth_Combo))
+				With .AddLabelCombo(mstrEMAILVIEW_LABEL_AUTHENTICATION, mobjControlCore.Lang("PREFSFORM_EMAIL_AUTHENICATION") & ":", mstrEMAILVIEW_COMBO_AUTHENTICATION, , CType(101, FOXControls.CLayoutControl.genmLayoutWidth_Combo))
 					.AddItem(mobjControlCore.Lang("PREFSFORM_EMAIL_AUTHENICATION_NO"), mstrEMAILVIEW_COMBO_AUTHENTICATION_NO)
 					.AddItem(mobjControlCore.Lang("PREFSFORM_EMAIL_AUTHENICATION_YES"), mstrEMAILVIEW_COMBO_AUTHENTICATION_YES)
 				End With

@@ -15,7 +15,7 @@ Public Class frmTriggerType
    ''' InitFormLayout.
    ''' </summary>
    Private Const mstrKEY_SECTION_TRIGGERTYPE As String = "SECTION_TRIGGERTYPE"
-   Private Const mstrKEY_LABLE_TRIGGERTYPE As String = "lblTriggerType"
+   Private Const mstrKEY_LABEL_TRIGGERTYPE As String = "lblTriggerType"
    Private Const mstrKEY_COMBO_TRIGGERTYPE As String = "cboTriggerType"
 
    Private mobjSession As CMgrSession
@@ -207,7 +207,7 @@ MyError:
 
       With mobjFormLayoutEngine
          With .AddSection(mstrKEY_SECTION_TRIGGERTYPE, 1).Column(1)
-            With .AddLabelCombo(mstrKEY_LABLE_TRIGGERTYPE, "Type:", mstrKEY_COMBO_TRIGGERTYPE)
+            With .AddLabelCombo(mstrKEY_LABEL_TRIGGERTYPE, "Type:", mstrKEY_COMBO_TRIGGERTYPE)
                .AddItem("File", genmMgrTriggerType.genmMgrTriggerTypePath)
                .AddItem("Idle", genmMgrTriggerType.genmMgrTriggerTypeIdle)
                ' Preselecting "File" means SelectedItemTag is normally set, so validation passes
