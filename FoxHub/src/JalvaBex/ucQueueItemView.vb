@@ -60,7 +60,7 @@ Public Class ucQueueItemView
   ''' These strings are a cache filled by RefreshQueueItem. OnPaint reads only these values and
   ''' never queries the queue item itself.
   ''' </summary>
-  Private mstrQueuItemID As String = String.Empty
+  Private mstrQueueItemID As String = String.Empty
   Private mstrProgress As String = String.Empty
   Private mstrMarkedRecs As String = String.Empty
   Private mstrUnMarkedRecs As String = String.Empty
@@ -330,7 +330,7 @@ L0:
   Private Const mintLINESPACE_HEIGHT As Integer = 2
   Private Const mintITEM_TOPPAD As Integer = 5
   Private Const mintTEXTINDENT As Integer = 23
-  Private Const mintLABLEVALUEMINSPACING As Integer = 8
+  Private Const mintLABELVALUEMINSPACING As Integer = 8
 
   '*******************************************************************************
   '*******************************************************************************
@@ -571,7 +571,7 @@ L1:
           ' starts at 52 + 35 − 16 = 71.
           lngRowTextY = lngHeaderHeight + (mintRowsOfText * mintROW_SPACING) - CInt(sizeOfText.Height)
           .DrawString(strValueString, mobjTextFont, mobjBrush, New PointF(mintTEXTINDENT, lngRowTextY))
-          .DrawString(mstrQueuItemID, mobjTextFont, mobjBrush, New PointF(mintTEXTINDENT + 8 + 64, lngRowTextY))
+          .DrawString(mstrQueueItemID, mobjTextFont, mobjBrush, New PointF(mintTEXTINDENT + 8 + 64, lngRowTextY))
         End If
 
         mintRowsOfText += 1
@@ -1413,7 +1413,7 @@ L0:
         'start
         lngPercentMarked = .GetProgress(lngNumTotal, lngNumUnMarked, lngNumMarked)
 
-        Me.mstrQueuItemID = .QueueItemID.ToString()
+        Me.mstrQueueItemID = .QueueItemID.ToString()
         mstrProgress = lngPercentMarked.ToString()
         mstrMarkedRecs = lngNumMarked.ToString()
         mstrUnMarkedRecs = lngNumUnMarked.ToString()
