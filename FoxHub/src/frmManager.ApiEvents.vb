@@ -104,7 +104,7 @@ Partial Public Class frmManager
                     Dim lngQueueItemID As Int32
                     Dim colBots As List(Of Integer)
                     Dim blnUnmarkRecords As Boolean
-                    Dim strDatabasePath2 As String
+                    Dim strFullDatabasePath As String
 
 
                     Dim intSubError As Integer
@@ -161,7 +161,7 @@ Partial Public Class frmManager
                     Try
                         ' Create a new project 
                         Dim objTempProject As CProject = Nothing
-                        strDatabasePath2 = String.Empty
+                        strFullDatabasePath = String.Empty
                         Try
                             objTempProject = New CProject
                         Catch ex As Exception
@@ -380,7 +380,7 @@ Partial Public Class frmManager
                                                 GoTo Exit_QueueAJob
                                             End If
                                             ' Get the Database Name from the Project!
-                                            strDatabasePath2 = strDatabaseFilepath
+                                            strFullDatabasePath = strDatabaseFilepath
 
                                         Else
 
@@ -400,7 +400,7 @@ Partial Public Class frmManager
                                                 GoTo Exit_QueueAJob
                                             End If
 
-                                            strDatabasePath2 = strDatabaseFilepath & "!" & IO.Path.GetFileNameWithoutExtension(strDatabaseFilepath)
+                                            strFullDatabasePath = strDatabaseFilepath & "!" & IO.Path.GetFileNameWithoutExtension(strDatabaseFilepath)
 
                                         End If
                                         blnConvertDatabase = False
@@ -423,7 +423,7 @@ Partial Public Class frmManager
                                             GoTo Exit_QueueAJob
                                         End If
 
-                                        strDatabasePath2 = strDatabaseFilepath
+                                        strFullDatabasePath = strDatabaseFilepath
                                         blnConvertDatabase = False
 
                                 End Select
@@ -574,7 +574,7 @@ Partial Public Class frmManager
                                             GoTo Exit_QueueAJob
                                         End If
                                         ' Use our Converted Engine Database.
-                                        strDatabasePath2 = objImportTemplate.DatabaseOutfile
+                                        strFullDatabasePath = objImportTemplate.DatabaseOutfile
 
                                     Case genmOutputDatabaseType.ProjectDatabase
                                         'All databases regardless if they are outside or inside of a Project, they are now part of the Project.
@@ -594,7 +594,7 @@ Partial Public Class frmManager
                                             GoTo Exit_QueueAJob
                                         End If
                                         ' Use our Converted Engine Database.
-                                        strDatabasePath2 = objImportTemplate.DatabaseOutfile
+                                        strFullDatabasePath = objImportTemplate.DatabaseOutfile
                                 End Select
                             End If
 
@@ -623,7 +623,7 @@ Partial Public Class frmManager
                                 ' Create the new Job
                                 objTempJob = New CJob(strJobName, -1, objTempProject, objOriginalDatabase, colBots)
                                 objTempJob.FullProjectPath = strProjectFilepath
-                                objTempJob.FullDatabasePath = strDatabasePath2
+                                objTempJob.FullDatabasePath = strFullDatabasePath
                                 objTempJob.JobType = genmMgrJobType.Bot
 
                                 ' See if we can add it to the Queue (and update to all clients)

@@ -131,12 +131,12 @@ L0:
         Dim objDataEng As CEngine_Database
         ' Every trace line in this method is tagged with the calling thread's managed ID through
         ' the index argument.
-        Dim iterCloner As Integer = Thread.CurrentThread.ManagedThreadId
+        Dim intCurrentThreadID As Integer = Thread.CurrentThread.ManagedThreadId
         Dim blnRunAfterTask As Boolean = False
         Dim strFoxProjectPath As String
         Dim strDataPath As String
         Dim intQueueitemid As Integer
-        Dim intBotIDs As List(Of Integer) = Nothing
+        Dim lstBotIDs As List(Of Integer) = Nothing
         Dim blnPreSetholdata As Boolean
         Dim blnUnmarkRecords As Boolean
         Dim strEventLogMessage As String = String.Empty
@@ -148,7 +148,7 @@ L0:
 
             If objJob Is Nothing Then
 
-                If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "Failed to find Job with an ID of """ & intJobID & """!", index:=iterCloner)
+                If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "Failed to find Job with an ID of """ & intJobID & """!", index:=intCurrentThreadID)
 
                 Exit Sub
 
@@ -159,7 +159,7 @@ L0:
 
             If objScheduleItem Is Nothing Then
 
-                If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "Failed to find Schedule with an ID of """ & intScheduleID & """!", index:=iterCloner)
+                If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "Failed to find Schedule with an ID of """ & intScheduleID & """!", index:=intCurrentThreadID)
 
                 Exit Sub
 
@@ -169,21 +169,21 @@ L0:
             strNickname = objJob.JobName
             strFoxProjectPath = objJob.FullProjectPath
             strDataPath = objJob.FullDatabasePath
-            intBotIDs = objJob.BotIDs
+            lstBotIDs = objJob.BotIDs
             intQueueitemid = intJobID
             blnPreSetholdata = True
             blnUnmarkRecords = True
 
             If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then
 
-                mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "strNickname -> " & strNickname, index:=iterCloner)
-                mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "strFOXFilepath-> " & strFoxProjectPath, index:=iterCloner)
-                mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "strDataFilepath-> " & strDataPath, index:=iterCloner)
-                mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "blnUnmarkRecords ->" & blnUnmarkRecords, index:=iterCloner)
+                mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "strNickname -> " & strNickname, index:=intCurrentThreadID)
+                mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "strFOXFilepath-> " & strFoxProjectPath, index:=intCurrentThreadID)
+                mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "strDataFilepath-> " & strDataPath, index:=intCurrentThreadID)
+                mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "blnUnmarkRecords ->" & blnUnmarkRecords, index:=intCurrentThreadID)
 
-                For i = 0 To intBotIDs.Count - 1
+                For i = 0 To lstBotIDs.Count - 1
 
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "(List of Bots) Bot [" & i.ToString & "] ID -> " & intBotIDs(i).ToString, level:=1, index:=iterCloner)
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "(List of Bots) Bot [" & i.ToString & "] ID -> " & lstBotIDs(i).ToString, level:=1, index:=intCurrentThreadID)
 
                 Next
 
@@ -274,7 +274,7 @@ L0:
             'Open Project.
             If Not CBool(Invoke(Function() objProject.OpenProject(strFoxProjectPath, False))) Then
 
-                If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "Project " & strFoxProjectPath & " Failed to open.", level:=0, popup:=True, index:=iterCloner)
+                If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "Project " & strFoxProjectPath & " Failed to open.", level:=0, popup:=True, index:=intCurrentThreadID)
 
                 ' The cancelled history entry is written before the alert, so the run is recorded
                 ' even if sending the alert throws.
@@ -295,7 +295,7 @@ L0:
             If mobjSession.LicenseActivationHelper.BotflowLicenseing Then
                 If mobjSession.IsBotFlowPublished(objProject) = False Then
 
-                    If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "Botflow " & strFoxProjectPath & " is not published!", level:=0, popup:=True, index:=iterCloner)
+                    If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "Botflow " & strFoxProjectPath & " is not published!", level:=0, popup:=True, index:=intCurrentThreadID)
 
                     'Close botflow - only want one copy of a project open.
                     objProject.CloseProject(False, True, False, True, True)
@@ -322,7 +322,7 @@ L0:
 
             End If
 
-            If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "mobjSchedulerThread.AddJob -> Job(" & strNickname & ") " & "Project '" & strFoxProjectPath & "' has an 'After Task' blnRunAfterTask -> " & blnRunAfterTask.ToString, level:=0, popup:=False, index:=iterCloner)
+            If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "mobjSchedulerThread.AddJob -> Job(" & strNickname & ") " & "Project '" & strFoxProjectPath & "' has an 'After Task' blnRunAfterTask -> " & blnRunAfterTask.ToString, level:=0, popup:=False, index:=intCurrentThreadID)
 
             'Data load feature - open the database for the QueueItem
             objDataEng = objJob.DataEng
@@ -412,7 +412,7 @@ L0:
 
                 ' A failed open is only traced. The queue item is still added with the unopened
                 ' engine.
-                If objDataEng.IsOpen = False AndAlso mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Failed to open the Database!" & objDataEng.DatabasePath & "\" & objDataEng.DatabaseName & " Failed.", level:=0, popup:=True, index:=iterCloner)
+                If objDataEng.IsOpen = False AndAlso mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Failed to open the Database!" & objDataEng.DatabasePath & "\" & objDataEng.DatabaseName & " Failed.", level:=0, popup:=True, index:=intCurrentThreadID)
 
             End If
 
@@ -428,7 +428,7 @@ L0:
             mblnSuppressMessages = False
             mobjSession.SuppressMessages = False
 
-            If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "Successfully Created QueueItem with ID -> [" & intAddedThreadID & "]", index:=iterCloner)
+            If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod, "Successfully Created QueueItem with ID -> [" & intAddedThreadID & "]", index:=intCurrentThreadID)
 
         Catch
 

@@ -245,16 +245,16 @@ PROC_ERR:
 
         Resume Next
     End Sub
-    Private bc As Boolean
+    Private mblnUnminimizing As Boolean
 
     Private Sub UnminimizeMe()
 
         On Error GoTo PROC_ERR
 
-        ' bc blocks a nested call while an earlier call is still restoring the window. Any error
-        ' resumes forward to the line that clears bc, so the block cannot stay set.
-        If bc Then Exit Sub
-        bc = True
+        ' mblnUnminimizing blocks a nested call while an earlier call is still restoring the window. Any error
+        ' resumes forward to the line that clears mblnUnminimizing, so the block cannot stay set.
+        If mblnUnminimizing Then Exit Sub
+        mblnUnminimizing = True
 
         ' The form is made visible before the minimized state is cleared and the form is
         ' activated.
@@ -271,7 +271,7 @@ PROC_ERR:
 
         On Error Resume Next
 
-        bc = False
+        mblnUnminimizing = False
 
         Exit Sub
 PROC_ERR:

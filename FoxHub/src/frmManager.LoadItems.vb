@@ -21,7 +21,7 @@ Partial Public Class frmManager
         ' Declared outside the loop, so the value carries over between items. A data path that
         ' contains none of DBF, MDB or ACCDB is opened with the type chosen for the previous data
         ' job, or with the Access type if there was none.
-        Dim intDataMDBType As FOXEnum.genmDataSourceType = FOXEnum.genmDataSourceType.DATASOURCE_MS_ACCESS_2000_OR_HIGHER
+        Dim enmDataMDBType As FOXEnum.genmDataSourceType = FOXEnum.genmDataSourceType.DATASOURCE_MS_ACCESS_2000_OR_HIGHER
         Dim objJob As CJob = Nothing
 
         ' Any runtime error is traced and logged by the handler, which then resumes at the
@@ -213,19 +213,19 @@ Partial Public Class frmManager
                         ' "C:\Data\ORDERS.ACCDB" contains only ACCDB, so it opens as Access. MDB
                         ' and ACCDB both map to the same Access type.
                         If InStr(objQueueItem.FullDataPath.ToUpper, "DBF") > 0 AndAlso InStr(objQueueItem.FullDataPath, "!") = 0 Then
-                            If intDataMDBType <> FOXEnum.genmDataSourceType.DATASOURCE_DBF Then
-                                intDataMDBType = FOXEnum.genmDataSourceType.DATASOURCE_DBF
+                            If enmDataMDBType <> FOXEnum.genmDataSourceType.DATASOURCE_DBF Then
+                                enmDataMDBType = FOXEnum.genmDataSourceType.DATASOURCE_DBF
                             End If
                         ElseIf InStr(objQueueItem.FullDataPath.ToUpper, "MDB") > 0 Then
-                            If intDataMDBType <> FOXEnum.genmDataSourceType.DATASOURCE_MS_ACCESS_2000_OR_HIGHER Then
-                                intDataMDBType = FOXEnum.genmDataSourceType.DATASOURCE_MS_ACCESS_2000_OR_HIGHER
+                            If enmDataMDBType <> FOXEnum.genmDataSourceType.DATASOURCE_MS_ACCESS_2000_OR_HIGHER Then
+                                enmDataMDBType = FOXEnum.genmDataSourceType.DATASOURCE_MS_ACCESS_2000_OR_HIGHER
                             End If
                         ElseIf InStr(objQueueItem.FullDataPath.ToUpper, "ACCDB") > 0 Then
-                            If intDataMDBType <> FOXEnum.genmDataSourceType.DATASOURCE_MS_ACCESS_2000_OR_HIGHER Then
-                                intDataMDBType = FOXEnum.genmDataSourceType.DATASOURCE_MS_ACCESS_2000_OR_HIGHER
+                            If enmDataMDBType <> FOXEnum.genmDataSourceType.DATASOURCE_MS_ACCESS_2000_OR_HIGHER Then
+                                enmDataMDBType = FOXEnum.genmDataSourceType.DATASOURCE_MS_ACCESS_2000_OR_HIGHER
                             End If
                         End If
-                        Call .GetDatabase(objQueueItem.FullDataPath, intDataMDBType, False, True)
+                        Call .GetDatabase(objQueueItem.FullDataPath, enmDataMDBType, False, True)
                         ' The error flag lives on the session's run settings, which this database
                         ' shares. It is cleared after tracing so the next item's open is not
                         ' judged by this item's error.

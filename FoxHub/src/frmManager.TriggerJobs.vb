@@ -37,7 +37,7 @@ Partial Public Class frmManager
         Dim delegateGetDB As Func(Of String, genmDataSourceType, CEngine_Database) = Nothing
         Dim objEngine_Database As CEngine_Database = Nothing
         Dim blnRunAfterTask As Boolean = False
-        Dim intQueueItemIndex As Integer = 0
+        Dim intJobID As Integer = 0
         Dim strMsg As String = String.Empty
 
 
@@ -69,13 +69,13 @@ Partial Public Class frmManager
             With objTriggerItem.JobIDs
                 ' The keys of JobIDs are the job IDs matched against the session's job list. The
                 ' values are not read here.
-                For Each intQueueItemIndex In objTriggerItem.JobIDs.Keys
+                For Each intJobID In objTriggerItem.JobIDs.Keys
 
                     objJob = Nothing
                     ' The whole session job list is scanned with no early exit, so if two keys
                     ' match, the last one wins. Keys are compared through CInt.
                     For Each ctrDict As DictionaryEntry In mobjSession.Jobs
-                        If CInt(ctrDict.Key) = intQueueItemIndex Then
+                        If CInt(ctrDict.Key) = intJobID Then
                             objJob = DirectCast(ctrDict.Value, CJob)
                         End If
                     Next
@@ -85,7 +85,7 @@ Partial Public Class frmManager
                     If objJob Is Nothing Then
                         If mobjDiag IsNot Nothing Then
                             If mobjDiag.IsTraceOn Then
-                                mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod, "Failed to get a reference to the job Object with ID -> " & intQueueItemIndex.ToString & " Exit!", 0, 0, True, genmTraceLineColor.Error, True, False, -1)
+                                mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod, "Failed to get a reference to the job Object with ID -> " & intJobID.ToString & " Exit!", 0, 0, True, genmTraceLineColor.Error, True, False, -1)
                             End If
                         End If
                     Else

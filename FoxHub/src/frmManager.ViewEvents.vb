@@ -508,15 +508,15 @@ PROC_ERR:
         'genmBotStatusForSpecificUser enum value. However, for legacy support we 
         'know if they have NOT assigned a Bot group, then the default will be to 
         'priviedge the Bot to run. Therefore for that condition we will show it.
-        Dim intBotStatusForSpecificUser As genmBotStatusForSpecificUser = TestBotUserIsValid(objBot)
+        Dim enmBotStatusForSpecificUser As genmBotStatusForSpecificUser = TestBotUserIsValid(objBot)
 
         ' The return value is assigned before the InvalidUsersForBot update. If the Add fails, the
         ' error is logged and the caller still gets the tested status.
-        ucBotView_FTMgr1_TestBotUserIsValid = intBotStatusForSpecificUser
+        ucBotView_FTMgr1_TestBotUserIsValid = enmBotStatusForSpecificUser
 
         ' Only an Invalid result records the bot ID. Other results leave InvalidUsersForBot
         ' untouched.
-        If intBotStatusForSpecificUser = genmBotStatusForSpecificUser.Invalid Then
+        If enmBotStatusForSpecificUser = genmBotStatusForSpecificUser.Invalid Then
             ucBotView_FTMgr1.InvalidUsersForBot.Add(objBot.BotID)
         End If
 
