@@ -292,11 +292,11 @@ CollectError:
                     ' QueueItem must be set before the form loads. Only bots whose BotID is not
                     ' already in the queue item's BotIDs are listed, with the computer name shown
                     ' and the BotID kept as the tag.
-                    For Each mobjBot As DraroRa.CBot In mobjQueueItem.Bots.Values
-                        If Not mobjQueueItem.BotIDs.Contains(mobjBot.BotID) Then
-                            .AddItem(mobjBot.BotComputerName, mobjBot.BotID)
+                    For Each objBot As DraroRa.CBot In mobjQueueItem.Bots.Values
+                        If Not mobjQueueItem.BotIDs.Contains(objBot.BotID) Then
+                            .AddItem(objBot.BotComputerName, objBot.BotID)
                         End If
-                    Next mobjBot
+                    Next objBot
                 End With
             End With
 

@@ -650,7 +650,7 @@ Public Class frmManagerPreferences
 	Private Sub Handle_RefreshSQLServerList()
 		Dim strServerList As String = String.Empty
 		Dim i As Integer = 1
-		Dim strTemp As String = String.Empty
+		Dim strServerName As String = String.Empty
 		Dim strSelectedItem As String = String.Empty
 		Dim objCurrentCursor As System.Windows.Forms.Cursor = System.Windows.Forms.Cursor.Current
 		On Error GoTo ErrorHandler
@@ -673,17 +673,17 @@ Public Class frmManagerPreferences
 						If i <= Len(strServerList) Then
 							If Mid(strServerList, i, 1) = "," Then
 								Call .AddRow()
-								Call .SetCellText(.RowCount, 1, strTemp)
-								Call .SetRowTag(.RowCount, strTemp)
-								strTemp = ""
+								Call .SetCellText(.RowCount, 1, strServerName)
+								Call .SetRowTag(.RowCount, strServerName)
+								strServerName = ""
 							Else
-								strTemp = strTemp & Mid(strServerList, i, 1)
+								strServerName = strServerName & Mid(strServerList, i, 1)
 							End If
 						Else
 							Call .AddRow()
-							Call .SetCellText(.RowCount, 1, strTemp)
-							Call .SetRowTag(.RowCount, strTemp)
-							strTemp = ""
+							Call .SetCellText(.RowCount, 1, strServerName)
+							Call .SetRowTag(.RowCount, strServerName)
+							strServerName = ""
 							Exit Do
 						End If
 						i = i + 1
@@ -861,9 +861,9 @@ Public Class frmManagerPreferences
 
 		If lngXPos <= e.X AndAlso Not mobjFormLayoutEngine Is Nothing AndAlso Not mobjFormLayoutEngine.Control(mstrDATAVIEW_TEXTBOX_SQLSERVER) Is Nothing AndAlso Not mobjFormLayoutEngine.Control(mstrDATAVIEW_GRID_SQLSERVER) Is Nothing Then
 			If CType(mobjFormLayoutEngine.Control(mstrDATAVIEW_GRID_SQLSERVER), ValleMex.ucGrid).RowCount = 0 Then
-				Dim intResult As MsgBoxResult = MsgBox("Would you like to see a list of available SQL servers?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Warning")
+				Dim enmResult As MsgBoxResult = MsgBox("Would you like to see a list of available SQL servers?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Warning")
 
-				If intResult = MsgBoxResult.Yes Then
+				If enmResult = MsgBoxResult.Yes Then
 					Call Handle_RefreshSQLServerList()
 
 					' Replays the original click on the textbox after the list is filled.
@@ -957,7 +957,7 @@ Public Class frmManagerPreferences
 	Private Sub RefreshSQLServerList()
 		Dim strServerList As String = String.Empty
 		Dim i As Integer = 1
-		Dim strTemp As String = String.Empty
+		Dim strServerName As String = String.Empty
 		Dim objCurrentCursor As System.Windows.Forms.Cursor
 		Dim objDataImport As FOXCore.CDataImportDBServices = New FOXCore.CDataImportDBServices(mobjSession.DLLChecker)
 		On Error GoTo ErrorHandler
@@ -983,17 +983,17 @@ Public Class frmManagerPreferences
 					If i <= Len(strServerList) Then
 						If Mid(strServerList, i, 1) = "," Then
 							Call .AddRow()
-							Call .SetRowTag(.RowCount, strTemp)
-							Call .SetCellText(.RowCount, 1, strTemp)
-							strTemp = ""
+							Call .SetRowTag(.RowCount, strServerName)
+							Call .SetCellText(.RowCount, 1, strServerName)
+							strServerName = ""
 						Else
-							strTemp = strTemp & Mid(strServerList, i, 1)
+							strServerName = strServerName & Mid(strServerList, i, 1)
 						End If
 					Else
 						Call .AddRow()
-						Call .SetRowTag(.RowCount, strTemp)
-						Call .SetCellText(.RowCount, 1, strTemp)
-						strTemp = ""
+						Call .SetRowTag(.RowCount, strServerName)
+						Call .SetCellText(.RowCount, 1, strServerName)
+						strServerName = ""
 						Exit Do
 					End If
 					i = i + 1

@@ -444,10 +444,10 @@ ErrorHandler:
             With Me.grdBots
                 .Redraw = False
 
-                Dim lngBlack As Color = Nothing
-                Dim lngWhite As Color = Nothing
+                Dim clrBlack As Color = Nothing
+                Dim clrWhite As Color = Nothing
 
-                .AddRow(lngWhite, lngBlack)
+                .AddRow(clrWhite, clrBlack)
                 ' AddRow appends, so RowCount is the new row's 1-based index. Cell, SetRowTag,
                 ' GetCellText and GetRowNotes take 1-based rows, while RowChecked takes 0-based
                 ' ones. For example, the third bot found is Cell(3, 1) and RowChecked(2).

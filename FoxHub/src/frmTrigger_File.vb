@@ -893,15 +893,15 @@ ErrTrap:
                         ' Cleared first so an entry loaded through the TriggerItem setter does not
                         ' stay beside the new selection.
                         mdicJobID.Clear()
-                        For Each word As KeyValuePair(Of Integer, String) In mdicAvailableJobs
-                            intKey = word.Key
+                        For Each kvpJob As KeyValuePair(Of Integer, String) In mdicAvailableJobs
+                            intKey = kvpJob.Key
                             If CStr(intKey) = CStr(.SelectedItemTag) Then
                                 intCount = intCount + 1
                                 ' In mdicJobID the key is a running count and the value is the job
                                 ' ID as text, so selecting job 42 gives {1: "42"}. Exit For keeps
                                 ' it to a single entry. Its shape differs from mlstJobIDs, which
                                 ' is keyed by job ID.
-                                mdicJobID.Add(intCount, CStr(word.Key))
+                                mdicJobID.Add(intCount, CStr(kvpJob.Key))
                                 Exit For
                             End If
                         Next
@@ -1086,8 +1086,8 @@ ErrTrap:
                             ' exception is caught at the end of this method and the remaining
                             ' fields stay unfilled.
                             If mlstJobIDs.Count > 0 Then
-                                For Each word As KeyValuePair(Of Integer, String) In mlstJobIDs
-                                    .SelectItemByTag(CStr(word.Key))
+                                For Each kvpJob As KeyValuePair(Of Integer, String) In mlstJobIDs
+                                    .SelectItemByTag(CStr(kvpJob.Key))
                                 Next
                             End If
                         Else

@@ -876,13 +876,13 @@ ErrorHandler:
 
                 'Initialize a project
                 Dim objProject As CProject
-                Dim alstBots As List(Of Integer) = Nothing
+                Dim lstBots As List(Of Integer) = Nothing
                 Dim strNickName As String = objJob.JobName
                 Dim strFOXFilepath As String = objJob.FullProjectPath
                 Dim strDataFilepath As String = objJob.FullDatabasePath
 
                 'Get List of Bots
-                alstBots = objJob.BotIDs
+                lstBots = objJob.BotIDs
 
                 Dim blnUnmarkRecords As Boolean = True
 
@@ -893,7 +893,7 @@ ErrorHandler:
                         Me.mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "strDataFilepath-> " & strDataFilepath, , , , , , , thrMainThread)
                         Me.mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "blnUnmarkRecords ->" & blnUnmarkRecords, , , , , , , thrMainThread)
 
-                        With alstBots
+                        With lstBots
                             For intBotFOXFilePos As Integer = 0 To .Count - 1
                                 Me.mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "(List of Bots) Bot [" & intBotFOXFilePos.ToString & _
                                                          "] ID -> " & .Item(intBotFOXFilePos).ToString, 1, , , , , , thrMainThread)
