@@ -862,13 +862,13 @@ Error_Handler:
                 mobjBrush.Color = mobjTheme.SecondaryHeaderButtonForecolor
 
                 Dim objFont As Font = New Font("Segoe UI", 10, FontStyle.Regular)
-                Dim strSize As SizeF
+                Dim objSize As SizeF
                 Dim strText As String = "Add"
 
-                strSize = .MeasureString(strText, objFont)
+                objSize = .MeasureString(strText, objFont)
                 ' The text is centred vertically in the 30-pixel header. A string 18 pixels high
                 ' starts at (30 - 18) / 2 = 6.
-                .DrawString(strText, objFont, mobjBrush, 8, CInt((mintHEADER_HEIGHT - CInt(strSize.Height)) / 2))
+                .DrawString(strText, objFont, mobjBrush, 8, CInt((mintHEADER_HEIGHT - CInt(objSize.Height)) / 2))
                 objFont.Dispose()
 
                 .ResetClip()
