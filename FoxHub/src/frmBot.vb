@@ -54,7 +54,7 @@ Public Class frmBot
     ''' <summary>
     ''' -1 marks no session type chosen; the constructors replace it with Active.
     ''' </summary>
-    Private mvenmWindowsUser As genmWindowsUser = CType(-1, genmWindowsUser)
+    Private mvenmWindowsUser As genmWindowsUser = genmWindowsUser.enmWU_UNKNOWN
     ''' <summary>
     ''' Nothing on an Integer is 0, so no port is set until FindAvailableBotPort or the caller sets
     ''' one.
@@ -763,7 +763,7 @@ Err_Renamed:
         Dim strBotComputerName As String = String.Empty
         ' Stays -1 when the combo has no selection or the username control is absent. Neither the
         ' Active nor the Exact duplicate branch then matches.
-        Dim enmBotUserType As genmWindowsUser = CType(-1, genmWindowsUser)
+        Dim enmBotUserType As genmWindowsUser = genmWindowsUser.enmWU_UNKNOWN
         Dim strBotUsername As String = String.Empty
         Dim strPort As String = String.Empty
         Dim intPort As Integer = 0

@@ -96,8 +96,8 @@ Partial Public Class frmManager
     Private mblnInitializing As Boolean = True
     Private mblnCloseRequested As Boolean = False
     Private mblnMovingMainDivider As Boolean = False
-    Private mvenmStartupStep As genmManagerStartupStep = 0
-    Private mvenmLockHubStep As genmManagerStartupStep = 0
+    Private mvenmStartupStep As genmManagerStartupStep = genmManagerStartupStep.STEP0_UNINITIALIZED
+    Private mvenmLockHubStep As genmManagerStartupStep = genmManagerStartupStep.STEP0_UNINITIALIZED
 
 
     ''' <summary>
@@ -120,7 +120,7 @@ Partial Public Class frmManager
     Private mblnSendEmailAlerts As Boolean = False
 
 
-    Private mvenmCurrentMgrView As genmMgrView = 0
+    Private mvenmCurrentMgrView As genmMgrView = genmMgrView.Unknown
 
     Private Sub ShowFoxHub()
 

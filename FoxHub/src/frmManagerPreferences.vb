@@ -391,12 +391,12 @@ Public Class frmManagerPreferences
 			With .AddSection().Column(1)
 				' ACCOUNT
 				.AddHeader(mstrEMAILVIEW_HEADER_GENERAL, mobjControlCore.Lang("PREFSFORM_EMAIL_ACCOUNT"))
-				.AddLabelTextbox(mstrEMAILVIEW_LABEL_EMAILADDRESS, mobjControlCore.Lang("PREFSFORM_EMAIL_EMAIL") & ":", mstrEMAILVIEW_TEXTBOX_EMAILADDRESS, , , , CType(3, FOXControls.CLayoutControl.genmLayoutWidth_Textbox), , , , , , True)
+				.AddLabelTextbox(mstrEMAILVIEW_LABEL_EMAILADDRESS, mobjControlCore.Lang("PREFSFORM_EMAIL_EMAIL") & ":", mstrEMAILVIEW_TEXTBOX_EMAILADDRESS, , , , FOXControls.CLayoutControl.genmLayoutWidth_Textbox.Medium, , , , , , True)
 				With .AddLabelCombo(mstrEMAILVIEW_LABEL_AUTHENTICATION, mobjControlCore.Lang("PREFSFORM_EMAIL_AUTHENICATION") & ":", mstrEMAILVIEW_COMBO_AUTHENTICATION, , CType(101, FOXControls.CLayoutControl.genmLayoutWidth_Combo))
 					.AddItem(mobjControlCore.Lang("PREFSFORM_EMAIL_AUTHENICATION_NO"), mstrEMAILVIEW_COMBO_AUTHENTICATION_NO)
 					.AddItem(mobjControlCore.Lang("PREFSFORM_EMAIL_AUTHENICATION_YES"), mstrEMAILVIEW_COMBO_AUTHENTICATION_YES)
 				End With
-				With .AddLabelTextbox(mstrEMAILVIEW_LABEL_PASSWORD, mobjControlCore.Lang("PREFSFORM_EMAIL_PASSWORD") & ":", mstrEMAILVIEW_TEXTBOX_PASSWORD, , , , CType(3, FOXControls.CLayoutControl.genmLayoutWidth_Textbox), , , , , , True)
+				With .AddLabelTextbox(mstrEMAILVIEW_LABEL_PASSWORD, mobjControlCore.Lang("PREFSFORM_EMAIL_PASSWORD") & ":", mstrEMAILVIEW_TEXTBOX_PASSWORD, , , , FOXControls.CLayoutControl.genmLayoutWidth_Textbox.Medium, , , , , , True)
 					.UseSystemPasswordChar = True
 				End With
 
@@ -415,9 +415,9 @@ Public Class frmManagerPreferences
 				End If
 
 				.AddHeader(mstrEMAILVIEW_HEADER_SENDEMAIL, mobjControlCore.Lang("PREFSFORM_EMAIL_SENDEMAIL"), strIconKey)
-				.AddLabelTextbox(mstrEMAILVIEW_LABEL_DISPLAYNAME, mobjControlCore.Lang("PREFSFORM_EMAIL_NAME") & ":", mstrEMAILVIEW_TEXTBOX_DISPLAYNAME, , , , CType(3, FOXControls.CLayoutControl.genmLayoutWidth_Textbox), , , , , , True)
-				.AddLabelTextbox(mstrEMAILVIEW_LABEL_SMTPSERVER, mobjControlCore.Lang("PREFSFORM_EMAIL_SERVER") & ":", mstrEMAILVIEW_TEXTBOX_SMTPSERVER, , , , CType(3, FOXControls.CLayoutControl.genmLayoutWidth_Textbox), , , , , , True)
-				With .AddLabelTextbox(mstrEMAILVIEW_LABEL_PORT, mobjControlCore.Lang("PREFSFORM_EMAIL_PORT") & ":", mstrEMAILVIEW_TEXTBOX_PORT, , , , CType(101, FOXControls.CLayoutControl.genmLayoutWidth_Textbox), , , , , , True)
+				.AddLabelTextbox(mstrEMAILVIEW_LABEL_DISPLAYNAME, mobjControlCore.Lang("PREFSFORM_EMAIL_NAME") & ":", mstrEMAILVIEW_TEXTBOX_DISPLAYNAME, , , , FOXControls.CLayoutControl.genmLayoutWidth_Textbox.Medium, , , , , , True)
+				.AddLabelTextbox(mstrEMAILVIEW_LABEL_SMTPSERVER, mobjControlCore.Lang("PREFSFORM_EMAIL_SERVER") & ":", mstrEMAILVIEW_TEXTBOX_SMTPSERVER, , , , FOXControls.CLayoutControl.genmLayoutWidth_Textbox.Medium, , , , , , True)
+				With .AddLabelTextbox(mstrEMAILVIEW_LABEL_PORT, mobjControlCore.Lang("PREFSFORM_EMAIL_PORT") & ":", mstrEMAILVIEW_TEXTBOX_PORT, , , , FOXControls.CLayoutControl.genmLayoutWidth_Textbox.Numeric, , , , , , True)
 					.AddSpinButtons(1, 1000000000, 1)
 				End With
 				With .AddLabelCombo(mstrEMAILVIEW_LABEL_USESSL, mobjControlCore.Lang("PREFSFORM_EMAIL_SSL") & ":", mstrEMAILVIEW_COMBO_USESSL, , CType(101, FOXControls.CLayoutControl.genmLayoutWidth_Combo))
@@ -433,8 +433,8 @@ Public Class frmManagerPreferences
 				End If
 
 				.AddHeader(mstrEMAILVIEW_HEADER_RECEIVEEMAIL, mobjControlCore.Lang("PREFSFORM_EMAIL_RECEIVEEMAIL"), strIconKey)
-				.AddLabelTextbox(mstrEMAILVIEW_LABEL_IMAPSERVER, mobjControlCore.Lang("PREFSFORM_EMAIL_SERVER") & ":", mstrEMAILVIEW_TEXTBOX_IMAPSERVER, , , , CType(3, FOXControls.CLayoutControl.genmLayoutWidth_Textbox), , , , , , True)
-				With .AddLabelTextbox(mstrEMAILVIEW_LABEL_IMAPPORT, mobjControlCore.Lang("PREFSFORM_EMAIL_PORT") & ":", mstrEMAILVIEW_TEXTBOX_IMAPPORT, , , , CType(101, FOXControls.CLayoutControl.genmLayoutWidth_Textbox), , , , , , True)
+				.AddLabelTextbox(mstrEMAILVIEW_LABEL_IMAPSERVER, mobjControlCore.Lang("PREFSFORM_EMAIL_SERVER") & ":", mstrEMAILVIEW_TEXTBOX_IMAPSERVER, , , , FOXControls.CLayoutControl.genmLayoutWidth_Textbox.Medium, , , , , , True)
+				With .AddLabelTextbox(mstrEMAILVIEW_LABEL_IMAPPORT, mobjControlCore.Lang("PREFSFORM_EMAIL_PORT") & ":", mstrEMAILVIEW_TEXTBOX_IMAPPORT, , , , FOXControls.CLayoutControl.genmLayoutWidth_Textbox.Numeric, , , , , , True)
 					.AddSpinButtons(1, 1000000000, 1)
 				End With
 				With .AddLabelCombo(mstrEMAILVIEW_LABEL_IMAPSSL, mobjControlCore.Lang("PREFSFORM_EMAIL_SSL") & ":", mstrEMAILVIEW_COMBO_IMAPSSL, , CType(101, FOXControls.CLayoutControl.genmLayoutWidth_Combo))
@@ -493,7 +493,7 @@ Public Class frmManagerPreferences
 				.AddHeader(mstrRUNNINGVIEW_HEADER, mobjControlCore.Lang("FORM_MGR_PREFS_RUNNING_RUNNING"))
 				' Adds the check, amount box and unit combo as one row. Their keys must match the
 				' constants tested in the layout engine event handlers.
-				.AddCheckTextboxCombo(mstrRUNNINGVIEW_CHECK_AUTOARCH, mobjControlCore.Lang("FORM_MGR_PREFS_RUNNING_AUTOARCH"), mstrRUNNINGVIEW_TEXTBOX_VALUE, CType(101, CLayoutControl.genmLayoutWidth_Textbox), , mstrRUNNINGVIEW_COMBO_TIME, CType(102, CLayoutControl.genmLayoutWidth_Combo), 100)
+				.AddCheckTextboxCombo(mstrRUNNINGVIEW_CHECK_AUTOARCH, mobjControlCore.Lang("FORM_MGR_PREFS_RUNNING_AUTOARCH"), mstrRUNNINGVIEW_TEXTBOX_VALUE, CLayoutControl.genmLayoutWidth_Textbox.Numeric, , mstrRUNNINGVIEW_COMBO_TIME, CType(102, CLayoutControl.genmLayoutWidth_Combo), 100)
 				' The combo is fetched back by key after the row is added, so its items can be
 				' filled.
 				With CType(mobjFormLayoutEngine.Control(mstrRUNNINGVIEW_COMBO_TIME), CCCombo)
