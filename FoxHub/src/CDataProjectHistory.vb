@@ -421,7 +421,7 @@ ErrorHandler:
               Dim lstBotIDs As Generic.List(Of Integer) = Nothing
               Dim lstBots As Generic.List(Of String) = Nothing
               Dim strProjectPath As String = String.Empty
-              Dim strDatabasePath2 As String = String.Empty
+              Dim strDataPath As String = String.Empty
               Dim strName As String = String.Empty
               Dim strStartDate As String = String.Empty
               Dim strStoppedDate As String = String.Empty
@@ -486,7 +486,7 @@ ErrorHandler:
               If IsDBNull(.Fields("Data").Value) Then
                 If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(Reflection.MethodBase.GetCurrentMethod(), "Failed to read Database Path!", 0, 0, True)
               Else
-                strDatabasePath2 = .Fields("Data").Value
+                strDataPath = .Fields("Data").Value
               End If
               If IsDBNull(.Fields("Name").Value) Then
                 If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(Reflection.MethodBase.GetCurrentMethod(), "Failed to read Name!", 0, 0, True)
@@ -528,7 +528,7 @@ ErrorHandler:
               End If
 
               ' Entries rebuilt here get QueueItemID 0 from this constructor.
-              Dim objHistoryEntry As New CDataProjectHistoricalEntry(intHistoryItemID, lstBotIDs, lstBots, strName, strProjectPath, strDatabasePath2, strCreatedDate, strStartDate, strStoppedDate, venmJobType, venmRunState, venmSourceType, strPercentComplete)
+              Dim objHistoryEntry As New CDataProjectHistoricalEntry(intHistoryItemID, lstBotIDs, lstBots, strName, strProjectPath, strDataPath, strCreatedDate, strStartDate, strStoppedDate, venmJobType, venmRunState, venmSourceType, strPercentComplete)
               mobjHistoryList.Add(objHistoryEntry)
               .MoveNext()
             Loop
