@@ -29,7 +29,7 @@ Public Class frmPleaseWait
 #Region "Member variables Exposed as properties of the object"
 	''' <summary>
 	''' Resize reads this value, so a new message shows only after the next resize. Resize also
-	''' trims it in place through MeauserText.
+	''' trims it in place through MeasureText.
 	''' </summary>
 	Public Property Message() As String
 		Get
@@ -179,9 +179,9 @@ RaiseError:
 			intX = Convert.ToInt32(Math.Floor(Me.ClientSize.Width - 40))
 
 			If String.IsNullOrEmpty(mstrMessage) = False Then
-				' MeauserText replaces intX and intY with the measured size of the trimmed
+				' MeasureText replaces intX and intY with the measured size of the trimmed
 				' message.
-				MeauserText(mstrMessage, intX, intY)
+				MeasureText(mstrMessage, intX, intY)
 				.Text = mstrMessage
 			Else
 				If (mblnMoveDown) Then
@@ -307,7 +307,7 @@ RaiseError:
 	''' Starting at height 0, the height limit grows one pixel at a time until every character fits.
 	''' Empty text skips the loop.
 	''' </summary>
-	Private Function MeauserText(ByRef strText As String, ByRef intWidth As Integer, ByRef intHeight As Integer) As Boolean
+	Private Function MeasureText(ByRef strText As String, ByRef intWidth As Integer, ByRef intHeight As Integer) As Boolean
 		Dim objSizeOfMaxHeight, objSize As SizeF
 		Dim intChars As Integer = 0
 		Dim intLen As Integer = 0
