@@ -176,7 +176,7 @@ RaiseError:
 		With lblPleaseWait
 			' The label is 40 pixels narrower than the client area, e.g. a 400-wide form gives
 			' 360.
-			intX = Convert.ToInt32(Math.Floor(Me.ClientSize.Width - 40))
+			intX = Me.ClientSize.Width - 40
 
 			If String.IsNullOrEmpty(mstrMessage) = False Then
 				' MeasureText replaces intX and intY with the measured size of the trimmed
