@@ -44,23 +44,23 @@ Partial Public Class ucBotView_FTMgr
             GoTo EXIT_SUB
         End If
 
-        intmnimumWidthUsername = GetLenthOfLongestUserName()
+        intmnimumWidthUsername = GetLengthOfLongestUserName()
 
         If mblnShowQueueItem Then
 
             ' Measured only when the column is shown. Otherwise the value stays 0 and the column
             ' width is set to 0 below.
-            intMinimumWidthQueueItem = GetLenthOfLongestQueueItemName
+            intMinimumWidthQueueItem = GetLengthOfLongestQueueItemName
 
         End If
 
         ' The 40 is added before the 100 floor below. For example, a longest name of 50 becomes 90
         ' and is then raised to 100, while 120 becomes 160.
-        intmnimumWidthBot = GetLenthOfLongestBotName() + 40
+        intmnimumWidthBot = GetLengthOfLongestBotName() + 40
 
-        intMinimumWidthBotRunState = GetLenthOfLongestStatus()
+        intMinimumWidthBotRunState = GetLengthOfLongestStatus()
 
-        intMinimumWidthBotDetails = GetLenthOfLongestDetail(False)
+        intMinimumWidthBotDetails = GetLengthOfLongestDetail(False)
 
         If mblnShowQueueItem Then
 

@@ -66,9 +66,9 @@ PROC_ERR:
     ''' in Segoe UI 10. A name with fewer but wider characters is never measured, so the result
     ''' can be short of the widest name. Returns 0 when mobjBots is Nothing.
     ''' </summary>
-    Private Function GetLenthOfLongestBotName() As Integer
+    Private Function GetLengthOfLongestBotName() As Integer
 
-        Const strPROC As String = "GetLenthOfLongestBotName"
+        Const strPROC As String = "GetLengthOfLongestBotName"
 
         Dim strMostLengthyString As String = String.Empty
         Dim rectTextBox As Size
@@ -80,7 +80,7 @@ PROC_ERR:
         On Error GoTo PROC_ERR
 
 
-        GetLenthOfLongestBotName = 0
+        GetLengthOfLongestBotName = 0
 
         ' is pbjBots available
         If mobjBots Is Nothing Then
@@ -100,7 +100,7 @@ PROC_ERR:
             ' floor.
             rectTextBox = TextRenderer.MeasureText(strMostLengthyString, objFont)
 
-            GetLenthOfLongestBotName = rectTextBox.Width
+            GetLengthOfLongestBotName = rectTextBox.Width
 
         End If
         ' ---------------------------------------------------------------------------
@@ -132,9 +132,9 @@ PROC_ERR:
     ''' TextRenderer (GDI). The two can return different widths for the same string, so callers
     ''' should not mix results. The result stays 0 when mobjBots is Nothing.
     ''' </summary>
-    Private Function GetLenthOfLongestDetail(Optional ByVal blnByGraphics As Boolean = False) As Integer
+    Private Function GetLengthOfLongestDetail(Optional ByVal blnByGraphics As Boolean = False) As Integer
 
-        Const strPROC As String = "GetLenthOfLongestDetail"
+        Const strPROC As String = "GetLengthOfLongestDetail"
 
         Dim strMostLengthyString As String = String.Empty
         Dim objFont As Font = Nothing     ' base font
@@ -160,7 +160,7 @@ PROC_ERR:
 
         Else
             ' start test
-            GetLenthOfLongestDetail = 0
+            GetLengthOfLongestDetail = 0
 
             ' FIXED: 20250402 - Replace CCollection with native .NET Bots Dictionary
             For Each objBot As CBot In mobjSession.Bots.Values
@@ -175,9 +175,9 @@ PROC_ERR:
 
                 ' MeasureString returns a fractional width. Ceiling rounds it up so the column
                 ' is not narrower than the text, for example 141.3 becomes 142.
-                GetLenthOfLongestDetail = CInt(Math.Ceiling(graphicsUserControl.MeasureString(strMostLengthyString, objFont).Width))
+                GetLengthOfLongestDetail = CInt(Math.Ceiling(graphicsUserControl.MeasureString(strMostLengthyString, objFont).Width))
             Else
-                GetLenthOfLongestDetail = CInt(Math.Ceiling(TextRenderer.MeasureText(strMostLengthyString, objFont).Width))
+                GetLengthOfLongestDetail = CInt(Math.Ceiling(TextRenderer.MeasureText(strMostLengthyString, objFont).Width))
             End If
         End If
         ' ---------------------------------------------------------------------------
@@ -209,9 +209,9 @@ PROC_ERR:
     ''' Same approach as the bot name helper, applied to queue item nicknames. Returns 0 when
     ''' mobjQueueItems is Nothing. ResetGrid calls it only while mblnShowQueueItem is set.
     ''' </summary>
-    Private Function GetLenthOfLongestQueueItemName() As Integer
+    Private Function GetLengthOfLongestQueueItemName() As Integer
 
-        Const strPROC As String = "GetLenthOfLongestQueueItemName"
+        Const strPROC As String = "GetLengthOfLongestQueueItemName"
 
         Dim strMostLengthyString As String = String.Empty
         Dim rectTextBox As Size
@@ -223,7 +223,7 @@ PROC_ERR:
         On Error GoTo PROC_ERR
 
 
-        GetLenthOfLongestQueueItemName = 0
+        GetLengthOfLongestQueueItemName = 0
 
         ' is pbjBots available
         If mobjQueueItems Is Nothing Then
@@ -242,7 +242,7 @@ PROC_ERR:
 
             rectTextBox = TextRenderer.MeasureText(strMostLengthyString, objFont)
 
-            GetLenthOfLongestQueueItemName = rectTextBox.Width
+            GetLengthOfLongestQueueItemName = rectTextBox.Width
 
         End If
         ' ---------------------------------------------------------------------------
@@ -268,9 +268,9 @@ PROC_ERR:
         MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod(), lngError, strErrorMessage)
         Resume Next
     End Function
-    Private Function GetLenthOfLongestStatus() As Integer
+    Private Function GetLengthOfLongestStatus() As Integer
 
-        Const strPROC As String = "GetLenthOfLongestStatus"
+        Const strPROC As String = "GetLengthOfLongestStatus"
 
         Dim strMostLengthyString As String = String.Empty
         Dim rectTextBox As Size
@@ -286,7 +286,7 @@ PROC_ERR:
 
         Else
             ' start test
-            GetLenthOfLongestStatus = 0
+            GetLengthOfLongestStatus = 0
 
             ' FIXED: 20250402 - Replace CCollection with native .NET Bots Dictionary
             For Each objBot As CBot In mobjBots.Values
@@ -301,7 +301,7 @@ PROC_ERR:
 
             ' Adds 10 pixels of padding to the measured status text. For example, a measured
             ' width of 85 gives 95, which ResetGrid then raises to its 100 floor.
-            GetLenthOfLongestStatus = rectTextBox.Width + 10
+            GetLengthOfLongestStatus = rectTextBox.Width + 10
 
         End If
         ' ---------------------------------------------------------------------------
@@ -332,9 +332,9 @@ PROC_ERR:
     ''' "active" label instead. Bots with any other WindowsUser value are not counted. Returns 0
     ''' when mobjBots is Nothing.
     ''' </summary>
-    Private Function GetLenthOfLongestUserName() As Integer
+    Private Function GetLengthOfLongestUserName() As Integer
 
-        Const strPROC As String = "GetLenthOfLongestUserName"
+        Const strPROC As String = "GetLengthOfLongestUserName"
 
         Dim strMostLengthyString As String = String.Empty
         Dim rectTextBox As Size
@@ -345,7 +345,7 @@ PROC_ERR:
         ' use 'On Error Go To' found at Procedure end!
         On Error GoTo PROC_ERR
 
-        GetLenthOfLongestUserName = 0
+        GetLengthOfLongestUserName = 0
 
         ' is pbjBots available
         If mobjBots Is Nothing Then
@@ -370,7 +370,7 @@ PROC_ERR:
 
             rectTextBox = TextRenderer.MeasureText(strMostLengthyString, objFont)
 
-            GetLenthOfLongestUserName = rectTextBox.Width
+            GetLengthOfLongestUserName = rectTextBox.Width
 
         End If
         ' ---------------------------------------------------------------------------
@@ -995,19 +995,19 @@ PROC_ERR:
         Else
 
             ' Autosize the Grid's Columns
-            intMaxWidthUserName = GetLenthOfLongestUserName()
+            intMaxWidthUserName = GetLengthOfLongestUserName()
             ' The queue item width is measured only when mblnShowQueueItem is set. Otherwise
             ' it stays 0, the floor below is skipped, and the column is added with width 0.
             If mblnShowQueueItem Then
-                intMaxWidthQueueItem = GetLenthOfLongestQueueItemName()
+                intMaxWidthQueueItem = GetLengthOfLongestQueueItemName()
             End If
             ' For example, a bot name measuring 130 pixels gives a column of 170.
-            intMaxWidthName = GetLenthOfLongestBotName() + 40       ' want a larger gap between Bots and its User (owner)
-            intMaxWidthStatus = GetLenthOfLongestStatus()
+            intMaxWidthName = GetLengthOfLongestBotName() + 40       ' want a larger gap between Bots and its User (owner)
+            intMaxWidthStatus = GetLengthOfLongestStatus()
 
             ' Uses the TextRenderer path so this width is measured the same way as the other
             ' columns.
-            intMaxWidthDetail = GetLenthOfLongestDetail(False)
+            intMaxWidthDetail = GetLengthOfLongestDetail(False)
 
             ' sets initial values
             If mblnShowQueueItem AndAlso intMaxWidthQueueItem < 100 Then

@@ -153,7 +153,7 @@ Partial Public Class ucBotView_FTMgr
                         ' The status column is widened when this cell is narrower than the longest
                         ' status text. AutosizeColumn is given the column number less one in every
                         ' call here; keep that offset.
-                        If .GetCellBounds(intForRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_STATUS)).Width < Me.GetLenthOfLongestStatus() Then .AutosizeColumn(.ColumnNoByColumnKey(mstrCOLUMN_KEY_STATUS) - 1)
+                        If .GetCellBounds(intForRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_STATUS)).Width < Me.GetLengthOfLongestStatus() Then .AutosizeColumn(.ColumnNoByColumnKey(mstrCOLUMN_KEY_STATUS) - 1)
                     End If
 
                     If blnInit = True Then
@@ -169,7 +169,7 @@ Partial Public Class ucBotView_FTMgr
                         .Cell(intForRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_DETAILS)).Text = strDetail
                     End If
                     If .Cell(intForRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_DETAILS)).Text <> "" Then
-                        If .GetCellBounds(intForRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_DETAILS)).Width < Me.GetLenthOfLongestDetail(True) Then .AutosizeColumn(.ColumnNoByColumnKey(mstrCOLUMN_KEY_DETAILS) - 1)
+                        If .GetCellBounds(intForRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_DETAILS)).Width < Me.GetLengthOfLongestDetail(True) Then .AutosizeColumn(.ColumnNoByColumnKey(mstrCOLUMN_KEY_DETAILS) - 1)
                     End If
 
                     .SetRowNotes(intForRow, objBot.Notes)
@@ -297,7 +297,7 @@ L1:
                 End If
 
                 If .Cell(i, .ColumnNoByColumnKey(mstrCOLUMN_KEY_STATUS)).Text <> "" Then
-                    If .GetCellBounds(i, .ColumnNoByColumnKey(mstrCOLUMN_KEY_STATUS)).Width < Me.GetLenthOfLongestStatus() Then .AutosizeColumn(.ColumnNoByColumnKey(mstrCOLUMN_KEY_STATUS) - 1)
+                    If .GetCellBounds(i, .ColumnNoByColumnKey(mstrCOLUMN_KEY_STATUS)).Width < Me.GetLengthOfLongestStatus() Then .AutosizeColumn(.ColumnNoByColumnKey(mstrCOLUMN_KEY_STATUS) - 1)
                 End If
 Continue_Next:
 

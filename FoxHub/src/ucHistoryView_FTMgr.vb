@@ -734,7 +734,7 @@ ErrorHandler:
     ''' measured in Segoe UI 10. Returns 0 when there are no rows. The widest text when drawn is not
     ''' always the one with the most characters.
     ''' </summary>
-    Private Function GetLenthOfLongestColValue(intColumnNumber As Integer) As Integer
+    Private Function GetLengthOfLongestColValue(intColumnNumber As Integer) As Integer
 
         Dim strLongestColText As String = String.Empty
         Dim objSizeTestText As Size
@@ -748,7 +748,7 @@ ErrorHandler:
         End If
 
         ' Set result to 0
-        GetLenthOfLongestColValue = 0
+        GetLengthOfLongestColValue = 0
 
         ' Find longest value
         For intCurrentRow As Integer = 1 To ucGrid1.RowCount
@@ -762,7 +762,7 @@ ErrorHandler:
         ' Calculate width from longest value
         objSizeTestText = System.Windows.Forms.TextRenderer.MeasureText(strLongestColText, objFont)
 
-        GetLenthOfLongestColValue = objSizeTestText.Width
+        GetLengthOfLongestColValue = objSizeTestText.Width
 
         On Error Resume Next
         objFont = Nothing

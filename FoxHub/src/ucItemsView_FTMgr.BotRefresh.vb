@@ -20,7 +20,7 @@ Partial Public Class ucItemsView_FTMgr
 #Region " CalculateGridColumnWidths() "
 
     ' Measures the longest bot run state detail and returns the width in pixels.
-    Private Function GetLenthOfLongestDetail(Optional ByVal blnByGraphics As Boolean = False) As Integer
+    Private Function GetLengthOfLongestDetail(Optional ByVal blnByGraphics As Boolean = False) As Integer
         '===================================== VARIABLES
         Dim strLongest As String = String.Empty
         Dim fnt As Font = Nothing
@@ -35,7 +35,7 @@ Partial Public Class ucItemsView_FTMgr
         g = Me.CreateGraphics
 
         On Error GoTo ErrorHandler
-        GetLenthOfLongestDetail = 0
+        GetLengthOfLongestDetail = 0
 
         '= Loop through each BOT in mobjSession.Bots.
         '= * If some other BOT detail is longer, it becomes the 
@@ -54,9 +54,9 @@ Partial Public Class ucItemsView_FTMgr
             ' Otherwise it is measured in Segoe UI 10 through TextRenderer, and the two can give
             ' different widths for the same text. Ceiling rounds a fractional width up, so 87.3
             ' becomes 88.
-            GetLenthOfLongestDetail = CInt(Math.Ceiling(g.MeasureString(strLongest, fnt).Width))
+            GetLengthOfLongestDetail = CInt(Math.Ceiling(g.MeasureString(strLongest, fnt).Width))
         Else
-            GetLenthOfLongestDetail = Convert.ToInt32(Math.Ceiling(TextRenderer.MeasureText(strLongest, fnt).Width))
+            GetLengthOfLongestDetail = Convert.ToInt32(Math.Ceiling(TextRenderer.MeasureText(strLongest, fnt).Width))
         End If
 
         On Error Resume Next
@@ -81,7 +81,7 @@ ErrorHandler:
     End Function
 
     ' Measures the longest job name and returns the width in pixels.
-    Private Function GetLenthOfLongestJobName() As Integer
+    Private Function GetLengthOfLongestJobName() As Integer
         '===================================== VARIABLES
         Dim strLongest As String = String.Empty
         Dim sizMeasure As Size
@@ -90,7 +90,7 @@ ErrorHandler:
         '===================================== START
 
         On Error GoTo ErrorHandler
-        GetLenthOfLongestJobName = 0
+        GetLengthOfLongestJobName = 0
 
         '= Loop through each JOB in mobjSession.Jobs.
         '= * If some other JOB name is longer, it becomes the 
@@ -102,7 +102,7 @@ ErrorHandler:
         Next
 
         sizMeasure = TextRenderer.MeasureText(strLongest, fnt)
-        GetLenthOfLongestJobName = sizMeasure.Width
+        GetLengthOfLongestJobName = sizMeasure.Width
 
         On Error Resume Next
         fnt.Dispose()
@@ -121,7 +121,7 @@ ErrorHandler:
     End Function
 
     ' Measures the longest status and returns the width in pixels.
-    Private Function GetLenthOfLongestStatus() As Integer
+    Private Function GetLengthOfLongestStatus() As Integer
         '===================================== VARIABLES
         Dim strLongest As String = String.Empty
         Dim sizMeasure As Size
@@ -130,7 +130,7 @@ ErrorHandler:
         '===================================== START
 
         On Error GoTo ErrorHandler
-        GetLenthOfLongestStatus = 0
+        GetLengthOfLongestStatus = 0
 
         '= Loop through each BOT in mobjSession.Bots.
         '= * If some other BOT status is longer, it becomes the 
@@ -143,7 +143,7 @@ ErrorHandler:
 
         sizMeasure = TextRenderer.MeasureText(strLongest, fnt)
         ' Ten pixels of padding are added to the measured text, so a 120-pixel status returns 130.
-        GetLenthOfLongestStatus = sizMeasure.Width + 10
+        GetLengthOfLongestStatus = sizMeasure.Width + 10
 
         On Error Resume Next
         fnt.Dispose()
@@ -587,7 +587,7 @@ ErrorHandler:
                         ' The status column is widened only when this cell is narrower than the
                         ' longest status of all bots plus padding. Each check remeasures every
                         ' bot's status text.
-                        If .GetCellBounds(intBotRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_STATUS)).Width < GetLenthOfLongestStatus() Then
+                        If .GetCellBounds(intBotRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_STATUS)).Width < GetLengthOfLongestStatus() Then
                             .AutosizeColumn(.ColumnNoByColumnKey(mstrCOLUMN_KEY_STATUS) - 1)
                         End If
                     End If
@@ -597,7 +597,7 @@ ErrorHandler:
                     If .Cell(intBotRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_DETAILS)).Text <> "" Then
                         ' The details width is measured in the grid's own font through GDI+, while
                         ' the status width above uses Segoe UI 10 through TextRenderer.
-                        If .GetCellBounds(intBotRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_DETAILS)).Width < GetLenthOfLongestDetail(True) Then
+                        If .GetCellBounds(intBotRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_DETAILS)).Width < GetLengthOfLongestDetail(True) Then
                             .AutosizeColumn(.ColumnNoByColumnKey(mstrCOLUMN_KEY_DETAILS) - 1)
                         End If
                     End If

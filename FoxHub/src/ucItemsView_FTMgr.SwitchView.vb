@@ -107,7 +107,7 @@ Partial Public Class ucItemsView_FTMgr
                                                 ' is used. For example, a nickname measuring 140
                                                 ' beats a narrower default, while one measuring 40
                                                 ' falls back to the default.
-                                                Dim intQueueItemNameColumnWidth As Integer = GetLenthOfLongestQueueItemName()
+                                                Dim intQueueItemNameColumnWidth As Integer = GetLengthOfLongestQueueItemName()
                                                 If intQueueItemNameColumnWidth = 0 Then
                                                     intQueueItemColumnWidth = mintCOLUMN_WIDTH_ID
                                                 ElseIf mintCOLUMN_WIDTH_ID > intQueueItemNameColumnWidth Then
@@ -140,7 +140,7 @@ Partial Public Class ucItemsView_FTMgr
                                         If .lstCols.Count = 5 Then
                                             'DEFAULT SETTING (where QUEUEITEM DOES NOT COME IMMEDDIATELY AFTER BOT), BY DEAFAULT CAN CHANGE
                                             If .lstCols(0).Text = "ID" Then
-                                                Dim intQueueItemNameColumnWidth As Integer = GetLenthOfLongestQueueItemName()
+                                                Dim intQueueItemNameColumnWidth As Integer = GetLengthOfLongestQueueItemName()
 
                                                 If intQueueItemNameColumnWidth = 0 Then
                                                     intQueueItemColumnWidth = mintCOLUMN_WIDTH_ID
@@ -157,7 +157,7 @@ Partial Public Class ucItemsView_FTMgr
                                                 intBotColumnWidth = .lstCols(1).Width
                                             End If
                                         ElseIf .lstCols.Count = 4 Then
-                                            Dim intQueueItemNameColumnWidth As Integer = GetLenthOfLongestQueueItemName()
+                                            Dim intQueueItemNameColumnWidth As Integer = GetLengthOfLongestQueueItemName()
 
                                             If intQueueItemNameColumnWidth = 0 Then
                                                 intQueueItemColumnWidth = mintCOLUMN_WIDTH_ID
@@ -203,7 +203,7 @@ Partial Public Class ucItemsView_FTMgr
                                             ' With no optional columns and no saved bot width at
                                             ' this position, the bot column is sized to the
                                             ' longest bot computer name.
-                                            intBotColumnWidth = GetLenthOfLongestBotName()
+                                            intBotColumnWidth = GetLengthOfLongestBotName()
                                         ElseIf .lstCols.Count = 6 Then
                                             intBotColumnWidth = .lstCols(2).Width
                                         End If
@@ -228,10 +228,10 @@ Partial Public Class ucItemsView_FTMgr
                             ' IIf evaluates both branches, so the measurement runs twice. The
                             ' result is never under 100. For example, a status measuring 85 gives
                             ' 100, and one measuring 130 gives 130.
-                            Dim intBotStatusColumnWidth As Integer = IIf(GetLenthOfLongestStatus() > 100, GetLenthOfLongestStatus(), 100)
+                            Dim intBotStatusColumnWidth As Integer = IIf(GetLengthOfLongestStatus() > 100, GetLengthOfLongestStatus(), 100)
                             .AddColumn(Me.mstrCOLUMN_HEADER_STATUS, intBotStatusColumnWidth, 10, True, blnAllowSorting, False, 0, Me.mstrCOLUMN_KEY_STATUS)
 
-                            Dim intBotDetailColumnWidth As Integer = IIf(GetLenthOfLongestDetail(False) > 100, GetLenthOfLongestDetail(False), 100)
+                            Dim intBotDetailColumnWidth As Integer = IIf(GetLengthOfLongestDetail(False) > 100, GetLengthOfLongestDetail(False), 100)
                             ' The details column is the only bot column created with sorting off.
                             .AddColumn(Me.mstrCOLUMN_HEADER_DETAILS, intBotDetailColumnWidth, 10, True, False, False, 0, Me.mstrCOLUMN_KEY_DETAILS)
 
@@ -293,9 +293,9 @@ Partial Public Class ucItemsView_FTMgr
                                         ' A restored job width never shrinks below the measured
                                         ' longest job name. The saved ID width is taken only when
                                         ' the old layout had 4 columns.
-                                        intJobColumnWidth = IIf(GetLenthOfLongestJobName() > .lstCols(1).Width, GetLenthOfLongestJobName(), .lstCols(1).Width)
+                                        intJobColumnWidth = IIf(GetLengthOfLongestJobName() > .lstCols(1).Width, GetLengthOfLongestJobName(), .lstCols(1).Width)
                                     Else
-                                        intJobColumnWidth = IIf(GetLenthOfLongestJobName() > .lstCols(0).Width, GetLenthOfLongestJobName(), .lstCols(0).Width)
+                                        intJobColumnWidth = IIf(GetLengthOfLongestJobName() > .lstCols(0).Width, GetLengthOfLongestJobName(), .lstCols(0).Width)
                                     End If
 
                                     ' Configure width of columns
@@ -368,7 +368,7 @@ Partial Public Class ucItemsView_FTMgr
                             End If
                             .AddColumn(Me.mobjSession.Lang("CONTROL_ITEMSVIEW_SCHEDULEITEM_SCHEDULETYPE"), intScheduleItemsScheduleTypeColumnWidth, 10, True, blnAllowSorting, False, 0, Me.mstrCOLUMN_KEY_SCHEDULEITEM_SCHEDULETYPE)
                             .AddColumn(Me.mobjSession.Lang("CONTROL_ITEMSVIEW_SCHEDULEITEM_SCHEDULEITEMTYPE"), intScheduleItemsScheduleTypeColumnWidth, 10, True, blnAllowSorting, False, 0, Me.mstrCOLUMN_KEY_SCHEDULEITEM_SCHEDULEITEMTYPE)
-                            Dim intScheduleItemNameColumnWidth As Integer = Me.GetLenthOfLongestScheduleItemName()
+                            Dim intScheduleItemNameColumnWidth As Integer = Me.GetLengthOfLongestScheduleItemName()
                             If intScheduleItemNameColumnWidth = 0 Then intScheduleItemNameColumnWidth = intScheduleItemsScheduleTypeColumnWidth
                             .AddColumn(Me.mobjSession.Lang("CONTROL_ITEMSVIEW_SCHEDULEITEM_NAME"), intScheduleItemNameColumnWidth, 10, True, blnAllowSorting, False, 0, Me.mstrCOLUMN_KEY_SCHEDULEITEM_NAME)
                             .AddColumn(Me.mobjSession.Lang("CONTROL_ITEMSVIEW_SCHEDULEITEM_RECURRENCE"), intScheduleItemsScheduleTypeColumnWidth, 10, True, blnAllowSorting, False, 0, Me.mstrCOLUMN_KEY_SCHEDULEITEM_RECURRENCE)
@@ -703,7 +703,7 @@ ErrorHandler:
     ''' Picks the name with the most characters, not the widest rendered one. It then measures that
     ''' name in the Segoe UI 10 font.
     ''' </summary>
-    Private Function GetLenthOfLongestBotName() As Integer
+    Private Function GetLengthOfLongestBotName() As Integer
 
         Dim strText As String = String.Empty
         Dim szText As Size
@@ -712,7 +712,7 @@ ErrorHandler:
         On Error GoTo ErrorHandler
 
         ' The result stays 0 if the loop fails before the measurement.
-        GetLenthOfLongestBotName = 0
+        GetLengthOfLongestBotName = 0
 
         For Each objBot As DraroRa.CBot In Me.mobjSession.Bots.Values
 
@@ -724,7 +724,7 @@ ErrorHandler:
         Next
 
         szText = TextRenderer.MeasureText(strText, fntItem)
-        GetLenthOfLongestBotName = szText.Width
+        GetLengthOfLongestBotName = szText.Width
 
 Exit_GetTextWidth:
         On Error Resume Next
@@ -745,7 +745,7 @@ ErrorHandler:
     ''' Uses the same longest-by-length rule as the bot version, applied to queue item nicknames.
     ''' With no queue items it measures an empty string, which callers treat as 0.
     ''' </summary>
-    Private Function GetLenthOfLongestQueueItemName() As Integer
+    Private Function GetLengthOfLongestQueueItemName() As Integer
 
         Dim strText As String = String.Empty
         Dim szText As Size
@@ -753,7 +753,7 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        GetLenthOfLongestQueueItemName = 0
+        GetLengthOfLongestQueueItemName = 0
 
         Dim objQueueItem As CQueueItem
 
@@ -767,7 +767,7 @@ ErrorHandler:
         Next
 
         szText = TextRenderer.MeasureText(strText, fntItem)
-        GetLenthOfLongestQueueItemName = szText.Width
+        GetLengthOfLongestQueueItemName = szText.Width
 
 Exit_GetTextWidth:
         On Error Resume Next
@@ -788,7 +788,7 @@ ErrorHandler:
     ''' Uses the same longest-by-length rule, applied to schedule item names. The caller uses the
     ''' result as the name column width, falling back to the default width when it is 0.
     ''' </summary>
-    Private Function GetLenthOfLongestScheduleItemName() As Integer
+    Private Function GetLengthOfLongestScheduleItemName() As Integer
 
         Dim strText As String = String.Empty
         Dim szText As Size
@@ -796,7 +796,7 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        GetLenthOfLongestScheduleItemName = 0
+        GetLengthOfLongestScheduleItemName = 0
 
         For Each objScheduleItem As CScheduleItem In Me.mobjSession.ScheduleItems.Values
 
@@ -808,7 +808,7 @@ ErrorHandler:
         Next
 
         szText = TextRenderer.MeasureText(strText, fntItem)
-        GetLenthOfLongestScheduleItemName = szText.Width
+        GetLengthOfLongestScheduleItemName = szText.Width
 
 Exit_GetTextWidth:
         On Error Resume Next

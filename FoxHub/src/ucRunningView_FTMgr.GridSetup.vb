@@ -258,12 +258,12 @@ ErrorHandler:
         If mobjSession Is Nothing OrElse mobjSession.LanguageEngine Is Nothing Then GoTo ExitSub
 
 
-        intColProgress = GetLenthOfLongestColValue(ucGrid1.ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_PROGRESS))
-        intColE = GetLenthOfLongestColValue(ucGrid1.ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_ESTIMATE))
+        intColProgress = GetLengthOfLongestColValue(ucGrid1.ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_PROGRESS))
+        intColE = GetLengthOfLongestColValue(ucGrid1.ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_ESTIMATE))
 
-        intColName = GetLenthOfLongestQueueItemName()
+        intColName = GetLengthOfLongestQueueItemName()
 
-        intColStatusLen = GetLenthOfLongestColValue(ucGrid1.ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_STATUS))
+        intColStatusLen = GetLengthOfLongestColValue(ucGrid1.ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_STATUS))
 
         intColProgress = CInt(IIf(intColProgress > 300, intColProgress, 300))
         intColE = CInt(IIf(intColE > 150, intColE, 150))

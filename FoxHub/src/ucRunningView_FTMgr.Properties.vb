@@ -720,7 +720,7 @@ L0:
         End Try
     End Sub
 
-    Private Function GetLenthOfLongestColValue(intColumnNumber As Integer) As Integer
+    Private Function GetLengthOfLongestColValue(intColumnNumber As Integer) As Integer
         Const strSEGOEUI As String = "Segoe UI"
         Dim intReturn As Integer = Nothing
         Dim strLongest As String = String.Empty
@@ -772,7 +772,7 @@ L0:
         Resume Next
     End Function
 
-    Private Function GetLenthOfLongestJobName() As Integer
+    Private Function GetLengthOfLongestJobName() As Integer
         Const strSEGOEUI As String = "Segoe UI"
         Dim intReturn As Integer = Nothing
         Dim strLongest As String = String.Empty
@@ -812,7 +812,7 @@ L0:
         Resume Next
     End Function
 
-    Private Function GetLenthOfLongestQueueItemName() As Integer
+    Private Function GetLengthOfLongestQueueItemName() As Integer
         Const strSEGOEUI As String = "Segoe UI"
         Dim intReturn As Integer = Nothing
         Dim strLongest As String = String.Empty

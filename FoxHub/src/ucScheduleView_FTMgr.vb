@@ -1283,7 +1283,7 @@ Err_Handler:
         Resume Next
     End Function
 
-    Private Function GetLenthOfLongestColValue(ByVal intColumnNumber As Integer) As Integer
+    Private Function GetLengthOfLongestColValue(ByVal intColumnNumber As Integer) As Integer
         Dim strLongestRowString As String = String.Empty
         Dim sizString As Size
         Dim objFont As New System.Drawing.Font("Segoe UI", 10)
@@ -1294,7 +1294,7 @@ Err_Handler:
 
         If grdScheduledItems Is Nothing OrElse grdScheduledItems.RowCount = 0 Then GoTo Finally_Exit
 
-        GetLenthOfLongestColValue = 0 'Complete this first
+        GetLengthOfLongestColValue = 0 'Complete this first
         For intCtr As Integer = 1 To grdScheduledItems.RowCount
             With grdScheduledItems
                 strGridContents = .GetCellText(intCtr, intColumnNumber)
@@ -1303,7 +1303,7 @@ Err_Handler:
         Next
 
         sizString = TextRenderer.MeasureText(strLongestRowString, objFont)
-        GetLenthOfLongestColValue = sizString.Width
+        GetLengthOfLongestColValue = sizString.Width
 
 Finally_Exit:
         On Error Resume Next
@@ -1321,7 +1321,7 @@ Err_Handler:
         Resume Next
     End Function
 
-    Private Function GetLenthOfLongestScheduleItemName() As Integer
+    Private Function GetLengthOfLongestScheduleItemName() As Integer
         Dim strLongestRowString As String = String.Empty
         Dim sizString As Size
         Dim objFont As New System.Drawing.Font("Segoe UI", 10)
@@ -1332,14 +1332,14 @@ Err_Handler:
 
         If mobjSession Is Nothing OrElse mobjSession.ScheduleItems Is Nothing Then GoTo Finally_Exit
 
-        GetLenthOfLongestScheduleItemName = 0 'Complete this first
+        GetLengthOfLongestScheduleItemName = 0 'Complete this first
         For Each objSchedule As CScheduleItem In mobjScheduleItems.Values
             strScheduleName = objSchedule.ScheduleItemName
             If strScheduleName.Length > strLongestRowString.Length Then strLongestRowString = strScheduleName
         Next
 
         sizString = TextRenderer.MeasureText(strLongestRowString, objFont)
-        GetLenthOfLongestScheduleItemName = sizString.Width
+        GetLengthOfLongestScheduleItemName = sizString.Width
 
 Finally_Exit:
         On Error Resume Next
@@ -1618,7 +1618,7 @@ Err_Handler:
         On Error GoTo Err_Handler
         If mobjSession Is Nothing OrElse mobjSession.LanguageEngine Is Nothing Then Exit Sub
 
-        intScheduleNameWidth = GetLenthOfLongestScheduleItemName()
+        intScheduleNameWidth = GetLengthOfLongestScheduleItemName()
         intScheduleNameWidth = IIf(intScheduleNameWidth > 300, intScheduleNameWidth, 300)
 
         'Setup our grid columns

@@ -1702,7 +1702,7 @@ ErrorHandler:
     ''' <summary>
     ''' Function returns the display width of the longest TriggerItemName in the TriggerItems collection.
     ''' </summary>
-    Private Function GetLenthOfLongestTriggerItemName() As Integer
+    Private Function GetLengthOfLongestTriggerItemName() As Integer
         Dim strLongestTriggerItemName As String = String.Empty
         Dim objSize As Size
         Dim objFont As Font = New Font("Segoe UI", 10)
@@ -1710,13 +1710,13 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        GetLenthOfLongestTriggerItemName = Nothing
+        GetLengthOfLongestTriggerItemName = Nothing
 
         ' Without a collection the result is 0. With an empty collection the empty string measures
         ' 0 wide.
         If mobjTriggerItems Is Nothing Then GoTo ExitHere
 
-        GetLenthOfLongestTriggerItemName = 0
+        GetLengthOfLongestTriggerItemName = 0
         For Each objTriggerItem As CTriggerItem In mobjTriggerItems.Values
             ' The longest name is picked by character count and only that one is measured, so a
             ' shorter name in wider glyphs can measure wider.
@@ -1726,7 +1726,7 @@ ErrorHandler:
         Next
 
         objSize = TextRenderer.MeasureText(strLongestTriggerItemName, objFont)
-        GetLenthOfLongestTriggerItemName = objSize.Width
+        GetLengthOfLongestTriggerItemName = objSize.Width
 
 ExitHere:
         On Error Resume Next
@@ -1842,7 +1842,7 @@ ErrorHandler:
         If mobjSession Is Nothing OrElse mobjSession.LanguageEngine Is Nothing Then Exit Sub
 
 
-        intGroupNameColumnWidth = GetLenthOfLongestTriggerItemName()
+        intGroupNameColumnWidth = GetLengthOfLongestTriggerItemName()
         intGroupNameColumnWidth = IIf(intGroupNameColumnWidth > mintCOLUMN_WIDTH_NAME, intGroupNameColumnWidth, mintCOLUMN_WIDTH_NAME)
 
         With ucGrid1
