@@ -26,8 +26,8 @@ Partial Public Class ucBotView_FTMgr
         Dim intMinimumWidthBotRunState As Integer = 0
         Dim intMinimumWidthBotDetails As Integer = 0
         Dim intMinimumWidthQueueItem As Integer = 0
-        Dim intmnimumWidthBot As Integer = 0
-        Dim intmnimumWidthUsername As Integer = 0
+        Dim intMinimumWidthBot As Integer = 0
+        Dim intMinimumWidthUsername As Integer = 0
         On Error GoTo ERROR_Renamed
         If Not mobjDiag Is Nothing Then
             If mobjDiag.IsTraceOn Then
@@ -44,7 +44,7 @@ Partial Public Class ucBotView_FTMgr
             GoTo EXIT_SUB
         End If
 
-        intmnimumWidthUsername = GetLengthOfLongestUserName()
+        intMinimumWidthUsername = GetLengthOfLongestUserName()
 
         If mblnShowQueueItem Then
 
@@ -56,7 +56,7 @@ Partial Public Class ucBotView_FTMgr
 
         ' The 40 is added before the 100 floor below. For example, a longest name of 50 becomes 90
         ' and is then raised to 100, while 120 becomes 160.
-        intmnimumWidthBot = GetLengthOfLongestBotName() + 40
+        intMinimumWidthBot = GetLengthOfLongestBotName() + 40
 
         intMinimumWidthBotRunState = GetLengthOfLongestStatus()
 
@@ -69,8 +69,8 @@ Partial Public Class ucBotView_FTMgr
             intMinimumWidthQueueItem = IIf(intMinimumWidthQueueItem > 100, intMinimumWidthQueueItem, 100)
         End If
 
-        intmnimumWidthUsername = IIf(intmnimumWidthUsername > 100, intmnimumWidthUsername, 100)
-        intmnimumWidthBot = IIf(intmnimumWidthBot > 100, intmnimumWidthBot, 100)
+        intMinimumWidthUsername = IIf(intMinimumWidthUsername > 100, intMinimumWidthUsername, 100)
+        intMinimumWidthBot = IIf(intMinimumWidthBot > 100, intMinimumWidthBot, 100)
         intMinimumWidthBotRunState = IIf(intMinimumWidthBotRunState > 100, intMinimumWidthBotRunState, 100)
         intMinimumWidthBotDetails = IIf(intMinimumWidthBotDetails > 100, intMinimumWidthBotDetails, 100)
 
@@ -95,8 +95,8 @@ Partial Public Class ucBotView_FTMgr
             Else
                 .Columns.Item(.ColumnNoByColumnKey(mstrCOLUMN_KEY_QUEUEITEM) - 1).Width = 0
             End If
-            .Columns.Item(.ColumnNoByColumnKey(mstrCOLUMN_KEY_BOT) - 1).Width = intmnimumWidthBot
-            .Columns.Item(.ColumnNoByColumnKey(mstrCOLUMN_KEY_USERNAME) - 1).Width = intmnimumWidthUsername
+            .Columns.Item(.ColumnNoByColumnKey(mstrCOLUMN_KEY_BOT) - 1).Width = intMinimumWidthBot
+            .Columns.Item(.ColumnNoByColumnKey(mstrCOLUMN_KEY_USERNAME) - 1).Width = intMinimumWidthUsername
             .Columns.Item(.ColumnNoByColumnKey(mstrCOLUMN_KEY_STATUS) - 1).Width = intMinimumWidthBotRunState
             .Columns.Item(.ColumnNoByColumnKey(mstrCOLUMN_KEY_DETAILS) - 1).Width = intMinimumWidthBotDetails
         End With

@@ -586,7 +586,7 @@ L1:
             If mvenmExperienceLevel = value Then
             Else
                 mvenmExperienceLevel = value
-                mblnExperiecneLevelChanged = True
+                mblnExperienceLevelChanged = True
                 Me.Invalidate()
             End If
             On Error Resume Next

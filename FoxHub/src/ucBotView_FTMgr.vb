@@ -178,7 +178,7 @@ Partial Public Class ucBotView_FTMgr
 
     Private mblnDiagModeChanged As Boolean
     Private mblnFutureFeatureChanged As Boolean
-    Private mblnExperiecneLevelChanged As Boolean
+    Private mblnExperienceLevelChanged As Boolean
     Private mblnShowAddButton As Boolean
 
     Private mlstInvalidUsersForBots As List(Of Integer)

@@ -68,7 +68,7 @@ Public Class ucCredentialView_FTMgr
 
     Private mblnFutureFeatureChanged As Boolean 'Fix for toggling the Advanced tools mode when on Advanced view.  The advanced tools mode was not refreshing.
 
-    Private mblnExperiecneLevelChanged As Boolean 'Fix for toggling the Advanced tools mode when on Advanced view.  The advanced tools mode was not refreshing.
+    Private mblnExperienceLevelChanged As Boolean 'Fix for toggling the Advanced tools mode when on Advanced view.  The advanced tools mode was not refreshing.
     'Variables that hold current highlighted row info       
     Private mblnAddButtonHovered As Boolean
 
@@ -416,7 +416,7 @@ Cleanup:
 
             mvenmExperienceLevel = value
 
-            mblnExperiecneLevelChanged = True
+            mblnExperienceLevelChanged = True
 
             Invalidate()
 

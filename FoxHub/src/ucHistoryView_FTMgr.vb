@@ -87,7 +87,7 @@ Public Class ucHistoryView_FTMgr
     Private mvenmDiagnosticToolsMode As genmDiagToolsMode = genmDiagToolsMode.None
     Private mblnDiagModeChanged As Boolean = False
     Private mblnFutureFeatureChanged As Boolean = False
-    Private mblnExperiecneLevelChanged As Boolean = False
+    Private mblnExperienceLevelChanged As Boolean = False
     Private mblnShowClearButton As Boolean = False
     Private mblnClearButtonHovered As Boolean = False
     Private mblnShowId As Boolean = False
@@ -522,7 +522,7 @@ ErrorHandler:
             End If
 
             Me.mvenmExperienceLevel = value
-            Me.mblnExperiecneLevelChanged = True
+            Me.mblnExperienceLevelChanged = True
             Me.Invalidate()
 
             On Error Resume Next

@@ -23,7 +23,7 @@ Partial Public Class ucItemsView_FTMgr
         ' - called on form load after bot running status established
         '-------------------------------------------------------------------
         Dim intLoop As Integer = 0
-        Dim strFriendlBotRunState As String = String.Empty
+        Dim strFriendlyBotRunState As String = String.Empty
         Dim strFriendlyBotRunState_DetailText As String = String.Empty
 
         On Error GoTo LocalErr
@@ -41,10 +41,10 @@ Partial Public Class ucItemsView_FTMgr
                 ' the method exits on any other view.
                 If objBot.BotID = CType(.GetRowTag(intLoop), CBot).BotID Then
                     'update the status cell
-                    strFriendlBotRunState = mobjSession.FriendlyBotRunStateText(objBot.BotID, objBot.BotRunState)
+                    strFriendlyBotRunState = mobjSession.FriendlyBotRunStateText(objBot.BotID, objBot.BotRunState)
                     strFriendlyBotRunState_DetailText = mobjSession.FriendlyBotRunState_DetailText(objBot.BotRunState_Detail)
 
-                    .SetCellText(intLoop, .ColumnNoByColumnKey(mstrCOLUMN_KEY_STATUS), strFriendlBotRunState, False)
+                    .SetCellText(intLoop, .ColumnNoByColumnKey(mstrCOLUMN_KEY_STATUS), strFriendlyBotRunState, False)
 
                     'update the details cell
                     .SetCellText(intLoop, .ColumnNoByColumnKey(mstrCOLUMN_KEY_DETAILS), strFriendlyBotRunState_DetailText, False)

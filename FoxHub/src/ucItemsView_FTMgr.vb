@@ -103,7 +103,7 @@ Partial Public Class ucItemsView_FTMgr
     Private Const mintCOLUMN_WIDTH_QUEUEITEM As Integer = 100
     Private Const mintCOLUMN_WIDTH_BOT As Integer = 200
     Private Const mintCOLUMN_WIDTH_STATUS As Integer = 100
-    Private Const mintCOLUMN_WIDTH_DETIAL As Integer = 100
+    Private Const mintCOLUMN_WIDTH_DETAIL As Integer = 100
 #End Region
 #Region "Job Grid"
     Private Const mstrCOLUMN_KEY_JOBID As String = "COLUMN_JOBID"

@@ -8,7 +8,7 @@ Partial Public Class ucJobView_FTMgr
     ''' DoCmd_RunJob gave them (also those added while it runs). A job whose project file is missing
     ''' (or does not open) is reported through InvalidJobProject instead. Ends with LoadingQueueItems(False).
     ''' </summary>
-    Private Sub ThreadWroker_RunJobs()
+    Private Sub ThreadWorker_RunJobs()
         Dim objJob As CJob
         Try
             Do

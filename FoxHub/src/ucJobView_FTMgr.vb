@@ -95,7 +95,7 @@ Partial Public Class ucJobView_FTMgr
 
     Private mblnDiagModeChanged As Boolean = False
     Private mblnFutureFeatureChanged As Boolean = False
-    Private mblnExperiecneLevelChanged As Boolean = False
+    Private mblnExperienceLevelChanged As Boolean = False
 
     Private mblnShowAddButton As Boolean = False
     Private mblnAddButtonHovered As Boolean = False
@@ -533,7 +533,7 @@ Error_Handler:
             If mvenmExperienceLevel = value Then Exit Property
 
             mvenmExperienceLevel = value
-            mblnExperiecneLevelChanged = True
+            mblnExperienceLevelChanged = True
             Me.Invalidate()
 
             On Error Resume Next
@@ -1132,7 +1132,7 @@ Error_Handler:
             '                               -> Create the ThreadWorker_RunJobs Thread
             '                               -> Start the ThreadWorker_RunJobs Thread
 
-            mobjRunJobThread = New System.Threading.Thread(AddressOf ThreadWroker_RunJobs)
+            mobjRunJobThread = New System.Threading.Thread(AddressOf ThreadWorker_RunJobs)
             mobjRunJobThread.Name = "mobjRunJobThread"
             ' As a background thread it does not keep the process alive after the main form
             ' closes.

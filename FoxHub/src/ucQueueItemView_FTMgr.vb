@@ -68,7 +68,7 @@ Public Class ucQueueItemView_FTMgr
     Private mvenmExperienceLevel As genmExperienceLevel = genmExperienceLevel.Beginner
     Private mblnDiagModeChanged As Boolean = False
     Private mblnFutureFeatureChanged As Boolean = False
-    Private mblnExperiecneLevelChanged As Boolean = False
+    Private mblnExperienceLevelChanged As Boolean = False
 
 
     Private mobjQueueItem As CQueueItem = Nothing
@@ -316,7 +316,7 @@ ErrorHandler:
     ''' job 30 pixels below its bottom. At 527 high that is 331, then 331 + 43 + 30 = 404. The tiles
     ''' fill the width past the 280-pixel panel and the height under the 82 pixels of header.
     ''' </summary>
-    Private Sub ucQueuItemView_Resize(sender As Object, e As EventArgs) Handles Me.Resize
+    Private Sub ucQueueItemView_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         On Error GoTo ErrorHandler
         Dim intTop As Integer, intHeight As Integer
         pnlLeftPanel.Height = Me.Height
@@ -576,7 +576,7 @@ ErrorHandler:
             On Error GoTo ErrorHandler
             If mvenmExperienceLevel <> value Then
                 mvenmExperienceLevel = value
-                mblnExperiecneLevelChanged = True
+                mblnExperienceLevelChanged = True
                 Me.Invalidate()
             End If
             On Error GoTo 0
@@ -1063,7 +1063,7 @@ ErrorHandler:
     ''' </summary>
     Public Function ReformatDate(strDate As String) As String
         On Error GoTo ErrorHandler
-        Dim charsToTrimm As Char() = "0".ToCharArray()
+        Dim charsToTrim As Char() = "0".ToCharArray()
         Dim vntline As String()
         Dim vntline2 As String()
         Dim vntline3 As String()
@@ -1072,13 +1072,13 @@ ErrorHandler:
         vntline3 = Split(vntline(0), "/")
         vntline2 = Split(vntline(1), ":")
         ' Month
-        strResult = vntline3(0).TrimStart(charsToTrimm) & "/" ' MM/MM/YY
+        strResult = vntline3(0).TrimStart(charsToTrim) & "/" ' MM/MM/YY
         ' Day
-        strResult = strResult & vntline3(1).TrimStart(charsToTrimm) & "/" ' MM/DD/YY
+        strResult = strResult & vntline3(1).TrimStart(charsToTrim) & "/" ' MM/DD/YY
         ' Year
         strResult = strResult & vntline3(2).Substring(2) & " " '  MM/DD/YY (short version of year)
         ' Hour
-        strResult = strResult & vntline2(0).TrimStart(charsToTrimm) & ":" '  MM/DD/YY HH:
+        strResult = strResult & vntline2(0).TrimStart(charsToTrim) & ":" '  MM/DD/YY HH:
         ' Minutes
         strResult = strResult & vntline2(1) & vntline(2).ToLower() ' MM/DD/YY HH:MM A or P M
 
@@ -1109,7 +1109,7 @@ ErrorHandler:
         Dim intCounter As Integer = 0
         On Error GoTo ErrorHandler
 
-        Dim charsToTrimm As Char() = "0".ToCharArray()
+        Dim charsToTrim As Char() = "0".ToCharArray()
         ReformatDuration = ""
         vntline = Split(strDuration, ":")
         ' Split a leading day part (d.hh) into its own entry
@@ -1142,18 +1142,18 @@ ErrorHandler:
                 If CInt(vntline(i)) > 0 Then
                     If CInt(vntline(i)) > 1 Then
 
-                        strResult = CInt(vntline(i).TrimStart(charsToTrimm)) & " mins " & strResult
+                        strResult = CInt(vntline(i).TrimStart(charsToTrim)) & " mins " & strResult
                     Else
-                        strResult = CInt(vntline(i).TrimStart(charsToTrimm)) & " min " & strResult
+                        strResult = CInt(vntline(i).TrimStart(charsToTrim)) & " min " & strResult
                     End If
                 End If
             End If
             If intCounter = 3 Then
                 If CInt(vntline(i)) > 0 Then
                     If CInt(vntline(i)) > 1 Then
-                        strResult = CInt(vntline(i).TrimStart(charsToTrimm)) & " hrs " & strResult
+                        strResult = CInt(vntline(i).TrimStart(charsToTrim)) & " hrs " & strResult
                     Else
-                        strResult = CInt(vntline(i).TrimStart(charsToTrimm)) & " hr " & strResult
+                        strResult = CInt(vntline(i).TrimStart(charsToTrim)) & " hr " & strResult
                     End If
                 End If
             End If
@@ -1480,7 +1480,7 @@ ErrorHandler:
     ''' <summary>
     ''' Skips the refresh while hidden, and passes False so bot tiles are not rebuilt every second.
     ''' </summary>
-    Private Sub mobjTime_Tick(sender As Object, e As EventArgs) Handles mobjTimer.Tick
+    Private Sub mobjTimer_Tick(sender As Object, e As EventArgs) Handles mobjTimer.Tick
         ' update the bot/queue info here instead of by parent?
         If Me.Visible Then
             SetQueueItemInfo(False)

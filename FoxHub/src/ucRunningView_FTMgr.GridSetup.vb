@@ -30,7 +30,7 @@ Partial Public Class ucRunningView_FTMgr
     ''' Acts only when the flag actually changes, so repeated reports of the same state are ignored.
     ''' When loading ends, the pending list is emptied before the grid is finalized.
     ''' </summary>
-    Private Sub HandledLoadingQueueItemsChanged(blnLoading As Boolean)
+    Private Sub HandleLoadingQueueItemsChanged(blnLoading As Boolean)
         On Error GoTo ErrorHandler
 
         ' A duplicate call with the current value leaves both the flag and mlstQueueItemsLoading

@@ -452,7 +452,7 @@ L1:
             If mvenmExperienceLevel = value Then Exit Property
             mvenmExperienceLevel = value
             ' The flag is left for later handling. The setter itself only triggers a repaint.
-            mblnExperiecneLevelChanged = True
+            mblnExperienceLevelChanged = True
             Me.Invalidate()
 
             On Error Resume Next
@@ -496,8 +496,8 @@ L0:
         Set(value As Boolean)
             On Error GoTo L0
             ' The setter does not assign mblnLoadingQueueItems itself. The new value is handed to
-            ' HandledLoadingQueueItemsChanged.
-            Call HandledLoadingQueueItemsChanged(value)
+            ' HandleLoadingQueueItemsChanged.
+            Call HandleLoadingQueueItemsChanged(value)
 
             On Error Resume Next
             Exit Property

@@ -94,7 +94,7 @@ Partial Public Class ucRunningView_FTMgr
     Private mvenmDiagnosticToolsMode As FOXEnum.genmDiagToolsMode = FOXEnum.genmDiagToolsMode.Off
     Private mblnDiagModeChanged As Boolean = False
     Private mblnFutureFeatureChanged As Boolean = False
-    Private mblnExperiecneLevelChanged As Boolean = False
+    Private mblnExperienceLevelChanged As Boolean = False
 
     Private mblnShowAddButton As Boolean = False
     Private mblnButtonHovered As Boolean = False

@@ -53,7 +53,7 @@ Public Class ucScheduleView_FTMgr
     Private mvenmDiagnosticToolsMode As FOXEnum.genmDiagToolsMode = FOXEnum.genmDiagToolsMode.Disabled
     Private mblnDiagModeChanged As Boolean = False
     Private mblnFutureFeatureChanged As Boolean = False
-    Private mblnExperiecneLevelChanged As Boolean = False
+    Private mblnExperienceLevelChanged As Boolean = False
     Private mblnShowId As Boolean = False
     Private mblnUseCustomIcon As Boolean = False
     Private mblnIconIsThemed As Boolean = False
@@ -231,7 +231,7 @@ Err_Handler:
             On Error GoTo Err_Handler
             If mvenmExperienceLevel = value Then Exit Property
             mvenmExperienceLevel = value
-            mblnExperiecneLevelChanged = True
+            mblnExperienceLevelChanged = True
             Me.Invalidate()
 
             On Error Resume Next
@@ -545,7 +545,7 @@ Err_Handler:
         Dim intControlWidth As Integer = Me.ClientSize.Width
         Dim intImageLeft As Integer = 0
         Dim intImageTop As Integer = 0
-        Dim intIcontTextLeft As Integer = 0
+        Dim intIconTextLeft As Integer = 0
         Dim intTextTop As Integer = 0
         Dim strHeaderDate As String = String.Empty
         Dim sizText As New SizeF
@@ -624,13 +624,13 @@ Err_Handler:
         objcgfx.FillRectangle(mobjBrush, 0, 0, Me.ClientSize.Width, mintHEADER_HEIGHT)
 
         ''Draw the main Icon when in standard view
-        intIcontTextLeft = mintHEADERICONLEFT
+        intIconTextLeft = mintHEADERICONLEFT
         With mobjMainImageList
             If .Images.IndexOfKey(strMainIconKey) >= 0 Then
                 Dim intIconIndex As Integer = .Images.IndexOfKey(strMainIconKey)
                 intImageTop = CInt(Math.Floor((mintHEADER_HEIGHT - .Images(intIconIndex).Height) / 2))
                 intImageLeft = mintHEADERICONLEFT
-                intIcontTextLeft += .Images(intIconIndex).Width + mintHEADERICONBUFFER
+                intIconTextLeft += .Images(intIconIndex).Width + mintHEADERICONBUFFER
                 .Draw(e.Graphics, intImageLeft, intImageTop, .Images.IndexOfKey(strMainIconKey))
             End If
         End With
@@ -640,14 +640,14 @@ Err_Handler:
         mobjBrush.Color = Color.White
         sizText = objcgfx.MeasureString(strHeaderText, fntHeader)
         intTextTop = CInt(Math.Ceiling(mintHEADER_HEIGHT - sizText.Height) / 2)
-        objcgfx.DrawString(strHeaderText, fntHeader, mobjBrush, New Rectangle(intIcontTextLeft, intTextTop, intControlWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+        objcgfx.DrawString(strHeaderText, fntHeader, mobjBrush, New Rectangle(intIconTextLeft, intTextTop, intControlWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
 
         '''Draw the header date
         mobjBrush.Color = Color.White
         sizText = objcgfx.MeasureString(strHeaderDate, fntHeader)
         intTextTop = CInt(Math.Ceiling(mintHEADER_HEIGHT - sizText.Height) / 2)
-        intIcontTextLeft = pnlScheduleDivider.Left + 16 - 2
-        objcgfx.DrawString(strHeaderDate, fntHeader, mobjBrush, New Rectangle(intIcontTextLeft, intTextTop, intControlWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+        intIconTextLeft = pnlScheduleDivider.Left + 16 - 2
+        objcgfx.DrawString(strHeaderDate, fntHeader, mobjBrush, New Rectangle(intIconTextLeft, intTextTop, intControlWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
         fntHeader.Dispose()
 
         'Draw the Add new item button in the top right corner
@@ -1357,7 +1357,7 @@ Err_Handler:
         Resume Next
     End Function
 
-    Private Function GetCountDownStringFromTimeSpan(ByVal tspTimeSpan As TimeSpan, Optional blnExcludeDay As Boolean = False, Optional blnExcluedHr As Boolean = False, Optional blnExcludeMin As Boolean = False, Optional blnExcludeSec As Boolean = False) As String
+    Private Function GetCountDownStringFromTimeSpan(ByVal tspTimeSpan As TimeSpan, Optional blnExcludeDay As Boolean = False, Optional blnExcludeHr As Boolean = False, Optional blnExcludeMin As Boolean = False, Optional blnExcludeSec As Boolean = False) As String
         Dim strCountDown As String = String.Empty
         Dim dtCountDown As Date = Nothing
         Dim strLessThanAMin As String = String.Empty
@@ -1391,7 +1391,7 @@ Err_Handler:
             Else
                 strHrStep = tspTimeSpan.Hours.ToString & " hour" & IIf(tspTimeSpan.Hours = 1, "", "s") & "."
             End If
-            If Not blnExcluedHr Then blnDisplayHrStep = True
+            If Not blnExcludeHr Then blnDisplayHrStep = True
         End If
 
         'Set the minute description

@@ -105,7 +105,7 @@ Public Class ucTriggerView_FTMgr
     Private mvenmDiagnosticToolsMode As genmDiagToolsMode = Nothing
     Private mblnDiagModeChanged As Boolean = False
     Private mblnFutureFeatureChanged As Boolean = False
-    Private mblnExperiecneLevelChanged As Boolean = False
+    Private mblnExperienceLevelChanged As Boolean = False
     Private mblnAddButtonHovered As Boolean = False
     Private mblnShowId As Boolean = False
     Private mblnMouseDown As Boolean = False
@@ -422,7 +422,7 @@ ErrorHandler:
             If mvenmExperienceLevel = venmExperienceLevel Then Exit Property
 
             mvenmExperienceLevel = venmExperienceLevel
-            mblnExperiecneLevelChanged = True
+            mblnExperienceLevelChanged = True
 
             Me.Invalidate()
 
