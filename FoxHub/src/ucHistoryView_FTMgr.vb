@@ -1140,8 +1140,8 @@ ErrorHandler:
     ''' </summary>
     Public Sub RefreshView(Optional blnRefreshSelectedRows As Boolean = True)
 
-        Dim strPerson As String = String.Empty
-        Dim menmInfoButtonType As CGridCell.menmInfoButtonType = CGridCell.menmInfoButtonType.None
+        Dim strJobType As String = String.Empty
+        Dim enmInfoButtonType As CGridCell.menmInfoButtonType = CGridCell.menmInfoButtonType.None
 
         On Error GoTo ErrorHandler
 
@@ -1161,24 +1161,24 @@ ErrorHandler:
                 ' Determine Button to display
                 Select Case objHistoryEntry.RunState
                     Case genmMgrQueueItemRunState.Stopped
-                        menmInfoButtonType = CGridCell.menmInfoButtonType.HistoryPlay
+                        enmInfoButtonType = CGridCell.menmInfoButtonType.HistoryPlay
 
                     Case genmMgrQueueItemRunState.Failed
-                        menmInfoButtonType = CGridCell.menmInfoButtonType.ErrorInfo
+                        enmInfoButtonType = CGridCell.menmInfoButtonType.ErrorInfo
 
                     Case Else
-                        menmInfoButtonType = CGridCell.menmInfoButtonType.HistoryPlay
+                        enmInfoButtonType = CGridCell.menmInfoButtonType.HistoryPlay
                 End Select
 
                 ' Determine Type to display
                 Select Case objHistoryEntry.JobType
                     Case genmMgrJobType.Solo
-                        strPerson = "Solo"
+                        strJobType = "Solo"
                     Case genmMgrJobType.Data
-                        strPerson = "Data"
+                        strJobType = "Data"
                     ' Any job type other than Solo shows "Data".
                     Case Else
-                        strPerson = "Data"
+                        strJobType = "Data"
                 End Select
 
                 ' Determine Source
@@ -1246,11 +1246,11 @@ ErrorHandler:
 
                 ' Each column is looked up by its key, so cell placement doesn't depend on the
                 ' order of the columns.
-                .SetCellInfoButton(intRowNum, .ColumnNoByColumnKey(mstrCOLUMN_KEY_HISTORY_STATUS), menmInfoButtonType)
+                .SetCellInfoButton(intRowNum, .ColumnNoByColumnKey(mstrCOLUMN_KEY_HISTORY_STATUS), enmInfoButtonType)
                 ' IIf evaluates both arguments, so ProjectPath is read even when Name is used. An
                 ' empty Name shows the project path instead.
                 .SetCellText(intRowNum, .ColumnNoByColumnKey(mstrCOLUMN_KEY_HISTORY_NAME), IIf(objHistoryEntry.Name.Length > 0, objHistoryEntry.Name, objHistoryEntry.ProjectPath).ToString, False)
-                .SetCellText(intRowNum, .ColumnNoByColumnKey(mstrCOLUMN_KEY_HISTORY_TYPE), strPerson, False)
+                .SetCellText(intRowNum, .ColumnNoByColumnKey(mstrCOLUMN_KEY_HISTORY_TYPE), strJobType, False)
                 .SetCellMainIcon(intRowNum, .ColumnNoByColumnKey(mstrCOLUMN_KEY_HISTORY_SOURCE), strSource)
                 .SetCellText(intRowNum, .ColumnNoByColumnKey(mstrCOLUMN_KEY_HISTORY_BOTS), strBots, True)
                 .SetCellText(intRowNum, .ColumnNoByColumnKey(mstrCOLUMN_KEY_HISTORY_COMPLETED), objHistoryEntry.PercentComplete, True)

@@ -1046,7 +1046,7 @@ Err_Handler:
 
     Public Sub DoCmd_ShowScheduleItemDetails()
         Dim objScheduleDetailsDiag As frmDiag_Details_FTMgr = Nothing
-        Dim mobjScheduleItem As DraroRa.CScheduleItem = Nothing
+        Dim objScheduleItem As DraroRa.CScheduleItem = Nothing
         On Error GoTo Err_Handler
         If mobjSession Is Nothing OrElse mobjSession.ScheduleItems Is Nothing Then
             GoTo Finally_Exit
@@ -1058,14 +1058,14 @@ Err_Handler:
 
         'Get our selected grid row's tag (this should be our CScheduleItem object)
         With grdScheduledItems
-            mobjScheduleItem = .GetRowTag(intSelectedRow)
+            objScheduleItem = .GetRowTag(intSelectedRow)
         End With
 
         objScheduleDetailsDiag = New frmDiag_Details_FTMgr
         With objScheduleDetailsDiag
             .Session = mobjSession
             .DetailsType = FOXEnum.genmMgrFrmDiagDetailsType.Schedule
-            .Schedule = mobjScheduleItem
+            .Schedule = objScheduleItem
             .ShowDialog(Me)
         End With
 
@@ -1075,7 +1075,7 @@ Finally_Exit:
             objScheduleDetailsDiag.Close()
             objScheduleDetailsDiag = Nothing
         End If
-        mobjScheduleItem = Nothing
+        objScheduleItem = Nothing
         Exit Sub
 
 Err_Handler:
@@ -1750,11 +1750,11 @@ Err_Handler:
         Dim lngRow As Integer = 0
         Dim datTime As DateTime = Nothing
         Dim datCurrentDate As DateTime = Nothing
-        Dim strTime As String = String.Empty
+        Dim strScheduleItemName As String = String.Empty
         Dim strType As String = String.Empty
         Dim strBotCount As String = String.Empty
         Dim strCountDown As String = String.Empty
-        Dim strTemp As String = String.Empty
+        Dim strDateTimeText As String = String.Empty
         Dim blnExpired As Boolean = False
         Dim lstRecurringDates As List(Of Tuple(Of DateTime, String, Boolean)) = Nothing
         Dim objUnsortedGridContents As List(Of Tuple(Of CScheduleItem, DateTime, String, String, String, String, Boolean)) = Nothing
@@ -1780,20 +1780,20 @@ Err_Handler:
                 ccCalendar1.AddDatesbyScheduleObject(objScheduleItem)
                 If IsScheduleItemValid(objScheduleItem, datCurrentDate) = False Then Continue For
                 If Not objScheduleItem Is Nothing Then
-                    If Not GetScheduleItemInfo(objScheduleItem, datTime, strTime, strType, strBotCount, strCountDown, blnExpiredSchedule, lstRecurringDates) Then
+                    If Not GetScheduleItemInfo(objScheduleItem, datTime, strScheduleItemName, strType, strBotCount, strCountDown, blnExpiredSchedule, lstRecurringDates) Then
                         'Log If needed
                         If Not mobjDiag Is Nothing AndAlso mobjDiag.IsTraceOn Then
-                            mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "GetGridInfoFromSchedule(" & objScheduleItem.ScheduleItemName & ", " & datTime & ", " & strTime & ", " & strType & ", " & strBotCount & ", " & strCountDown & ") FAILED!", 0, 0, True, FOXEnum.genmTraceLineColor.Red)
+                            mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "GetGridInfoFromSchedule(" & objScheduleItem.ScheduleItemName & ", " & datTime & ", " & strScheduleItemName & ", " & strType & ", " & strBotCount & ", " & strCountDown & ") FAILED!", 0, 0, True, FOXEnum.genmTraceLineColor.Red)
                         End If
                     End If
                     If Not lstRecurringDates Is Nothing AndAlso lstRecurringDates.Count > 0 Then
                         'Add each item to an unsorted collection...
                         For Each objDateInfo As Tuple(Of DateTime, String, Boolean) In lstRecurringDates
-                            objUnsortedGridContents.Add(New Tuple(Of CScheduleItem, DateTime, String, String, String, String, Boolean)(objScheduleItem, objDateInfo.Item1, strTime, strType, strBotCount, objDateInfo.Item2, objDateInfo.Item3))
+                            objUnsortedGridContents.Add(New Tuple(Of CScheduleItem, DateTime, String, String, String, String, Boolean)(objScheduleItem, objDateInfo.Item1, strScheduleItemName, strType, strBotCount, objDateInfo.Item2, objDateInfo.Item3))
                         Next
                     Else
                         'Adds one Item to the unsorted collection
-                        objUnsortedGridContents.Add(New Tuple(Of CScheduleItem, DateTime, String, String, String, String, Boolean)(objScheduleItem, datTime, strTime, strType, strBotCount, strCountDown, blnExpiredSchedule))
+                        objUnsortedGridContents.Add(New Tuple(Of CScheduleItem, DateTime, String, String, String, String, Boolean)(objScheduleItem, datTime, strScheduleItemName, strType, strBotCount, strCountDown, blnExpiredSchedule))
                     End If
                 Else
                     'Log the fact that no schedule item was found...
@@ -1810,13 +1810,13 @@ Err_Handler:
                 'Place in the grid
                 Dim objSchedule = objScheduleItem.Item1
                 datTime = objScheduleItem.Item2
-                strTime = objScheduleItem.Item3
+                strScheduleItemName = objScheduleItem.Item3
                 strType = objScheduleItem.Item4
                 strBotCount = objScheduleItem.Item5
                 strCountDown = objScheduleItem.Item6
                 blnExpired = objScheduleItem.Item7
 
-                Dim strDaysOfDos As String
+                Dim strDayMonthPattern As String
                 'Step #1, add a row
                 .AddRow(Nothing, Nothing)
                 lngRow = .RowCount
@@ -1834,15 +1834,15 @@ Err_Handler:
 
 
                 ''Step #3 Time/Date
-                strDaysOfDos = mobjSession.LanguageEngine.Culture.DateTimeFormat.ShortDatePattern
-                strDaysOfDos = System.Text.RegularExpressions.Regex.Replace(strDaysOfDos, "[^dM]*y+[^dM]*", "")
-                strTemp = datTime.ToString(strDaysOfDos) & " " & datTime.ToString(mobjSession.LanguageEngine.Culture.DateTimeFormat.ShortTimePattern).ToLower
-                .SetCellText(lngRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_SCHEDULEITEM_TIME), strTemp, False)
+                strDayMonthPattern = mobjSession.LanguageEngine.Culture.DateTimeFormat.ShortDatePattern
+                strDayMonthPattern = System.Text.RegularExpressions.Regex.Replace(strDayMonthPattern, "[^dM]*y+[^dM]*", "")
+                strDateTimeText = datTime.ToString(strDayMonthPattern) & " " & datTime.ToString(mobjSession.LanguageEngine.Culture.DateTimeFormat.ShortTimePattern).ToLower
+                .SetCellText(lngRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_SCHEDULEITEM_TIME), strDateTimeText, False)
 
                 'Step #3 Name
-                .Cell(lngRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_SCHEDULEITEM_NAME)).Text = strTime
+                .Cell(lngRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_SCHEDULEITEM_NAME)).Text = strScheduleItemName
                 If .Cell(lngRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_SCHEDULEITEM_NAME)).Text <> "" Then
-                    If .GetCellBounds(lngRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_SCHEDULEITEM_NAME)).Width < GetStringLength(strTime) Then
+                    If .GetCellBounds(lngRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_SCHEDULEITEM_NAME)).Width < GetStringLength(strScheduleItemName) Then
                         .AutosizeColumn(.ColumnNoByColumnKey(mstrCOLUMN_KEY_SCHEDULEITEM_NAME) - 1)
                     End If
                 End If
@@ -1970,7 +1970,7 @@ Err_Handler:
     End Sub
 
     Private Sub mobjSchedulerThread_TimerElapsed() Handles mobjSchedulerThread.TimerElapsed
-        Dim blnSelectedRowsCount As Boolean = True
+        Dim blnClearHighlightedRow As Boolean = True
         Dim blnHighlightRow As Boolean = False
         Dim intRowToHighlight As Integer = 0
         Try
@@ -1980,16 +1980,16 @@ Err_Handler:
             End If
             With grdScheduledItems
                 If .SelectedRows.Count > 0 Then
-                    blnSelectedRowsCount = False
+                    blnClearHighlightedRow = False
                     blnHighlightRow = True
                     intRowToHighlight = .SelectedRows(0)
                 End If
             End With
             If Me.InvokeRequired Then
-                Me.Invoke(New Action(Of Boolean, Boolean, Integer)(AddressOf RefreshView), blnSelectedRowsCount, blnHighlightRow, intRowToHighlight)
+                Me.Invoke(New Action(Of Boolean, Boolean, Integer)(AddressOf RefreshView), blnClearHighlightedRow, blnHighlightRow, intRowToHighlight)
                 Exit Sub
             Else
-                RefreshView(blnSelectedRowsCount, blnHighlightRow, intRowToHighlight)
+                RefreshView(blnClearHighlightedRow, blnHighlightRow, intRowToHighlight)
             End If
         Catch ex As Exception
             Dim lngErrNum As Integer = Err.Number
