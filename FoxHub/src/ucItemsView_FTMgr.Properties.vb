@@ -492,7 +492,7 @@ ErrorHandler:
         ' collection add can be matched to this call.
         Dim intThreadID As Int32 = Thread.CurrentThread.ManagedThreadId
         Dim datStartTime As Date = Nothing
-        Dim intQueueItemIDTemp As Int32 = 0
+        Dim intNewQueueItemID As Int32 = 0
 
         On Error GoTo ErrorHandler
 
@@ -533,9 +533,9 @@ ErrorHandler:
         ' The QueueItemID comes from this table insert. It has to come first because the
         ' AssignedRecords dictionary and the collection key below are both keyed by it. If the
         ' save fails, nothing is added to memory and the function returns False.
-        If Not mobjMgrConfig.SaveQueueItemToQueueItemsTableAndGetQueueItemID(objQueueItem, blnRunAfterTask, intQueueItemIDTemp, datStartTime) Then GoTo ExitProc
+        If Not mobjMgrConfig.SaveQueueItemToQueueItemsTableAndGetQueueItemID(objQueueItem, blnRunAfterTask, intNewQueueItemID, datStartTime) Then GoTo ExitProc
 
-        objQueueItem.QueueItemID = intQueueItemIDTemp
+        objQueueItem.QueueItemID = intNewQueueItemID
 
         ' API items start in the Stopped state, and manual items start Unassigned. Only the API
         ' path writes the new ID back through the ByRef intQueueItemID. On the manual path the
@@ -553,7 +553,7 @@ ErrorHandler:
                                                      String.Empty,
                                                      String.Empty)
 
-            intQueueItemID = intQueueItemIDTemp
+            intQueueItemID = intNewQueueItemID
         Else
             If Me.mobjDiag IsNot Nothing Then
                 If Me.mobjDiag.IsTraceOn Then
@@ -573,7 +573,7 @@ ErrorHandler:
         If Not mobjMgrConfig.UpdateQueueItemBots(objQueueItem) Then
             If Me.mobjDiag IsNot Nothing Then
                 If Me.mobjDiag.IsTraceOn Then
-                    Me.mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "An error occured updating the Bots for QueueItemID -> " & intQueueItemIDTemp.ToString, 0, 0, True)
+                    Me.mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "An error occured updating the Bots for QueueItemID -> " & intNewQueueItemID.ToString, 0, 0, True)
                 End If
             End If
         End If

@@ -217,8 +217,8 @@ Error_Handler:
         Dim intOriginX_ButtonHLRectangle As Integer = 0
         Dim intOriginY_ButtonHLRectangle As Integer = 0
         Dim rectBackFillsilver As Rectangle = Nothing
-        Dim xImage As Bitmap = Nothing
-        Dim xImageAdd As Bitmap = Nothing
+        Dim bmpIcon As Bitmap = Nothing
+        Dim bmpAddIcon As Bitmap = Nothing
         Dim strImageKey As String = String.Empty
         Dim strImageKeyAdd As String = String.Empty
         Dim strText As String = String.Empty
@@ -228,8 +228,8 @@ Error_Handler:
         Dim intCurrentOriginX_Header_Title As Integer = 0
         Dim intCurrentOriginY_Header_Title As Integer = 0
         Dim intCurrentOriginX_Header_Extra As Integer = 0
-        Dim xSize As SizeF
-        Dim xFont As Font = Nothing
+        Dim sizHeaderText As SizeF
+        Dim fntHeader As Font = Nothing
 
         On Error GoTo Error_Handler
 
@@ -314,14 +314,14 @@ Error_Handler:
 
             mobjBrush.Color = Color.White
 
-            xFont = New Font("Segoe UI", 10)
-            xSize = .MeasureString(strText, xFont)
+            fntHeader = New Font("Segoe UI", 10)
+            sizHeaderText = .MeasureString(strText, fntHeader)
 
             ' Ceiling is applied to the difference before halving, and CInt then rounds. Example:
             ' text 18.2 high gives Ceiling(22.8) = 23, then 23 / 2 = 11.5, and CInt gives 12.
-            intCurrentOriginY_Header_Title = CInt(Math.Ceiling(mintHEADER_HEIGHT - xSize.Height) / 2)
+            intCurrentOriginY_Header_Title = CInt(Math.Ceiling(mintHEADER_HEIGHT - sizHeaderText.Height) / 2)
 
-            .DrawString(strText, xFont, mobjBrush, New Rectangle(intCurrentOriginX_Header_Title, intCurrentOriginY_Header_Title, intAvailableWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
+            .DrawString(strText, fntHeader, mobjBrush, New Rectangle(intCurrentOriginX_Header_Title, intCurrentOriginY_Header_Title, intAvailableWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
 
             If mblnShowAddButton Then
                 ' The add button is a square as tall as the header at the right edge. Example: a
@@ -347,11 +347,11 @@ Error_Handler:
 
                 ' The copy is only used to read the image size for centring. Example: a 28-pixel
                 ' image is drawn Ceiling((41 - 28) / 2) = 7 in from the hotspot's top and left.
-                xImageAdd = New Bitmap(mobjMainImageList.Images.Item("ADD_LIGHT"))
+                bmpAddIcon = New Bitmap(mobjMainImageList.Images.Item("ADD_LIGHT"))
 
                 With mobjMainImageList
-                    .Draw(e.Graphics, mrectAddButtonHotspot.Left + CInt(Math.Ceiling((mintHEADER_HEIGHT - xImageAdd.Width) / 2)),
-                          mrectAddButtonHotspot.Top + CInt(Math.Ceiling((mintHEADER_HEIGHT - xImageAdd.Height) / 2)), .Images.IndexOfKey("ADD_LIGHT"))
+                    .Draw(e.Graphics, mrectAddButtonHotspot.Left + CInt(Math.Ceiling((mintHEADER_HEIGHT - bmpAddIcon.Width) / 2)),
+                          mrectAddButtonHotspot.Top + CInt(Math.Ceiling((mintHEADER_HEIGHT - bmpAddIcon.Height) / 2)), .Images.IndexOfKey("ADD_LIGHT"))
                 End With
 
                 .SmoothingMode = Drawing2D.SmoothingMode.HighSpeed
@@ -393,10 +393,10 @@ Error_Handler:
 
         rectBackFillsilver = Nothing
 
-        If xFont IsNot Nothing Then xFont.Dispose()
-        xFont = Nothing
-        If xImageAdd IsNot Nothing Then xImageAdd.Dispose()
-        xImageAdd = Nothing
+        If fntHeader IsNot Nothing Then fntHeader.Dispose()
+        fntHeader = Nothing
+        If bmpAddIcon IsNot Nothing Then bmpAddIcon.Dispose()
+        bmpAddIcon = Nothing
 
         Exit Sub
 Error_Handler:
@@ -1322,8 +1322,8 @@ Error_Handler:
     ''' </summary>
     Private Function GetLengthOfLongestColValue(intColumnNumber As Integer) As Integer
         Dim strLongestText As String = String.Empty
-        Dim xSize As Size
-        Dim xFont As New Font("Segoe UI", 10)
+        Dim sizText As Size
+        Dim fntText As New Font("Segoe UI", 10)
         Dim strText As String = String.Empty
 
         On Error GoTo Error_Handler
@@ -1342,12 +1342,12 @@ Error_Handler:
             End With
         Next
 
-        xSize = TextRenderer.MeasureText(strLongestText, xFont)
+        sizText = TextRenderer.MeasureText(strLongestText, fntText)
 
-        GetLengthOfLongestColValue = xSize.Width
+        GetLengthOfLongestColValue = sizText.Width
 
         On Error Resume Next
-        xFont = Nothing
+        fntText = Nothing
 
         Exit Function
 Error_Handler:
@@ -1365,8 +1365,8 @@ Error_Handler:
     ''' </summary>
     Private Function GetLengthOfLongestJobName() As Integer
         Dim strLongestText As String = String.Empty
-        Dim xSize As Size
-        Dim xFont As New Font("Segoe UI", 10)
+        Dim sizText As Size
+        Dim fntText As New Font("Segoe UI", 10)
         Dim strText As String = String.Empty
 
         On Error GoTo Error_Handler
@@ -1383,12 +1383,12 @@ Error_Handler:
 
         Next
 
-        xSize = TextRenderer.MeasureText(strLongestText, xFont)
+        sizText = TextRenderer.MeasureText(strLongestText, fntText)
 
-        GetLengthOfLongestJobName = xSize.Width
+        GetLengthOfLongestJobName = sizText.Width
 
         On Error Resume Next
-        xFont = Nothing
+        fntText = Nothing
 
         Exit Function
 Error_Handler:

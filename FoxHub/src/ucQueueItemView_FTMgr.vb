@@ -1064,23 +1064,23 @@ ErrorHandler:
     Public Function ReformatDate(strDate As String) As String
         On Error GoTo ErrorHandler
         Dim charsToTrim As Char() = "0".ToCharArray()
-        Dim vntline As String()
-        Dim vntline2 As String()
-        Dim vntline3 As String()
+        Dim arrstrParts As String()
+        Dim arrstrTimeParts As String()
+        Dim arrstrDateParts As String()
         Dim strResult As String = ""
-        vntline = Split(strDate, " ")
-        vntline3 = Split(vntline(0), "/")
-        vntline2 = Split(vntline(1), ":")
+        arrstrParts = Split(strDate, " ")
+        arrstrDateParts = Split(arrstrParts(0), "/")
+        arrstrTimeParts = Split(arrstrParts(1), ":")
         ' Month
-        strResult = vntline3(0).TrimStart(charsToTrim) & "/" ' MM/MM/YY
+        strResult = arrstrDateParts(0).TrimStart(charsToTrim) & "/" ' MM/MM/YY
         ' Day
-        strResult = strResult & vntline3(1).TrimStart(charsToTrim) & "/" ' MM/DD/YY
+        strResult = strResult & arrstrDateParts(1).TrimStart(charsToTrim) & "/" ' MM/DD/YY
         ' Year
-        strResult = strResult & vntline3(2).Substring(2) & " " '  MM/DD/YY (short version of year)
+        strResult = strResult & arrstrDateParts(2).Substring(2) & " " '  MM/DD/YY (short version of year)
         ' Hour
-        strResult = strResult & vntline2(0).TrimStart(charsToTrim) & ":" '  MM/DD/YY HH:
+        strResult = strResult & arrstrTimeParts(0).TrimStart(charsToTrim) & ":" '  MM/DD/YY HH:
         ' Minutes
-        strResult = strResult & vntline2(1) & vntline(2).ToLower() ' MM/DD/YY HH:MM A or P M
+        strResult = strResult & arrstrTimeParts(1) & arrstrParts(2).ToLower() ' MM/DD/YY HH:MM A or P M
 
         ' If a part is missing, each statement that reads it fails and Resume Next carries on, so
         ' the result holds only the parts that could be read.
@@ -1104,27 +1104,27 @@ ErrorHandler:
     ''' session's localized less-than-one-minute text instead.
     ''' </summary>
     Public Function ReformatDuration(strDuration As String) As String
-        Dim vntline As String()
+        Dim arrstrParts As String()
         Dim strResult As String = String.Empty
         Dim intCounter As Integer = 0
         On Error GoTo ErrorHandler
 
         Dim charsToTrim As Char() = "0".ToCharArray()
         ReformatDuration = ""
-        vntline = Split(strDuration, ":")
+        arrstrParts = Split(strDuration, ":")
         ' Split a leading day part (d.hh) into its own entry
-        If vntline.Length = 3 AndAlso vntline(0).Contains(".") Then
-            vntline = Split(vntline(0).Replace(".", ":") & ":" & vntline(1) & ":" & vntline(2), ":")
+        If arrstrParts.Length = 3 AndAlso arrstrParts(0).Contains(".") Then
+            arrstrParts = Split(arrstrParts(0).Replace(".", ":") & ":" & arrstrParts(1) & ":" & arrstrParts(2), ":")
         End If
 
-        If vntline.Length < 2 Then ' less than 1 minute
+        If arrstrParts.Length < 2 Then ' less than 1 minute
 
             ReformatDuration = mobjSession.Lang("UC_QUEUEITEMVIEW_LESSTHAN_ONE_MIN")
             Exit Function
-        ElseIf vntline.Length = 2 AndAlso vntline(0) = "00" Then
+        ElseIf arrstrParts.Length = 2 AndAlso arrstrParts(0) = "00" Then
             ReformatDuration = mobjSession.Lang("UC_QUEUEITEMVIEW_LESSTHAN_ONE_MIN")
             Exit Function
-        ElseIf vntline.Length = 3 AndAlso (vntline(0) = "00" AndAlso vntline(1) = "00") Then
+        ElseIf arrstrParts.Length = 3 AndAlso (arrstrParts(0) = "00" AndAlso arrstrParts(1) = "00") Then
             ReformatDuration = mobjSession.Lang("UC_QUEUEITEMVIEW_LESSTHAN_ONE_MIN")
             Exit Function
         End If
@@ -1132,37 +1132,37 @@ ErrorHandler:
         ' Walking back from the last field, the counter numbers the units from the right: 1
         ' seconds (ignored), 2 minutes, 3 hours, 4 days. So "1.02:05:30.5" yields "1 day 2 hrs 5
         ' mins ".
-        For i As Integer = vntline.GetUpperBound(0) To 0 Step -1
+        For i As Integer = arrstrParts.GetUpperBound(0) To 0 Step -1
 
             intCounter = intCounter + 1
             If intCounter = 2 Then
                 ' The value goes through CInt before the zeros are trimmed, because
                 ' "00".TrimStart("0") is empty and CInt of an empty string would fail. Zero units
                 ' are left out entirely.
-                If CInt(vntline(i)) > 0 Then
-                    If CInt(vntline(i)) > 1 Then
+                If CInt(arrstrParts(i)) > 0 Then
+                    If CInt(arrstrParts(i)) > 1 Then
 
-                        strResult = CInt(vntline(i).TrimStart(charsToTrim)) & " mins " & strResult
+                        strResult = CInt(arrstrParts(i).TrimStart(charsToTrim)) & " mins " & strResult
                     Else
-                        strResult = CInt(vntline(i).TrimStart(charsToTrim)) & " min " & strResult
+                        strResult = CInt(arrstrParts(i).TrimStart(charsToTrim)) & " min " & strResult
                     End If
                 End If
             End If
             If intCounter = 3 Then
-                If CInt(vntline(i)) > 0 Then
-                    If CInt(vntline(i)) > 1 Then
-                        strResult = CInt(vntline(i).TrimStart(charsToTrim)) & " hrs " & strResult
+                If CInt(arrstrParts(i)) > 0 Then
+                    If CInt(arrstrParts(i)) > 1 Then
+                        strResult = CInt(arrstrParts(i).TrimStart(charsToTrim)) & " hrs " & strResult
                     Else
-                        strResult = CInt(vntline(i).TrimStart(charsToTrim)) & " hr " & strResult
+                        strResult = CInt(arrstrParts(i).TrimStart(charsToTrim)) & " hr " & strResult
                     End If
                 End If
             End If
             If intCounter = 4 Then
-                If CInt(vntline(i)) > 0 Then
-                    If CInt(vntline(i)) > 1 Then
-                        strResult = CInt(vntline(i)) & " days " & strResult
+                If CInt(arrstrParts(i)) > 0 Then
+                    If CInt(arrstrParts(i)) > 1 Then
+                        strResult = CInt(arrstrParts(i)) & " days " & strResult
                     Else
-                        strResult = CInt(vntline(i)) & " day " & strResult
+                        strResult = CInt(arrstrParts(i)) & " day " & strResult
                     End If
                 End If
             End If

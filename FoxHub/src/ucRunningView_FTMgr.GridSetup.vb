@@ -248,7 +248,7 @@ ErrorHandler:
     Private Sub ResetGrid()
         Dim intColName As Integer = 0
         Dim intColProgress As Integer = 0
-        Dim intColE As Integer = 0
+        Dim intColEstimate As Integer = 0
         Dim intColStatusLen As Integer = 0
 
         On Error GoTo ErrorHandler
@@ -259,14 +259,14 @@ ErrorHandler:
 
 
         intColProgress = GetLengthOfLongestColValue(ucGrid1.ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_PROGRESS))
-        intColE = GetLengthOfLongestColValue(ucGrid1.ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_ESTIMATE))
+        intColEstimate = GetLengthOfLongestColValue(ucGrid1.ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_ESTIMATE))
 
         intColName = GetLengthOfLongestQueueItemName()
 
         intColStatusLen = GetLengthOfLongestColValue(ucGrid1.ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_STATUS))
 
         intColProgress = CInt(IIf(intColProgress > 300, intColProgress, 300))
-        intColE = CInt(IIf(intColE > 150, intColE, 150))
+        intColEstimate = CInt(IIf(intColEstimate > 150, intColEstimate, 150))
         intColName = CInt(IIf(intColName > 300, intColName, 300))
 
         intColStatusLen = CInt(IIf(intColStatusLen > mintCOLUMN_WIDTH_STATUSBTN, intColStatusLen, mintCOLUMN_WIDTH_STATUSBTN))

@@ -79,18 +79,18 @@ Partial Public Class ucRunningView_FTMgr
                         ' non-Data job type is labelled Solo here, unlike the non-failed path.
                         If structProgress.venmQueueItemRunState = genmMgrQueueItemRunState.genmMgrQueueItemRunStateFailed Then
                             If structProgress.venmQueueItemJobType = genmMgrJobType.genmMgrJobTypeDataJob Then
-                                Dim intProgressTmp As Integer = 0
+                                Dim intProgress As Integer = 0
 
                                 ' IsNumeric guards the implicit String-to-Integer conversion. A
                                 ' numeric non-integer rounds, so "42.6" becomes 43, and any other
                                 ' text becomes 0.
                                 If IsNumeric(structProgress.strProgress) = True Then
-                                    intProgressTmp = structProgress.strProgress
+                                    intProgress = structProgress.strProgress
                                 Else
-                                    intProgressTmp = 0
+                                    intProgress = 0
                                 End If
 
-                                .SetCellProgressBar(intRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_PROGRESS), intProgressTmp, ccProgressBar.genmColorMode.genmColorMode4_Red)
+                                .SetCellProgressBar(intRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_PROGRESS), intProgress, ccProgressBar.genmColorMode.genmColorMode4_Red)
                                 'Type
                                 .SetCellText(intRow, .ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_TYPE), mobjSession.Lang("UC_RUNNINGVIEW_GRID_TYPE_DATA", genmLanguage.genmLanguageDefault), False)
                             Else

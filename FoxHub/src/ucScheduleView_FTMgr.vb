@@ -1162,7 +1162,7 @@ Err_Handler:
 
             If Not lstDates Is Nothing AndAlso lstDates.Count > 0 Then
                 For Each datDate In lstDates
-                    Dim strCountDowntempo As String = String.Empty
+                    Dim strDateCountDown As String = String.Empty
                     Dim blnRunComplete As Boolean = False
 
                     Select Case objSchedule.EndType
@@ -1171,59 +1171,59 @@ Err_Handler:
                                 'Set Countdown and proceed
                                 If datDate < dtCurrent Then
                                     'Job is Past, no need to countdown until its tomorrow
-                                    strCountDowntempo = mobjSession.Lang("UC_SCHEDULEVIEW_PAST")
+                                    strDateCountDown = mobjSession.Lang("UC_SCHEDULEVIEW_PAST")
                                     blnRunComplete = True
                                 ElseIf datDate > dtCurrent Then
                                     'Countdown normally
                                     tspCountDown = datDate.Subtract(dtCurrent)
-                                    strCountDowntempo = GetCountDownStringFromTimeSpan(tspCountDown)
+                                    strDateCountDown = GetCountDownStringFromTimeSpan(tspCountDown)
                                 Else
                                     'Job is NOW and about to occur in a minute.
-                                    strCountDowntempo = mobjSession.Lang("UC_SCHEDULEVIEW_NOW")
+                                    strDateCountDown = mobjSession.Lang("UC_SCHEDULEVIEW_NOW")
                                 End If
                             Else
                                 'The schedule has run out
-                                strCountDowntempo = mobjSession.Lang("UC_SCHEDULEVIEW_PAST")
+                                strDateCountDown = mobjSession.Lang("UC_SCHEDULEVIEW_PAST")
                                 blnRunComplete = True
                             End If
                         Case FOXEnum.genmScheduleEndType.ScheduledDate
                             If objSchedule.EndDateTime < dtCurrent Then
-                                strCountDowntempo = mobjSession.Lang("UC_SCHEDULEVIEW_PAST")
+                                strDateCountDown = mobjSession.Lang("UC_SCHEDULEVIEW_PAST")
                                 blnRunComplete = True
                             ElseIf objSchedule.EndDateTime > dtCurrent Then
                                 'Run the schedule normally.
                                 If datDate < dtCurrent Then
                                     'Job is Past, no need to countdown until its tomorrow
-                                    strCountDowntempo = mobjSession.Lang("UC_SCHEDULEVIEW_PAST")
+                                    strDateCountDown = mobjSession.Lang("UC_SCHEDULEVIEW_PAST")
                                     blnRunComplete = True
                                 ElseIf datDate > dtCurrent Then
                                     'Countdown normally
                                     tspCountDown = datDate.Subtract(dtCurrent)
-                                    strCountDowntempo = GetCountDownStringFromTimeSpan(tspCountDown)
+                                    strDateCountDown = GetCountDownStringFromTimeSpan(tspCountDown)
                                 Else
                                     'Job is NOW and about to occur in a minute.
-                                    strCountDowntempo = mobjSession.Lang("UC_SCHEDULEVIEW_NOW")
+                                    strDateCountDown = mobjSession.Lang("UC_SCHEDULEVIEW_NOW")
                                 End If
                             Else
                                 'The schedule has ended
-                                strCountDowntempo = mobjSession.Lang("UC_SCHEDULEVIEW_PAST")
+                                strDateCountDown = mobjSession.Lang("UC_SCHEDULEVIEW_PAST")
                                 blnRunComplete = True
                             End If
                         Case FOXEnum.genmScheduleEndType.Manual
                             If datDate < dtCurrent Then
                                 'Job is Past, no need to countdown until its tomorrow
-                                strCountDowntempo = mobjSession.Lang("UC_SCHEDULEVIEW_PAST")
+                                strDateCountDown = mobjSession.Lang("UC_SCHEDULEVIEW_PAST")
                                 blnRunComplete = True
                             ElseIf datDate > dtCurrent Then
                                 'Countdown normally
                                 tspCountDown = datDate.Subtract(dtCurrent)
-                                strCountDowntempo = GetCountDownStringFromTimeSpan(tspCountDown)
+                                strDateCountDown = GetCountDownStringFromTimeSpan(tspCountDown)
                             Else
                                 'Job is NOW and about to occur in a minute.
-                                strCountDowntempo = mobjSession.Lang("UC_SCHEDULEVIEW_NOW")
+                                strDateCountDown = mobjSession.Lang("UC_SCHEDULEVIEW_NOW")
                             End If
                     End Select
-                    lstRecurringDates.Add(New Tuple(Of DateTime, String, Boolean)(datDate, strCountDowntempo, blnRunComplete))
+                    lstRecurringDates.Add(New Tuple(Of DateTime, String, Boolean)(datDate, strDateCountDown, blnRunComplete))
                 Next
             End If
 
