@@ -554,7 +554,7 @@ PROC_ERR:
 		Dim strOriginalNotes As String = String.Empty
 		' The -1 is a placeholder that is always overwritten from the selected row before it is
 		' compared.
-		Dim enmOriginalWindowsUser As FOXEnum.genmWindowsUser = CType(-1, FOXEnum.genmWindowsUser)
+		Dim enmOriginalWindowsUser As FOXEnum.genmWindowsUser = FOXEnum.genmWindowsUser.enmWU_UNKNOWN
 
 		Dim strOriginalWindowsUsername As String = String.Empty
 		Dim intOriginalPort As Integer = -1

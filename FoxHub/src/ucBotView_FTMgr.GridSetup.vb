@@ -758,11 +758,11 @@ PROC_ERR:
             ' The column order and keys here match ResetGrid. Starting widths are 75 for ID,
             ' 200 for bot, and 100 for the others until ResetGrid measures them.
             .AddColumn(mobjSession.Lang("UC_BOTVIEW_GRID_BOTID", genmLanguage.PrimaryLanguage), mintCOLUMN_WIDTH_ID, 10, True, True, False, 0, mstrCOLUMN_KEY_BOTID, CGridCol.menmTextAlignment.eAlignLeft)      ' ID
-            .AddColumn(mobjSession.Lang("UC_BOTVIEW_GRID_QUEUEITEM", genmLanguage.PrimaryLanguage), 100, 10, True, False, False, 0, mstrCOLUMN_KEY_QUEUEITEM, CGridCol.menmTextAlignment.eAlignLeft)      ' QueueItem if mode is "All Bots" and "Queue Item Bots"
+            .AddColumn(mobjSession.Lang("UC_BOTVIEW_GRID_QUEUEITEM", genmLanguage.PrimaryLanguage), mintCOLUMN_WIDTH_QUEUEITEM, 10, True, False, False, 0, mstrCOLUMN_KEY_QUEUEITEM, CGridCol.menmTextAlignment.eAlignLeft)      ' QueueItem if mode is "All Bots" and "Queue Item Bots"
             .AddColumn(mobjSession.Lang("UC_BOTVIEW_GRID_BOT", genmLanguage.PrimaryLanguage), mintCOLUMN_WIDTH_BOT, 10, True, True, False, 0, mstrCOLUMN_KEY_BOT, CGridCol.menmTextAlignment.eAlignLeft) ' BotName
-            .AddColumn(mobjSession.Lang("UC_BOTVIEW_GRID_USERNAME", genmLanguage.PrimaryLanguage), 100, 10, True, True, False, 0, mstrCOLUMN_KEY_USERNAME, CGridCol.menmTextAlignment.eAlignLeft)         ' Startup Mode or WindowUSer
-            .AddColumn(mobjSession.Lang("UC_BOTVIEW_GRID_STATUS", genmLanguage.PrimaryLanguage), 100, 10, True, True, False, 0, mstrCOLUMN_KEY_STATUS, CGridCol.menmTextAlignment.eAlignLeft)      ' State
-            .AddColumn(mobjSession.Lang("UC_BOTVIEW_GRID_DETAILS", genmLanguage.PrimaryLanguage), 100, 10, True, False, False, 0, mstrCOLUMN_KEY_DETAILS, CGridCol.menmTextAlignment.eAlignLeft)     ' Detail
+            .AddColumn(mobjSession.Lang("UC_BOTVIEW_GRID_USERNAME", genmLanguage.PrimaryLanguage), mintCOLUMN_WIDTH_USERNAME, 10, True, True, False, 0, mstrCOLUMN_KEY_USERNAME, CGridCol.menmTextAlignment.eAlignLeft)         ' Startup Mode or WindowUSer
+            .AddColumn(mobjSession.Lang("UC_BOTVIEW_GRID_STATUS", genmLanguage.PrimaryLanguage), mintCOLUMN_WIDTH_STATUS, 10, True, True, False, 0, mstrCOLUMN_KEY_STATUS, CGridCol.menmTextAlignment.eAlignLeft)      ' State
+            .AddColumn(mobjSession.Lang("UC_BOTVIEW_GRID_DETAILS", genmLanguage.PrimaryLanguage), mintCOLUMN_WIDTH_DETAIL, 10, True, False, False, 0, mstrCOLUMN_KEY_DETAILS, CGridCol.menmTextAlignment.eAlignLeft)     ' Detail
 
         End With
 

@@ -323,13 +323,13 @@ L0:
                 If mvenmBotViewMode = menmBotViewMode.All_Bots Then
                     mobjBrush.Color = Color.White
                     Dim objTextSize As New SizeF(.MeasureString(strHeaderText, objFont10))
-                    intTextTop = CInt(Math.Ceiling(41 - objTextSize.Height) / 2)
+                    intTextTop = CInt(Math.Ceiling(mintHEADER_HEIGHT - objTextSize.Height) / 2)
                     .DrawString(strHeaderText, objFont10, mobjBrush, New Rectangle(intTextLeft, intTextTop, intTextWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
                 Else
                     mobjBrush.Color = Color.White
                     strHeaderText = mobjSession.Lang("UC_RUNNINGVIEW_HEADER_TEXT", genmLanguage.English)
                     Dim objTextSize As New SizeF(.MeasureString(strHeaderText, objFont10))
-                    intTextTop = CInt(Math.Ceiling(41 - objTextSize.Height) / 2)
+                    intTextTop = CInt(Math.Ceiling(mintHEADER_HEIGHT - objTextSize.Height) / 2)
                     .DrawString(strHeaderText, objFont10, mobjBrush, New Rectangle(intTextLeft, intTextTop, intTextWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)
                     ' Breadcrumb layout: the arrow sits 16 pixels after the running view
                     ' caption, and the queue item text sits 16 pixels after the arrow.
@@ -347,7 +347,7 @@ L0:
                     End With
                     mobjBrush.Color = Color.White
                     objTextSize = New SizeF(.MeasureString(mstrQueueItemHeaderText, objFont10))
-                    intTextTop = CInt(Math.Ceiling(41 - objTextSize.Height) / 2)
+                    intTextTop = CInt(Math.Ceiling(mintHEADER_HEIGHT - objTextSize.Height) / 2)
                     ' The queue item text gets only the width that is left to the right of the
                     ' arrow.
                     intTextWidth = intWidth - intTextLeft
@@ -368,7 +368,7 @@ L0:
                 If mvenmBotViewMode = menmBotViewMode.QueueItem_Bots Then
                     mobjBrush.Color = Color.Black
                     Dim objQueueTextSize As New SizeF(.MeasureString(mstrQueueItemHeaderText, objFont11))
-                    intTextTop = CInt(Math.Ceiling(41 - objQueueTextSize.Height) / 2) + mintHEADER_HEIGHT
+                    intTextTop = CInt(Math.Ceiling(mintHEADER_HEIGHT - objQueueTextSize.Height) / 2) + mintHEADER_HEIGHT
                     intTextLeft = mintHEADERICONLEFT
                     intTextWidth = Me.ClientSize.Width
                     .DrawString(mstrQueueItemHeaderText, objFont11, mobjBrush, New Rectangle(intTextLeft, intTextTop, intTextWidth - 4, mintHEADER_HEIGHT), mobjStringFormat_HeaderText)

@@ -515,7 +515,7 @@ PROC_ERR:
         Dim strName As String = String.Empty
         Dim objSelectedJob As CJob = Nothing
         Dim frmSoloJob As frmSoloJob = Nothing
-        Dim venmSelectedJobType As genmMgrJobType = 0
+        Dim venmSelectedJobType As genmMgrJobType = genmMgrJobType.none
         Dim objJob As CJob = Nothing
 
         On Error GoTo PROC_ERR

@@ -26,7 +26,7 @@ Partial Public Class ucItemsView_FTMgr
     ''' The value -1 marks the view as not yet set until Load assigns None.
     ''' </summary>
     Private mvenmCurrentView As genmViewCenterViewFTMgr = -1
-    Private mvenmCurrentMgrView As genmMgrView = 0
+    Private mvenmCurrentMgrView As genmMgrView = genmMgrView.Unknown
 
     Private mblnShowAddButton As Boolean = False
     Private mblnAddButtonHovered As Boolean = False

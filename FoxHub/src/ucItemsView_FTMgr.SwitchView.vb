@@ -36,7 +36,7 @@ Partial Public Class ucItemsView_FTMgr
 
         mvenmCurrentView = venmView
 
-        If venmView = 0 Then
+        If venmView = genmViewCenterViewFTMgr.genmViewCenterViewFTMgr_None Then
             'if no computers are selected (in the computerview control)
             'then we need to clear the GRID
             blnEnableGrid = False

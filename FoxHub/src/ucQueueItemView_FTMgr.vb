@@ -298,7 +298,7 @@ Public Class ucQueueItemView_FTMgr
         End With
 
         With UcBotTiles1
-            .SetBounds(mintLEFT_PANEL_WIDTH, intTop + 41, Me.Width - mintLEFT_PANEL_WIDTH, Me.Height - (intTop + 41)) ' sets remaining to the bot tiles
+            .SetBounds(mintLEFT_PANEL_WIDTH, intTop + mintHEADER_HEIGHT, Me.Width - mintLEFT_PANEL_WIDTH, Me.Height - (intTop + mintHEADER_HEIGHT)) ' sets remaining to the bot tiles
         End With
 
         On Error GoTo 0

@@ -265,9 +265,9 @@ ErrorHandler:
 
         intColStatusLen = GetLengthOfLongestColValue(ucGrid1.ColumnNoByColumnKey(mstrCOLUMN_KEY_RUNVIEW_STATUS))
 
-        intColProgress = CInt(IIf(intColProgress > 300, intColProgress, 300))
-        intColEstimate = CInt(IIf(intColEstimate > 150, intColEstimate, 150))
-        intColName = CInt(IIf(intColName > 300, intColName, 300))
+        intColProgress = CInt(IIf(intColProgress > mintCOLUMN_WIDTH_PROGRESS, intColProgress, mintCOLUMN_WIDTH_PROGRESS))
+        intColEstimate = CInt(IIf(intColEstimate > mintCOLUMN_WIDTH_ESTIMATE, intColEstimate, mintCOLUMN_WIDTH_ESTIMATE))
+        intColName = CInt(IIf(intColName > mintCOLUMN_WIDTH_NAME, intColName, mintCOLUMN_WIDTH_NAME))
 
         intColStatusLen = CInt(IIf(intColStatusLen > mintCOLUMN_WIDTH_STATUSBTN, intColStatusLen, mintCOLUMN_WIDTH_STATUSBTN))
 
@@ -284,13 +284,13 @@ ErrorHandler:
 
             ' Columns are found later by these keys, not by position, because the optional ID
             ' column shifts every position by one.
-            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_STATUS"), mintCOLUMN_WIDTH_STATUSBTN, mintCOLUMN_WIDTH_STATUSBTN, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_STATUS, 2)
-            .AddColumn(mobjSession.Lang("UC_BOTVIEW_GRID_QUEUEITEM"), 300, mintCOLUMN_WIDTH_MINIMUM, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_NAME)
-            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_TYPE"), 60, 60, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_TYPE)
-            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_SOURCE"), 60, 60, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_SOURCE, 1)
-            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_BOTS"), 60, 60, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_BOTS)
-            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_ISSUES"), 60, 60, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_ISSUES, 1)
-            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_PROGRESS"), 300, mintCOLUMN_WIDTH_MINIMUM, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_PROGRESS, 2)
+            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_STATUS"), mintCOLUMN_WIDTH_STATUSBTN, mintCOLUMN_WIDTH_STATUSBTN, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_STATUS, CGridCol.menmTextAlignment.Right)
+            .AddColumn(mobjSession.Lang("UC_BOTVIEW_GRID_QUEUEITEM"), mintCOLUMN_WIDTH_NAME, mintCOLUMN_WIDTH_MINIMUM, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_NAME)
+            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_TYPE"), mintCOLUMN_WIDTH_TYPE, 60, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_TYPE)
+            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_SOURCE"), mintCOLUMN_WIDTH_SOURCE, 60, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_SOURCE, CGridCol.menmTextAlignment.Centre)
+            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_BOTS"), mintCOLUMN_WIDTH_BOTS, 60, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_BOTS)
+            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_ISSUES"), mintCOLUMN_WIDTH_ISSUES, 60, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_ISSUES, CGridCol.menmTextAlignment.Centre)
+            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_PROGRESS"), mintCOLUMN_WIDTH_PROGRESS, mintCOLUMN_WIDTH_MINIMUM, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_PROGRESS, CGridCol.menmTextAlignment.Right)
             .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_ESTIMATE"), mintCOLUMN_WIDTH_ESTIMATE, mintCOLUMN_WIDTH_MINIMUM, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_ESTIMATE)
 
         End With
@@ -325,12 +325,12 @@ ErrorHandler:
         With ucGrid1
 
             .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_STATUS"), mintCOLUMN_WIDTH_STATUSBTN, mintCOLUMN_WIDTH_STATUSBTN, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_STATUS, CGridCol.menmTextAlignment.Centre)
-            .AddColumn(mobjSession.Lang("UC_BOTVIEW_GRID_QUEUEITEM"), 300, mintCOLUMN_WIDTH_MINIMUM, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_NAME)
-            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_TYPE"), 60, 60, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_TYPE)
-            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_SOURCE"), 60, 60, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_SOURCE, 1)
-            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_BOTS"), 60, 60, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_BOTS)
-            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_ISSUES"), 60, 60, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_ISSUES, 1)
-            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_PROGRESS"), 300, mintCOLUMN_WIDTH_MINIMUM, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_PROGRESS, CGridCol.menmTextAlignment.Centre)
+            .AddColumn(mobjSession.Lang("UC_BOTVIEW_GRID_QUEUEITEM"), mintCOLUMN_WIDTH_NAME, mintCOLUMN_WIDTH_MINIMUM, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_NAME)
+            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_TYPE"), mintCOLUMN_WIDTH_TYPE, 60, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_TYPE)
+            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_SOURCE"), mintCOLUMN_WIDTH_SOURCE, 60, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_SOURCE, CGridCol.menmTextAlignment.Centre)
+            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_BOTS"), mintCOLUMN_WIDTH_BOTS, 60, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_BOTS)
+            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_ISSUES"), mintCOLUMN_WIDTH_ISSUES, 60, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_ISSUES, CGridCol.menmTextAlignment.Centre)
+            .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_PROGRESS"), mintCOLUMN_WIDTH_PROGRESS, mintCOLUMN_WIDTH_MINIMUM, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_PROGRESS, CGridCol.menmTextAlignment.Centre)
             .AddColumn(mobjSession.Lang("UC_RUNNINGVIEW_GRID_ESTIMATE"), mintCOLUMN_WIDTH_ESTIMATE, mintCOLUMN_WIDTH_MINIMUM, False, False, False, 0, mstrCOLUMN_KEY_RUNVIEW_ESTIMATE)
 
         End With
