@@ -198,9 +198,9 @@ Cleanup:
                 lintClientHeight = .Height
             End With
 
-            Dim llngPoint As Point = PointToClient(MousePosition)
-            Dim llngMouseX As Integer = llngPoint.X
-            Dim llngMouseY As Integer = llngPoint.Y
+            Dim lpntMouse As Point = PointToClient(MousePosition)
+            Dim llngMouseX As Integer = lpntMouse.X
+            Dim llngMouseY As Integer = lpntMouse.Y
             ' The header text is looked up from the session language on every paint, so the
             ' session has to be assigned before the control is shown.
             lstrHeader = mobjSession.Lang("UC_CREDENTIAL_HEADER")

@@ -292,14 +292,14 @@ ErrorHandler:
                 ' The icon is drawn only when its key exists. If not, the caption starts at
                 ' mintHEADERICONLEFT.
                 If .Images.IndexOfKey(strIconName) >= 0 Then
-                    Dim intIconoffset As Integer = .Images.IndexOfKey(strIconName)
+                    Dim intIconIndex As Integer = .Images.IndexOfKey(strIconName)
 
                     ' Centers the icon vertically in the header. For a 24-pixel-tall icon,
                     ' Floor((41 - 24) / 2) = 8. With a 24-pixel-wide icon the caption starts at 12
                     ' + 24 + 8 = 44.
-                    intBotIconTop = CInt(Math.Floor((mintHEADER_HEIGHT - .Images.Item(intIconoffset).Height) / 2))
+                    intBotIconTop = CInt(Math.Floor((mintHEADER_HEIGHT - .Images.Item(intIconIndex).Height) / 2))
                     intBotIconLeft = mintHEADERICONLEFT
-                    intHeaderTextIndent = intHeaderTextIndent + .Images.Item(intIconoffset).Width + mintHEADERICONBUFFER
+                    intHeaderTextIndent = intHeaderTextIndent + .Images.Item(intIconIndex).Width + mintHEADERICONBUFFER
                     .Draw(e.Graphics, intBotIconLeft, intBotIconTop, .Images.IndexOfKey(strIconName))
                 End If
             End With

@@ -1876,7 +1876,7 @@ Error_Handler:
                        Optional objTriggerItem As CTriggerItem = Nothing, Optional objScheduleItem As CScheduleItem = Nothing) As Boolean
 
         Dim intThreadID As Integer = Thread.CurrentThread.ManagedThreadId
-        Dim objdtmCurrent As Date = Nothing
+        Dim dtmCurrent As Date = Nothing
         Dim intNewQueueItemID As Integer = 0
         Dim objAssignedRecords As CAssignedRecords = Nothing
 
@@ -1891,7 +1891,7 @@ Error_Handler:
         ' Data jobs need a database engine. Solo and other job types go ahead with objDatabase as
         ' Nothing.
         If objJobToRun.JobType <> genmMgrJobType.Data OrElse objDatabase IsNot Nothing Then
-            objdtmCurrent = Now()
+            dtmCurrent = Now()
 
             Dim objQueueItem As New CQueueItem(objJobToRun.JobName, objProject, objDatabase, objJobToRun.BotIDs, mobjBots)
             With objQueueItem
@@ -1916,7 +1916,7 @@ Error_Handler:
 
                 ' The row is written first because QueueItemID comes from the database. When this
                 ' fails, nothing is added to the collection.
-                If Not mobjMgrConfig.SaveQueueItemToQueueItemsTableAndGetQueueItemID(objQueueItem, blnRunAfterTask, intNewQueueItemID, objdtmCurrent) Then
+                If Not mobjMgrConfig.SaveQueueItemToQueueItemsTableAndGetQueueItemID(objQueueItem, blnRunAfterTask, intNewQueueItemID, dtmCurrent) Then
                     GoTo Exit_Handler
                 End If
 
@@ -1926,12 +1926,12 @@ Error_Handler:
                 ' Starting.
                 If blnAPIQueueItem Then
                     If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "Adding a QueueItem from an API call.")
-                    .InitializeExistingQueueItem("", objdtmCurrent.ToString, genmMgrQueueItemRunState.Stopped)
+                    .InitializeExistingQueueItem("", dtmCurrent.ToString, genmMgrQueueItemRunState.Stopped)
                     ' The new ID is passed back through the ByRef argument only for API items.
                     intQueueItemID = intNewQueueItemID
                 Else
                     If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "MANUALLY Adding a QueueItem from the Jobs list.")
-                    .InitializeExistingQueueItem("", objdtmCurrent.ToString, genmMgrQueueItemRunState.Starting)
+                    .InitializeExistingQueueItem("", dtmCurrent.ToString, genmMgrQueueItemRunState.Starting)
                 End If
 
 
@@ -2031,7 +2031,7 @@ Error_Handler:
 Exit_Handler:
         On Error Resume Next
 
-        objdtmCurrent = Nothing
+        dtmCurrent = Nothing
 
         objAssignedRecords = Nothing
 
