@@ -26,7 +26,7 @@ Partial Public Class CTarget_NoTarget
    Dim strStr As String = String.Empty
    Dim intDelayUnitOfTime As genmDelayUnitsOfTime
    Dim dblMilliSeconds As Double
-   Dim dblEllapsedMilliseconds As Double
+   Dim dblElapsedMilliseconds As Double
    Dim strStatus As String
    Dim strStatusMilliseconds As String
    Dim strStatusSeconds As String
@@ -126,13 +126,13 @@ Partial Public Class CTarget_NoTarget
 
      objFullTimer = New FOXTimer.CHighPerformanceTimer
      objPauseTimer = New FOXTimer.CHighPerformanceTimer
-     dblEllapsedMilliseconds = 0
+     dblElapsedMilliseconds = 0
      objFullTimer.StartTimer()
      blnFirstRun = True
      ' The test is <= and elapsed starts at 0, so the body always runs at least once; even a zero
      ' delay waits one pause. The loop ends at the first check after elapsed passes the total, so
      ' a 250 ms delay waits about 300 ms, with checks near 0, 100, 200 and 300.
-     Do While (dblEllapsedMilliseconds <= dblMilliSeconds)
+     Do While (dblElapsedMilliseconds <= dblMilliSeconds)
        dblStatusNumber = 0
        If Not mobjDiag Is Nothing Then
          If mobjDiag.IsTraceOn Then
@@ -151,7 +151,7 @@ Partial Public Class CTarget_NoTarget
            If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod, "Milliseconds remaining = " & CStr(dblStatusNumber), 1, 0, False, genmTraceLineColor.Trace_Black, True, False, -1)
          End If
        Else
-         dblStatusNumber = dblMilliSeconds - dblEllapsedMilliseconds
+         dblStatusNumber = dblMilliSeconds - dblElapsedMilliseconds
          ' CInt rounds to the nearest integer, with halves going to even. A remaining time above
          ' Integer.MaxValue ms, about 24.8 days, raises an overflow that lands in PROC_ERR.
          dblStatusNumber = CInt(dblStatusNumber)
@@ -181,7 +181,7 @@ Partial Public Class CTarget_NoTarget
          strStatusSeconds = Format(dblStatusNumber, "0.0")
          If Right(strStatusSeconds, 2) = ".0" Then strStatusSeconds = Left(strStatusSeconds, Len(strStatusSeconds) - 2)
        Else
-         dblStatusNumber = dblMilliSeconds - dblEllapsedMilliseconds
+         dblStatusNumber = dblMilliSeconds - dblElapsedMilliseconds
          dblStatusNumber = CInt(dblStatusNumber)
          If Not mobjDiag Is Nothing Then
            If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod, "Milliseconds remaining = " & CStr(dblStatusNumber), 1, 0, False, genmTraceLineColor.Trace_Black, True, False, -1)
@@ -209,7 +209,7 @@ Partial Public Class CTarget_NoTarget
          strStatusMinutes = Format(dblStatusNumber, "0.0")
          If Right(strStatusMinutes, 2) = ".0" Then strStatusMinutes = Left(strStatusMinutes, Len(strStatusMinutes) - 2)
        Else
-         dblStatusNumber = dblMilliSeconds - dblEllapsedMilliseconds
+         dblStatusNumber = dblMilliSeconds - dblElapsedMilliseconds
          dblStatusNumber = CInt(dblStatusNumber)
          If Not mobjDiag Is Nothing Then
            If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod, "Milliseconds remaining = " & CStr(dblStatusNumber), 1, 0, False, genmTraceLineColor.Trace_Black, True, False, -1)
@@ -243,7 +243,7 @@ Partial Public Class CTarget_NoTarget
        End Select
        If Not mobjDiag Is Nothing Then
          If mobjDiag.IsTraceOn Then
-           mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod, "dblEllapsedMilliseconds=" & CStr(dblEllapsedMilliseconds), 0, 0, False, genmTraceLineColor.Trace_Black, True, False, -1)
+           mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod, "dblEllapsedMilliseconds=" & CStr(dblElapsedMilliseconds), 0, 0, False, genmTraceLineColor.Trace_Black, True, False, -1)
            mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod, "strStatusMilliseconds='" & strStatusMilliseconds & "'", 0, 0, False, genmTraceLineColor.Trace_Black, True, False, -1)
            mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod, "strStatusText='" & strStatus & "'", 0, 0, False, genmTraceLineColor.Trace_Black, True, False, -1)
          End If
@@ -252,7 +252,7 @@ Partial Public Class CTarget_NoTarget
        objPauseTimer.Pause(PAUSE_INTERVAL_MILLISECONDS, 1)
        ' Elapsed time comes from the timer started before the loop, not from a sum of pauses, so
        ' overruns in single pauses do not add up over the whole wait.
-       dblEllapsedMilliseconds = objFullTimer.GetElapsedMillisecs(False, "")
+       dblElapsedMilliseconds = objFullTimer.GetElapsedMillisecs(False, "")
        ' Break and stop are checked only after each pause, so a request takes effect within about
        ' one pause interval. Leaving early still falls through to glngSUCCESS_CONTINUE, not to an
        ' error.

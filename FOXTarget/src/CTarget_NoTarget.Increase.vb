@@ -519,7 +519,7 @@ ErrorHandler:
     ''' </summary>
     Public Function Execute_Hibernate(ByRef objAction As CAction) As Boolean
         ' Errors are logged and execution resumes at the next statement.
-        On Error GoTo ErrorHander
+        On Error GoTo ErrorHandler
 
         Dim lngThreadId As Integer = Thread.CurrentThread.ManagedThreadId
         Dim boolForce As Boolean = False
@@ -577,7 +577,7 @@ ExitFunctionNow:
         End If
         Exit Function
 
-ErrorHander:
+ErrorHandler:
         Dim lngErrNum As Integer = Err.Number
         Dim strError As String = Err.Description
         If Not mobjDiag Is Nothing Then

@@ -26,7 +26,7 @@ Partial Public Class CTarget_NoTarget
         Dim dblRemainingMinutes As Double = 0
         Dim dblRemainingHours As Double = 0
         Dim dblMillisecondsElapsed As Double = 0
-        Dim bnoRunIndefinitely As Boolean = False
+        Dim blnRunIndefinitely As Boolean = False
         Dim dblMinsRemaining As Double = 0
         Dim dblSecondsRemaining As Double = 0
 
@@ -65,7 +65,7 @@ Partial Public Class CTarget_NoTarget
                 dblCustomWaitMS = dblCustomWaitTime * 1000
             Case FOXEnum.genmTiming.TIMING_INDEFINITE
                 'wait indefinitely
-                bnoRunIndefinitely = True
+                blnRunIndefinitely = True
             Case FOXEnum.genmTiming.TIMING_CUSTOM
                 Select Case eCustomWaitUnit
                     Case FOXEnum.genmCustomWaitUnit.HOURS
@@ -118,7 +118,7 @@ Partial Public Class CTarget_NoTarget
             Else
                 strMessage = "Waiting for " & strProcess & " to stop: "
             End If
-            If Not bnoRunIndefinitely Then
+            If Not blnRunIndefinitely Then
                 ' dblCustomWaitMS stays 0 when TIMING is missing (-1) or a custom unit is missing,
                 ' so such a step ends here with False after one poll. The limit is checked once
                 ' per pass, after the poll, so the wait can overrun by up to one pause.
@@ -250,7 +250,7 @@ ErrHandler:
         Dim dblRemainingMinutes As Double = 0
         Dim dblRemainingHours As Double = 0
         Dim dblMillisecondsElapsed As Double = 0
-        Dim bnoRunIndefinitely As Boolean = False
+        Dim blnRunIndefinitely As Boolean = False
         Dim dblMinsRemaining As Double = 0
         Dim dblSecondsRemaining As Double = 0
 
@@ -285,7 +285,7 @@ ErrHandler:
                 dblCustomWaitMS = dblCustomWaitTime * 1000
             Case FOXEnum.genmTiming.TIMING_INDEFINITE
                 'wait indefinitely
-                bnoRunIndefinitely = True
+                blnRunIndefinitely = True
             Case FOXEnum.genmTiming.TIMING_CUSTOM
                 Select Case eCustomWaitUnit
                     Case FOXEnum.genmCustomWaitUnit.HOURS
@@ -335,7 +335,7 @@ ErrHandler:
                 strMessage = "Waiting for " & strService & " to stop: "
             End If
 
-            If Not bnoRunIndefinitely Then
+            If Not blnRunIndefinitely Then
                 ' Same timeout rule as the process wait: no set duration means one poll, then
                 ' False.
                 If dblMillisecondsElapsed >= dblCustomWaitMS Then GoTo ExitRoutine 'if time exceeds the custom wait time, stop waiting

@@ -514,7 +514,7 @@ Err_Handler:
         Dim strCheckColumn As String
         Dim strCompositeSeparatorGuid As String
         Dim strCompositeString As String
-        Dim objOrigionalLookupList As CLookupList
+        Dim objOriginalLookupList As CLookupList
         Dim objNewLookupList As CLookupList
         Dim lstStrings As List(Of String)
 
@@ -528,7 +528,7 @@ Err_Handler:
             strCheckColumn = String.Empty
             ' A fixed marker placed between column values when building the duplicate key.
             strCompositeSeparatorGuid = "{SEPARATOR}"
-            objOrigionalLookupList = Nothing
+            objOriginalLookupList = Nothing
             objNewLookupList = Nothing
             lstStrings = New List(Of String)
 
@@ -562,7 +562,7 @@ On Error GoTo Err_Handler
 
             'Check if list exists
             If mobjProject.LookupLists.LookupListExists(strList) Then
-                objOrigionalLookupList = mobjProject.LookupLists.LookupList(strList)
+                objOriginalLookupList = mobjProject.LookupLists.LookupList(strList)
             Else
                 mobjRunSettings.Error_Action.SetError(genmActionErrorType.genmActionErrorTypeListNotFound, MethodBase.GetCurrentMethod, "The specified list """ & strList & """ does not exist.")
                 GoTo Exit_Sub
@@ -579,7 +579,7 @@ On Error GoTo Err_Handler
                     mobjRunSettings.Error_Action.SetError(genmActionErrorType.genmActionErrorTypeInvalidParameter, MethodBase.GetCurrentMethod, "The column field is empty.")
                     GoTo Exit_Sub
                 Else
-                    If objOrigionalLookupList.Columns.LookupListColExists(strCheckColumn) Then
+                    If objOriginalLookupList.Columns.LookupListColExists(strCheckColumn) Then
                         ' Rejected because the item number is unique per row and is renumbered, so
                         ' it could never find a duplicate.
                         If strCheckColumn = "Item No" Then
@@ -596,23 +596,23 @@ On Error GoTo Err_Handler
             'Define our new lookup list
             objNewLookupList = New CLookupList
             With objNewLookupList
-                .Name = objOrigionalLookupList.Name
-                .Description = objOrigionalLookupList.Description
+                .Name = objOriginalLookupList.Name
+                .Description = objOriginalLookupList.Description
                 ' The GUID, name and type are carried over so the rebuilt list takes the place of
                 ' the original.
-                .GUID = objOrigionalLookupList.GUID
-                .ListType = objOrigionalLookupList.ListType
+                .GUID = objOriginalLookupList.GUID
+                .ListType = objOriginalLookupList.ListType
                 'Copy columns
-                .Columns.CopyFromLookupListCols(objOrigionalLookupList.Columns)
+                .Columns.CopyFromLookupListCols(objOriginalLookupList.Columns)
             End With
 
             'Initialize our recordset
             objNewLookupList.InitializeRecordset()
 
-            With objOrigionalLookupList
+            With objOriginalLookupList
                 ' Rows and columns of a lookup list are addressed from 1 here.
                 For lngLoopRow = 1 To .RowCount
-                    Dim strCompositSearchString As String = String.Empty
+                    Dim strCompositeSearchString As String = String.Empty
                     ' Column 1 holds the item number, which differs on every row, so it is left
                     ' out of the key and rewritten on copy.
                     For lngLoopCol = 2 To .Columns.Count
@@ -622,14 +622,14 @@ On Error GoTo Err_Handler
                         If lngColumnOption = genmRemoveListDuplicatesColumn.genmRemoveListDuplicatesColumnsAll OrElse lngLoopCol = .Columns.GetColumnByName(strCheckColumn).ColumnOrder Then
                             Dim strTempValue As String = String.Empty
                             .GetLookupValueRowColumn(lngLoopRow, lngLoopCol, strTempValue)
-                            If strCompositSearchString = String.Empty Then
+                            If strCompositeSearchString = String.Empty Then
                                 ' Values are joined with the separator so adjacent values cannot
                                 ' run together: rows "ab","c" and "a","bc" give different keys.
                                 ' Two values "a" and "b" build
                                 ' "a{SEPARATOR}{SEPARATOR}b{SEPARATOR}".
-                                strCompositSearchString = strTempValue & strCompositeSeparatorGuid
+                                strCompositeSearchString = strTempValue & strCompositeSeparatorGuid
                             Else
-                                strCompositSearchString &= strCompositeSeparatorGuid & strTempValue & strCompositeSeparatorGuid
+                                strCompositeSearchString &= strCompositeSeparatorGuid & strTempValue & strCompositeSeparatorGuid
                             End If
                             strTempValue = Nothing
                         End If
@@ -637,8 +637,8 @@ On Error GoTo Err_Handler
                     ' List.Contains uses ordinal string equality, so keys that differ only in case
                     ' or spacing are distinct rows. Only the first row with a given key is kept,
                     ' and kept rows stay in their original order.
-                    If Not lstStrings.Contains(strCompositSearchString) Then
-                        lstStrings.Add(strCompositSearchString)
+                    If Not lstStrings.Contains(strCompositeSearchString) Then
+                        lstStrings.Add(strCompositeSearchString)
                         ' Kept rows are renumbered 1, 2, 3 in the order kept. If old row 2
                         ' duplicates row 1, old row 3 becomes item 2.
                         Dim lngNewItemNo As Integer = lstStrings.Count
@@ -654,7 +654,7 @@ On Error GoTo Err_Handler
                         Next
                         lngNewItemNo = 0
                     End If
-                    strCompositSearchString = Nothing
+                    strCompositeSearchString = Nothing
                 Next
             End With
 
@@ -669,7 +669,7 @@ On Error GoTo Err_Handler
 Exit_Sub:
             'Cleanup
 On Error Resume Next
-            objOrigionalLookupList = Nothing
+            objOriginalLookupList = Nothing
             objNewLookupList = Nothing
             lstStrings = Nothing
 
