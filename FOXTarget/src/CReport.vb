@@ -1158,11 +1158,11 @@ eh:
             strCredentials = strCredentials + " " + mobjLanguage.Lang("REPORT_CREDENTIALS", FOXEnum.genmLanguage.Lng_Language)
         End If
 
-        Dim strCaptionSize As FOXPDFEngine.Drawing.XSize = xGraph.MeasureString(strCredentials, New FOXPDFEngine.Drawing.XFont("Segoe UI Light", 16, FOXPDFEngine.Drawing.XFontStyle.Regular), format)
+        Dim objCaptionSize As FOXPDFEngine.Drawing.XSize = xGraph.MeasureString(strCredentials, New FOXPDFEngine.Drawing.XFont("Segoe UI Light", 16, FOXPDFEngine.Drawing.XFontStyle.Regular), format)
 
-        objNewRectangle = New RectangleF(objRectangle.Width - CInt(strCaptionSize.Width), _
+        objNewRectangle = New RectangleF(objRectangle.Width - CInt(objCaptionSize.Width), _
                                          objRectangle.Y + (CReportPage.UnitHeight * 4 * 1.5), _
-                                         CInt(strCaptionSize.Width), CReportPage.UnitHeight * 4)
+                                         CInt(objCaptionSize.Width), CReportPage.UnitHeight * 4)
         xGraph.DrawString(strCredentials, New FOXPDFEngine.Drawing.XFont("Segoe UI Light", 16, FOXPDFEngine.Drawing.XFontStyle.Regular), New SolidBrush(Color.Black), objNewRectangle, format)
 
 
@@ -1420,11 +1420,11 @@ eh:
         Else
             strCaption = strCaption + " " + mobjLanguage.Lang("REPORT_VARIABLES", FOXEnum.genmLanguage.Lng_Language)
         End If
-        Dim strCaptionSize As FOXPDFEngine.Drawing.XSize = xGraph.MeasureString(strCaption, New FOXPDFEngine.Drawing.XFont("Segoe UI Light", 16, FOXPDFEngine.Drawing.XFontStyle.Regular), format)
+        Dim objCaptionSize As FOXPDFEngine.Drawing.XSize = xGraph.MeasureString(strCaption, New FOXPDFEngine.Drawing.XFont("Segoe UI Light", 16, FOXPDFEngine.Drawing.XFontStyle.Regular), format)
 
-        objNewRectangle = New RectangleF(objRectangle.Width - CInt(strCaptionSize.Width), _
+        objNewRectangle = New RectangleF(objRectangle.Width - CInt(objCaptionSize.Width), _
                                          objRectangle.Y + (CReportPage.UnitHeight * 4 * 1.5), _
-                                         CInt(strCaptionSize.Width), CReportPage.UnitHeight * 4)
+                                         CInt(objCaptionSize.Width), CReportPage.UnitHeight * 4)
 
         xGraph.DrawString(strCaption, New FOXPDFEngine.Drawing.XFont("Segoe UI Light", 16, FOXPDFEngine.Drawing.XFontStyle.Regular), _
                          New SolidBrush(Color.Black), _
@@ -1614,7 +1614,7 @@ eh:
             Dim lstNotes As New List(Of String)
             Dim intNotesLines As Integer = 0
 
-            Dim doubleXTarget As Single
+            Dim sngXTarget As Single
             'work out the height of the block for each action. This should allow for Notes to be displayed on the Report..
 
 
@@ -1658,7 +1658,7 @@ eh:
             ' This Dim has no initializer and sits inside the loop, so in VB it keeps its value
             ' from the previous iteration. A cmdEndTask action assigns nothing below, so it reuses
             ' the previous action's offset. On the first action the value is 0.
-            Dim doubleIndentOffset As Single
+            Dim sngIndentOffset As Single
 
             If objAction.ActionType = FOXEnum.CommandType.cmdEndTask Then
 
@@ -1666,16 +1666,16 @@ eh:
                 ' The indent is the right edge of the line-number box, plus 17 points per level,
                 ' plus 8. The box starts 13 points in and is 20 wide. So level 0 gives X + 41 and
                 ' level 2 gives X + 75, where X is the left margin.
-                doubleIndentOffset = objTextRectangle.Right + (intThisRowIndex * mintINDENT_WIDTH) + 8
+                sngIndentOffset = objTextRectangle.Right + (intThisRowIndex * mintINDENT_WIDTH) + 8
             Else
-                doubleIndentOffset = objTextRectangle.Right + (intThisRowIndex * mintINDENT_WIDTH) + 8
+                sngIndentOffset = objTextRectangle.Right + (intThisRowIndex * mintINDENT_WIDTH) + 8
             End If
 
             ' The detail column starts after the indent, a 20-point gap and the action-name
             ' column. Example: level 0 with a 65-point name column puts it at X + 41 + 20 + 65 = X
             ' + 126.
-            doubleXTarget = doubleIndentOffset + 20 + intMaxWidthOfString
-            Dim intNoteWidth As Integer = CInt(mobjCurrentPage.PDFPage.Width.Point) - doubleXTarget - mobjCurrentPage.Margins
+            sngXTarget = sngIndentOffset + 20 + intMaxWidthOfString
+            Dim intNoteWidth As Integer = CInt(mobjCurrentPage.PDFPage.Width.Point) - sngXTarget - mobjCurrentPage.Margins
 
             strNotes = objAction.Notes
             If Not String.IsNullOrEmpty(strNotes) Then
@@ -1781,17 +1781,17 @@ eh:
                     Dim intY As Integer = objRectangle.Y + CInt((CReportPage.UnitHeight * 5 - penWidth - intWidth) / 2)
 
                     xGraph.SmoothingMode = FOXPDFEngine.Drawing.XSmoothingMode.HighQuality
-                    xGraph.DrawEllipse(New SolidBrush(Color.FromArgb(27, 169, 210)), doubleIndentOffset, intY, intWidth - 3, intWidth)
+                    xGraph.DrawEllipse(New SolidBrush(Color.FromArgb(27, 169, 210)), sngIndentOffset, intY, intWidth - 3, intWidth)
                     xGraph.DrawEllipse(New SolidBrush(Color.FromArgb(27, 169, 210)), objRectangle.Width, intY, intWidth - 3, intWidth)
 
                     xGraph.SmoothingMode = FOXPDFEngine.Drawing.XSmoothingMode.HighSpeed
                     ' cmdStartLoop shows no name. Instead it draws a bar from the indent offset to
                     ' x = objRectangle.Width, with an ellipse at each end.
-                    xGraph.DrawRectangle(New SolidBrush(Color.FromArgb(27, 169, 210)), doubleIndentOffset + 1, intY, objRectangle.Width - doubleIndentOffset, intWidth)
+                    xGraph.DrawRectangle(New SolidBrush(Color.FromArgb(27, 169, 210)), sngIndentOffset + 1, intY, objRectangle.Width - sngIndentOffset, intWidth)
 
                 Else
                     'set the rectangle to draw into here
-                    objTextRectangle = New RectangleF(doubleIndentOffset, objRectangle.Y + intLineNumberOffset - 1, intMaxWidthOfString, objRectangle.Height - penWidth)
+                    objTextRectangle = New RectangleF(sngIndentOffset, objRectangle.Y + intLineNumberOffset - 1, intMaxWidthOfString, objRectangle.Height - penWidth)
 
                     Dim strText1 As String
                     strText1 = mobjProject.ActionsDefs.RetrieveActionNameFromActionType(objAction.ActionType)
@@ -1923,14 +1923,14 @@ eh:
                         Dim sz As FOXPDFEngine.Drawing.XSize
                         Dim strLines() As String = strFooter.Split(New String() {System.Environment.NewLine, vbCrLf, vbLf}, StringSplitOptions.None)
                         Dim intNoteHeight As Integer = CReportPage.UnitHeight * 3 * strLines.Length
-                        objTextRectangle = New RectangleF(doubleXTarget, objTextRectangle.Top, objRectangle.Width - objTextRectangle.Right, intNoteHeight)
+                        objTextRectangle = New RectangleF(sngXTarget, objTextRectangle.Top, objRectangle.Width - objTextRectangle.Right, intNoteHeight)
 
                         For i As Integer = 0 To strLines.Length() - 1
                             sz = xGraph.MeasureString(strLines(i), objFontDetail)
                             intNoteHeight = CInt(sz.Height) + 1
                             ' Each caption line sits one measured line height below the previous
                             ' one. The height is rounded to whole points by CInt.
-                            xGraph.DrawString(strLines(i), objFontDetail, objGreyBrush, New RectangleF(doubleXTarget, objTextRectangle.Top + (i * CInt(sz.Height)), objRectangle.Width - objTextRectangle.Right, intNoteHeight), format)
+                            xGraph.DrawString(strLines(i), objFontDetail, objGreyBrush, New RectangleF(sngXTarget, objTextRectangle.Top + (i * CInt(sz.Height)), objRectangle.Width - objTextRectangle.Right, intNoteHeight), format)
                         Next
 
                     Else  'For all other commands
@@ -1939,7 +1939,7 @@ eh:
                         ' at least one line for any text, empty text included.
                         lst = SplitStringByLineWidth(strFooter, CInt(objRectangle.Width - objTextRectangle.Right), xGraph, objFontDetail, format)
 
-                        objTextRectangle = New RectangleF(doubleXTarget, objTextRectangle.Top, objRectangle.Width - objTextRectangle.Right, _
+                        objTextRectangle = New RectangleF(sngXTarget, objTextRectangle.Top, objRectangle.Width - objTextRectangle.Right, _
                                                         CReportPage.UnitHeight * 3)
                         xGraph.DrawString(lst(0), objFontDetail, _
                                                     objGreyBrush, objTextRectangle, format)
@@ -1958,7 +1958,7 @@ eh:
                 If Not String.IsNullOrEmpty(strTaskDestinations) Then
 
                     ' The target line sits directly below the rectangle of the detail line.
-                    objTextRectangle = New RectangleF(doubleXTarget, objTextRectangle.Bottom, objRectangle.Width - objTextRectangle.Right, _
+                    objTextRectangle = New RectangleF(sngXTarget, objTextRectangle.Bottom, objRectangle.Width - objTextRectangle.Right, _
                                                   CReportPage.UnitHeight * 3)
 
                     ' draw the condition statement
@@ -1994,9 +1994,9 @@ eh:
                     ' Notes of cmdComment_NoOperation start on the detail line, matching the 3
                     ' units given back earlier. Other actions start their notes under the previous
                     ' line, which is the target line when there is one.
-                    objTextRectangle = New RectangleF(doubleXTarget, objTextRectangle.Top, objRectangle.Width, CReportPage.UnitHeight * 3)
+                    objTextRectangle = New RectangleF(sngXTarget, objTextRectangle.Top, objRectangle.Width, CReportPage.UnitHeight * 3)
                 Else
-                    objTextRectangle = New RectangleF(doubleXTarget, objTextRectangle.Bottom, objRectangle.Width, CReportPage.UnitHeight * 3)
+                    objTextRectangle = New RectangleF(sngXTarget, objTextRectangle.Bottom, objRectangle.Width, CReportPage.UnitHeight * 3)
                 End If
 
                 ' lstNotes is created new for every action. It is an empty list, not Nothing, when
@@ -2007,7 +2007,7 @@ eh:
                             New SolidBrush(Color.FromArgb(27, 169, 210)), _
                             objTextRectangle, _
                             format)
-                        objTextRectangle = New RectangleF(doubleXTarget, objTextRectangle.Bottom, objRectangle.Width, CReportPage.UnitHeight * 3)
+                        objTextRectangle = New RectangleF(sngXTarget, objTextRectangle.Bottom, objRectangle.Width, CReportPage.UnitHeight * 3)
                     Next
                 Else
                     'just draw the one line of notes

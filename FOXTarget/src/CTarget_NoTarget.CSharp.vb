@@ -248,8 +248,8 @@ ErrHandler:
         '   Determines if a given Process is running and stores the result in a provided Control or Variable.
         Dim strTarget As String = String.Empty
         Dim strProcess As String = String.Empty
-        Dim intPID As IntPtr = IntPtr.Zero
-        Dim ntResult As Boolean = Nothing
+        Dim hWnd As IntPtr = IntPtr.Zero
+        Dim blnResult As Boolean = Nothing
         Dim strTokenName As String = String.Empty
         Dim intTokenType As FOXEnum.genmTokenType = -1
 
@@ -272,7 +272,7 @@ ErrHandler:
         End With
 
         '   Determine if the Process is running or not.
-        If mobjWin32Helper.IsProcessRunning(strProcess, intPID) Then ntResult = True
+        If mobjWin32Helper.IsProcessRunning(strProcess, hWnd) Then blnResult = True
 
         Select Case intTokenType
             Case FOXEnum.genmTokenType.DatabaseField
@@ -291,14 +291,14 @@ ErrHandler:
                     Dim intFieldType As Integer = mobjDataEng.FieldType(strTokenName, False)
                     Select Case intFieldType
                         Case FOXEnum.genmDatabaseFieldType.Boolean
-                            If Not mobjDataEng.SetFieldVal(strTokenName, CBool(ntResult), True, False) Then
+                            If Not mobjDataEng.SetFieldVal(strTokenName, CBool(blnResult), True, False) Then
                                 '   The value cannot be saved.
                                 mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.ActionFailure, System.Reflection.MethodBase.GetCurrentMethod(), "Failed to copy the Process exists result to the database field """ + strTokenName + """.", False)
                                 Exit Sub
                             End If
                         Case FOXEnum.genmDatabaseFieldType.Char
                             Dim strValue As String = String.Empty
-                            If ntResult Then strValue = "TRUE" Else strValue = "FALSE"
+                            If blnResult Then strValue = "TRUE" Else strValue = "FALSE"
                             Dim intFieldSize As Integer = mobjDataEng.FieldSize(strTokenName, False)
                             If strValue.Length > intFieldSize Then
                                 strValue = Left(strValue, intFieldSize)
@@ -312,7 +312,7 @@ ErrHandler:
                         Case 3, 4, 6, 7, 19, 20, 21
                             ' Save the result to the Database Field.
                             Dim intValue As Integer = 0
-                            If ntResult Then intValue = 1 Else intValue = CInt(False)
+                            If blnResult Then intValue = 1 Else intValue = CInt(False)
                             If Not mobjDataEng.SetFieldVal(strTokenName, intValue, True, False) Then
                                 '   The value cannot be saved.
                                 mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.ActionFailure, System.Reflection.MethodBase.GetCurrentMethod(), "Failed to copy the Process exists result to the database field """ + strTokenName + """.", False)
@@ -332,7 +332,7 @@ ErrHandler:
                     mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.VariableNotFound, System.Reflection.MethodBase.GetCurrentMethod(), strTokenName, False)
                     Exit Sub
                 End If
-                If Not mobjVariables.SetVariableValue(strTokenName, ntResult, True) Then
+                If Not mobjVariables.SetVariableValue(strTokenName, blnResult, True) Then
                     '   Report that the result could not be saved.
                     mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.ActionFailure, System.Reflection.MethodBase.GetCurrentMethod(), "FAILED to save the result to the Variable.", False)
                     Exit Sub

@@ -524,17 +524,17 @@ Error_Handler:
                     If enmSourceLanguage <> -1 Then
                         Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo(mobjLanguage.LanguageDefs(enmSourceLanguage).CultureCode)
                     End If
-                    Dim sngnum As Double
+                    Dim dblNum As Double
                     ' Parsing and formatting use different cultures. For example, "1,5" parsed
                     ' under de-DE is 1.5, which CStr writes as "1.5" under en-US.
-                    sngnum = CDbl(strValue)
+                    dblNum = CDbl(strValue)
                     'just set the current culture right away to the destination, so we can properly format
                     If enmDestinationLanguage <> -1 Then
                         Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo(mobjLanguage.LanguageDefs(enmDestinationLanguage).CultureCode)
                     Else
                         Thread.CurrentThread.CurrentCulture = objCultureInfo
                     End If
-                    strResult = CStr(sngnum)
+                    strResult = CStr(dblNum)
                 Case Else
                     'Character
                     'string
@@ -669,8 +669,8 @@ Error_Handler:
                 If enmSourceLanguage <> -1 Then
                     Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo(mobjLanguage.LanguageDefs(enmSourceLanguage).CultureCode)
                 End If
-                Dim sngnum As Double
-                sngnum = CDbl(strValue)
+                Dim dblNum As Double
+                dblNum = CDbl(strValue)
                 'just set the current culture right away to the destination, so we can
                 'properly format
                 If enmDestinationLanguage <> -1 Then
@@ -678,7 +678,7 @@ Error_Handler:
                 Else
                     Thread.CurrentThread.CurrentCulture = objCultureInfo
                 End If
-                strResult = CStr(sngnum)
+                strResult = CStr(dblNum)
             Case genmVariableDataType.genmVariableDataTypeInt
                 If enmSourceLanguage <> -1 Then
                     Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo(mobjLanguage.LanguageDefs(enmSourceLanguage).CultureCode)

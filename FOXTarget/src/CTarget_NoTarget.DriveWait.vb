@@ -29,10 +29,10 @@ Partial Public Class CTarget_NoTarget
         '-----------------------------------------------------------------------------------
         Dim strDriveName As String = String.Empty
         Dim enmWaitFor As genmWaitForDriveWaitFor = 0
-        ' -1 means the action had no TIMING property. No case below matches it, so lngWaitTime
+        ' -1 means the action had no TIMING property. No case below matches it, so dblWaitTime
         ' stays 0 and the loop gives up after the first drive check.
         Dim enmTiming As genmTiming = -1
-        ' If Timeout is chosen but no unit is stored, this -1 matches no case, so lngWaitTime
+        ' If Timeout is chosen but no unit is stored, this -1 matches no case, so dblWaitTime
         ' stays 0.
         Dim enmCustomWaitUnit As genmCustomWaitUnit = -1
         Dim hSourceWindow As IntPtr = IntPtr.Zero
@@ -42,8 +42,8 @@ Partial Public Class CTarget_NoTarget
 
         Dim strStatusString As String = String.Empty
 
-        Dim lngWaitTime As Double = 0
-        Dim lngWaitTimeSecs As Double = 0
+        Dim dblWaitTime As Double = 0
+        Dim dblCustomWaitTime As Double = 0
         Dim dblMinutes As Double = 0
         Dim dblSeconds As Double = 0
         Dim dblHours As Double = 0
@@ -53,9 +53,9 @@ Partial Public Class CTarget_NoTarget
         Dim dblMinuteDiff As Double = 0
         Dim dblSecondDiff As Double = 0
 
-        Dim lngSeconds As Double = 0
-        Dim lngMinutes As Double = 0
-        Dim lngHours As Double = 0
+        Dim dblElapsedSeconds As Double = 0
+        Dim dblElapsedMinutes As Double = 0
+        Dim dblElapsedHours As Double = 0
 
         Dim intErrNumber As Integer
         Dim strErrDescription As String
@@ -96,7 +96,7 @@ Partial Public Class CTarget_NoTarget
                 If .PropertyExists("CUSTOMWAITTIME") Then
                     ' This value is in the unit given by CUSTOMWAITUNIT, not always seconds. It is
                     ' converted to milliseconds below.
-                    lngWaitTimeSecs = CDbl(.Value("CUSTOMWAITTIME"))
+                    dblCustomWaitTime = CDbl(.Value("CUSTOMWAITTIME"))
                 End If
 
                 'Custom/Timeout Unit
@@ -117,9 +117,9 @@ Partial Public Class CTarget_NoTarget
             ' The default wait is 3 seconds, which is 3000 ms.
             Case genmTiming.Default
                 enmCustomWaitUnit = genmCustomWaitUnit.genmWAITUNIT_SECONDS
-                lngWaitTimeSecs = 3
+                dblCustomWaitTime = 3
                 ' Wait times are kept in milliseconds to match GetElapsedMillisecs.
-                lngWaitTime = lngWaitTimeSecs * 1000
+                dblWaitTime = dblCustomWaitTime * 1000
 
             Case genmTiming.WaitForever
                 blnWaitForever = True
@@ -128,13 +128,13 @@ Partial Public Class CTarget_NoTarget
                 Select Case enmCustomWaitUnit
 
                     Case genmCustomWaitUnit.genmWAITUNIT_HOURS
-                        lngWaitTime = lngWaitTimeSecs * 1000 * 60 * 60
+                        dblWaitTime = dblCustomWaitTime * 1000 * 60 * 60
 
                     Case genmCustomWaitUnit.genmWAITUNIT_MINUTES
-                        lngWaitTime = lngWaitTimeSecs * 1000 * 60
+                        dblWaitTime = dblCustomWaitTime * 1000 * 60
 
                     Case genmCustomWaitUnit.genmWAITUNIT_SECONDS
-                        lngWaitTime = lngWaitTimeSecs * 1000
+                        dblWaitTime = dblCustomWaitTime * 1000
 
                 End Select
 
@@ -209,25 +209,25 @@ Partial Public Class CTarget_NoTarget
                 ' Timing out jumps past the success assignment, so the result is False. This check
                 ' runs only after the drive has been tested, so a zero wait still tests the drive
                 ' once.
-                If dblElapsedMillisecs >= lngWaitTime Then GoTo CleanUp
+                If dblElapsedMillisecs >= dblWaitTime Then GoTo CleanUp
                 Select Case enmCustomWaitUnit
                     Case genmCustomWaitUnit.genmWAITUNIT_SECONDS
                         ' Example: a 90 second wait with 1200 ms elapsed leaves 88800 ms. That
                         ' gives seconds 89, minutes 1 and hours 0, so the status reads "1 minute
                         ' 29 seconds remaining".
-                        dblSeconds = Math.Ceiling((lngWaitTimeSecs * 1000 - dblElapsedMillisecs) / 1000)
-                        dblMinutes = Math.Floor((lngWaitTimeSecs * 1000 - dblElapsedMillisecs) / (60 * 1000))
-                        dblHours = Math.Floor((lngWaitTimeSecs * 1000 - dblElapsedMillisecs) / (60 * 60 * 1000))
+                        dblSeconds = Math.Ceiling((dblCustomWaitTime * 1000 - dblElapsedMillisecs) / 1000)
+                        dblMinutes = Math.Floor((dblCustomWaitTime * 1000 - dblElapsedMillisecs) / (60 * 1000))
+                        dblHours = Math.Floor((dblCustomWaitTime * 1000 - dblElapsedMillisecs) / (60 * 60 * 1000))
 
                     Case genmCustomWaitUnit.genmWAITUNIT_MINUTES
-                        dblSeconds = Math.Ceiling((lngWaitTimeSecs * 1000 * 60 - dblElapsedMillisecs) / 1000)
-                        dblMinutes = Math.Floor((lngWaitTimeSecs * 1000 * 60 - dblElapsedMillisecs) / (60 * 1000))
-                        dblHours = Math.Floor((lngWaitTimeSecs * 1000 * 60 - dblElapsedMillisecs) / (60 * 60 * 1000))
+                        dblSeconds = Math.Ceiling((dblCustomWaitTime * 1000 * 60 - dblElapsedMillisecs) / 1000)
+                        dblMinutes = Math.Floor((dblCustomWaitTime * 1000 * 60 - dblElapsedMillisecs) / (60 * 1000))
+                        dblHours = Math.Floor((dblCustomWaitTime * 1000 * 60 - dblElapsedMillisecs) / (60 * 60 * 1000))
 
                     Case genmCustomWaitUnit.genmWAITUNIT_HOURS
-                        dblSeconds = Math.Ceiling((lngWaitTimeSecs * 1000 * 60 * 60 - dblElapsedMillisecs) / 1000)
-                        dblMinutes = Math.Floor((lngWaitTimeSecs * 1000 * 60 * 60 - dblElapsedMillisecs) / (60 * 1000))
-                        dblHours = Math.Floor((lngWaitTimeSecs * 1000 * 60 * 60 - dblElapsedMillisecs) / (60 * 60 * 1000))
+                        dblSeconds = Math.Ceiling((dblCustomWaitTime * 1000 * 60 * 60 - dblElapsedMillisecs) / 1000)
+                        dblMinutes = Math.Floor((dblCustomWaitTime * 1000 * 60 * 60 - dblElapsedMillisecs) / (60 * 1000))
+                        dblHours = Math.Floor((dblCustomWaitTime * 1000 * 60 * 60 - dblElapsedMillisecs) / (60 * 60 * 1000))
                 End Select
 
                 dblMinuteDiff = dblMinutes - (dblHours * 60)
@@ -266,27 +266,27 @@ Partial Public Class CTarget_NoTarget
                 End If
             Else
                 'Display the elapsed time
-                lngSeconds = Math.Floor(dblElapsedMillisecs / 1000)
+                dblElapsedSeconds = Math.Floor(dblElapsedMillisecs / 1000)
 
                 ' Under one full second the whole status, prefix included, is blanked.
-                If lngSeconds < 1 Then
+                If dblElapsedSeconds < 1 Then
                     strStatusString = ""
-                ElseIf lngSeconds >= 60 Then 'One minute or more
-                    lngMinutes = Math.Floor(lngSeconds / 60)
-                    lngSeconds = Math.Floor(lngSeconds Mod 60)
+                ElseIf dblElapsedSeconds >= 60 Then 'One minute or more
+                    dblElapsedMinutes = Math.Floor(dblElapsedSeconds / 60)
+                    dblElapsedSeconds = Math.Floor(dblElapsedSeconds Mod 60)
                     ' Exactly 60 minutes still shows as minutes; hours appear only past that.
-                    If lngMinutes > 60 Then  'More than an hour
-                        lngHours = Math.Floor(lngMinutes / 60)
-                        lngMinutes = Math.Floor(lngMinutes Mod 60)
-                        strStatusString = strStatusString & CStr(lngHours) & " hour" & IIf(lngHours <> 1, "s ", " ") _
-                              & CStr(lngMinutes) & " minute" & IIf(lngMinutes <> 1, "s ", " ") _
-                              & CStr(lngSeconds) & " second" & IIf(lngSeconds <> 1, "s", "") & " elapsed"
+                    If dblElapsedMinutes > 60 Then  'More than an hour
+                        dblElapsedHours = Math.Floor(dblElapsedMinutes / 60)
+                        dblElapsedMinutes = Math.Floor(dblElapsedMinutes Mod 60)
+                        strStatusString = strStatusString & CStr(dblElapsedHours) & " hour" & IIf(dblElapsedHours <> 1, "s ", " ") _
+                              & CStr(dblElapsedMinutes) & " minute" & IIf(dblElapsedMinutes <> 1, "s ", " ") _
+                              & CStr(dblElapsedSeconds) & " second" & IIf(dblElapsedSeconds <> 1, "s", "") & " elapsed"
                     Else
-                        strStatusString = strStatusString & CStr(lngMinutes) & " minute" & IIf(lngMinutes <> 1, "s ", " ") _
-                              & CStr(lngSeconds) & " second" & IIf(lngSeconds <> 1, "s", "") & " elapsed"
+                        strStatusString = strStatusString & CStr(dblElapsedMinutes) & " minute" & IIf(dblElapsedMinutes <> 1, "s ", " ") _
+                              & CStr(dblElapsedSeconds) & " second" & IIf(dblElapsedSeconds <> 1, "s", "") & " elapsed"
                     End If
                 Else
-                    strStatusString = strStatusString & CStr(lngSeconds) & " second" & IIf(lngSeconds <> 1, "s", "") & " elapsed"
+                    strStatusString = strStatusString & CStr(dblElapsedSeconds) & " second" & IIf(dblElapsedSeconds <> 1, "s", "") & " elapsed"
                 End If
             End If
 

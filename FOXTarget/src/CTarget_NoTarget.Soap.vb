@@ -679,7 +679,7 @@ PROC_ERR:
                     End If
                 End If
             Catch ex As Exception
-                Dim strErrNumber As Integer = Err.Number()
+                Dim intErrNumber As Integer = Err.Number()
                 Dim strErrDes As String = Err.Description()
                 ' A 4xx or 5xx answer comes as a WebException whose response holds the status; it
                 ' is read and the response closed.
@@ -691,7 +691,7 @@ PROC_ERR:
                 'trace if required
                 If Not mobjDiag Is Nothing Then
                     If mobjDiag.IsTraceOn Then
-                        mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, 0, "err nbr = " & strErrNumber & " err desc = " & strErrDes, 0, genmTraceLineColor.genmTraceLineColorRed, -1)
+                        mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, 0, "err nbr = " & intErrNumber & " err desc = " & strErrDes, 0, genmTraceLineColor.genmTraceLineColorRed, -1)
                     End If
                 End If
 
@@ -704,16 +704,16 @@ PROC_ERR:
                     ' Appends rather than overwrites (second argument True), so repeated runs
                     ' accumulate in one file. The writer uses its default UTF-8 encoding.
                     objFile_error = My.Computer.FileSystem.OpenTextFileWriter(strSOAPSaveToString, True)
-                    objFile_error.WriteLine("err nbr = " & strErrNumber & " err desc = " & strErrDes)
+                    objFile_error.WriteLine("err nbr = " & intErrNumber & " err desc = " & strErrDes)
                     objFile_error.Close()
                 ElseIf enumSOAPSaveTo = genmSOAPSaveTo.genmSOAPSaveToVariable Then
                     'save response in variable
-                    mobjVariables.SetVariableValue(strSOAPSaveToString, "err nbr = " & strErrNumber & " err desc = " & strErrDes, True)
+                    mobjVariables.SetVariableValue(strSOAPSaveToString, "err nbr = " & intErrNumber & " err desc = " & strErrDes, True)
                 End If
 
                 ' The status variable is written from here when Err.Number is 5 or a status was
                 ' read, from the response or from the error response.
-                If strErrNumber = 5 OrElse sStatusCode <> "" Then
+                If intErrNumber = 5 OrElse sStatusCode <> "" Then
                     If blnSOAPStatusCode Then
                         mobjVariables.SetVariableValue(strSOAPStatusCodeString, sStatusCode, True)
                     End If

@@ -339,10 +339,10 @@ HandleErr:
         Dim strSaveToList As String = String.Empty
         Dim blnReplace As Boolean = False
         Dim blnListExist As Boolean = False
-        Dim alngRow As Integer = 0
-        Dim alngColumn As Integer = 0
-        Dim alngNewRow As Integer = 0
-        Dim alngSkipRow As Integer = 0
+        Dim lngRow As Integer = 0
+        Dim lngColumn As Integer = 0
+        Dim lngNewRow As Integer = 0
+        Dim lngSkipRow As Integer = 0
         Dim enmColumn As genmSubtractListColumn = genmSubtractListColumn.genmSubtractListColumnAllPopulated
         Dim strColumnString As String = String.Empty
         Dim strSequence As String = "{SEPARATOR}"
@@ -446,20 +446,20 @@ HandleErr:
                 'Check the column name of list 1 and list 2
                 'Column names of list 1 and list 2 has to be the same
                 '2 1 lists might not have the same column name in the same column order, but as long as the header is matched, let them do it
-                For alngColumn = 1 To objList1.Columns.Count
+                For lngColumn = 1 To objList1.Columns.Count
                     'If column doesn't match, throw error
-                    If objList1.Columns(alngColumn).ColumnName <> objList2.Columns(alngColumn).ColumnName Then
+                    If objList1.Columns(lngColumn).ColumnName <> objList2.Columns(lngColumn).ColumnName Then
                         ' Names are compared by position, so two lists with the same headers in a
                         ' different order fail here. The count check above guarantees that index
-                        ' alngColumn exists in list 2.
+                        ' lngColumn exists in list 2.
                         mobjRunSettings.Error_Action.SetError(genmActionErrorType.genmActionErrorFoxActionFailed,
-                                                          System.Reflection.MethodBase.GetCurrentMethod, "The names of column number " & alngColumn & " do not match.", False)
+                                                          System.Reflection.MethodBase.GetCurrentMethod, "The names of column number " & lngColumn & " do not match.", False)
                         GoTo HandleErrResume
                     End If
                 Next
 
-                ' alngColumn is reused as the loop counter in the key loops below.
-                alngColumn = 0
+                ' lngColumn is reused as the loop counter in the key loops below.
+                lngColumn = 0
 
                 'If the column string dropdown is Custom Column
                 If enmColumn = genmSubtractListColumn.genmSubtractListColumnCustomColumn Then
@@ -507,14 +507,14 @@ HandleErr:
                 'Store the custom column into this variable
                 objListColumn = objList1.Columns.LookupListCol(strColumnString)
                 'Store the column order
-                alngSkipRow = objListColumn.ColumnOrder
+                lngSkipRow = objListColumn.ColumnOrder
                 'loop thru each item in the lookup list to remove
                 With objList2
-                    ' alngSkipRow is the column position taken from list 1 but used here to read
+                    ' lngSkipRow is the column position taken from list 1 but used here to read
                     ' list 2. This works only because the column names were checked above to match
                     ' position by position. In all-columns mode the column lookup above still
-                    ' runs, but alngSkipRow is never read.
-                    For alngRow = 1 To .RowCount
+                    ' runs, but lngSkipRow is never read.
+                    For lngRow = 1 To .RowCount
                         Dim strSeq As String = String.Empty
 
                         'Depends on which radiobutton is selected, cehck for all columns if it is an entire row or just a specified column
@@ -523,10 +523,10 @@ HandleErr:
                             ' Column 1 is skipped because the result list fills it with its own
                             ' row number (see the StoreValue in the copy loop below). It is never
                             ' part of the key.
-                            For alngColumn = 2 To .Columns.Count 'COLUMN = 2, you wanna skip the column number
+                            For lngColumn = 2 To .Columns.Count 'COLUMN = 2, you wanna skip the column number
                                 Dim value As String = String.Empty
                                 'Get the value of each column for the list 2 to compare
-                                .GetLookupValueRowColumn(alngRow, alngColumn, value)
+                                .GetLookupValueRowColumn(lngRow, lngColumn, value)
                                 'concatenate all values in each row on list 2 and store them into string as the sequence
                                 If strSeq = String.Empty Then 'Just in case, for the first run thru that strSeq is empty
                                     strSeq = value & strSequence
@@ -542,7 +542,7 @@ HandleErr:
                             Next
                         ElseIf enmColumn = genmSubtractListColumn.genmSubtractListColumnCustomColumn Then 'If a column is specific
                             'Get the value in the specified column
-                            .GetLookupValueRowColumn(alngRow, alngSkipRow, strSeq) 'Save it in strSeq
+                            .GetLookupValueRowColumn(lngRow, lngSkipRow, strSeq) 'Save it in strSeq
                         End If
 
                         'when the loop is running and adding into the array, 1st run is the column number
@@ -574,15 +574,15 @@ HandleErr:
 
                 'Now remove all items from list 1 that exist in (and by key) list 2
                 'Find every row (or sequence) in list 1 that exist in list 2 according to the item no or sequence
-                For alngRow = 1 To objList1.RowCount 'Check every number up to the row number max
+                For lngRow = 1 To objList1.RowCount 'Check every number up to the row number max
                     Dim str As String = String.Empty
                     'Get the same sequence in list 1 for a row
                     If enmColumn = genmSubtractListColumn.genmSubtractListColumnAllPopulated Then 'If entire row
 
-                        For alngColumn = 2 To objList1.Columns.Count 'In list 2, same value for the other column [data, description, code, amount, currency]
+                        For lngColumn = 2 To objList1.Columns.Count 'In list 2, same value for the other column [data, description, code, amount, currency]
                             Dim value As String = String.Empty
                             'Get the value of each column for the list 1 to compare
-                            objList1.GetLookupValueRowColumn(alngRow, alngColumn, value)
+                            objList1.GetLookupValueRowColumn(lngRow, lngColumn, value)
                             'Concatenate both lists item nos to compare if they exist in the list 2
                             If str = String.Empty Then 'Just in case, for the first run thru that str is empty
                                 str = value & strSequence
@@ -594,7 +594,7 @@ HandleErr:
 
                     ElseIf enmColumn = genmSubtractListColumn.genmSubtractListColumnCustomColumn Then 'If a column is specific
                         'Get the value in the specified column
-                        objList1.GetLookupValueRowColumn(alngRow, alngSkipRow, str) 'Save it in str
+                        objList1.GetLookupValueRowColumn(lngRow, lngSkipRow, str) 'Save it in str
                     End If
 
                     'If the sequence gets found in list 2, don't copy the row into list 1
@@ -602,18 +602,18 @@ HandleErr:
                     If alstSequence.Contains(str) = False Then
                         With objNewList
 
-                            For alngColumn = 1 To objList1.Columns.Count
+                            For lngColumn = 1 To objList1.Columns.Count
 
-                                If alngColumn = 1 Then
+                                If lngColumn = 1 Then
                                     'insert 1 into the first column with the row number increment
-                                    .StoreValue(alngRow - alngNewRow, alngColumn, CStr((alngRow - alngNewRow)), False)
+                                    .StoreValue(lngRow - lngNewRow, lngColumn, CStr((lngRow - lngNewRow)), False)
                                 Else
                                     'Put the value that doesn't exist into the new list which has the header
                                     'retrieve column values from list 1 and store it in the new list
                                     Dim strValue As String = String.Empty
-                                    objList1.GetLookupValueRowColumn(alngRow, alngColumn, strValue)
+                                    objList1.GetLookupValueRowColumn(lngRow, lngColumn, strValue)
                                     'puts the list 1 that is not in list 2 into the new list
-                                    .StoreValue(alngRow - alngNewRow, alngColumn, strValue, False)
+                                    .StoreValue(lngRow - lngNewRow, lngColumn, strValue, False)
                                     strValue = Nothing
                                 End If
 
@@ -622,11 +622,11 @@ HandleErr:
                         End With
 
                     Else
-                        ' alngNewRow counts the list 1 rows dropped so far, and kept rows are
-                        ' written at alngRow - alngNewRow. Example: list 1 has 5 rows and rows 2
+                        ' lngNewRow counts the list 1 rows dropped so far, and kept rows are
+                        ' written at lngRow - lngNewRow. Example: list 1 has 5 rows and rows 2
                         ' and 4 match list 2. Row 1 goes to 1, row 3 to 2 and row 5 to 3, so the
                         ' result has no gaps.
-                        alngNewRow = alngNewRow + 1 'If the String exist on list 2, skip the row from list 1 into the new list
+                        lngNewRow = lngNewRow + 1 'If the String exist on list 2, skip the row from list 1 into the new list
                     End If
 
                     str = Nothing

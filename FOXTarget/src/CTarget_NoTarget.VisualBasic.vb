@@ -415,7 +415,7 @@ ErrorHandler:
 
     Dim strVBScriptCode As String = String.Empty
     Dim strErrDescription As String = String.Empty
-    Dim subBool, blnIsFilePath As Boolean
+    Dim blnResult, blnIsFilePath As Boolean
 
     On Error GoTo ErrorHandler
 
@@ -440,18 +440,18 @@ ErrorHandler:
     mobjRunSettings.Error_Action.ClearError()
 
     If Not blnIsFilePath Then
-      subBool = mobjScriptEngine.Execute(strVBScriptCode, strErrDescription)
+      blnResult = mobjScriptEngine.Execute(strVBScriptCode, strErrDescription)
     Else
-      subBool = mobjScriptEngine.RunVBScriptFile(strVBScriptCode, strErrDescription)
+      blnResult = mobjScriptEngine.RunVBScriptFile(strVBScriptCode, strErrDescription)
     End If
 
     mobjRunSettings.UpdateExecutionStatus("")
 
-    If subBool = False Then
+    If blnResult = False Then
       mobjRunSettings.Error_Action.SetError(genmActionErrorType.atErr_AppError, System.Reflection.MethodBase.GetCurrentMethod, strErrDescription)
     End If
 
-    Execute_VBScript = subBool
+    Execute_VBScript = blnResult
 
     On Error Resume Next
 

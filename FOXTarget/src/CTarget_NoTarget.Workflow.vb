@@ -91,7 +91,7 @@ ErrorHandler:
 
     Public Sub Execute_ReverseList(ByRef objAction As FOXProject.CAction)
 
-        Dim lListName As String = String.Empty
+        Dim strListName As String = String.Empty
         Dim lColIndex As Integer = 0
         Dim lRowIndex As Integer = 0
         Dim lToRowIndex As Integer
@@ -108,17 +108,17 @@ ErrorHandler:
             If .PropertyExists("REVERSELIST_LIST") = True Then
                 ' If the property is absent, the name stays empty and the existence check below
                 ' reports the list as missing.
-                lListName = .Value("REVERSELIST_LIST")
-                lListName = mobjCore.TranslateEntireString(lListName).Trim()
+                strListName = .Value("REVERSELIST_LIST")
+                strListName = mobjCore.TranslateEntireString(strListName).Trim()
             End If
         End With
 
-        If mobjProject.LookupLists.LookupListExists(lListName) = True Then
-            oLookupList = mobjProject.LookupLists.LookupList(lListName)
+        If mobjProject.LookupLists.LookupListExists(strListName) = True Then
+            oLookupList = mobjProject.LookupLists.LookupList(strListName)
         Else
             ' A missing list is reported with the service-not-found error type, and nothing is
             ' changed.
-            mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.iGRPSvcNotFound, System.Reflection.MethodBase.GetCurrentMethod, "The specified list """ & lListName & """ does not exist.")
+            mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.iGRPSvcNotFound, System.Reflection.MethodBase.GetCurrentMethod, "The specified list """ & strListName & """ does not exist.")
             GoTo ExitSub
         End If
 
@@ -182,7 +182,7 @@ ErrorHandler:
 #Region " Remove Old List And Add New Reversed List "
         ' The old list is deleted before the new one is added because both share the same name.
         ' A failure during the copy above jumps to ExitSub and skips this replacement.
-        mobjProject.LookupLists.DeleteLookupList(lListName, True)
+        mobjProject.LookupLists.DeleteLookupList(strListName, True)
 
 
         With mobjProject.LookupLists
@@ -290,7 +290,7 @@ ErrorHandler:
                 Dim strFieldLabel As String = objStartDataJsonSchema("workflow")("startData")(Index)("label").ToString()        'holds the field label, use label for tokenizing values
                 ' This is declared as Object because a collection field replaces the string with a
                 ' JArray.
-                Dim sFieldValue As Object = String.Empty
+                Dim objFieldValue As Object = String.Empty
                 Dim iFieldPosition As Integer = 0
                 Dim bFoundMatchingField As Boolean = False
                 ' This stays at the enum's default value when no collection-type property is
@@ -300,8 +300,8 @@ ErrorHandler:
                 'find field value for the UI field name (label)
                 While objAction.ExtProp.PropertyExists("RUNWORKFLOWSTARTDATAFIELDVALUE" & iFieldPosition)
                     If CStr(objAction.ExtProp.Value("RUNWORKFLOWSTARTDATAFIELDLABEL" & iFieldPosition)) = strFieldLabel Then
-                        sFieldValue = CStr(objAction.ExtProp.Value("RUNWORKFLOWSTARTDATAFIELDVALUE" & iFieldPosition))
-                        sFieldValue = mobjEngine_Tokens.TranslateEntireString(CStr(sFieldValue), False, False)
+                        objFieldValue = CStr(objAction.ExtProp.Value("RUNWORKFLOWSTARTDATAFIELDVALUE" & iFieldPosition))
+                        objFieldValue = mobjEngine_Tokens.TranslateEntireString(CStr(objFieldValue), False, False)
                         bFoundMatchingField = True
 
                         'get the start data as collection type 
@@ -334,7 +334,7 @@ ErrorHandler:
 
                     Case "DATETIME"
                         'must be a date
-                        If Not IsDate(sFieldValue) Then
+                        If Not IsDate(objFieldValue) Then
                             If Not mobjDiag Is Nothing Then
                                 If mobjDiag.IsTraceOn = True Then
                                     Call mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, 0, "The """ & strFieldName & """ field is not a Date")
@@ -344,16 +344,16 @@ ErrorHandler:
                             GoTo ExitPoint
                         End If
                         'cast to universal datetime format
-                        Dim dtGoodDate As Date = Date.Parse(sFieldValue)
+                        Dim dtGoodDate As Date = Date.Parse(objFieldValue)
                         ' The "s" format is the sortable yyyy-MM-ddTHH:mm:ss form, with no
                         ' time-zone offset. Parsing uses the current culture.
-                        sFieldValue = dtGoodDate.ToString("s")
+                        objFieldValue = dtGoodDate.ToString("s")
 
                     ' Boolean.TryParse accepts only "true" or "false" in any letter case, with
                     ' surrounding spaces allowed. The value is still sent as a string.
                     Case "BOOLEAN"
                         'must be a Boolean
-                        If Not Boolean.TryParse(sFieldValue, False) Then
+                        If Not Boolean.TryParse(objFieldValue, False) Then
                             If Not mobjDiag Is Nothing Then
                                 If mobjDiag.IsTraceOn = True Then
                                     Call mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, 0, "The """ & strFieldName & """ field is not a Boolean")
@@ -365,7 +365,7 @@ ErrorHandler:
 
                     Case "INTEGER"
                         'must be int32 
-                        If Not IsNumeric(sFieldValue) OrElse CStr(sFieldValue).Contains(".") Then
+                        If Not IsNumeric(objFieldValue) OrElse CStr(objFieldValue).Contains(".") Then
                             If Not mobjDiag Is Nothing Then
                                 If mobjDiag.IsTraceOn = True Then
                                     Call mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, 0, "The """ & strFieldName & """ field is not an integer")
@@ -378,7 +378,7 @@ ErrorHandler:
                     ' The value is validated only, and is sent as text.
                     Case "DECIMAL"
                         'must be decimal 
-                        If Not IsNumeric(sFieldValue) Then
+                        If Not IsNumeric(objFieldValue) Then
                             If Not mobjDiag Is Nothing Then
                                 If mobjDiag.IsTraceOn = True Then
                                     Call mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, 0, "The """ & strFieldName & """ field is not an decimal")
@@ -390,13 +390,13 @@ ErrorHandler:
 
                     Case "FILE"
                         'must be full path on disk
-                        If Not mobjWin32Helper.IsValidFullPath(sFieldValue) Then
-                            mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.iGRPSvcStartErrors, System.Reflection.MethodBase.GetCurrentMethod, mobjLanguage.Lang("TARGET_NONE_RUNWORKFLOW_ERROR_INVALIDFILEPATH").Replace("~#1", CStr(sFieldValue)))
+                        If Not mobjWin32Helper.IsValidFullPath(objFieldValue) Then
+                            mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.iGRPSvcStartErrors, System.Reflection.MethodBase.GetCurrentMethod, mobjLanguage.Lang("TARGET_NONE_RUNWORKFLOW_ERROR_INVALIDFILEPATH").Replace("~#1", CStr(objFieldValue)))
                             GoTo ExitPoint
                         Else
                             'validated file is on disk, upload the file to the workflow cloud
-                            If mobjNWCAPI.UploadFile(strWorkflowID, strAccessToken, strFileName, sFieldValue, sResults) Then
-                                sFieldValue = sResults
+                            If mobjNWCAPI.UploadFile(strWorkflowID, strAccessToken, strFileName, objFieldValue, sResults) Then
+                                objFieldValue = sResults
                             Else 'file failed to upload
                                 mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.iGRPSvcStartErrors, System.Reflection.MethodBase.GetCurrentMethod, mobjLanguage.Lang("TARGET_NONE_RUNWORKFLOW_ERROR_FILEUPLOADFAIL"))
                                 GoTo ExitPoint
@@ -409,7 +409,7 @@ ErrorHandler:
                         Dim jsonArray As New Newtonsoft.Json.Linq.JArray 'single array 
                         ' The split is on commas that are outside double quotes. For example,
                         ' a,"b,c",d gives a | "b,c" | d, and the quotes stay in the parts.
-                        Dim sCollection() As String = Regex.Split(CStr(sFieldValue), ",(?=(?:[^""]*""[^""]*"")*(?![^""]*""))")     ' Split collection string
+                        Dim sCollection() As String = Regex.Split(CStr(objFieldValue), ",(?=(?:[^""]*""[^""]*"")*(?![^""]*""))")     ' Split collection string
 
                         'if a file type, then each value is a full path local to on disk file, upload it and put the file urls into the json array
 
@@ -419,7 +419,7 @@ ErrorHandler:
                                 If Not mobjWin32Helper.IsValidFullPath(strLocalFileName) Then
                                     ' The message shows the whole collection text, not just the
                                     ' entry that failed.
-                                    mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.iGRPSvcStartErrors, System.Reflection.MethodBase.GetCurrentMethod, mobjLanguage.Lang("TARGET_NONE_RUNWORKFLOW_ERROR_INVALIDFILEPATH").Replace("~#1", CStr(sFieldValue)))
+                                    mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.iGRPSvcStartErrors, System.Reflection.MethodBase.GetCurrentMethod, mobjLanguage.Lang("TARGET_NONE_RUNWORKFLOW_ERROR_INVALIDFILEPATH").Replace("~#1", CStr(objFieldValue)))
                                     GoTo ExitPoint
                                 Else
                                     'validated file is on disk, upload the file to the workflow cloud
@@ -443,10 +443,10 @@ ErrorHandler:
                             Next
                         End If
                         'put the list into the value
-                        sFieldValue = jsonArray
+                        objFieldValue = jsonArray
                 End Select
                 'add the JToken for the startData 
-                objStartDataJsonObject.Add(New Newtonsoft.Json.Linq.JProperty(strFieldName, sFieldValue))
+                objStartDataJsonObject.Add(New Newtonsoft.Json.Linq.JProperty(strFieldName, objFieldValue))
             Next
 
         Else
