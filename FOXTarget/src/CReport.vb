@@ -1821,7 +1821,7 @@ eh:
                     ' The theme is switched to the report theme only to read the action colors. It
                     ' is then switched back to the type read here. Under Resume Next error
                     ' handling, the restore still runs if a read fails.
-                    Dim intThemeType As FOXEnum.genmAppThemes = mobjTheme.ThemeType
+                    Dim enmThemeType As FOXEnum.genmAppThemes = mobjTheme.ThemeType
                     mobjTheme.SwitchTheme(FOXEnum.genmAppThemes.gintTHEME_REPORT, False)
 
                     'now set the color of the brush based upon the action color
@@ -1887,7 +1887,7 @@ eh:
                             colBrush.Color = mobjTheme.GutterBackcolor
                     End Select
                     'restore this theme
-                    mobjTheme.SwitchTheme(intThemeType, False)
+                    mobjTheme.SwitchTheme(enmThemeType, False)
 
                     xGraph.DrawRectangle(colBrush, RectangleA)
 

@@ -30,16 +30,16 @@ Partial Public Class CTarget_NoTarget
     ''' </summary>
     Public Sub Execute_QueryList(ByRef objAction As CAction)
         Dim strListName As String = String.Empty
-        Dim intColumn As genmQueryListColumn = Nothing
+        Dim enmColumn As genmQueryListColumn = Nothing
         Dim strColumnHeader As String = String.Empty
         Dim strNewList As String = String.Empty
         Dim blnReplace As Boolean = False
         Dim blnCreateNewList As Boolean = False
-        Dim intRule1 As genmQueryListRule = Nothing
+        Dim enmRule1 As genmQueryListRule = Nothing
         Dim strRule1String As String = String.Empty
         Dim blnRule2 As Boolean = False
-        Dim intOptional1 As genmQueryListAndOr = Nothing
-        Dim intRule2 As genmQueryListRule = Nothing
+        Dim enmAndOr As genmQueryListAndOr = Nothing
+        Dim enmRule2 As genmQueryListRule = Nothing
         Dim strRule2String As String = String.Empty
         Dim lngColNum As Integer = 0
         Dim lngRowNum As Integer = 0
@@ -65,7 +65,7 @@ Partial Public Class CTarget_NoTarget
             End If
 
             If .PropertyExists("QUERYLISTCOLUMN") Then
-                intColumn = DirectCast(.Value("QUERYLISTCOLUMN"), genmQueryListColumn)
+                enmColumn = DirectCast(.Value("QUERYLISTCOLUMN"), genmQueryListColumn)
             End If
 
             If .PropertyExists("QUERYLISTCOLUMNSTRING") Then
@@ -83,7 +83,7 @@ Partial Public Class CTarget_NoTarget
             End If
 
             If .PropertyExists("QUERYLISTRULE1") Then
-                intRule1 = DirectCast(.Value("QUERYLISTRULE1"), genmQueryListRule)
+                enmRule1 = DirectCast(.Value("QUERYLISTRULE1"), genmQueryListRule)
             End If
 
             If .PropertyExists("QUERYLISTRULE1STRING") Then
@@ -96,11 +96,11 @@ Partial Public Class CTarget_NoTarget
             End If
 
             If .PropertyExists("QUERYLISTANDOR") Then
-                intOptional1 = DirectCast(.Value("QUERYLISTANDOR"), genmQueryListAndOr)
+                enmAndOr = DirectCast(.Value("QUERYLISTANDOR"), genmQueryListAndOr)
             End If
 
             If .PropertyExists("QUERYLISTRULE2") Then
-                intRule2 = DirectCast(.Value("QUERYLISTRULE2"), genmQueryListRule)
+                enmRule2 = DirectCast(.Value("QUERYLISTRULE2"), genmQueryListRule)
             End If
 
             If .PropertyExists("QUERYLISTRULE2STRING") Then
@@ -124,7 +124,7 @@ Partial Public Class CTarget_NoTarget
         End If
 
         ' Check the column field for errors
-        If intColumn = genmQueryListColumn.genmQueryListColumn_String Then
+        If enmColumn = genmQueryListColumn.genmQueryListColumn_String Then
             If strColumnHeader.ToString <> "" Then
                 If objOriginalList.Columns.LookupListColExists(strColumnHeader) Then
                     ' Column 1 is the item number column, which is rewritten with new row numbers
@@ -184,7 +184,7 @@ Partial Public Class CTarget_NoTarget
         End If
 
         ' Check for errors in the Rule 1
-        If intRule1 <> genmQueryListRule.genmQueryListRule_NotBlank AndAlso intRule1 <> genmQueryListRule.genmQueryListRule_Blank Then
+        If enmRule1 <> genmQueryListRule.genmQueryListRule_NotBlank AndAlso enmRule1 <> genmQueryListRule.genmQueryListRule_Blank Then
             If strRule1String = "" Then
                 If mobjDiag IsNot Nothing Then
                     If mobjDiag.IsTraceOn Then
@@ -196,7 +196,7 @@ Partial Public Class CTarget_NoTarget
             End If
             ' Numeric rules are checked here, before any rows are read. The CDec conversions
             ' inside the row loop rely on this check having passed.
-            If intRule1 = genmQueryListRule.genmQueryListRule_GreaterThan OrElse intRule1 = genmQueryListRule.genmQueryListRule_GreaterThanOrEqualTo OrElse intRule1 = genmQueryListRule.genmQueryListRule_LessThan OrElse intRule1 = genmQueryListRule.genmQueryListRule_LessThanOrEqualTo Then
+            If enmRule1 = genmQueryListRule.genmQueryListRule_GreaterThan OrElse enmRule1 = genmQueryListRule.genmQueryListRule_GreaterThanOrEqualTo OrElse enmRule1 = genmQueryListRule.genmQueryListRule_LessThan OrElse enmRule1 = genmQueryListRule.genmQueryListRule_LessThanOrEqualTo Then
                 Dim decTemp As Decimal = New Decimal
                 Dim strTemp As String = strRule1String.Trim
                 If Decimal.TryParse(strTemp, decTemp) Then
@@ -217,7 +217,7 @@ Partial Public Class CTarget_NoTarget
 
         ' Check for errors in the Rule 2
         If blnRule2 Then
-            If intRule2 <> genmQueryListRule.genmQueryListRule_NotBlank AndAlso intRule2 <> genmQueryListRule.genmQueryListRule_Blank Then
+            If enmRule2 <> genmQueryListRule.genmQueryListRule_NotBlank AndAlso enmRule2 <> genmQueryListRule.genmQueryListRule_Blank Then
                 If strRule2String = "" Then
                     If mobjDiag IsNot Nothing Then
                         If mobjDiag.IsTraceOn Then
@@ -227,7 +227,7 @@ Partial Public Class CTarget_NoTarget
                     mobjRunSettings.Error_Action.SetError(genmActionErrorType.enmActionErrorTypeTargetValueError, MethodBase.GetCurrentMethod(), "The second rule field is empty.", False)
                     GoTo ExitSub
                 End If
-                If intRule2 = genmQueryListRule.genmQueryListRule_GreaterThan OrElse intRule2 = genmQueryListRule.genmQueryListRule_GreaterThanOrEqualTo OrElse intRule2 = genmQueryListRule.genmQueryListRule_LessThan OrElse intRule2 = genmQueryListRule.genmQueryListRule_LessThanOrEqualTo Then
+                If enmRule2 = genmQueryListRule.genmQueryListRule_GreaterThan OrElse enmRule2 = genmQueryListRule.genmQueryListRule_GreaterThanOrEqualTo OrElse enmRule2 = genmQueryListRule.genmQueryListRule_LessThan OrElse enmRule2 = genmQueryListRule.genmQueryListRule_LessThanOrEqualTo Then
                     Dim decTemp2 As Decimal = New Decimal
                     ' Commas are removed from the second rule's text before this check. For
                     ' example, "1,250" is tested as "1250".
@@ -261,10 +261,10 @@ Partial Public Class CTarget_NoTarget
 
         With objOriginalList
             ' Set the column start and finish variables
-            If intColumn = genmQueryListColumn.genmQueryListColumn_String Then
+            If enmColumn = genmQueryListColumn.genmQueryListColumn_String Then
                 lngColumnNumberStart = lngColNum
                 lngColumnNumberEnd = lngColNum
-            ElseIf intColumn = genmQueryListColumn.genmQueryListColumn_AllColumns Then
+            ElseIf enmColumn = genmQueryListColumn.genmQueryListColumn_AllColumns Then
                 ' Starts at 2 to skip the item number column. With 5 columns, columns 2 through 5
                 ' are tested.
                 lngColumnNumberStart = 2
@@ -287,7 +287,7 @@ Partial Public Class CTarget_NoTarget
                     Dim strFieldValue As String = String.Empty
                     .GetLookupValueRowColumn(lngRowNum, lngCurrentCol, strFieldValue)
 
-                    Select Case intRule1
+                    Select Case enmRule1
                         Case genmQueryListRule.genmQueryListRule_BeginsWith
                             ' StartsWith, EndsWith and Contains are case-sensitive. With the Is
                             ' and IsNot rules, these compare the field exactly as stored,
@@ -379,7 +379,7 @@ Partial Public Class CTarget_NoTarget
                     ' Rule 2 is evaluated only when the AND/OR option is active. Otherwise
                     ' blnCheckAgain2 stays False.
                     If blnRule2 Then
-                        Select Case intRule2
+                        Select Case enmRule2
                             Case genmQueryListRule.genmQueryListRule_BeginsWith
                                 If strFieldValue.StartsWith(strRule2String) Then
                                     blnCheckAgain2 = True
@@ -466,7 +466,7 @@ Partial Public Class CTarget_NoTarget
 
                     ' With AND, both rules must have matched. Any other setting, or no second
                     ' rule, needs only one of them.
-                    If blnRule2 AndAlso intOptional1 = genmQueryListAndOr.genmQueryListAndOr_AND Then
+                    If blnRule2 AndAlso enmAndOr = genmQueryListAndOr.genmQueryListAndOr_AND Then
                         If blnCheckAgain Then
                             If blnCheckAgain2 Then
                                 blnAdd = False

@@ -38,7 +38,7 @@ Partial Public Class CTarget_NoTarget
         ' *******************************************************************
         Dim intThreadID As Integer = Threading.Thread.CurrentThread.ManagedThreadId
 
-        Dim intCSharpMethodSDCard As FOXEnum.genmCSharpMethod = Nothing
+        Dim enmCSharpMethod As FOXEnum.genmCSharpMethod = Nothing
         Dim strTimerString As String = String.Empty
         Dim strTimeOut As String = String.Empty
         Dim intTimerValue As Integer = 0
@@ -62,7 +62,7 @@ Partial Public Class CTarget_NoTarget
 
         '   Assign the properties of this action to simple variables.
         objCache = objAction.ExtProp
-        If objCache.PropertyExists("CSHARPMETHOD") Then intCSharpMethodSDCard = CType(objCache.Value("CSHARPMETHOD"), FOXEnum.genmCSharpMethod)
+        If objCache.PropertyExists("CSHARPMETHOD") Then enmCSharpMethod = CType(objCache.Value("CSHARPMETHOD"), FOXEnum.genmCSharpMethod)
         If objCache.PropertyExists("CSHARPTIMEOUT") Then strTimeOut = CType(objCache.Value("CSHARPTIMEOUT"), String) : strTimeOut = mobjEngine_Tokens.TranslateEntireString(strTimeOut, False, False)
         If objCache.PropertyExists("CSHARPFILE") Then strCSharpFile = CType(objCache.Value("CSHARPFILE"), String) : strCSharpFile = mobjEngine_Tokens.TranslateEntireString(strCSharpFile, False, False)
         If objCache.PropertyExists("CSHARPCODE") Then strCSharpCode = CType(objCache.Value("CSHARPCODE"), String) : strCSharpCode = mobjEngine_Tokens.TranslateEntireString(strCSharpCode, False, False)
@@ -72,7 +72,7 @@ Partial Public Class CTarget_NoTarget
         objCache = Nothing
 
         ' Checking if Script File is used
-        If intCSharpMethodSDCard = FOXEnum.genmCSharpMethod.ScriptFile Then
+        If enmCSharpMethod = FOXEnum.genmCSharpMethod.ScriptFile Then
 
             If Not FileIO.FileSystem.FileExists(strCSharpFile) Then
                 If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod(), 0, "The script file does not exist: " + strCSharpFile, 0, FOXEnum.genmTraceLineColor.Red, -1)
@@ -176,7 +176,7 @@ ErrHandler:
         ' Executes the play sound action.
         Dim objCache As FOXCore.CProperties
         Dim oldCursor As Cursor
-        Dim intSoundToPlay As FOXEnum.genmSounds
+        Dim enmSoundToPlay As FOXEnum.genmSounds
         Dim blnWaitForSoundFinishToPlay As Boolean
 
         On Error GoTo ErrHandler
@@ -186,12 +186,12 @@ ErrHandler:
 
         ' Copy properties to variables.
         objCache = objAction.ExtProp
-        intSoundToPlay = CType(objCache.Value(mobjConst.GetConst(FOXConstants.CConstants.genmConstant.propSOUNDTOPLAY)), FOXEnum.genmSounds)
+        enmSoundToPlay = CType(objCache.Value(mobjConst.GetConst(FOXConstants.CConstants.genmConstant.propSOUNDTOPLAY)), FOXEnum.genmSounds)
         blnWaitForSoundFinishToPlay = CType(objCache.Value(mobjConst.GetConst(FOXConstants.CConstants.genmConstant.propWAITFORSOUNDFINISHTOPLAY)), Boolean)
         objCache = Nothing
 
         ' Play the sound.
-        mobjSound.PlaySound(intSoundToPlay, blnWaitForSoundFinishToPlay, False, "")
+        mobjSound.PlaySound(enmSoundToPlay, blnWaitForSoundFinishToPlay, False, "")
 
         ' The End.
         On Error Resume Next
@@ -218,18 +218,18 @@ ErrHandler:
         ' Made seperate function calls lighter by pulling all property retrieval out
         ' and putting them in the main function.
         Dim objCache As FOXCore.CProperties = objAction.ExtProp
-        Dim intReportType As FOXEnum.genmReportType = Nothing
+        Dim enmReportType As FOXEnum.genmReportType = Nothing
 
         Select Case objAction.ActionType
             Case FOXEnum.genmAction.actionPRINT_REPORT_PARAMETERS
-                intReportType = FOXEnum.genmReportType.ParameterReport
+                enmReportType = FOXEnum.genmReportType.ParameterReport
             Case FOXEnum.genmAction.actionPRINT_REPORT_LATEST_RESULT
-                intReportType = FOXEnum.genmReportType.LatestResults
+                enmReportType = FOXEnum.genmReportType.LatestResults
             Case FOXEnum.genmAction.actionPRINT_REPORT_ACTIVITY_LOG
-                intReportType = CType(objCache.Value(mobjConst.GetConst(FOXConstants.CConstants.genmConstant.propREPORTTYPE)), FOXEnum.genmReportType)
+                enmReportType = CType(objCache.Value(mobjConst.GetConst(FOXConstants.CConstants.genmConstant.propREPORTTYPE)), FOXEnum.genmReportType)
         End Select
 
-        If Not intReportType = Nothing Then RaiseEvent DisplayReport(intReportType, True, "")
+        If Not enmReportType = Nothing Then RaiseEvent DisplayReport(enmReportType, True, "")
 
         objCache = Nothing
 
@@ -251,7 +251,7 @@ ErrHandler:
         Dim hWnd As IntPtr = IntPtr.Zero
         Dim blnResult As Boolean = Nothing
         Dim strTokenName As String = String.Empty
-        Dim intTokenType As FOXEnum.genmTokenType = -1
+        Dim enmTokenType As FOXEnum.genmTokenType = -1
 
         Dim strDatabaseName As String = String.Empty
         Dim strFieldName As String = String.Empty
@@ -268,13 +268,13 @@ ErrHandler:
             strProcess = .TranslateEntireString(strProcess, False, False)
 
             '   Get the result.
-            .GetInfoFromToken(strTarget, strTokenName, strDatabaseName, strFieldName, intTokenType, Nothing, "")
+            .GetInfoFromToken(strTarget, strTokenName, strDatabaseName, strFieldName, enmTokenType, Nothing, "")
         End With
 
         '   Determine if the Process is running or not.
         If mobjWin32Helper.IsProcessRunning(strProcess, hWnd) Then blnResult = True
 
-        Select Case intTokenType
+        Select Case enmTokenType
             Case FOXEnum.genmTokenType.DatabaseField
                 '   Process exists is going to a Database Field.
                 If mobjDataEng.RecIsNothing() Then

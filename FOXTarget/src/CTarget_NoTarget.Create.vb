@@ -328,7 +328,7 @@ EH:
       Dim sList As String = String.Empty
       ' Both start at 0 when their properties are absent. intColumnPositionNumeric stays 0 if no
       ' case below matches.
-      Dim intColumnPosition As genmCreateListColumnColumnPosition = Nothing
+      Dim enmColumnPosition As genmCreateListColumnColumnPosition = Nothing
       Dim sColumnPosition As String = String.Empty
       Dim intColumnPositionNumeric As Integer = Nothing
       Dim sColumnName As String = String.Empty
@@ -351,7 +351,7 @@ EH:
 
          'Get the Column Position
          If .PropertyExists("CREATELISTCOLUMNCOLUMNPOSITION") = True Then
-            intColumnPosition = .Value("CREATELISTCOLUMNCOLUMNPOSITION")
+            enmColumnPosition = .Value("CREATELISTCOLUMNCOLUMNPOSITION")
          End If
 
          'Get the Column Position String
@@ -390,7 +390,7 @@ EH:
       ' Only position value 3 uses the typed position. It must be numeric and from 2 to the
       ' current column count, because column 1 holds the Item No column. With 4 columns, 2 to 4 is
       ' accepted and 5 is rejected.
-      If intColumnPosition = 3 Then
+      If enmColumnPosition = 3 Then
          If sColumnPosition = "" Then
             If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod, 0, "The column position field is empty", 0, genmTraceLineColor.FORCE_RED, -1)
             mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.ERROR_ACTION, MethodBase.GetCurrentMethod, "The column position field is empty.", False)
@@ -421,7 +421,7 @@ EH:
          End If
       End With
 
-      Select Case intColumnPosition
+      Select Case enmColumnPosition
          Case genmCreateListColumnColumnPosition.Beginning
             ' Beginning means position 2, because column 1 is reserved.
             intColumnPositionNumeric = 2
@@ -469,7 +469,7 @@ EH:
       '
       '----------------------------------------------------------------------------------------------------------------------------------------
       Dim sList As String = String.Empty
-      Dim intRowPosition As genmCreateListRowRowPosition = Nothing
+      Dim enmRowPosition As genmCreateListRowRowPosition = Nothing
       Dim sRowPosition As String = String.Empty
       Dim intRowPositionNumeric As Integer = Nothing
       Dim sRowAmount As String = String.Empty
@@ -492,7 +492,7 @@ EH:
 
          'get the Row Position
          If .PropertyExists("CREATELISTROWROWPOSITION") = True Then
-            intRowPosition = .Value("CREATELISTROWROWPOSITION")
+            enmRowPosition = .Value("CREATELISTROWROWPOSITION")
          End If
 
          'Get the Row Position String
@@ -527,7 +527,7 @@ EH:
 
       ' A typed row must be from 1 to the current row count. Row 1 is also accepted when the list
       ' is empty.
-      If intRowPosition = 3 Then
+      If enmRowPosition = 3 Then
          If sRowPosition = "" Then
             If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod, 0, "The row position field is empty", 0, genmTraceLineColor.FORCE_RED, -1)
             mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.ERROR_ACTION, MethodBase.GetCurrentMethod, "The row position field is empty.", False)
@@ -551,7 +551,7 @@ EH:
       End If
       ' Every row in the loop uses this same position. Any value other than Beginning or Current,
       ' including an absent position, appends after the last row. With 7 rows that is position 8.
-      Select Case intRowPosition
+      Select Case enmRowPosition
          Case genmCreateListRowRowPosition.Beginning
             intRowPositionNumeric = 1
 

@@ -69,7 +69,7 @@ Partial Public Class CTarget_NoTarget
 
         Dim strVariableName As String
         Dim strValue As String
-        Dim intVariableType As FOXEnum.genmVariableDataType
+        Dim enmVariableType As FOXEnum.genmVariableDataType
         Dim enmVariableCulture As FOXEnum.genmLanguage = FOXEnum.genmLanguage.NOTDEFINED
         Dim strInitialValue As String
         Dim blnEraseIfExist As Boolean
@@ -162,7 +162,7 @@ Partial Public Class CTarget_NoTarget
                 strValue = Trim(strValue)
 
                 'Get the variable type.
-                intVariableType = objAction.ExtProp.Value(mobjConst.GetConst(FOXConstants.CConstants.genmConst.apVARIABLECLASS_VARIABLECREATEEDIT))
+                enmVariableType = objAction.ExtProp.Value(mobjConst.GetConst(FOXConstants.CConstants.genmConst.apVARIABLECLASS_VARIABLECREATEEDIT))
 
                 'Get the culture id of the variable.
                 If objAction.ExtProp.PropertyExists("VARIABLECULTURE") Then
@@ -174,7 +174,7 @@ Partial Public Class CTarget_NoTarget
                 strInitialValue = mobjEngine_Tokens.TranslateEntireString(strInitialValue, False, False)
 
                 'Create new variable.
-                If mobjVariables.AddVariableByName(strVariableName, intVariableType, enmVariableCulture, strInitialValue, strValue, True) = False Then
+                If mobjVariables.AddVariableByName(strVariableName, enmVariableType, enmVariableCulture, strInitialValue, strValue, True) = False Then
                     ' This runs after any existing variable has already been deleted above.
                     mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.aVariableError, System.Reflection.MethodInfo.GetCurrentMethod(), "Failed to create the variable.", False)
                     GoTo ExitHandler

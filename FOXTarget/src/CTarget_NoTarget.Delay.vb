@@ -24,7 +24,7 @@ Partial Public Class CTarget_NoTarget
    Const ROUNDING_INTERVAL_SECONDS As Double = 1000
    Const ROUNDING_INTERVAL_MINUTES As Double = 30000
    Dim strStr As String = String.Empty
-   Dim intDelayUnitOfTime As genmDelayUnitsOfTime
+   Dim enmDelayUnitOfTime As genmDelayUnitsOfTime
    Dim dblMilliSeconds As Double
    Dim dblElapsedMilliseconds As Double
    Dim strStatus As String
@@ -54,7 +54,7 @@ Partial Public Class CTarget_NoTarget
      '*****
      If objProperties.PropertyExists("WAITUNIT") Then
        If CInt(objProperties.Value("WAITUNIT")) = 1 Then
-         intDelayUnitOfTime = genmDelayUnitsOfTime.delaytimeunitofTimeMilliseconds
+         enmDelayUnitOfTime = genmDelayUnitsOfTime.delaytimeunitofTimeMilliseconds
          strStr = CStr(objProperties.Value("WAITMILLISECONDS"))
          ' The translated text, not the stored text, is what must pass IsNumeric.
          strStr = mobjSessionSettings.Core.TranslateEntireString(strStr)
@@ -69,7 +69,7 @@ Partial Public Class CTarget_NoTarget
            If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod, "Apply DELAY for " & CStr(dblMilliSeconds) & " Milliseconds.", 0, 0, False, genmTraceLineColor.Trace_Black, True, False, -1)
          End If
        ElseIf CInt(objProperties.Value("WAITUNIT")) = 0 Then
-         intDelayUnitOfTime = genmDelayUnitsOfTime.delaytimeunitofTimeSeconds
+         enmDelayUnitOfTime = genmDelayUnitsOfTime.delaytimeunitofTimeSeconds
          strStr = CStr(objProperties.Value("WAITSECONDS"))
          strStr = mobjSessionSettings.Core.TranslateEntireString(strStr)
          If IsNumeric(strStr) Then
@@ -86,7 +86,7 @@ Partial Public Class CTarget_NoTarget
          ' 1500 ms.
          dblMilliSeconds *= 1000
        ElseIf CInt(objProperties.Value("WAITUNIT")) = 2 Then
-         intDelayUnitOfTime = genmDelayUnitsOfTime.delaytimeunitofTimeMinutes
+         enmDelayUnitOfTime = genmDelayUnitsOfTime.delaytimeunitofTimeMinutes
          strStr = CStr(objProperties.Value("WAITMINUTES"))
          strStr = mobjSessionSettings.Core.TranslateEntireString(strStr)
          If IsNumeric(strStr) Then
@@ -110,7 +110,7 @@ Partial Public Class CTarget_NoTarget
          GoTo PROC_EXIT
        End If
      Else
-       intDelayUnitOfTime = genmDelayUnitsOfTime.delaytimeunitofTimeSeconds
+       enmDelayUnitOfTime = genmDelayUnitsOfTime.delaytimeunitofTimeSeconds
        ' Actions without WAITUNIT read WAITSECONDS directly, with no TranslateEntireString call
        ' and no IsNumeric check. A non-numeric value makes CDbl raise, which goes to PROC_ERR.
        dblMilliSeconds = CDbl(objProperties.Value("WAITSECONDS"))
@@ -231,7 +231,7 @@ Partial Public Class CTarget_NoTarget
          If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod, "strStatusMinutes='" & strStatusMinutes & "'", 1, 0, False, genmTraceLineColor.Trace_Black, True, False, -1)
        End If
        strStatus = "Wait remaining:  "
-       Select Case intDelayUnitOfTime
+       Select Case enmDelayUnitOfTime
          Case genmDelayUnitsOfTime.delaytimeunitofTimeMilliseconds
            strStatus = strStatus & strStatusMilliseconds & " millisecond" & CStr(IIf(CDbl(strStatusMilliseconds) = 1, "", "s"))
          Case genmDelayUnitsOfTime.delaytimeunitofTimeSeconds
@@ -296,7 +296,7 @@ PROC_ERR:
    Const PROCEDURE_NAME As String = "Execute_DeleteCredential"
    Dim i As Integer
    Dim objXProp As FOXCore.CProperties
-   Dim intDeleteType As genmDeleteCredentialDeleteType
+   Dim enmDeleteType As genmDeleteCredentialDeleteType
    Dim objCredential As FOXCore.CCredential
    Dim strCredentialName As String
    Dim strGUID As String
@@ -312,9 +312,9 @@ PROC_ERR:
 
    objXProp = objAction.ExtProp
 
-   intDeleteType = CInt(objXProp.Value("DELETETYPE"))
+   enmDeleteType = CInt(objXProp.Value("DELETETYPE"))
 
-   Select Case intDeleteType
+   Select Case enmDeleteType
 
      Case genmDeleteCredentialDeleteType.Delete_Credentials_list
 

@@ -18,7 +18,7 @@ Partial Public Class CTarget_NoTarget
         ' function carries on and returns False unless it reaches the success assignment.
         On Error GoTo ErrorHandler
         Dim strMessage As String = "?"
-        Dim intColor As FOXEnum.genmTraceLineColor = FOXEnum.genmTraceLineColor.BLACK
+        Dim enmColor As FOXEnum.genmTraceLineColor = FOXEnum.genmTraceLineColor.BLACK
         Dim intIndentations As Integer = 0
 
         Execute_DiagnosticLine = False
@@ -34,14 +34,14 @@ Partial Public Class CTarget_NoTarget
         Else
             With objAction.ExtProp
                 strMessage = .Value(mobjConst.GetConst(FOXConstants.CConstants.genm.enGsDiagLine))
-                intColor = .Value(mobjConst.GetConst(FOXConstants.CConstants.genm.enGsDiagLineColor))
+                enmColor = .Value(mobjConst.GetConst(FOXConstants.CConstants.genm.enGsDiagLineColor))
                 intIndentations = .Value(mobjConst.GetConst(FOXConstants.CConstants.genm.enGsDiagLineIndentation))
             End With
             'Translate the message
             strMessage = mobjCore.TranslateEntireString(strMessage)
 
             'Write the line
-            If Not mobjDiag.Execute_DiagnosticLine(strMessage, intColor, intIndentations, strError) Then
+            If Not mobjDiag.Execute_DiagnosticLine(strMessage, enmColor, intIndentations, strError) Then
                 ' The log can fail without giving a reason. A generic message keeps strError
                 ' non-empty on every failure path.
                 If strError = "" Then

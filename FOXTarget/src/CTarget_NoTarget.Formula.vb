@@ -217,7 +217,7 @@ PROC_EXIT:
 	Public Sub Execute_EnableService(ByRef objAction As CAction)
 		Dim strServiceName As String
 
-		Dim intStartupType As genmEnableServiceStartupType = CType(0, genmEnableServiceStartupType)
+		Dim enmStartupType As genmEnableServiceStartupType = CType(0, genmEnableServiceStartupType)
 
 		Dim enumStartupType As ServiceStartMode = ServiceStartMode.Automatic
 
@@ -231,11 +231,11 @@ PROC_EXIT:
 
 		' The stored value is converted to the enum implicitly. Values outside it reach Case Else
 		' below.
-		intStartupType = objAction.ExtProp.Value("ENABLESERVICE_STARTUPTYPE")
+		enmStartupType = objAction.ExtProp.Value("ENABLESERVICE_STARTUPTYPE")
 
 		' Only Automatic and Manual are mapped. Any other startup type is reported as an error and
 		' the service is not changed.
-		Select Case intStartupType
+		Select Case enmStartupType
 			Case genmEnableServiceStartupType.Automatic
 				enumStartupType = ServiceStartMode.Automatic
 			Case genmEnableServiceStartupType.Manual

@@ -45,7 +45,7 @@ Partial Public Class CTarget_NoTarget
         Dim strFoldersToZip As String
         Dim strZipFile As String
         Dim blnOverwriteZip As Boolean
-        Dim objDuplicateMode As FOXEnum.genmZipDuplicatesMode
+        Dim enmDuplicateMode As FOXEnum.genmZipDuplicatesMode
         Dim strCurrentFolder As String
         Dim blnIsDirectory As Boolean
         Dim intStatus As Integer
@@ -59,7 +59,7 @@ Partial Public Class CTarget_NoTarget
         ' Only the value 2 deletes an existing archive first. Any other value keeps the existing
         ' file.
         blnOverwriteZip = IIf(CInt(objProps.Value(mobjConst.GetConst(FOXConstants.CConstants.genm.modConst_ActionPropNames_BACKUPSPECIFIEDFILES))) = 2, True, False)
-        objDuplicateMode = objProps.Value(mobjConst.GetConst(FOXConstants.CConstants.genm.modConst_ActionPropNames_ZIPDUPLICATESMODE))
+        enmDuplicateMode = objProps.Value(mobjConst.GetConst(FOXConstants.CConstants.genm.modConst_ActionPropNames_ZIPDUPLICATESMODE))
         objProps = Nothing
 
         strFoldersToZip = mobjEngine_Tokens.TranslateEntireString(strFoldersToZip, False)
@@ -90,7 +90,7 @@ Partial Public Class CTarget_NoTarget
                 'Tell about the progress.
                 mobjRunSettings.UpdateExecutionStatus("Zipping Folder " & strCurrentFolder & " (" & i + 1 & " of " & UBound(astrFoldersToZip) + 1 & ")")
                 'Zip a single Folder
-                intStatus = mobjWin32Helper.ZipDirectory(strZipFile, strCurrentFolder & "\", False, objDuplicateMode, strDescription)
+                intStatus = mobjWin32Helper.ZipDirectory(strZipFile, strCurrentFolder & "\", False, enmDuplicateMode, strDescription)
 
                 ' Codes not listed here, including 0, count as success and the loop moves on.
                 Select Case intStatus
@@ -116,7 +116,7 @@ Partial Public Class CTarget_NoTarget
                 'Tell about the progress.
                 mobjRunSettings.UpdateExecutionStatus("Zipping File " & strCurrentFolder & " (" & i + 1 & " of " & UBound(astrFoldersToZip) + 1 & ")")
                 'Zip a single File
-                intStatus = mobjWin32Helper.ZipFile(strZipFile, strCurrentFolder, False, objDuplicateMode, strDescription)
+                intStatus = mobjWin32Helper.ZipFile(strZipFile, strCurrentFolder, False, enmDuplicateMode, strDescription)
 
                 Select Case intStatus
                     Case 1

@@ -22,7 +22,7 @@ Partial Public Class CTarget_NoTarget
         ' an empty string, or the enum's default value.
         Dim strListName As String = String.Empty
         Dim strColName As String = String.Empty
-        Dim genmDirection As FOXEnum.genmMoveListColumnDirection
+        Dim enmDirection As FOXEnum.genmMoveListColumnDirection
         Dim strPosition As String = String.Empty
         Dim intPosition As Integer = 0
         Dim intCurrentPos As Integer = 0
@@ -49,7 +49,7 @@ Partial Public Class CTarget_NoTarget
                 strColName = mobjCore.TranslateEntireString(strColName).Trim
             End If
             If objProperties.PropertyExists("MOVELISTCOLUMN_DIRECTION") Then
-                genmDirection = DirectCast(objProperties.Value("MOVELISTCOLUMN_DIRECTION"),
+                enmDirection = DirectCast(objProperties.Value("MOVELISTCOLUMN_DIRECTION"),
                     genmMoveListColumnDirection)
             End If
             If objProperties.PropertyExists("MOVELISTCOLUMN_POSITION") Then
@@ -99,8 +99,8 @@ Partial Public Class CTarget_NoTarget
             GoTo trap_exit
         End If
         ''Check if the position is a number
-        If genmDirection <> genmMoveListColumnDirection.genmMoveListColumnDirectionLeadingEdge AndAlso
-                genmDirection <> genmMoveListColumnDirection.genmMoveListColumnDirectionTrailingEdge Then
+        If enmDirection <> genmMoveListColumnDirection.genmMoveListColumnDirectionLeadingEdge AndAlso
+                enmDirection <> genmMoveListColumnDirection.genmMoveListColumnDirectionTrailingEdge Then
             ' Only the leading and trailing edge ignore the position value. Every other direction,
             ' including an unknown one, must pass this numeric check before it reaches the Select
             ' below.
@@ -114,7 +114,7 @@ Partial Public Class CTarget_NoTarget
             End If
         End If
         ''Look at the direction and get the new column number
-        Select Case genmDirection
+        Select Case enmDirection
             Case genmMoveListColumnDirection.genmMoveListColumnDirectionLeadingEdge
                 ' Column 1 is always Item No, so the first movable slot is 2.
                 intPosition = 2
@@ -301,7 +301,7 @@ trap:
         Dim strListName As String = String.Empty
         Dim strRowNum As String = String.Empty
         Dim intRowNum As Integer = 0
-        Dim genmDirection As FOXEnum.genmMoveListRowDirection
+        Dim enmDirection As FOXEnum.genmMoveListRowDirection
         Dim strPosition As String = String.Empty
         Dim intPosition As Integer = 0
         Dim intCurrentPos As Integer = 0
@@ -326,7 +326,7 @@ trap:
                 strRowNum = mobjCore.TranslateEntireString(strRowNum).Trim
             End If
             If objProperties.PropertyExists("MOVELISTROW_DIRECTION") Then
-                genmDirection = DirectCast(objProperties.Value("MOVELISTROW_DIRECTION"),
+                enmDirection = DirectCast(objProperties.Value("MOVELISTROW_DIRECTION"),
                     genmMoveListRowDirection)
             End If
             If objProperties.PropertyExists("MOVELISTROW_POSITION") Then
@@ -362,14 +362,14 @@ trap:
                     System.Reflection.MethodBase.GetCurrentMethod, "The specified row """ & intRowNum & """ is outside the range of rows: 1-" & objList.RowCount, False)
                 GoTo trap_exit
             End If
-            If genmDirection <> genmMoveListRowDirection.genmMoveListRowDirectionLeadingEdge AndAlso genmDirection <> genmMoveListRowDirection.genmMoveListRowDirectionTrailingEdge Then
+            If enmDirection <> genmMoveListRowDirection.genmMoveListRowDirectionLeadingEdge AndAlso enmDirection <> genmMoveListRowDirection.genmMoveListRowDirectionTrailingEdge Then
                 If Not IsNumeric(strPosition) Then
                     mobjRunSettings.Error_Action.SetError(genmActionErrorType.genmActionErrorFormattingError,
                         System.Reflection.MethodBase.GetCurrentMethod, "The row position """ & strPosition & """ is not a number.", False)
                     GoTo trap_exit
                 End If
             End If
-            Select Case genmDirection
+            Select Case enmDirection
                 Case genmMoveListRowDirection.genmMoveListRowDirectionLeadingEdge
                     ' Rows have no reserved slot, so the leading edge is row 1, unlike the column
                     ' move, which starts at 2.
@@ -488,27 +488,27 @@ trap:
 
         ' Maps the action type to a mute mode and hands it to the sound card.
         On Error GoTo trap
-        Dim genmMuteType As FOXEnum.genmMuteUnmuteType
+        Dim enmMuteType As FOXEnum.genmMuteUnmuteType
         ''Check the action enumeration to determine the type of the action and give it a value
         With objAction
             Select Case .ActionType
                 ''Mute sound card
                 Case FOXEnum.genmAction.genmActionMute
-                    genmMuteType = genmMuteUnmuteType.genmMute
+                    enmMuteType = genmMuteUnmuteType.genmMute
                 ''Unmute sound card
                 Case FOXEnum.genmAction.genmActionUnmute
-                    genmMuteType = genmMuteUnmuteType.genmUnmute
+                    enmMuteType = genmMuteUnmuteType.genmUnmute
                 ''Toggle sound card
                 Case FOXEnum.genmAction.genmActionToggleMuteUnmute
-                    genmMuteType = genmMuteUnmuteType.genmToggleMuteUnmute
+                    enmMuteType = genmMuteUnmuteType.genmToggleMuteUnmute
                 ' Any other action type is treated as a toggle.
                 Case Else
-                    genmMuteType = genmMuteUnmuteType.genmToggleMuteUnmute
+                    enmMuteType = genmMuteUnmuteType.genmToggleMuteUnmute
             End Select
         End With
         ''Call the change mute state function from FOXWin32.CSound
         With mobjSound
-            Select Case genmMuteType
+            Select Case enmMuteType
                 Case genmMuteUnmuteType.genmMute
                     .ChangeMuteState(genmMuteUnmuteType.genmMute, False, "")
                 Case genmMuteUnmuteType.genmUnmute
@@ -580,7 +580,7 @@ trap:
         ' Set to False up front so that every GoTo trap_exit returns failure. Only reaching the
         ' end of the method sets True.
         Execute_OpenData = False
-        Dim bytSourceType As FOXEnum.genmDataSourceType
+        Dim enmSourceType As FOXEnum.genmDataSourceType
         Dim strSourceFile As String
         Dim lngError As Integer
         Dim strError As String
@@ -595,16 +595,16 @@ trap:
 
         With objAction.ExtProp
             ''Get type
-            bytSourceType = CType(.Value(mobjConst.GetConst(FOXConstants.CConstants.genm.DIModeProp)),
+            enmSourceType = CType(.Value(mobjConst.GetConst(FOXConstants.CConstants.genm.DIModeProp)),
                 FOXEnum.genmDataSourceType)
             strSourceFile = mobjEngine_Tokens.TranslateEntireString(CStr(.Value(mobjConst.GetConst(FOXConstants.CConstants.genm.SOURCEFILEPROP))), False, False)
             ''Check to see if the data file exists
-            If mobjWin32Helper.FileExists(strSourceFile, True, False) = False AndAlso bytSourceType <> genmDataSourceType.genmDataSourceActiveDatabase Then
+            If mobjWin32Helper.FileExists(strSourceFile, True, False) = False AndAlso enmSourceType <> genmDataSourceType.genmDataSourceActiveDatabase Then
                 mobjRunSettings.Error_Action.SetError(genmActionErrorType.genmActionErrorFormattingError,
                     System.Reflection.MethodBase.GetCurrentMethod, "The source file does not exist:" & vbNewLine & vbNewLine & strSourceFile, False)
                 GoTo trap_exit
             End If
-            Select Case bytSourceType
+            Select Case enmSourceType
                 ' All five types go through conversion, not only CSV; afterwards the output file
                 ' is opened instead of the source.
                 Case genmDataSourceType.genmDataSourceXLS,
@@ -660,20 +660,20 @@ trap:
             Select Case objImportTemplate.OutputDatabaseType
                 Case genmOutputDatabaseType.genmFixed
                     ' Fixed output is opened as a plain database.
-                    bytSourceType = genmDataSourceType.genmDataSourceDatabase
+                    enmSourceType = genmDataSourceType.genmDataSourceDatabase
                 Case genmOutputDatabaseType.genmAccess, genmOutputDatabaseType.genmSQLServerADO
                     ' Access and SQL Server output are opened as a query on a table named after
                     ' the output file. For example, orders.mdb becomes orders.mdb! followed by
                     ' LegalizeTableName("orders"). Any other output type keeps the original source
                     ' type.
-                    bytSourceType = genmDataSourceType.genmDataSourceQuery
+                    enmSourceType = genmDataSourceType.genmDataSourceQuery
                     ''Fix the filename with the table name ... cute!
                     strSourceFile = strSourceFile & "!" & mobjDataImport.LegalizeTableName(System.IO.Path.GetFileNameWithoutExtension(strSourceFile))
             End Select
         End If
         '(Getting a database will store change history if enabled. We need to pass in parameters that will store change history so
         'that importing this file will not store change history on the imported values)
-        mobjDataEng.GetDatabase(strSourceFile, bytSourceType, True, False, False)
+        mobjDataEng.GetDatabase(strSourceFile, enmSourceType, True, False, False)
         Execute_OpenData = True
 trap_exit:
         On Error Resume Next

@@ -510,7 +510,7 @@ Err_Handler:
         Dim strList As String
         Dim lngLoopRow As Integer
         Dim lngLoopCol As Integer
-        Dim lngColumnOption As genmRemoveListDuplicatesColumn
+        Dim enmColumnOption As genmRemoveListDuplicatesColumn
         Dim strCheckColumn As String
         Dim strCompositeSeparatorGuid As String
         Dim strCompositeString As String
@@ -524,7 +524,7 @@ Err_Handler:
 
             'Set method level variables
             strList = String.Empty
-            lngColumnOption = genmRemoveListDuplicatesColumn.genmRemoveListDuplicatesColumnsAll
+            enmColumnOption = genmRemoveListDuplicatesColumn.genmRemoveListDuplicatesColumnsAll
             strCheckColumn = String.Empty
             ' A fixed marker placed between column values when building the duplicate key.
             strCompositeSeparatorGuid = "{SEPARATOR}"
@@ -548,7 +548,7 @@ On Error GoTo Err_Handler
 
                 'Load the column option
                 If .PropertyExists("REMOVELISTDUPLICATES_COLUMN") Then
-                    lngColumnOption = DirectCast(.Value("REMOVELISTDUPLICATES_COLUMN"), genmRemoveListDuplicatesColumn)
+                    enmColumnOption = DirectCast(.Value("REMOVELISTDUPLICATES_COLUMN"), genmRemoveListDuplicatesColumn)
                 End If
 
                 'The column to check if the column option is chosen
@@ -569,7 +569,7 @@ On Error GoTo Err_Handler
             End If
 
             'Check if column exists if applicable
-            If lngColumnOption = genmRemoveListDuplicatesColumn.genmRemoveListDuplicatesColumnsColumn Then
+            If enmColumnOption = genmRemoveListDuplicatesColumn.genmRemoveListDuplicatesColumnsColumn Then
                 If strCheckColumn = "" Then
                     If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then
                         'Set the error message
@@ -619,7 +619,7 @@ On Error GoTo Err_Handler
                         ' With the all-columns option, every column from 2 on goes into the key.
                         ' Otherwise only the column whose ColumnOrder equals the loop position
                         ' does, so that one named column decides what counts as a duplicate.
-                        If lngColumnOption = genmRemoveListDuplicatesColumn.genmRemoveListDuplicatesColumnsAll OrElse lngLoopCol = .Columns.GetColumnByName(strCheckColumn).ColumnOrder Then
+                        If enmColumnOption = genmRemoveListDuplicatesColumn.genmRemoveListDuplicatesColumnsAll OrElse lngLoopCol = .Columns.GetColumnByName(strCheckColumn).ColumnOrder Then
                             Dim strTempValue As String = String.Empty
                             .GetLookupValueRowColumn(lngLoopRow, lngLoopCol, strTempValue)
                             If strCompositeSearchString = String.Empty Then

@@ -20,7 +20,7 @@ Partial Public Class CTarget_NoTarget
 
         ' Captured once so the enter and exit trace lines carry the same thread ID.
         Dim intThreadID As Integer = System.Threading.Thread.CurrentThread.ManagedThreadId
-        Dim numMode As genmMode = genmMode.genmModeNA
+        Dim enmMode As genmMode = genmMode.genmModeNA
         Dim strModeName As String = String.Empty
 
         On Error GoTo ErrorHandler
@@ -29,11 +29,11 @@ Partial Public Class CTarget_NoTarget
 
         ' Converted without a range check, so any value the property converts to becomes the run
         ' mode. Execute_ShowMessage later tests that mode.
-        numMode = CType(objAction.ExtProp.Value("SETMODEVALUE"), genmMode)
+        enmMode = CType(objAction.ExtProp.Value("SETMODEVALUE"), genmMode)
 
         Execute_SetMode = False
         ' The new mode applies to every later action that reads mobjRunSettings.Mode.
-        mobjRunSettings.Mode = numMode
+        mobjRunSettings.Mode = enmMode
         Execute_SetMode = True
 
 Function_Exit:

@@ -22,29 +22,29 @@ Partial Public Class CTarget_NoTarget
 
             Dim strMessage As String = CStr(.ExtProp.Value("MESSAGEMESSAGE"))
             strMessage = mobjEngine_Tokens.TranslateEntireString(strMessage, False, False)
-            Dim intIcon As MsgBoxStyle
+            Dim enmIcon As MsgBoxStyle
 
             ' The icon name is matched case-insensitively. Any other value, including empty, shows
             ' no icon and keeps the title as given.
             Select Case UCase(CStr(.ExtProp.Value("MESSAGEICON")))
                 Case "INFORMATION"
-                    intIcon = MsgBoxStyle.Information
+                    enmIcon = MsgBoxStyle.Information
                     ' A default title is used only when the translated title is empty.
                     If strTitle = "" Then
                         strTitle = "Information"
                     End If
                 Case "WARNING"
-                    intIcon = MsgBoxStyle.Exclamation
+                    enmIcon = MsgBoxStyle.Exclamation
                     If strTitle = "" Then
                         strTitle = "Warning"
                     End If
                 Case "ERROR"
-                    intIcon = MsgBoxStyle.Critical
+                    enmIcon = MsgBoxStyle.Critical
                     If strTitle = "" Then
                         strTitle = "Error"
                     End If
                 Case Else
-                    intIcon = MsgBoxStyle.OkOnly
+                    enmIcon = MsgBoxStyle.OkOnly
             End Select
 
             ' The application window is focused before the message is requested.
@@ -57,7 +57,7 @@ Partial Public Class CTarget_NoTarget
                 End If
             End If
 
-            RaiseEvent RequestDisplayMsgBox(strMessage, intIcon, strTitle)
+            RaiseEvent RequestDisplayMsgBox(strMessage, enmIcon, strTitle)
 
         End With
 

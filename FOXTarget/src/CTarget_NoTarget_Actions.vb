@@ -295,7 +295,7 @@ EH:
     Public Function Execute_ToggleRecord(ByRef objAction As FOXProject.CAction) As Short
 
         Dim blnReady As Boolean = False
-        Dim lngRecordContext As genmTargetRecord = 0
+        Dim enmRecordContext As genmTargetRecord = 0
         Dim strTranslatedSpecificRecord As String = String.Empty
         Dim lngSpecificRecord As Integer = 0
         Dim strError As String = String.Empty
@@ -307,7 +307,7 @@ EH:
         On Error GoTo EH
 
         'Retrieve the data from the ext properties of the action
-        lngRecordContext = objAction.ExtProp.Value("TOGGLERECORD_TARGETRECORD")
+        enmRecordContext = objAction.ExtProp.Value("TOGGLERECORD_TARGETRECORD")
 
         'See if there is a database to work with
 
@@ -319,7 +319,7 @@ EH:
 
         If blnReady = False Then
 
-            Select Case lngRecordContext
+            Select Case enmRecordContext
                 Case TARGETRECORD_DBCURRENT
                     strError = mobjLanguage.Lang("TARGET_NONE_TOGGLERECORD_NODBCURRREC")
                 Case TARGETRECORD_DBPREVIOUS
@@ -342,7 +342,7 @@ EH:
 
         'We know that the target dataset exists.
 
-        Select Case lngRecordContext
+        Select Case enmRecordContext
             Case TARGETRECORD_DBCURRENT
                 'Toggle the current record
                 With mobjDataEng

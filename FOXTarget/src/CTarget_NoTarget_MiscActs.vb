@@ -33,7 +33,7 @@ Partial Public Class CTarget_NoTarget : Implements IDisposable
         ' Every path in this function returns 0, because Return Nothing in a Short function gives
         ' 0 and Exit Function leaves the default. Failures show only through Error_Action.
         Dim intRecIndex As Integer
-        Dim intAction As FOXEnum.genmTargetRecord
+        Dim enmAction As FOXEnum.genmTargetRecord
         Dim strTemp As String
         Dim blnOK As Boolean
         Dim strTemp1 As String
@@ -44,7 +44,7 @@ Partial Public Class CTarget_NoTarget : Implements IDisposable
 
         'TargetRecord specified:
         '---------------------------------
-        intAction = CInt(objAction.ExtProp.Value("TARGETRECORD"))
+        enmAction = CInt(objAction.ExtProp.Value("TARGETRECORD"))
 
         blnOK = True
         ' A data engine with an empty DatabaseName counts the same as having no engine. Both stop
@@ -59,7 +59,7 @@ Partial Public Class CTarget_NoTarget : Implements IDisposable
             strErr = "Unable to turn off "
             ' The message names the target only for the six known values. Any other value is
             ' reported again by Case Else below, but only when a database is loaded.
-            Select Case intAction
+            Select Case enmAction
                 Case FOXEnum.genmTargetRecord.enmTargetRecord_CurrentRecord
                     strErr = strErr & "the current record"
                 Case FOXEnum.genmTargetRecord.enmTargetRecord_PreviousRecord
@@ -79,7 +79,7 @@ Partial Public Class CTarget_NoTarget : Implements IDisposable
         End If
 
 
-        Select Case intAction
+        Select Case enmAction
 
             '------------------------------
             Case FOXEnum.genmTargetRecord.enmTargetRecord_CurrentRecord
@@ -312,7 +312,7 @@ ErrHandler:
 
         On Error GoTo ErrHandler
         Dim intRecIndex As Integer
-        Dim intAction As FOXEnum.genmTargetRecord
+        Dim enmAction As FOXEnum.genmTargetRecord
         Dim strTemp As String
         Dim blnOK As Boolean
         Dim strTemp1 As String
@@ -323,9 +323,9 @@ ErrHandler:
 
         'Figure out what we are supposed to do.  (Set to All if it isn't flagged.)
         If objAction.ExtProp.PropertyExists("TARGETRECORD") = False Then
-            intAction = FOXEnum.genmTargetRecord.enmTargetRecord_AllRecords
+            enmAction = FOXEnum.genmTargetRecord.enmTargetRecord_AllRecords
         Else
-            intAction = CType(objAction.ExtProp.Value("TARGETRECORD"), genmTargetRecord)
+            enmAction = CType(objAction.ExtProp.Value("TARGETRECORD"), genmTargetRecord)
         End If
 
 
@@ -340,7 +340,7 @@ ErrHandler:
         If blnOK = False Then
             Dim strErr As String
             strErr = "Unable to turn on "
-            Select Case intAction
+            Select Case enmAction
                 Case FOXEnum.genmTargetRecord.enmTargetRecord_CurrentRecord
                     strErr = strErr & "the current record"
                 Case FOXEnum.genmTargetRecord.enmTargetRecord_PreviousRecord
@@ -360,7 +360,7 @@ ErrHandler:
         End If
 
 
-        Select Case intAction
+        Select Case enmAction
 
             '------------------------------
             Case FOXEnum.genmTargetRecord.enmTargetRecord_CurrentRecord
