@@ -172,8 +172,8 @@ Partial Public Class CReport
                 DrawCredentialHeaderBlock()
                 DrawCredentialReportGridHeader()
 
-                For Each objPassword As FOXCore.CCredential In mobjProject.Credentials
-                    DrawCredentialReportGridRow(objPassword)
+                For Each objCredential As FOXCore.CCredential In mobjProject.Credentials
+                    DrawCredentialReportGridRow(objCredential)
                 Next
 
             Case FOXEnum.genmReportType.gintREPORTTYPE_LIST
@@ -1247,7 +1247,7 @@ eh:
     ''' A credential takes a 4-unit row for its name, then a separate block of 3 units per note line
     ''' plus 1 when it has a note.
     ''' </summary>
-    Private Sub DrawCredentialReportGridRow(ByRef objPassword As FOXCore.CCredential)
+    Private Sub DrawCredentialReportGridRow(ByRef objCredential As FOXCore.CCredential)
         ' Initialize things
 
         Dim objBrush As FOXPDFEngine.Drawing.XBrush = New SolidBrush(Color.White)
@@ -1257,7 +1257,7 @@ eh:
 
         Dim strName As String
         Dim strNote As String
-        With objPassword
+        With objCredential
             strName = .Name
             strNote = .Note
         End With

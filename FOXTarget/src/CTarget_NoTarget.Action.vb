@@ -278,11 +278,11 @@ Partial Public Class CTarget_NoTarget
                 ' These flags are reset for each row but not for each column. Once a rule matches
                 ' in one column, it stays matched for the rest of the row. Under AND, rule 1 and
                 ' rule 2 can therefore be met in different columns of the same row.
-                Dim blnCheckAgain As Boolean = False
-                Dim blnCheckAgain2 As Boolean = False
-                ' blnAdd stays True when no column matched, and such a row is left out. It becomes
+                Dim blnRule1Matched As Boolean = False
+                Dim blnRule2Matched As Boolean = False
+                ' blnSkipRow stays True when no column matched, and such a row is left out. It becomes
                 ' False when the row matches, and only then is the row copied to the new list.
-                Dim blnAdd As Boolean = True
+                Dim blnSkipRow As Boolean = True
                 For lngCurrentCol = lngColumnNumberStart To lngColumnNumberEnd
                     Dim strFieldValue As String = String.Empty
                     .GetLookupValueRowColumn(lngRowNum, lngCurrentCol, strFieldValue)
@@ -293,23 +293,23 @@ Partial Public Class CTarget_NoTarget
                             ' and IsNot rules, these compare the field exactly as stored,
                             ' untrimmed.
                             If strFieldValue.StartsWith(strRule1String) Then
-                                blnCheckAgain = True
+                                blnRule1Matched = True
                             End If
                         Case genmQueryListRule.genmQueryListRule_Contains
                             If strFieldValue.Contains(strRule1String) Then
-                                blnCheckAgain = True
+                                blnRule1Matched = True
                             End If
                         Case genmQueryListRule.genmQueryListRule_DoesNotContain
                             If Not strFieldValue.Contains(strRule1String) Then
-                                blnCheckAgain = True
+                                blnRule1Matched = True
                             End If
                         Case genmQueryListRule.genmQueryListRule_EndsWith
                             If strFieldValue.EndsWith(strRule1String) Then
-                                blnCheckAgain = True
+                                blnRule1Matched = True
                             End If
                         Case genmQueryListRule.genmQueryListRule_Is
                             If strFieldValue = strRule1String Then
-                                blnCheckAgain = True
+                                blnRule1Matched = True
                             End If
                         Case genmQueryListRule.genmQueryListRule_GreaterThan
                             Dim decValue As Decimal = Nothing
@@ -319,7 +319,7 @@ Partial Public Class CTarget_NoTarget
                             ' never satisfy a numeric rule.
                             If Decimal.TryParse(strFieldValue, decValue) Then
                                 If decValue > CDec(strRule1String) Then
-                                    blnCheckAgain = True
+                                    blnRule1Matched = True
                                 End If
                             End If
                             decValue = Nothing
@@ -329,17 +329,17 @@ Partial Public Class CTarget_NoTarget
                             strFieldValue = strFieldValue.Trim
                             If Decimal.TryParse(strFieldValue, decValue) Then
                                 If decValue >= CDec(strRule1String) Then
-                                    blnCheckAgain = True
+                                    blnRule1Matched = True
                                 End If
                             End If
                             decValue = Nothing
                         Case genmQueryListRule.genmQueryListRule_Blank
                             If strFieldValue = "" Then
-                                blnCheckAgain = True
+                                blnRule1Matched = True
                             End If
                         Case genmQueryListRule.genmQueryListRule_NotBlank
                             If strFieldValue <> "" Then
-                                blnCheckAgain = True
+                                blnRule1Matched = True
                             End If
                         Case genmQueryListRule.genmQueryListRule_LessThan
                             Dim decValue As Decimal = Nothing
@@ -347,7 +347,7 @@ Partial Public Class CTarget_NoTarget
                             strFieldValue = strFieldValue.Trim
                             If Decimal.TryParse(strFieldValue, decValue) Then
                                 If decValue < CDec(strRule1String) Then
-                                    blnCheckAgain = True
+                                    blnRule1Matched = True
                                 End If
                             End If
                             decValue = Nothing
@@ -357,48 +357,48 @@ Partial Public Class CTarget_NoTarget
                             strFieldValue = strFieldValue.Trim
                             If Decimal.TryParse(strFieldValue, decValue) Then
                                 If decValue <= CDec(strRule1String) Then
-                                    blnCheckAgain = True
+                                    blnRule1Matched = True
                                 End If
                             End If
                             decValue = Nothing
                         Case genmQueryListRule.genmQueryListRule_DoesNotBeginWith
                             If Not strFieldValue.StartsWith(strRule1String) Then
-                                blnCheckAgain = True
+                                blnRule1Matched = True
                             End If
                         Case genmQueryListRule.genmQueryListRule_DoesNotEndWith
                             If Not strFieldValue.EndsWith(strRule1String) Then
-                                blnCheckAgain = True
+                                blnRule1Matched = True
                             End If
 
                         Case genmQueryListRule.genmQueryListRule_IsNot
                             If strFieldValue <> strRule1String Then
-                                blnCheckAgain = True
+                                blnRule1Matched = True
                             End If
                     End Select
 
                     ' Rule 2 is evaluated only when the AND/OR option is active. Otherwise
-                    ' blnCheckAgain2 stays False.
+                    ' blnRule2Matched stays False.
                     If blnRule2 Then
                         Select Case enmRule2
                             Case genmQueryListRule.genmQueryListRule_BeginsWith
                                 If strFieldValue.StartsWith(strRule2String) Then
-                                    blnCheckAgain2 = True
+                                    blnRule2Matched = True
                                 End If
                             Case genmQueryListRule.genmQueryListRule_Contains
                                 If strFieldValue.Contains(strRule2String) Then
-                                    blnCheckAgain2 = True
+                                    blnRule2Matched = True
                                 End If
                             Case genmQueryListRule.genmQueryListRule_DoesNotContain
                                 If Not strFieldValue.Contains(strRule2String) Then
-                                    blnCheckAgain2 = True
+                                    blnRule2Matched = True
                                 End If
                             Case genmQueryListRule.genmQueryListRule_EndsWith
                                 If strFieldValue.EndsWith(strRule2String) Then
-                                    blnCheckAgain2 = True
+                                    blnRule2Matched = True
                                 End If
                             Case genmQueryListRule.genmQueryListRule_Is
                                 If strFieldValue = strRule2String Then
-                                    blnCheckAgain2 = True
+                                    blnRule2Matched = True
                                 End If
                             Case genmQueryListRule.genmQueryListRule_GreaterThan
                                 Dim decValue As Decimal = Nothing
@@ -406,7 +406,7 @@ Partial Public Class CTarget_NoTarget
                                 strFieldValue = strFieldValue.Trim
                                 If Decimal.TryParse(strFieldValue, decValue) Then
                                     If decValue > CDec(strRule2String) Then
-                                        blnCheckAgain2 = True
+                                        blnRule2Matched = True
                                     End If
                                 End If
                                 decValue = Nothing
@@ -416,17 +416,17 @@ Partial Public Class CTarget_NoTarget
                                 strFieldValue = strFieldValue.Trim
                                 If Decimal.TryParse(strFieldValue, decValue) Then
                                     If decValue >= CDec(strRule2String) Then
-                                        blnCheckAgain2 = True
+                                        blnRule2Matched = True
                                     End If
                                 End If
                                 decValue = Nothing
                             Case genmQueryListRule.genmQueryListRule_Blank
                                 If strFieldValue = "" Then
-                                    blnCheckAgain2 = True
+                                    blnRule2Matched = True
                                 End If
                             Case genmQueryListRule.genmQueryListRule_NotBlank
                                 If strFieldValue <> "" Then
-                                    blnCheckAgain2 = True
+                                    blnRule2Matched = True
                                 End If
                             Case genmQueryListRule.genmQueryListRule_LessThan
                                 Dim decValue As Decimal = Nothing
@@ -434,7 +434,7 @@ Partial Public Class CTarget_NoTarget
                                 strFieldValue = strFieldValue.Trim
                                 If Decimal.TryParse(strFieldValue, decValue) Then
                                     If decValue < CDec(strRule2String) Then
-                                        blnCheckAgain2 = True
+                                        blnRule2Matched = True
                                     End If
                                 End If
                                 decValue = Nothing
@@ -444,22 +444,22 @@ Partial Public Class CTarget_NoTarget
                                 strFieldValue = strFieldValue.Trim
                                 If Decimal.TryParse(strFieldValue, decValue) Then
                                     If decValue <= CDec(strRule2String) Then
-                                        blnCheckAgain2 = True
+                                        blnRule2Matched = True
                                     End If
                                 End If
                                 decValue = Nothing
                             Case genmQueryListRule.genmQueryListRule_DoesNotBeginWith
                                 If Not strFieldValue.StartsWith(strRule2String) Then
-                                    blnCheckAgain2 = True
+                                    blnRule2Matched = True
                                 End If
                             Case genmQueryListRule.genmQueryListRule_DoesNotEndWith
                                 If Not strFieldValue.EndsWith(strRule2String) Then
-                                    blnCheckAgain2 = True
+                                    blnRule2Matched = True
                                 End If
 
                             Case genmQueryListRule.genmQueryListRule_IsNot
                                 If strFieldValue <> strRule2String Then
-                                    blnCheckAgain2 = True
+                                    blnRule2Matched = True
                                 End If
                         End Select
                     End If
@@ -467,21 +467,21 @@ Partial Public Class CTarget_NoTarget
                     ' With AND, both rules must have matched. Any other setting, or no second
                     ' rule, needs only one of them.
                     If blnRule2 AndAlso enmAndOr = genmQueryListAndOr.genmQueryListAndOr_AND Then
-                        If blnCheckAgain Then
-                            If blnCheckAgain2 Then
-                                blnAdd = False
+                        If blnRule1Matched Then
+                            If blnRule2Matched Then
+                                blnSkipRow = False
                             End If
                         End If
                     Else
-                        If blnCheckAgain Then
-                            blnAdd = False
-                        ElseIf blnCheckAgain2 Then
-                            blnAdd = False
+                        If blnRule1Matched Then
+                            blnSkipRow = False
+                        ElseIf blnRule2Matched Then
+                            blnSkipRow = False
                         End If
                     End If
 
                     ' Once the row matches stop checking it
-                    If Not blnAdd Then
+                    If Not blnSkipRow Then
                         ' One matching column is enough to keep the row, so the remaining columns
                         ' are skipped.
                         Exit For
@@ -489,7 +489,7 @@ Partial Public Class CTarget_NoTarget
 
                 Next
 
-                If blnAdd = False Then
+                If blnSkipRow = False Then
                     ' Kept rows are packed together with no gaps. For example, if rows 2 and 4 of
                     ' 5 are left out, source row 3 is stored as row 2 and source row 5 as row 3.
                     Dim intRowDest As Integer = lngRowNum - lngRemovedRows
@@ -549,14 +549,14 @@ ExitSub:
         objExistingList = Nothing
         Exit Sub
 ErrorHandler:
-        Dim returnCode As Integer = Err.Number
-        Dim ErrorString As String = Err.Description
+        Dim lngErrNum As Integer = Err.Number
+        Dim strErrDesc As String = Err.Description
         If mobjDiag IsNot Nothing Then
             If mobjDiag.IsTraceOn Then
-                mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod(), returnCode, ErrorString, 0, genmTraceLineColor.Red, -1)
+                mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod(), lngErrNum, strErrDesc, 0, genmTraceLineColor.Red, -1)
             End If
         End If
-        MyPrintErr(MethodBase.GetCurrentMethod(), returnCode, ErrorString)
+        MyPrintErr(MethodBase.GetCurrentMethod(), lngErrNum, strErrDesc)
         ' Execution leaves through ExitSub, so a partly built list never replaces the old one.
         Resume ExitSub
     End Sub
@@ -648,14 +648,14 @@ ExitFunction:
         mobjRunSettings.UpdateExecutionStatus("")
         Exit Function
 ErrorHandler:
-        Dim returnCode As Integer = Err.Number
-        Dim ErrorString As String = Err.Description
+        Dim lngErrNum As Integer = Err.Number
+        Dim strErrDesc As String = Err.Description
         If mobjDiag IsNot Nothing Then
             If mobjDiag.IsTraceOn Then
-                mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod(), returnCode, ErrorString, 0, genmTraceLineColor.Red, -1)
+                mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod(), lngErrNum, strErrDesc, 0, genmTraceLineColor.Red, -1)
             End If
         End If
-        MyPrintErr(MethodBase.GetCurrentMethod(), returnCode, ErrorString)
+        MyPrintErr(MethodBase.GetCurrentMethod(), lngErrNum, strErrDesc)
         Resume Next
     End Function
 

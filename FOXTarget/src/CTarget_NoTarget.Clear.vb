@@ -657,20 +657,20 @@ ERROR_HANDLER:
         ' The OnError statement below initiates a global error handler for this function or subroutine.
         ' It is only necessary when there is no Try/Catch block in the procedure.
         On Error GoTo ERROR_HANDLER
-        ' The function returns blnTokenExists, which is True only when the clear type is Specific,
+        ' The function returns blnSuccess, which is True only when the clear type is Specific,
         ' Except or All. Any other type returns False without setting an action error.
         Dim clearType As genmClearCredentialClearType
         Dim credElement As genmClearCredentialElement
         Dim credName As String
-        Dim blnTokenExists As Boolean = False
+        Dim blnSuccess As Boolean = False
 
         Dim objCredential As CCredential
-        Dim blnSkip As Boolean
+        Dim blnClear As Boolean
         Dim i As Integer
-        Dim intBinCnt As Integer
+        Dim intCredIndex As Integer
         Dim intCredCount As Integer
-        Dim intBinCnt2 As Integer
-        Dim strPasswordValue As String
+        Dim intEntryIndex As Integer
+        Dim strListedName As String
 
         ' Retrieve the clear type, element to clear and name of the credential (is applicable) from the action's parameters.
         With objAction.ExtProp
@@ -702,26 +702,26 @@ ERROR_HANDLER:
 
                     intCredCount = mobjProject.Credentials.Count
                     ' Credentials are indexed from 1 to Count.
-                    For intBinCnt = 1 To intCredCount
-                        objCredential = mobjProject.Credentials.Item(intBinCnt)
-                        ' Setting blnSkip to True here means the credential will be cleared. It
+                    For intCredIndex = 1 To intCredCount
+                        objCredential = mobjProject.Credentials.Item(intCredIndex)
+                        ' Setting blnClear to True here means the credential will be cleared. It
                         ' turns False only when the credential's name appears among the PASSWORD_
                         ' entries, and that is what exempts it.
-                        blnSkip = True
+                        blnClear = True
 
                         ' Iterate through each of the listed password tokens.
                         Do
-                            intBinCnt2 = intBinCnt2 + 1
-                            If .PropertyExists("PASSWORD_" & CStr(intBinCnt2)) Then
-                                strPasswordValue = CStr(.Value("PASSWORD_" & CStr(intBinCnt2)))
+                            intEntryIndex = intEntryIndex + 1
+                            If .PropertyExists("PASSWORD_" & CStr(intEntryIndex)) Then
+                                strListedName = CStr(.Value("PASSWORD_" & CStr(intEntryIndex)))
                             Else
                                 Exit Do
                             End If
 
                             ' If the credential name and the password both match, then we need to skip this credential.
-                            If strPasswordValue = objCredential.Name Then
-                                blnSkip = False
-                                intBinCnt2 = 0
+                            If strListedName = objCredential.Name Then
+                                blnClear = False
+                                intEntryIndex = 0
                                 Exit Do
                             End If
                         Loop
@@ -729,18 +729,18 @@ ERROR_HANDLER:
                         ' Resetting the counter makes the next credential scan the PASSWORD_
                         ' entries again from PASSWORD_1. Without the reset, the second credential
                         ' would start where the first one stopped.
-                        intBinCnt2 = 0
+                        intEntryIndex = 0
 
                         ' Clear the current credential if we didn't find a match.
-                        If blnSkip = True Then objCredential.Clear(credElement)
+                        If blnClear = True Then objCredential.Clear(credElement)
                     Next
 
                 Case genmClearCredentialClearType.genmCCCT_All
 
                     ' Clear all credentials currently defined for the project.
                     intCredCount = mobjProject.Credentials.Count
-                    For intBinCnt = 1 To intCredCount
-                        Me.mobjProject.Credentials.Item(intBinCnt).Clear(credElement)
+                    For intCredIndex = 1 To intCredCount
+                        Me.mobjProject.Credentials.Item(intCredIndex).Clear(credElement)
                     Next
 
                 Case Else
@@ -749,7 +749,7 @@ ERROR_HANDLER:
             End Select
         End With
 
-        blnTokenExists = True
+        blnSuccess = True
 
 CLEAN_UP:
         ' The On Error Resume Next statement is included to protect the cleanup code in the event of an error.
@@ -757,7 +757,7 @@ CLEAN_UP:
         On Error Resume Next
         objCredential = Nothing
 
-        Execute_ClearCredential = blnTokenExists
+        Execute_ClearCredential = blnSuccess
 
         Exit Function
 

@@ -165,7 +165,7 @@ Partial Public Class CTarget_NoTarget
         Dim enmClearVariableClearType As FOXEnum.genmClearVariableClearType
         Dim objCurVar As FOXCore.CVariable
         Dim lngCurVariable2 As Integer
-        Dim blnMatch As Boolean
+        Dim blnClear As Boolean
         Dim lngErrorNumber As Integer
         Dim strErrorDescription As String
         objProp = objAction.ExtProp
@@ -207,7 +207,7 @@ Partial Public Class CTarget_NoTarget
                     For lngCurVariable2 = 1 To mobjVariables.Count
                         objCurVar = mobjVariables.Item(lngCurVariable2)
 
-                        blnMatch = True
+                        blnClear = True
                         Do
                             lngCurVariable = lngCurVariable + 1
                             If objProp.PropertyExists(CStr(mobjConst.GetConst(genmCLEAR_VARIABLE_NAME)) & CStr(lngCurVariable)) Then
@@ -216,7 +216,7 @@ Partial Public Class CTarget_NoTarget
                                 Exit Do
                             End If
                             If strVariable = objCurVar.Name Then
-                                blnMatch = False
+                                blnClear = False
                                 lngCurVariable = 0
                                 Exit Do
                             End If
@@ -225,7 +225,7 @@ Partial Public Class CTarget_NoTarget
                         ' again at name 1. Without this reset, every later variable would start
                         ' its scan past the end of the list, find no match, and be cleared.
                         lngCurVariable = 0
-                        If blnMatch Then
+                        If blnClear Then
                             mobjVariables.ClearVariable(objCurVar.Name)
                         End If
                     Next

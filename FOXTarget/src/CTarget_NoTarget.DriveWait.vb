@@ -37,7 +37,7 @@ Partial Public Class CTarget_NoTarget
         Dim enmCustomWaitUnit As genmCustomWaitUnit = -1
         Dim hSourceWindow As IntPtr = IntPtr.Zero
         Dim objTimer As CHighPerformanceTimer = Nothing
-        Dim TimerListBox As CHighPerformanceTimer = Nothing
+        Dim objPauseTimer As CHighPerformanceTimer = Nothing
 
 
         Dim strStatusString As String = String.Empty
@@ -154,7 +154,7 @@ Partial Public Class CTarget_NoTarget
         objTimer = New CHighPerformanceTimer
         ' This timer only paces the 500 ms pause between polls. objTimer alone measures the
         ' elapsed time.
-        TimerListBox = New CHighPerformanceTimer
+        objPauseTimer = New CHighPerformanceTimer
 
         'Start the timer
         Call objTimer.StartTimer()
@@ -303,7 +303,7 @@ Partial Public Class CTarget_NoTarget
             If mobjRunSettings.RunState = genmRunState.CancelNow Then Exit Do
 
             'Pause the logic so that we don't eat too much CPU wait
-            Call TimerListBox.Pause(500, 0)
+            Call objPauseTimer.Pause(500, 0)
         Loop
 
         'Success
@@ -316,7 +316,7 @@ CleanUp:
 
         'Clear the object reference
         objTimer = Nothing
-        TimerListBox = Nothing
+        objPauseTimer = Nothing
 
         ' Clear the execution status
         Call mobjRunSettings.UpdateExecutionStatus("")

@@ -646,19 +646,19 @@ PROC_ERR:
                         End If
                 End Select
 
-                Dim byte1 = objBodyEncoding.GetBytes(strSOAPRequest)
+                Dim bytRequest = objBodyEncoding.GetBytes(strSOAPRequest)
                 ' Must be set before GetRequestStream and must equal the number of bytes written,
                 ' not the number of characters.
-                objRequest.ContentLength = byte1.Length
+                objRequest.ContentLength = bytRequest.Length
                 Dim myStream = objRequest.GetRequestStream()
-                myStream.Write(byte1, 0, byte1.Length)
+                myStream.Write(bytRequest, 0, bytRequest.Length)
                 ' Closing the stream ends the body. GetResponse then throws a WebException for 4xx
                 ' and 5xx statuses, so those land in the inner Catch, which reads the status from
                 ' the error response and leaves the response body unread.
                 myStream.Close()
 
                 objBodyEncoding = Nothing
-                byte1 = Nothing
+                bytRequest = Nothing
 
                 objResponse = TryCast(objRequest.GetResponse(), HttpWebResponse)
 

@@ -225,7 +225,7 @@ ErrorHandler:
 
         Dim objStartDataJsonSchema As Newtonsoft.Json.Linq.JObject = Nothing
         Dim objStartDataJsonObject As Newtonsoft.Json.Linq.JObject = Nothing
-        Dim objStartDataJsonArray As Newtonsoft.Json.Linq.JObject = Nothing
+        Dim objOptionsJsonObject As Newtonsoft.Json.Linq.JObject = Nothing
         Dim strFileName As String = String.Empty
         Dim strCallBackURL As String = String.Empty
 
@@ -437,9 +437,9 @@ ErrorHandler:
 
                             'otherwise if the type is choice, then the value is a choice name
                         Else
-                            For Each strFileUrl As String In sCollection
+                            For Each strChoiceName As String In sCollection
                                 ' Choice entries are trimmed and added as strings.
-                                jsonArray.Add(CStr(strFileUrl.Trim))
+                                jsonArray.Add(CStr(strChoiceName.Trim))
                             Next
                         End If
                         'put the list into the value
@@ -457,17 +457,17 @@ ErrorHandler:
 
         'we start with creating the start data request 
         'create json array to represent the start data
-        objStartDataJsonArray = New Newtonsoft.Json.Linq.JObject()
+        objOptionsJsonObject = New Newtonsoft.Json.Linq.JObject()
 
         'add the JToken for the options
-        With objStartDataJsonArray
+        With objOptionsJsonObject
             .Add(New Newtonsoft.Json.Linq.JProperty("callbackUrl", strCallBackURL))
         End With
 
         'add both startdata and options to the JObject
         Dim jsonStartObject As New Newtonsoft.Json.Linq.JObject()
         jsonStartObject.Add("startData", objStartDataJsonObject)
-        jsonStartObject.Add("options", objStartDataJsonArray)
+        jsonStartObject.Add("options", objOptionsJsonObject)
 
         'at this point we have verified the inputs so we can start the workflow
         If mobjNWCAPI.StartWorkflow(strWorkflowID, strAccessToken, strFileName, objStartDataJsonObject.ToString, sResults) Then

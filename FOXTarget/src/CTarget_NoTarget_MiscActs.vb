@@ -34,10 +34,10 @@ Partial Public Class CTarget_NoTarget : Implements IDisposable
         ' 0 and Exit Function leaves the default. Failures show only through Error_Action.
         Dim intRecIndex As Integer
         Dim enmAction As FOXEnum.genmTargetRecord
-        Dim strTemp As String
+        Dim strSpecificRecord As String
         Dim blnOK As Boolean
-        Dim strTemp1 As String
-        Dim strTemp2 As String
+        Dim strStartRecord As String
+        Dim strEndRecord As String
         Dim lngRange1 As Integer
         Dim lngRange2 As Integer
 
@@ -127,19 +127,19 @@ Partial Public Class CTarget_NoTarget : Implements IDisposable
             Case FOXEnum.genmTargetRecord.enmTargetRecord_ExactRecord
                 '------------------------------
 
-                strTemp = CStr(objAction.ExtProp.Value("SPECIFICRECORD"))
+                strSpecificRecord = CStr(objAction.ExtProp.Value("SPECIFICRECORD"))
                 ' Tokens are translated before the numeric test, so the record number can come
                 ' from a token.
-                strTemp = mobjEngine_Tokens.TranslateEntireString(strTemp, False, False)
+                strSpecificRecord = mobjEngine_Tokens.TranslateEntireString(strSpecificRecord, False, False)
 
                 ' IsNumeric accepts decimals, and CInt rounds them to even. "2.5" becomes record 2
                 ' and "3.5" becomes record 4. A number outside the Integer range makes CInt raise
                 ' an overflow, which is handled by ErrHandler.
-                If IsNumeric(strTemp) = False Then
-                    mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.enmActionError_Unknown, System.Reflection.MethodBase.GetCurrentMethod(), "Unable to turn off the record because the record number is invalid: " & " " & strTemp, False)
+                If IsNumeric(strSpecificRecord) = False Then
+                    mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.enmActionError_Unknown, System.Reflection.MethodBase.GetCurrentMethod(), "Unable to turn off the record because the record number is invalid: " & " " & strSpecificRecord, False)
                     Return Nothing
                 End If
-                intRecIndex = CInt(strTemp)
+                intRecIndex = CInt(strSpecificRecord)
 
                 'Make sure it falls within the valid range of record
                 If intRecIndex < 1 OrElse intRecIndex > mobjDataEng.RecordCount Then
@@ -154,25 +154,25 @@ Partial Public Class CTarget_NoTarget : Implements IDisposable
             Case FOXEnum.genmTargetRecord.enmTargetRecord_MarkRecords
                 '------------------------------
 
-                strTemp1 = CStr(objAction.ExtProp.Value("MARKRECORDSTARTRECORD"))
+                strStartRecord = CStr(objAction.ExtProp.Value("MARKRECORDSTARTRECORD"))
                 ' The start and end are both translated before either is validated. A token that
                 ' fails in the end value therefore still has its start value translated first.
-                strTemp1 = mobjEngine_Tokens.TranslateEntireString(strTemp1, False, False)
+                strStartRecord = mobjEngine_Tokens.TranslateEntireString(strStartRecord, False, False)
 
-                strTemp2 = CStr(objAction.ExtProp.Value("MARKRECORDENDRECORD"))
-                strTemp2 = mobjEngine_Tokens.TranslateEntireString(strTemp2, False, False)
+                strEndRecord = CStr(objAction.ExtProp.Value("MARKRECORDENDRECORD"))
+                strEndRecord = mobjEngine_Tokens.TranslateEntireString(strEndRecord, False, False)
 
-                If IsNumeric(strTemp1) = False Then
-                    mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.enmActionError_Unknown, System.Reflection.MethodBase.GetCurrentMethod(), "Unable to turn off the record because the starting record number is invalid: " & " " & strTemp1, False)
+                If IsNumeric(strStartRecord) = False Then
+                    mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.enmActionError_Unknown, System.Reflection.MethodBase.GetCurrentMethod(), "Unable to turn off the record because the starting record number is invalid: " & " " & strStartRecord, False)
                     Return Nothing
                 End If
-                lngRange1 = CInt(strTemp1)
+                lngRange1 = CInt(strStartRecord)
 
-                If IsNumeric(strTemp2) = False Then
-                    mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.enmActionError_Unknown, System.Reflection.MethodBase.GetCurrentMethod(), "Unable to turn off the record because the ending record number is invalid: " & strTemp2, False)
+                If IsNumeric(strEndRecord) = False Then
+                    mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.enmActionError_Unknown, System.Reflection.MethodBase.GetCurrentMethod(), "Unable to turn off the record because the ending record number is invalid: " & strEndRecord, False)
                     Return Nothing
                 End If
-                lngRange2 = CInt(strTemp2)
+                lngRange2 = CInt(strEndRecord)
 
                 ' The order is checked before the bounds. A reversed range such as 8 to 3 is
                 ' reported as reversed even when 8 is past the last record.
@@ -313,10 +313,10 @@ ErrHandler:
         On Error GoTo ErrHandler
         Dim intRecIndex As Integer
         Dim enmAction As FOXEnum.genmTargetRecord
-        Dim strTemp As String
+        Dim strSpecificRecord As String
         Dim blnOK As Boolean
-        Dim strTemp1 As String
-        Dim strTemp2 As String
+        Dim strStartRecord As String
+        Dim strEndRecord As String
         Dim lngRange1 As Integer
         Dim lngRange2 As Integer
 
@@ -407,16 +407,16 @@ ErrHandler:
             Case FOXEnum.genmTargetRecord.enmTargetRecord_ExactRecord
                 '------------------------------
 
-                strTemp = CStr(objAction.ExtProp.Value("SPECIFICRECORD"))
+                strSpecificRecord = CStr(objAction.ExtProp.Value("SPECIFICRECORD"))
                 ' Tokens are translated first. IsNumeric and CInt then treat decimals and overflow
                 ' as in Execute_TurnOffRecord.
-                strTemp = mobjEngine_Tokens.TranslateEntireString(strTemp, False, False)
+                strSpecificRecord = mobjEngine_Tokens.TranslateEntireString(strSpecificRecord, False, False)
 
-                If IsNumeric(strTemp) = False Then
-                    mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.enmActionError_Unknown, System.Reflection.MethodBase.GetCurrentMethod(), "Unable to turn on the record because the record number is invalid: " & " " & strTemp, False)
+                If IsNumeric(strSpecificRecord) = False Then
+                    mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.enmActionError_Unknown, System.Reflection.MethodBase.GetCurrentMethod(), "Unable to turn on the record because the record number is invalid: " & " " & strSpecificRecord, False)
                     Exit Sub
                 End If
-                intRecIndex = CInt(strTemp)
+                intRecIndex = CInt(strSpecificRecord)
 
                 'Make sure it falls within the valid range of record
                 If intRecIndex < 1 OrElse intRecIndex > mobjDataEng.RecordCount Then
@@ -431,23 +431,23 @@ ErrHandler:
             Case FOXEnum.genmTargetRecord.enmTargetRecord_MarkRecords
                 '------------------------------
 
-                strTemp1 = CStr(objAction.ExtProp.Value("UNMARKRECORDSTARTRECORD"))
-                strTemp1 = mobjEngine_Tokens.TranslateEntireString(strTemp1, False, False)
+                strStartRecord = CStr(objAction.ExtProp.Value("UNMARKRECORDSTARTRECORD"))
+                strStartRecord = mobjEngine_Tokens.TranslateEntireString(strStartRecord, False, False)
 
-                strTemp2 = CStr(objAction.ExtProp.Value("UNMARKRECORDENDRECORD"))
-                strTemp2 = mobjEngine_Tokens.TranslateEntireString(strTemp2, False, False)
+                strEndRecord = CStr(objAction.ExtProp.Value("UNMARKRECORDENDRECORD"))
+                strEndRecord = mobjEngine_Tokens.TranslateEntireString(strEndRecord, False, False)
 
-                If IsNumeric(strTemp1) = False Then
-                    mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.enmActionError_Unknown, System.Reflection.MethodBase.GetCurrentMethod(), "Unable to turn on the record because the starting record number is invalid: " & " " & strTemp1, False)
+                If IsNumeric(strStartRecord) = False Then
+                    mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.enmActionError_Unknown, System.Reflection.MethodBase.GetCurrentMethod(), "Unable to turn on the record because the starting record number is invalid: " & " " & strStartRecord, False)
                     Exit Sub
                 End If
-                lngRange1 = CInt(strTemp1)
+                lngRange1 = CInt(strStartRecord)
 
-                If IsNumeric(strTemp2) = False Then
-                    mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.enmActionError_Unknown, System.Reflection.MethodBase.GetCurrentMethod(), "Unable to turn on the record because the ending record number is invalid: " & strTemp2, False)
+                If IsNumeric(strEndRecord) = False Then
+                    mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.enmActionError_Unknown, System.Reflection.MethodBase.GetCurrentMethod(), "Unable to turn on the record because the ending record number is invalid: " & strEndRecord, False)
                     Exit Sub
                 End If
-                lngRange2 = CInt(strTemp2)
+                lngRange2 = CInt(strEndRecord)
 
                 ' The order is checked before the bounds, so a reversed range is reported as
                 ' reversed whatever its values.
