@@ -291,7 +291,7 @@ ErrHandler:
                     Dim intFieldType As Integer = mobjDataEng.FieldType(strTokenName, False)
                     Select Case intFieldType
                         Case FOXEnum.genmDatabaseFieldType.Boolean
-                            If Not mobjDataEng.SetFieldVal(strTokenName, CBool(blnResult), True, False) Then
+                            If Not mobjDataEng.SetFieldVal(strTokenName, blnResult, True, False) Then
                                 '   The value cannot be saved.
                                 mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.ActionFailure, System.Reflection.MethodBase.GetCurrentMethod(), "Failed to copy the Process exists result to the database field """ + strTokenName + """.", False)
                                 Exit Sub
@@ -303,7 +303,7 @@ ErrHandler:
                             If strValue.Length > intFieldSize Then
                                 strValue = Left(strValue, intFieldSize)
                             End If
-                            If Not mobjDataEng.SetFieldVal(strTokenName, CStr(strValue), True, False) Then
+                            If Not mobjDataEng.SetFieldVal(strTokenName, strValue, True, False) Then
                                 '   The value cannot be saved.
                                 mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.ActionFailure, System.Reflection.MethodBase.GetCurrentMethod(), "Failed to copy the Process exists result to the database field """ + strTokenName + """.", False)
                                 Exit Sub
@@ -312,7 +312,7 @@ ErrHandler:
                         Case 3, 4, 6, 7, 19, 20, 21
                             ' Save the result to the Database Field.
                             Dim intValue As Integer = 0
-                            If blnResult Then intValue = 1 Else intValue = CInt(False)
+                            If blnResult Then intValue = 1 Else intValue = 0
                             If Not mobjDataEng.SetFieldVal(strTokenName, intValue, True, False) Then
                                 '   The value cannot be saved.
                                 mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.ActionFailure, System.Reflection.MethodBase.GetCurrentMethod(), "Failed to copy the Process exists result to the database field """ + strTokenName + """.", False)

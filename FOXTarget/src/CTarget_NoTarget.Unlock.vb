@@ -138,7 +138,7 @@ Partial Public Class CTarget_NoTarget
                         ' 60000 ms (60 s) have passed since the timer started, or when the run is
                         ' broken or aborting. A full wait is about 60 reads before the final
                         ' check.
-                        Do While CInt(venmResponse) = CInt(FOXEnum.genmResponseCodes.genmCSPWaiting)
+                        Do While venmResponse = FOXEnum.genmResponseCodes.genmCSPWaiting
                             objKeyPress = New FOXTimer.CHighPerformanceTimer
                             objKeyPress.Pause(1000, 0)
                             objKeyPress = Nothing

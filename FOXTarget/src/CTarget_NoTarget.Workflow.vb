@@ -427,7 +427,7 @@ ErrorHandler:
                                         ' Each uploaded file adds one response string to the
                                         ' array, in the order the entries appear in the collection
                                         ' text.
-                                        jsonArray.Add(CStr(sResults))
+                                        jsonArray.Add(sResults)
                                     Else 'file failed to upload
                                         mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.iGRPSvcStartErrors, System.Reflection.MethodBase.GetCurrentMethod, mobjLanguage.Lang("TARGET_NONE_RUNWORKFLOW_ERROR_FILEUPLOADFAIL"))
                                         GoTo ExitPoint
@@ -439,7 +439,7 @@ ErrorHandler:
                         Else
                             For Each strChoiceName As String In sCollection
                                 ' Choice entries are trimmed and added as strings.
-                                jsonArray.Add(CStr(strChoiceName.Trim))
+                                jsonArray.Add(strChoiceName.Trim)
                             Next
                         End If
                         'put the list into the value
