@@ -390,7 +390,7 @@ EH:
       ' Only position value 3 uses the typed position. It must be numeric and from 2 to the
       ' current column count, because column 1 holds the Item No column. With 4 columns, 2 to 4 is
       ' accepted and 5 is rejected.
-      If enmColumnPosition = 3 Then
+      If enmColumnPosition = genmCreateListColumnColumnPosition.SpecificColumn Then
          If sColumnPosition = "" Then
             If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod, 0, "The column position field is empty", 0, genmTraceLineColor.FORCE_RED, -1)
             mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.ERROR_ACTION, MethodBase.GetCurrentMethod, "The column position field is empty.", False)
@@ -527,7 +527,7 @@ EH:
 
       ' A typed row must be from 1 to the current row count. Row 1 is also accepted when the list
       ' is empty.
-      If enmRowPosition = 3 Then
+      If enmRowPosition = genmCreateListRowRowPosition.SpecificRow Then
          If sRowPosition = "" Then
             If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod, 0, "The row position field is empty", 0, genmTraceLineColor.FORCE_RED, -1)
             mobjRunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.ERROR_ACTION, MethodBase.GetCurrentMethod, "The row position field is empty.", False)

@@ -53,7 +53,7 @@ Partial Public Class CTarget_NoTarget
      '  10 and previous, in this case use 0 - Seconds
      '*****
      If objProperties.PropertyExists("WAITUNIT") Then
-       If CInt(objProperties.Value("WAITUNIT")) = 1 Then
+       If CInt(objProperties.Value("WAITUNIT")) = genmDelayUnitsOfTime.delaytimeunitofTimeMilliseconds Then
          enmDelayUnitOfTime = genmDelayUnitsOfTime.delaytimeunitofTimeMilliseconds
          strStr = CStr(objProperties.Value("WAITMILLISECONDS"))
          ' The translated text, not the stored text, is what must pass IsNumeric.
@@ -68,7 +68,7 @@ Partial Public Class CTarget_NoTarget
          If Not mobjDiag Is Nothing Then
            If mobjDiag.IsTraceOn Then mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod, "Apply DELAY for " & CStr(dblMilliSeconds) & " Milliseconds.", 0, 0, False, genmTraceLineColor.Trace_Black, True, False, -1)
          End If
-       ElseIf CInt(objProperties.Value("WAITUNIT")) = 0 Then
+       ElseIf CInt(objProperties.Value("WAITUNIT")) = genmDelayUnitsOfTime.delaytimeunitofTimeSeconds Then
          enmDelayUnitOfTime = genmDelayUnitsOfTime.delaytimeunitofTimeSeconds
          strStr = CStr(objProperties.Value("WAITSECONDS"))
          strStr = mobjSessionSettings.Core.TranslateEntireString(strStr)
@@ -85,7 +85,7 @@ Partial Public Class CTarget_NoTarget
          ' Every unit becomes milliseconds so the loop works in one unit. For example, 1.5 s is
          ' 1500 ms.
          dblMilliSeconds *= 1000
-       ElseIf CInt(objProperties.Value("WAITUNIT")) = 2 Then
+       ElseIf CInt(objProperties.Value("WAITUNIT")) = genmDelayUnitsOfTime.delaytimeunitofTimeMinutes Then
          enmDelayUnitOfTime = genmDelayUnitsOfTime.delaytimeunitofTimeMinutes
          strStr = CStr(objProperties.Value("WAITMINUTES"))
          strStr = mobjSessionSettings.Core.TranslateEntireString(strStr)
