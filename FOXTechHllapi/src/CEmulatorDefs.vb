@@ -378,8 +378,8 @@ ErrorHandler:
         On Error GoTo ErrorHandler
 
         objEmulDef = New CEmulatorDef
-        Dim objWin32Helper As New CWinTargetHelper
-        objWin32Helper.Diag = mobjDiag
+        Dim objTargetHelper As New CWinTargetHelper
+        objTargetHelper.Diag = mobjDiag
 
         'If no specific EmulatorDef version was provided (most likely) then use the default Valrelix version
         If String.IsNullOrEmpty(strVersion) = True Then strVersion = mstrValrelixDefsVersion
@@ -409,7 +409,7 @@ ErrorHandler:
             ' Class names are passed through the helper only when they are to be verified.
             ' Otherwise they are stored empty.
             If blnVerifyDisplayClassName Then
-                objWin32Helper.NormalizeClassName(strDisplayClassName, .DisplayClassName)
+                objTargetHelper.NormalizeClassName(strDisplayClassName, .DisplayClassName)
             Else
                 .DisplayClassName = ""
             End If
@@ -419,7 +419,7 @@ ErrorHandler:
 
             .VerifyContainerClassName = blnVerifyContainerClassName
             If blnVerifyContainerClassName Then
-                objWin32Helper.NormalizeClassName(strContainerClassName, .ContainerClassName)
+                objTargetHelper.NormalizeClassName(strContainerClassName, .ContainerClassName)
             Else
                 .ContainerClassName = ""
             End If
@@ -445,7 +445,7 @@ ErrorHandler:
         On Error Resume Next
 
         objEmulDef = Nothing
-        objWin32Helper = Nothing
+        objTargetHelper = Nothing
 
         Exit Sub
 
