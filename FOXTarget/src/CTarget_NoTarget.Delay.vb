@@ -23,7 +23,7 @@ Partial Public Class CTarget_NoTarget
    Const ROUNDING_INTERVAL_MILLISECONDS As Double = 500
    Const ROUNDING_INTERVAL_SECONDS As Double = 1000
    Const ROUNDING_INTERVAL_MINUTES As Double = 30000
-   Dim strStr As String = String.Empty
+   Dim strWaitValue As String = String.Empty
    Dim enmDelayUnitOfTime As genmDelayUnitsOfTime
    Dim dblMilliSeconds As Double
    Dim dblElapsedMilliseconds As Double
@@ -55,11 +55,11 @@ Partial Public Class CTarget_NoTarget
      If objProperties.PropertyExists("WAITUNIT") Then
        If CInt(objProperties.Value("WAITUNIT")) = genmDelayUnitsOfTime.delaytimeunitofTimeMilliseconds Then
          enmDelayUnitOfTime = genmDelayUnitsOfTime.delaytimeunitofTimeMilliseconds
-         strStr = CStr(objProperties.Value("WAITMILLISECONDS"))
+         strWaitValue = CStr(objProperties.Value("WAITMILLISECONDS"))
          ' The translated text, not the stored text, is what must pass IsNumeric.
-         strStr = mobjSessionSettings.Core.TranslateEntireString(strStr)
-         If IsNumeric(strStr) Then
-           dblMilliSeconds = CDbl(strStr)
+         strWaitValue = mobjSessionSettings.Core.TranslateEntireString(strWaitValue)
+         If IsNumeric(strWaitValue) Then
+           dblMilliSeconds = CDbl(strWaitValue)
          Else
            mobjRunSettings.Error_Action.SetError(genmActionErrorType.Action_Execution_Initializaiton, System.Reflection.MethodInfo.GetCurrentMethod, "Type Mismatch: Data is the wrong type for the field (i.e. text in a numeric field).", False)
            Execute_Delay = genmExecuteReturn.glngERROR
@@ -70,10 +70,10 @@ Partial Public Class CTarget_NoTarget
          End If
        ElseIf CInt(objProperties.Value("WAITUNIT")) = genmDelayUnitsOfTime.delaytimeunitofTimeSeconds Then
          enmDelayUnitOfTime = genmDelayUnitsOfTime.delaytimeunitofTimeSeconds
-         strStr = CStr(objProperties.Value("WAITSECONDS"))
-         strStr = mobjSessionSettings.Core.TranslateEntireString(strStr)
-         If IsNumeric(strStr) Then
-           dblMilliSeconds = CDbl(strStr)
+         strWaitValue = CStr(objProperties.Value("WAITSECONDS"))
+         strWaitValue = mobjSessionSettings.Core.TranslateEntireString(strWaitValue)
+         If IsNumeric(strWaitValue) Then
+           dblMilliSeconds = CDbl(strWaitValue)
          Else
            mobjRunSettings.Error_Action.SetError(genmActionErrorType.Action_Execution_Initializaiton, System.Reflection.MethodInfo.GetCurrentMethod, "Type Mismatch: Data is the wrong type for the field (i.e. text in a numeric field).", False)
            Execute_Delay = genmExecuteReturn.glngERROR
@@ -87,10 +87,10 @@ Partial Public Class CTarget_NoTarget
          dblMilliSeconds *= 1000
        ElseIf CInt(objProperties.Value("WAITUNIT")) = genmDelayUnitsOfTime.delaytimeunitofTimeMinutes Then
          enmDelayUnitOfTime = genmDelayUnitsOfTime.delaytimeunitofTimeMinutes
-         strStr = CStr(objProperties.Value("WAITMINUTES"))
-         strStr = mobjSessionSettings.Core.TranslateEntireString(strStr)
-         If IsNumeric(strStr) Then
-           dblMilliSeconds = CDbl(strStr)
+         strWaitValue = CStr(objProperties.Value("WAITMINUTES"))
+         strWaitValue = mobjSessionSettings.Core.TranslateEntireString(strWaitValue)
+         If IsNumeric(strWaitValue) Then
+           dblMilliSeconds = CDbl(strWaitValue)
          Else
            mobjRunSettings.Error_Action.SetError(genmActionErrorType.Action_Execution_Initializaiton, System.Reflection.MethodInfo.GetCurrentMethod, "Type Mismatch: Data is the wrong type for the field (i.e. text in a numeric field).", False)
            Execute_Delay = genmExecuteReturn.glngERROR

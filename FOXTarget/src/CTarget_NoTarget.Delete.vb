@@ -205,7 +205,7 @@ ErrorHandler:
             Dim lngRows As Integer = objList.RowCount
             Dim lngColumns As Integer = objList.Columns.Count
             Dim lngRow As Integer = 0
-            Dim blnFoundEmptyCell As Boolean = False
+            Dim blnColumnEmpty As Boolean = False
             Dim lngColumn As Integer = 0
             Dim strContent As String = String.Empty
             colColumns = New List(Of String)
@@ -216,15 +216,15 @@ ErrorHandler:
                 ' every row, the list gets that one column name. With no rows at all, every column
                 ' from 2 up counts as empty. Collecting stops once only two columns would remain.
                 For lngColumn = 2 To lngColumns
-                    blnFoundEmptyCell = True
+                    blnColumnEmpty = True
                     For lngRow = 1 To lngRows
                         .GetLookupValueRowColumn(lngRow, lngColumn, strContent)
                         If Not strContent = "" Then
-                            blnFoundEmptyCell = False
+                            blnColumnEmpty = False
                             Exit For
                         End If
                     Next
-                    If blnFoundEmptyCell = True AndAlso lngColumns - colColumns.Count > 2 Then
+                    If blnColumnEmpty = True AndAlso lngColumns - colColumns.Count > 2 Then
                         ' Names are only collected here and deleted in one call after the scan, so
                         ' the column indexes stay valid while scanning.
                         colColumns.Add(objList.Columns(lngColumn).ColumnName)
