@@ -839,7 +839,7 @@ Err_Handler:
         Dim arrParts() As String
         Dim strPath As String
         Dim strFieldName As String
-        Dim strFleldNames As String
+        Dim strSourceFieldName As String
         Dim strFields As String
         Dim objAccessDAO As DAO.Field = New DAO.Field
         Dim objTableDef As DAO.TableDef = New DAO.TableDef()
@@ -898,11 +898,11 @@ Err_Handler:
             End If
             Select Case oRs.Fields(i).Type
                 Case DataTypeEnum.adBinary, DataTypeEnum.adVarBinary, DataTypeEnum.adLongVarBinary
-                    strFleldNames = ""
+                    strSourceFieldName = ""
                     ImportMsgLogs("+ Unable to import Field Name " & oRs.Fields(i).Name.ToUpper & ", due to unsupported Data Type(Binary).")
 
                 Case DataTypeEnum.adBoolean
-                    strFleldNames = oRs.Fields(i).Name
+                    strSourceFieldName = oRs.Fields(i).Name
                     objAccessDAO = objTableDef.CreateField(strFieldName, DAO.DataTypeEnum.dbBoolean)
                     objTableDef.Fields.Append(objAccessDAO)
                 ' Timestamps and variants are stored as 254-character text, the same as the
@@ -910,53 +910,53 @@ Err_Handler:
                 Case DataTypeEnum.adChar, DataTypeEnum.adDBTimeStamp, DataTypeEnum.adVariant, _
                      DataTypeEnum.adVarChar, DataTypeEnum.adLongVarChar, DataTypeEnum.adVarWChar, _
                      DataTypeEnum.adWChar, DataTypeEnum.adLongVarWChar
-                    strFleldNames = oRs.Fields(i).Name
+                    strSourceFieldName = oRs.Fields(i).Name
                     objAccessDAO = objTableDef.CreateField(strFieldName, DAO.DataTypeEnum.dbText, 254)
                     objTableDef.Fields.Append(objAccessDAO)
                 Case DataTypeEnum.adCurrency
-                    strFleldNames = oRs.Fields(i).Name
+                    strSourceFieldName = oRs.Fields(i).Name
                     objAccessDAO = objTableDef.CreateField(strFieldName, DAO.DataTypeEnum.dbCurrency)
                     objTableDef.Fields.Append(objAccessDAO)
                 Case DataTypeEnum.adDate
-                    strFleldNames = oRs.Fields(i).Name
+                    strSourceFieldName = oRs.Fields(i).Name
                     objAccessDAO = objTableDef.CreateField(strFieldName, DAO.DataTypeEnum.dbDate)
                     objTableDef.Fields.Append(objAccessDAO)
                 Case DataTypeEnum.adDecimal
-                    strFleldNames = oRs.Fields(i).Name
+                    strSourceFieldName = oRs.Fields(i).Name
                     objAccessDAO = objTableDef.CreateField(strFieldName, DAO.DataTypeEnum.dbDecimal)
                     objTableDef.Fields.Append(objAccessDAO)
                 Case DataTypeEnum.adDouble
-                    strFleldNames = oRs.Fields(i).Name
+                    strSourceFieldName = oRs.Fields(i).Name
                     objAccessDAO = objTableDef.CreateField(strFieldName, DAO.DataTypeEnum.dbDouble)
                     objTableDef.Fields.Append(objAccessDAO)
                 ' All integer types, including 64-bit, map to a DAO Long.
                 Case DataTypeEnum.adSmallInt, DataTypeEnum.adTinyInt, DataTypeEnum.adUnsignedTinyInt, _
                          DataTypeEnum.adBigInt, DataTypeEnum.adInteger
-                    strFleldNames = oRs.Fields(i).Name
+                    strSourceFieldName = oRs.Fields(i).Name
                     objAccessDAO = objTableDef.CreateField(strFieldName, DAO.DataTypeEnum.dbLong)
                     objTableDef.Fields.Append(objAccessDAO)
                 Case DataTypeEnum.adGUID
-                    strFleldNames = oRs.Fields(i).Name
+                    strSourceFieldName = oRs.Fields(i).Name
                     objAccessDAO = objTableDef.CreateField(strFieldName, DAO.DataTypeEnum.dbGUID)
                     objTableDef.Fields.Append(objAccessDAO)
                 ' Numeric maps to Double, while Decimal keeps dbDecimal.
                 Case DataTypeEnum.adNumeric
-                    strFleldNames = oRs.Fields(i).Name
+                    strSourceFieldName = oRs.Fields(i).Name
                     objAccessDAO = objTableDef.CreateField(strFieldName, DAO.DataTypeEnum.dbDouble)
                     objTableDef.Fields.Append(objAccessDAO)
                 Case DataTypeEnum.adSingle
-                    strFleldNames = oRs.Fields(i).Name
+                    strSourceFieldName = oRs.Fields(i).Name
                     objAccessDAO = objTableDef.CreateField(strFieldName, DAO.DataTypeEnum.dbSingle)
                     objTableDef.Fields.Append(objAccessDAO)
                 Case Else
-                    strFleldNames = ""
+                    strSourceFieldName = ""
                     ImportMsgLogs("+ Unable to import Field Name " & oRs.Fields(i).Name.ToUpper & ", due to unsupported Data Type (" & CInt(oRs.Fields(i).Type) & ").")
 
             End Select
             ' Only columns that got a destination field are recorded, which keeps strFields
             ' aligned one-to-one with objTableDef.Fields.
-            If strFleldNames <> "" Then
-                strFields = strFields & ";" & strFleldNames
+            If strSourceFieldName <> "" Then
+                strFields = strFields & ";" & strSourceFieldName
             End If
 
 
@@ -968,7 +968,7 @@ Err_Handler:
         ' Opens the table just appended, using the same name it was created with.
         recTemp = dbTemp.OpenRecordset(Mid(strFileName, InStrRev(strFileName, "\", , CompareMethod.Text) + 1))
 
-        strFleldNames = ""
+        strSourceFieldName = ""
         With oRs
 
             If Not .BOF Then .MoveFirst()
@@ -978,15 +978,15 @@ Err_Handler:
                     ' arrParts holds the source column names in the order their fields were
                     ' appended to the table definition, so index i names the recordset column
                     ' behind recTemp.Fields(i). Skipped columns appear in neither list.
-                    strFleldNames = arrParts(i)
+                    strSourceFieldName = arrParts(i)
                     ' Null source values are left unset on the new record.
-                    If oRs.Fields(strFleldNames).Value IsNot Nothing AndAlso Not IsDBNull(oRs.Fields(strFleldNames).Value) Then
+                    If oRs.Fields(strSourceFieldName).Value IsNot Nothing AndAlso Not IsDBNull(oRs.Fields(strSourceFieldName).Value) Then
                         ' Type 10 is DAO's text type. Values are cut to 254 characters to fit the
                         ' width every text field is created with.
                         If recTemp.Fields(i).Type = 10 Then
-                            recTemp.Fields(i).Value = Mid$(CStr(oRs.Fields(strFleldNames).Value), 1, 254)
+                            recTemp.Fields(i).Value = Mid$(CStr(oRs.Fields(strSourceFieldName).Value), 1, 254)
                         Else
-                            recTemp.Fields(i).Value = oRs.Fields(strFleldNames).Value
+                            recTemp.Fields(i).Value = oRs.Fields(strSourceFieldName).Value
                         End If
                     End If
 
@@ -1000,7 +1000,7 @@ Err_Handler:
 
 Exit_Handler:
         On Error Resume Next
-        strFleldNames = vbNullString
+        strSourceFieldName = vbNullString
         strPath = vbNullString
         strFields = vbNullString
         arrParts = New String(0) {}

@@ -884,8 +884,8 @@ Err_:
 
                         ParsingDefinitions(intCol).Start = Len(aryTokens(intCol)) + ParsingDefinitions(intCol - 1).Start
                         'Increment the start of the parsing definitions after to account for the increase in col length
-                        For intAjustParseDef As Integer = (intCol + 1) To ParsingDefinitions.Count - 1
-                            ParsingDefinitions(intAjustParseDef).Start += intAddLength
+                        For intAdjustParseDef As Integer = (intCol + 1) To ParsingDefinitions.Count - 1
+                            ParsingDefinitions(intAdjustParseDef).Start += intAddLength
                         Next
 
                         'Used to track the record Lengths to be used later in detail.
@@ -2705,7 +2705,7 @@ Err_:
         Dim intFieldCount As Integer
         Dim intParseCount As Integer
         Dim objParsingDefn As CParsingDefinition
-        Dim objFieldDefition As CFieldDefinition
+        Dim objFieldDefinition As CFieldDefinition
         Dim intIndex As Integer
         Dim strDrive As String = ""
         Dim strPath As String = ""
@@ -2976,14 +2976,14 @@ Err_:
 
                 intFieldCount = CInt(objWin32Helper.GetPrivateProfileString("General", "CreationFieldCount", "0", strTemplateFilepath))
                 For intIndex = 1 To intFieldCount
-                    objFieldDefition = New CFieldDefinition
-                    With objFieldDefition
+                    objFieldDefinition = New CFieldDefinition
+                    With objFieldDefinition
                         .Name = objWin32Helper.GetPrivateProfileString("C" & CStr(intIndex), "Name", "", strTemplateFilepath)
                         .Length = CInt(objWin32Helper.GetPrivateProfileString("C" & CStr(intIndex), "Length", "", strTemplateFilepath))
                         .Type = CInt(objWin32Helper.GetPrivateProfileString("C" & CStr(intIndex), "Type", "", strTemplateFilepath))
                         .Enabled = CBool(objWin32Helper.GetPrivateProfileString("C" & CStr(intIndex), "Enabled", "", strTemplateFilepath))
                     End With
-                    Me.mlstCreationDefinitions.Add(objFieldDefition)
+                    Me.mlstCreationDefinitions.Add(objFieldDefinition)
                 Next
 
 
