@@ -60,13 +60,13 @@ Public Class CCredential
 
         ' Deserialize the class-level field values from the specified SerializationInfo.
 
-        Dim strEntry As System.Runtime.Serialization.SerializationEntry
+        Dim objEntry As System.Runtime.Serialization.SerializationEntry
         ' The loop walks the entries actually present instead of fetching each key. A stream
         ' lacking a key does not throw; that member keeps its initial value: False and empty for
         ' the linked-project pair, Nothing for the other strings and for mdicFields.
-        For Each strEntry In info
+        For Each objEntry In info
 
-            Select Case strEntry.Name
+            Select Case objEntry.Name
 
                 Case mstrKEY_GUID
 

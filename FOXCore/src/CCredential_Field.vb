@@ -93,12 +93,12 @@ ErrorHandler:
 
         ' Deserialize the class-level field values from the specified SerializationInfo.
 
-        Dim strEntry As System.Runtime.Serialization.SerializationEntry
+        Dim objEntry As System.Runtime.Serialization.SerializationEntry
         ' Entries whose key is absent keep String.Empty from the field initializers, never
         ' Nothing.
-        For Each strEntry In info
+        For Each objEntry In info
 
-            Select Case strEntry.Name
+            Select Case objEntry.Name
 
                 Case mstrKEY_GUID
 

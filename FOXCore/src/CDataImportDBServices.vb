@@ -286,7 +286,7 @@ Err_Handler:
         Dim lngConHandle As IntPtr
         Dim strDriver As String
         Dim strSBuf As String
-        Dim lngsbuflen As Short
+        Dim intSBufLen As Short
 
         Dim lngStrIndex1 As Integer
         Dim lngStrIndex2 As Integer
@@ -306,12 +306,12 @@ Err_Handler:
         Dim SBuf As New System.Text.StringBuilder
         SBuf.Append(strSBuf)
         ' The first call passes an empty buffer so the driver reports the needed length in
-        ' lngsbuflen. The second call uses a buffer of that length plus two null characters.
-        mobjWin32Helper.Win32APIHelper.SQLBrowseConnectHelper(lngConHandle, strDriver, Len(strDriver), SBuf, Len(strSBuf), lngsbuflen)
-        strSBuf = New String(Convert.ToChar(0), lngsbuflen + 2)
+        ' intSBufLen. The second call uses a buffer of that length plus two null characters.
+        mobjWin32Helper.Win32APIHelper.SQLBrowseConnectHelper(lngConHandle, strDriver, Len(strDriver), SBuf, Len(strSBuf), intSBufLen)
+        strSBuf = New String(Convert.ToChar(0), intSBufLen + 2)
         SBuf.Clear()
         SBuf.Append(strSBuf)
-        mobjWin32Helper.Win32APIHelper.SQLBrowseConnectHelper(lngConHandle, strDriver, Len(strDriver), SBuf, Len(strSBuf), lngsbuflen)
+        mobjWin32Helper.Win32APIHelper.SQLBrowseConnectHelper(lngConHandle, strDriver, Len(strDriver), SBuf, Len(strSBuf), intSBufLen)
         strSBuf = SBuf.ToString
         ' The server names are the text between the first "{" and the first "}". For example,
         ' "Server={A,B}" yields "A,B".
@@ -534,8 +534,8 @@ Err_Handler:
 
             Dim strDBs As String = String.Empty
             Dim strParts() As String
-            Dim rsSQLServers As MySql.Data.MySqlClient.MySqlCommand
-            Dim MYSqldrSQLServers As MySql.Data.MySqlClient.MySqlDataReader
+            Dim objCommand As MySql.Data.MySqlClient.MySqlCommand
+            Dim objReader As MySql.Data.MySqlClient.MySqlDataReader
 
             On Error GoTo Err_Handler
 
@@ -544,14 +544,14 @@ Err_Handler:
                 oConnection.Open()
             End If
 
-            rsSQLServers = New MySql.Data.MySqlClient.MySqlCommand("SHOW DATABASES", oConnection)
+            objCommand = New MySql.Data.MySqlClient.MySqlCommand("SHOW DATABASES", oConnection)
 
-            MYSqldrSQLServers = rsSQLServers.ExecuteReader
+            objReader = objCommand.ExecuteReader
 
             strDBs = ""
-            If MYSqldrSQLServers.HasRows Then
-                While MYSqldrSQLServers.Read
-                    strDBs = CType(MYSqldrSQLServers.Item(0), String) & ";" & strDBs
+            If objReader.HasRows Then
+                While objReader.Read
+                    strDBs = CType(objReader.Item(0), String) & ";" & strDBs
                 End While
             End If
             strDBs = Left$(strDBs, Len(strDBs) - 1)
@@ -563,9 +563,9 @@ Exit_Handler:
             strParts = New String(0) {}
 
             ' Only the reader is closed; the connection stays open.
-            If MYSqldrSQLServers IsNot Nothing Then
-                MYSqldrSQLServers.Close()
-                MYSqldrSQLServers = Nothing
+            If objReader IsNot Nothing Then
+                objReader.Close()
+                objReader = Nothing
             End If
             Exit Function
 
@@ -664,36 +664,36 @@ Err_Handler:
             Dim arrFoundNames() As String = Nothing
             Dim strCustomerNames As String = String.Empty
             Dim strSQL As String = String.Empty
-            Dim rsSQLServers As MySql.Data.MySqlClient.MySqlCommand
-            Dim MyqsldrSQLServers As MySql.Data.MySqlClient.MySqlDataReader
+            Dim objCommand As MySql.Data.MySqlClient.MySqlCommand
+            Dim objReader As MySql.Data.MySqlClient.MySqlDataReader
 
 
             On Error GoTo Err_Handler
 
             ' The database name is backtick-quoted with backticks doubled. USE changes the
             ' connection's default database, and that setting remains after this call.
-            rsSQLServers = New MySql.Data.MySqlClient.MySqlCommand("Use `" & Replace(strDBName, "`", "``") & "`", oConnection)
-            rsSQLServers.ExecuteNonQuery()
-            MyqsldrSQLServers = New MySql.Data.MySqlClient.MySqlCommand("SHOW FULL TABLES IN `" & Replace(strDBName, "`", "``") & "` WHERE TABLE_TYPE LIKE 'BASE TABLE'", oConnection).ExecuteReader
+            objCommand = New MySql.Data.MySqlClient.MySqlCommand("Use `" & Replace(strDBName, "`", "``") & "`", oConnection)
+            objCommand.ExecuteNonQuery()
+            objReader = New MySql.Data.MySqlClient.MySqlCommand("SHOW FULL TABLES IN `" & Replace(strDBName, "`", "``") & "` WHERE TABLE_TYPE LIKE 'BASE TABLE'", oConnection).ExecuteReader
 
-            If MyqsldrSQLServers.HasRows Then
-                While MyqsldrSQLServers.Read
-                    strCustomerNames = "~T~" & CType(MyqsldrSQLServers.Item(0), String) & ";" & strCustomerNames
+            If objReader.HasRows Then
+                While objReader.Read
+                    strCustomerNames = "~T~" & CType(objReader.Item(0), String) & ";" & strCustomerNames
                 End While
             End If
 
             ' The reader must be closed before the next command runs on the same connection.
-            MyqsldrSQLServers.Close()
+            objReader.Close()
             ' Views are read after tables and also put in front, so all "~V~" entries come before
             ' the "~T~" entries.
-            MyqsldrSQLServers = New MySql.Data.MySqlClient.MySqlCommand("SHOW FULL TABLES IN `" & Replace(strDBName, "`", "``") & "` WHERE TABLE_TYPE LIKE 'VIEW'", oConnection).ExecuteReader
+            objReader = New MySql.Data.MySqlClient.MySqlCommand("SHOW FULL TABLES IN `" & Replace(strDBName, "`", "``") & "` WHERE TABLE_TYPE LIKE 'VIEW'", oConnection).ExecuteReader
 
-            If MyqsldrSQLServers.HasRows Then
-                While MyqsldrSQLServers.Read
-                    strCustomerNames = "~V~" & CType(MyqsldrSQLServers.Item(0), String) & ";" & strCustomerNames
+            If objReader.HasRows Then
+                While objReader.Read
+                    strCustomerNames = "~V~" & CType(objReader.Item(0), String) & ";" & strCustomerNames
                 End While
             End If
-            MyqsldrSQLServers.Close()
+            objReader.Close()
 
             ' With no tables or views the function returns Nothing.
             If strCustomerNames.Trim <> "" Then
@@ -706,10 +706,10 @@ Exit_Handler:
             strCustomerNames = vbNullString
             arrFoundNames = New String(0) {}
 
-            If MyqsldrSQLServers IsNot Nothing Then
+            If objReader IsNot Nothing Then
                 ' After an error the reader may still be open, so it is closed here.
-                If MyqsldrSQLServers.IsClosed = False Then MyqsldrSQLServers.Close()
-                MyqsldrSQLServers = Nothing
+                If objReader.IsClosed = False Then objReader.Close()
+                objReader = Nothing
             End If
             Exit Function
 
@@ -858,13 +858,13 @@ Err_Handler:
         strFileName = Replace(strFileName.Trim, "/", "\", , , CompareMethod.Text)
 
 
-        Dim DBE As DAO.DBEngine
+        Dim objDBEngine As DAO.DBEngine
         Dim wsTemp As DAO.Workspace
-        DBE = New DAO.DBEngine
+        objDBEngine = New DAO.DBEngine
         ' The folder is opened as a dBASE III database and the file name becomes the table name.
         ' For example, "C:\out\cust.dbf" gives folder "C:\out" and table "cust.dbf".
         strPath = Left$(strFileName, InStrRev(strFileName, "\", , CompareMethod.Text) - 1)
-        wsTemp = DBE.CreateWorkspace("Temp", "ADMIN", "")
+        wsTemp = objDBEngine.CreateWorkspace("Temp", "ADMIN", "")
         dbTemp = wsTemp.OpenDatabase(strPath, False, False, "dBASE III;")
         objTableDef = dbTemp.CreateTableDef(Mid(strFileName, InStrRev(strFileName, "\", , CompareMethod.Text) + 1))
         ' Rename numbering restarts at 1 for each export.

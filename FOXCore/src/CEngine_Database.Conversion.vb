@@ -366,7 +366,7 @@ Err_:
         Dim lngLength As Integer
         Dim lngNumOutputTable As Integer
 
-        Dim yintField() As DAO.Field
+        Dim aryFields() As DAO.Field
         Dim OWorkspace As DAO.Workspace
         Dim DataB As DAO.Database
         Dim minRs As DAO.Recordset
@@ -374,7 +374,7 @@ Err_:
         Dim outDB As DAO.Database
         Dim outrs As DAO.Recordset
         Dim NewTable As DAO.TableDef
-        Dim myVbtDBEngine As DAO.DBEngine
+        Dim objDBEngine As DAO.DBEngine
 
         Dim lngNumber As Integer
         Dim strDescription As String
@@ -391,14 +391,14 @@ Err_:
         strProcess = "Initializing - "
 
         ConvertSpreadsheet = False
-        myVbtDBEngine = New DAO.DBEngine
+        objDBEngine = New DAO.DBEngine
         SheetName = SheetName.Trim()
         strOutputFileName = strOutputFileName.Trim()
-        OWorkspace = myVbtDBEngine.CreateWorkspace("Temp", "ADMIN", "")
+        OWorkspace = objDBEngine.CreateWorkspace("Temp", "ADMIN", "")
         DataB = OWorkspace.OpenDatabase(SourcePath, False, False, Connect)
         minRs = DataB.OpenRecordset(SheetName, DAO.RecordsetTypeEnum.dbOpenDynaset)
         NewTable = DataB.TableDefs(SheetName)
-        outWSpace = myVbtDBEngine.CreateWorkspace("Temp", "ADMIN", "")
+        outWSpace = objDBEngine.CreateWorkspace("Temp", "ADMIN", "")
         outDB = OWorkspace.OpenDatabase(strOutputPath, False, False, "dBASE III;")
         'Note: dao seems to have a problem with the "+" operator. Thus the odd use below.
         lngNumOutputTable = NewTable.Fields.Count
@@ -406,10 +406,10 @@ Err_:
         ' ReDim gives indexes 0 to lngNumOutputTable, one more than the column count. Each
         ' bookkeeping field below grows the array with ReDim Preserve, which keeps the fields
         ' already created.
-        ReDim yintField(lngNumOutputTable)
+        ReDim aryFields(lngNumOutputTable)
 
         For lngCount = 0 To lngNumOutputTable
-            yintField(lngCount) = New DAO.Field
+            aryFields(lngCount) = New DAO.Field
         Next
 
         Dim NewNewTable As New DAO.TableDef
@@ -470,11 +470,11 @@ Err_:
             ' dBASE field names hold at most ten characters, so "CUSTOMER_NAME" becomes
             ' "CUSTOMER_N". The bookkeeping checks below compare these shortened names, and each
             ' bookkeeping name fits in ten characters.
-            yintField(lngCount).Name = Left$(NewTable.Fields(lngCount).Name, 10)
+            aryFields(lngCount).Name = Left$(NewTable.Fields(lngCount).Name, 10)
             ' Kept for the messages in Err_, which name the field being handled when the failure
             ' happened.
-            strFieldName = yintField(lngCount).Name
-            Select Case yintField(lngCount).Name.ToUpper
+            strFieldName = aryFields(lngCount).Name
+            Select Case aryFields(lngCount).Name.ToUpper
                 Case "ADDED"
                     blnNoAdded = False
                 Case "LOGTEXT"
@@ -488,15 +488,15 @@ Err_:
                 ' With trimming, text fields start at size 1 and only grow in the sizing pass.
                 ' Other types keep their source size.
                 If TrimFields <> 0 Then
-                    yintField(lngCount).Size = 1
+                    aryFields(lngCount).Size = 1
                 Else
-                    yintField(lngCount).Size = NewTable.Fields(lngCount).Size
+                    aryFields(lngCount).Size = NewTable.Fields(lngCount).Size
                 End If
             Else
-                yintField(lngCount).Size = NewTable.Fields(lngCount).Size
+                aryFields(lngCount).Size = NewTable.Fields(lngCount).Size
             End If
-            yintField(lngCount).Type = NewTable.Fields(lngCount).Type
-            NewNewTable.Fields.Append(yintField(lngCount))
+            aryFields(lngCount).Type = NewTable.Fields(lngCount).Type
+            NewNewTable.Fields.Append(aryFields(lngCount))
             If ABORT = True Then
                 If Not minRs Is Nothing Then
                     minRs.Close()
@@ -554,12 +554,12 @@ Err_:
             ' After the field loops lngCount equals lngNumOutputTable, so appended fields go into
             ' the array after the source columns.
             lngCount = lngCount + 1
-            ReDim Preserve yintField(lngCount)
-            yintField(lngCount) = New DAO.Field
-            yintField(lngCount).Name = "LOGTEXT"
-            yintField(lngCount).Size = 30
-            yintField(lngCount).Type = DAO.DataTypeEnum.dbText
-            NewNewTable.Fields.Append(yintField(lngCount))
+            ReDim Preserve aryFields(lngCount)
+            aryFields(lngCount) = New DAO.Field
+            aryFields(lngCount).Name = "LOGTEXT"
+            aryFields(lngCount).Size = 30
+            aryFields(lngCount).Type = DAO.DataTypeEnum.dbText
+            NewNewTable.Fields.Append(aryFields(lngCount))
         End If
 
 
@@ -567,35 +567,35 @@ Err_:
         If mblnMgrDatabase Then
             If blnModifyDB Then
                 lngCount = lngCount + 1
-                ReDim Preserve yintField(lngCount)
-                yintField(lngCount) = New DAO.Field
-                yintField(lngCount).Name = "RPA_RESULT"
-                yintField(lngCount).Size = 254
-                yintField(lngCount).Type = DAO.DataTypeEnum.dbText
-                NewNewTable.Fields.Append(yintField(lngCount))
+                ReDim Preserve aryFields(lngCount)
+                aryFields(lngCount) = New DAO.Field
+                aryFields(lngCount).Name = "RPA_RESULT"
+                aryFields(lngCount).Size = 254
+                aryFields(lngCount).Type = DAO.DataTypeEnum.dbText
+                NewNewTable.Fields.Append(aryFields(lngCount))
             End If
         End If
 
         If blnNoAdded Then
             lngCount = lngCount + 1
-            ReDim Preserve yintField(lngCount)
-            yintField(lngCount) = New DAO.Field
-            yintField(lngCount).Name = "ADDED"
-            yintField(lngCount).Size = 1
-            yintField(lngCount).Type = DAO.DataTypeEnum.dbText
-            NewNewTable.Fields.Append(yintField(lngCount))
+            ReDim Preserve aryFields(lngCount)
+            aryFields(lngCount) = New DAO.Field
+            aryFields(lngCount).Name = "ADDED"
+            aryFields(lngCount).Size = 1
+            aryFields(lngCount).Type = DAO.DataTypeEnum.dbText
+            NewNewTable.Fields.Append(aryFields(lngCount))
         End If
 
         If blnAddField Then
             lngCount = lngCount + 1
-            ReDim Preserve yintField(lngCount)
-            yintField(lngCount) = New DAO.Field
-            yintField(lngCount).Name = "RECORDNMBR"
-            yintField(lngCount).Size = 8
+            ReDim Preserve aryFields(lngCount)
+            aryFields(lngCount) = New DAO.Field
+            aryFields(lngCount).Name = "RECORDNMBR"
+            aryFields(lngCount).Size = 8
             ' The record number field must exist and it must be a string otherwise different DBF
             ' output may cause the application to fail.
-            yintField(lngCount).Type = DAO.DataTypeEnum.dbText
-            NewNewTable.Fields.Append(yintField(lngCount))
+            aryFields(lngCount).Type = DAO.DataTypeEnum.dbText
+            NewNewTable.Fields.Append(aryFields(lngCount))
         End If
 
         ' The target holds the source columns first, then LOGTEXT, RPA_RESULT, ADDED and

@@ -368,7 +368,7 @@ ErrHnd:
     End Sub
     Public Function MarkedRecords() As Integer
         'NOTE: Returns the number of marked records.
-        Dim blnIsMainThread As Integer = Thread.CurrentThread.ManagedThreadId
+        Dim intThreadID As Integer = Thread.CurrentThread.ManagedThreadId
 
         Dim intTotalRecords As Integer = 0
         Dim intStartingRec As Integer = 1
@@ -391,7 +391,7 @@ ErrHnd:
         If mobjDiag IsNot Nothing Then
             If mobjDiag.IsTraceOn Then
                 mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(),
-                                "intTotalRecords = " & intTotalRecords, , , , , , , blnIsMainThread)
+                                "intTotalRecords = " & intTotalRecords, , , , , , , intThreadID)
             End If
         End If
 
@@ -401,7 +401,7 @@ ErrHnd:
         If mobjDiag IsNot Nothing Then
             If mobjDiag.IsTraceOn Then
                 mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(),
-                                "GetTotalUnmarkedRecords(" & intStartingRec & "," & intTotalRecords & ") = " & intUnmarkedRecords, , , , , , , blnIsMainThread)
+                                "GetTotalUnmarkedRecords(" & intStartingRec & "," & intTotalRecords & ") = " & intUnmarkedRecords, , , , , , , intThreadID)
             End If
         End If
 
@@ -412,7 +412,7 @@ ErrHnd:
         If mobjDiag IsNot Nothing Then
             If mobjDiag.IsTraceOn Then
                 mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(),
-                                "intMarkedRecords = " & intMarkedRecords, , , , , , , blnIsMainThread)
+                                "intMarkedRecords = " & intMarkedRecords, , , , , , , intThreadID)
             End If
         End If
 

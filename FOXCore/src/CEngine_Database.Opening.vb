@@ -1039,10 +1039,10 @@ Partial Public Class CEngine_Database
               objTempDatabase = objTempWorkspace.OpenDatabase(strFilePath, False, False, strConnect)
 
               ' Add the new table to the existing database file
-              Dim trickyDBs As Microsoft.Office.Interop.Access.Dao.TableDefs = objTempDatabase.TableDefs
-              trickyDBs.Append(odbNewTableDef)
-              trickyDBs.Refresh()
-              trickyDBs = Nothing
+              Dim objTableDefs As Microsoft.Office.Interop.Access.Dao.TableDefs = objTempDatabase.TableDefs
+              objTableDefs.Append(odbNewTableDef)
+              objTableDefs.Refresh()
+              objTableDefs = Nothing
 
               ' The source is reopened with the same recordset type as the first open, so a type
               ' chosen by the 3219 retries is kept.

@@ -2402,9 +2402,9 @@ Err_:
 
 
             On Error GoTo Err_
-            Dim intarray As Integer = 0
+            Dim intColumn As Integer = 0
             Dim lngCurrentRecord As Integer = 0
-            Dim vntFieldValue As String = String.Empty
+            Dim strFieldValue As String = String.Empty
             Dim drDataRow As DataRow
             With rsResults
                 ' No rows raises NoRecords, and the column list and creation definitions built
@@ -2424,19 +2424,19 @@ Err_:
                     ' Values are read by the creation definition's name and written by position,
                     ' so definition i must describe RecordSet column i. DBNull becomes an empty
                     ' string and Text values are trimmed.
-                    For intarray = 0 To rsResults.FieldCount - 1
+                    For intColumn = 0 To rsResults.FieldCount - 1
                         'Added check if type is text trim empty spaces from
                         'each end of the string
-                        If IsDBNull(rsResults(mlstCreationDefinitions(intarray).Name)) Then
-                            vntFieldValue = ""
+                        If IsDBNull(rsResults(mlstCreationDefinitions(intColumn).Name)) Then
+                            strFieldValue = ""
                         Else
-                            vntFieldValue = rsResults(mlstCreationDefinitions(intarray).Name)
+                            strFieldValue = rsResults(mlstCreationDefinitions(intColumn).Name)
                         End If
 
-                        If mlstCreationDefinitions(intarray).Type = genmFTDataTypes.ftdText Then
-                            drDataRow(intarray) = Trim(vntFieldValue)
+                        If mlstCreationDefinitions(intColumn).Type = genmFTDataTypes.ftdText Then
+                            drDataRow(intColumn) = Trim(strFieldValue)
                         Else
-                            drDataRow(intarray) = vntFieldValue
+                            drDataRow(intColumn) = strFieldValue
                         End If
                     Next
 
@@ -3235,35 +3235,35 @@ Err_:
             Dim blnStillNumberType As Boolean = True
             Dim blnStillBooleanType As Boolean = True
             For intRow = 0 To mobjRecordSet.Rows.Count - 1
-                Dim strValue As Object = Me.mobjRecordSet.Rows(intRow)(intCounter)
+                Dim objValue As Object = Me.mobjRecordSet.Rows(intRow)(intCounter)
 
 
-                If String.IsNullOrEmpty(strValue.ToString) Then
+                If String.IsNullOrEmpty(objValue.ToString) Then
                     'Validate that Empty fields in CSV/SDF are empty fields
                     If mvenmDatabaseType = genmDataSourceType.dstCSV OrElse mvenmDatabaseType = genmDataSourceType.dstSDF Then
                         blnStillDateType = False
                         blnStillNumberType = False
                         blnStillBooleanType = False
-                        strValue = ""
+                        objValue = ""
                     End If
                 Else
                     If blnStillDateType Then
                         Dim dtTest As Date
-                        If Not Date.TryParse(strValue.ToString, dtTest) Then
+                        If Not Date.TryParse(objValue.ToString, dtTest) Then
                             blnStillDateType = False
                         End If
                         'IsDate is a lot slower than .TryParse
                     End If
 
                     If blnStillNumberType Then
-                        If Not IsNumeric(strValue.ToString) Then
+                        If Not IsNumeric(objValue.ToString) Then
                             blnStillNumberType = False
                         End If
                     End If
 
                     If blnStillBooleanType Then
                         Dim blnTest As Boolean
-                        If Not Boolean.TryParse(strValue.ToString, blnTest) Then
+                        If Not Boolean.TryParse(objValue.ToString, blnTest) Then
                             blnStillBooleanType = False
                         End If
                     End If

@@ -766,13 +766,13 @@ Err_:
 
         If blnAsString Then
             If mvenmVariableDataType = FOXEnum.genmVariableDataType.gintVTypeDate Then
-                Dim date_ As Date = CDate(ValueProperty())
+                Dim datValue As Date = CDate(ValueProperty())
                 ' A date whose time is exactly 00:00:00 comes back as the short date only. Any
                 ' other time gives date and time. Milliseconds are not looked at.
-                If date_.Hour = 0 AndAlso date_.Minute = 0 AndAlso date_.Second = 0 Then
-                    Value = date_.ToShortDateString()
+                If datValue.Hour = 0 AndAlso datValue.Minute = 0 AndAlso datValue.Second = 0 Then
+                    Value = datValue.ToShortDateString()
                 Else
-                    Value = date_.ToString()
+                    Value = datValue.ToString()
                 End If
             Else
                 Value = ValueProperty().ToString()

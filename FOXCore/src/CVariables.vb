@@ -433,12 +433,12 @@ ExitProc:
         On Error Resume Next
         Exit Function
 ErrorTrap:
-        Dim x As Integer = Err.Number
-        Dim y As String = Err.Description
+        Dim intErrNumber As Integer = Err.Number
+        Dim strErrDescription As String = Err.Description
         If mobjDiag IsNot Nothing Then
-            If mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, x, y)
+            If mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, intErrNumber, strErrDescription)
         End If
-        MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, x, y)
+        MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, intErrNumber, strErrDescription)
         Resume Next
     End Function
     Public Function RetrieveVariableValue(
