@@ -785,23 +785,23 @@ Err_:
         Dim intIndex As Integer
         Dim aryTokens() As String = Nothing
         Dim objChar As Char
-        Dim intDelimCode As genmOpenData_Delimiter
+        Dim enmDelimCode As genmOpenData_Delimiter
         Dim intFieldWidth As Integer
 
         intColTotal = 0
         Select Case Delimiter
             Case ","
-                intDelimCode = genmOpenData_Delimiter.odlmComma
+                enmDelimCode = genmOpenData_Delimiter.odlmComma
             Case "|"
-                intDelimCode = genmOpenData_Delimiter.odlmPipe
+                enmDelimCode = genmOpenData_Delimiter.odlmPipe
             Case ";"
-                intDelimCode = genmOpenData_Delimiter.odlmSemiColon
+                enmDelimCode = genmOpenData_Delimiter.odlmSemiColon
             Case " "
-                intDelimCode = genmOpenData_Delimiter.odlmSpace
+                enmDelimCode = genmOpenData_Delimiter.odlmSpace
             Case vbTab
-                intDelimCode = genmOpenData_Delimiter.odlmTab
+                enmDelimCode = genmOpenData_Delimiter.odlmTab
             Case Else
-                intDelimCode = genmOpenData_Delimiter.odlmOtherChar
+                enmDelimCode = genmOpenData_Delimiter.odlmOtherChar
         End Select
 
         Dim intFileWidth As Integer
@@ -810,7 +810,7 @@ Err_:
         Dim strNewRecord As String
 
         'After legalizing field names for CSV records set the aryTokens to the parsed array.
-        intColTotal = objWin32Helper.DelimitedtoFixed(aryCSV(0), aryTokens, intDelimCode, Delimiter)
+        intColTotal = objWin32Helper.DelimitedtoFixed(aryCSV(0), aryTokens, enmDelimCode, Delimiter)
 
         ' The column count comes from the first line only, which is the header when
         ' FieldNamesProvided. DelimitedtoFixed returns tokens at indexes 1 to n, so index 0 is
@@ -859,7 +859,7 @@ Err_:
         ' empty values and extra columns are dropped.
         For intRow = 0 To mintTotalRecords
             'After legalizing field names for CSV records set the aryTokens to the parsed array.
-            objWin32Helper.DelimitedtoFixed(aryCSV(intRow), aryTokens, intDelimCode, Delimiter)
+            objWin32Helper.DelimitedtoFixed(aryCSV(intRow), aryTokens, enmDelimCode, Delimiter)
             'Append to the array empty elements for columns if needed.
             ReDim Preserve aryTokens(ParsingDefinitions.Count)
 
@@ -960,7 +960,7 @@ Err_:
         Dim lngCount As Integer = 0
 
         Dim strFieldName As String = String.Empty
-        Dim genmDataType As genmFTDataTypes
+        Dim enmDataType As genmFTDataTypes
         Dim strDataValue As String = String.Empty
         Dim objFieldDefinition As CFieldDefinition = Nothing
         Dim lngColumnLoopIndex As Integer = 0
@@ -1101,7 +1101,7 @@ Err_:
                         Dim objValue As Object = (objUsedRange.Cells(lngRowIndex + 1, intColumn + 1))
 
                         ' NumberFormat is read late-bound through Object.
-                        genmDataType = GetExcelType(objValue.NumberFormat.ToString)
+                        enmDataType = GetExcelType(objValue.NumberFormat.ToString)
                         strDataValue = objUsedRange.Cells(lngRowIndex + 1, intColumn + 1).Value
                         If strDataValue Is Nothing Then
                             strDataValue = String.Empty
@@ -1122,15 +1122,15 @@ Err_:
                             ' Text holding TRUE or FALSE becomes Boolean, and a number format over
                             ' a non-number becomes Text. A Boolean format over anything but TRUE,
                             ' FALSE or blank also becomes Text.
-                            If genmDataType = genmFTDataTypes.ftdText Then
+                            If enmDataType = genmFTDataTypes.ftdText Then
                                 If (strDataValue.ToUpper = "FALSE") OrElse (strDataValue.ToUpper = "TRUE") Then
-                                    genmDataType = genmFTDataTypes.ftdBoolean
+                                    enmDataType = genmFTDataTypes.ftdBoolean
                                 End If
-                            ElseIf genmDataType = genmFTDataTypes.ftdNumeric OrElse genmDataType = genmFTDataTypes.ftdNumber Then
+                            ElseIf enmDataType = genmFTDataTypes.ftdNumeric OrElse enmDataType = genmFTDataTypes.ftdNumber Then
                                 If Not IsNumeric(strDataValue) Then
-                                    genmDataType = genmFTDataTypes.ftdText
+                                    enmDataType = genmFTDataTypes.ftdText
                                 End If
-                            ElseIf genmDataType = genmFTDataTypes.ftdDate Then
+                            ElseIf enmDataType = genmFTDataTypes.ftdDate Then
                                 ' Date cells are stored as the string form of the cell value. A
                                 ' date-formatted value that is not a date stays Date only if it
                                 ' begins with "/".
@@ -1138,12 +1138,12 @@ Err_:
                                     mobjRecordSet.Rows(mobjRecordSet.Rows.Count - 1).Item(intColumn) = strDataValue
                                 End If
                                 If IsDate(strDataValue) = False And Left(strDataValue.Trim, 1) <> "/" Then
-                                    genmDataType = genmFTDataTypes.ftdText
+                                    enmDataType = genmFTDataTypes.ftdText
                                 End If
-                            ElseIf genmDataType = genmFTDataTypes.ftdBoolean Then
+                            ElseIf enmDataType = genmFTDataTypes.ftdBoolean Then
                                 If strDataValue.ToUpper <> "TRUE" AndAlso strDataValue.ToUpper <> "FALSE" AndAlso _
                                 Not strDataValue.Trim = "" Then
-                                    genmDataType = genmFTDataTypes.ftdText
+                                    enmDataType = genmFTDataTypes.ftdText
                                 End If
                             End If
 
@@ -1151,8 +1151,8 @@ Err_:
                             ' column into Text, unless AllowExcelTypeChange accepts
                             ' CurrentActionVersion; in that case the first type is kept.
                             If .Type = genmFTDataTypes.ftdUndefined Then
-                                .Type = genmDataType
-                            ElseIf .Type <> genmDataType Then
+                                .Type = enmDataType
+                            ElseIf .Type <> enmDataType Then
                                 If Not AllowExcelTypeChange(mstrCurrentActionVersion) Then
                                     .Type = genmFTDataTypes.ftdText
                                 End If
@@ -1726,13 +1726,13 @@ Err_:
                         ' examined again. A blank value classifies as Text, so one blank entry
                         ' makes the column Text.
                         If .Type <> genmFTDataTypes.ftdText Then
-                            Dim genmXMLDataType As genmFTDataTypes
+                            Dim enmXMLDataType As genmFTDataTypes
                             Dim strXMLFieldValue As String = objDataTable.Rows(lngRowIndex)(lngColumnLoopIndex).ToString.ToUpper
-                            genmXMLDataType = GetXMLType(strXMLFieldValue)
+                            enmXMLDataType = GetXMLType(strXMLFieldValue)
                             If .Type = genmFTDataTypes.ftdUndefined Then
-                                .Type = genmXMLDataType
+                                .Type = enmXMLDataType
                             Else
-                                If .Type <> genmXMLDataType Then
+                                If .Type <> enmXMLDataType Then
                                     .Type = genmFTDataTypes.ftdText
                                 End If
                             End If
@@ -1793,21 +1793,21 @@ Err_:
     ''' </summary>
     Public Function GetXMLType(ByVal strValue As String) As genmFTDataTypes
         On Error GoTo Err_
-        Dim genmDataType As genmFTDataTypes
+        Dim enmDataType As genmFTDataTypes
 
-        genmDataType = genmFTDataTypes.ftdText
+        enmDataType = genmFTDataTypes.ftdText
         If strValue = "TRUE" OrElse strValue = "FALSE" Then
-            genmDataType = genmFTDataTypes.ftdBoolean
+            enmDataType = genmFTDataTypes.ftdBoolean
         ElseIf IsNumeric(strValue) Then
-            genmDataType = genmFTDataTypes.ftdNumber
+            enmDataType = genmFTDataTypes.ftdNumber
         ElseIf IsDate(strValue) Then
-            genmDataType = genmFTDataTypes.ftdDate
+            enmDataType = genmFTDataTypes.ftdDate
         Else
             If strValue.Length > 255 Then
-                genmDataType = genmFTDataTypes.ftdMemo
+                enmDataType = genmFTDataTypes.ftdMemo
             End If
         End If
-        Return genmDataType
+        Return enmDataType
         Exit Function
 Err_:
         Dim lngErrNum As Integer = Err.Number
@@ -2046,7 +2046,7 @@ Err_:
     Public Sub GenerateCreationDefinitions(Optional ByVal strFieldNamesRow As String = "")
         On Error GoTo Err_
         Dim intDelimIndex As Integer
-        Dim genDelim As genmOpenData_Delimiter
+        Dim enmDelim As genmOpenData_Delimiter
         Dim aryDelim() As String = Nothing
         Dim objCreationDefn As CFieldDefinition
 
@@ -2055,19 +2055,19 @@ Err_:
             Dim objWin32Helper As New FOXWin32.CWin32Helper()
             Select Case Delimiter
                 Case ","
-                    genDelim = genmOpenData_Delimiter.odlmComma
+                    enmDelim = genmOpenData_Delimiter.odlmComma
                 Case "|"
-                    genDelim = genmOpenData_Delimiter.odlmPipe
+                    enmDelim = genmOpenData_Delimiter.odlmPipe
                 Case ";"
-                    genDelim = genmOpenData_Delimiter.odlmSemiColon
+                    enmDelim = genmOpenData_Delimiter.odlmSemiColon
                 Case " "
-                    genDelim = genmOpenData_Delimiter.odlmSpace
+                    enmDelim = genmOpenData_Delimiter.odlmSpace
                 Case vbTab
-                    genDelim = genmOpenData_Delimiter.odlmTab
+                    enmDelim = genmOpenData_Delimiter.odlmTab
                 Case Else
-                    genDelim = genmOpenData_Delimiter.odlmOtherChar
+                    enmDelim = genmOpenData_Delimiter.odlmOtherChar
             End Select
-            objWin32Helper.DelimitedtoFixed(strFieldNamesRow, aryDelim, genDelim, Delimiter)
+            objWin32Helper.DelimitedtoFixed(strFieldNamesRow, aryDelim, enmDelim, Delimiter)
         End If
 
         For intDefnLoop As Integer = 0 To ParsingDefinitions.Count - 1
@@ -2881,13 +2881,13 @@ Err_:
                     End If
                 Next
             Else
-                Dim genmFileType As genmDataSourceType
+                Dim enmFileType As genmDataSourceType
 
                 ' The type stored under InType must equal InputDatabaseType for CSV, fixed width,
                 ' Excel and XML; a mismatch returns False. Other stored types are not checked.
-                genmFileType = CInt(objWin32Helper.GetPrivateProfileString("General", "InType", "", strTemplateFilepath))
-                If Not Me.mvenmDatabaseType = genmFileType Then
-                    Select Case genmFileType
+                enmFileType = CInt(objWin32Helper.GetPrivateProfileString("General", "InType", "", strTemplateFilepath))
+                If Not Me.mvenmDatabaseType = enmFileType Then
+                    Select Case enmFileType
                         Case genmDataSourceType.dstCSV
                             If blnShowNotifyMsgs Then
                                 MsgBox(mobjLanguage.Lang("IMPORTTEMPLATE_WARNING_CSV").Replace("~#1", strTemplateFilepath) & vbCrLf & vbCrLf & _
