@@ -39,7 +39,7 @@ PROC_EXIT:
 PROC_ERR:
 		DAOFieldSize = 0
 		' Err is copied first because the calls below can reset it before it is reported.
-		Dim lngErrNumber As Integer = CInt(Err.Number)
+		Dim lngErrNumber As Integer = Err.Number
 		Dim strErrDescription = Err.Description
 		Call MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNumber, strErrDescription)
 		' With blnIgnoreErrorObj True the failure goes out through the FTError event and the run
@@ -69,7 +69,7 @@ PROC_EXIT:
 
 PROC_ERR:
 		FieldCount = 0
-		Dim lngErrNumber As Integer = CInt(Err.Number)
+		Dim lngErrNumber As Integer = Err.Number
 		Dim strErrDescription = Err.Description
 		Call MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNumber, strErrDescription)
 		If blnIgnoreErrorObj Then
@@ -121,7 +121,7 @@ PROC_EXIT:
 
 PROC_ERR:
 		FieldName = ""
-		Dim lngErrNumber As Integer = CInt(Err.Number)
+		Dim lngErrNumber As Integer = Err.Number
 		Dim strErrDescription = Err.Description
 		Call MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNumber, strErrDescription)
 		If blnIgnoreErrorObj Then
@@ -164,7 +164,7 @@ PROC_EXIT:
 
 PROC_ERR:
 		FieldSize = 0
-		Dim lngErrNumber As Integer = CInt(Err.Number)
+		Dim lngErrNumber As Integer = Err.Number
 		Dim strErrDescription = Err.Description
 		Call MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNumber, strErrDescription)
 		If blnIgnoreErrorObj Then
@@ -189,7 +189,7 @@ PROC_ERR:
 
 PROC_ERR:
 		FieldType = 0
-		Dim lngErrNumber As Integer = CInt(Err.Number)
+		Dim lngErrNumber As Integer = Err.Number
 		Dim strErrDescription = Err.Description
 		Call MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNumber, strErrDescription)
 		If blnIgnoreErrorObj Then
@@ -227,7 +227,7 @@ PROC_ERR:
 
 PROC_ERR:
 		FieldVal = ""
-		Dim lngErrNumber As Integer = CInt(Err.Number)
+		Dim lngErrNumber As Integer = Err.Number
 		Dim strErrDescription = Err.Description
 		Call MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNumber, strErrDescription)
 		If blnIgnoreErrorObj Then
@@ -267,7 +267,7 @@ PROC_ERR:
 		Dim lngErrNumber As Integer
 		Dim strErrDescription As String
 
-		lngErrNumber = CInt(Err.Number)
+		lngErrNumber = Err.Number
 		strErrDescription = Err.Description
 		Call MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNumber, strErrDescription)
 		If blnIgnoreErrorObj Then
@@ -318,7 +318,7 @@ PROC_ERR:
 
 PROC_ERR:
 		FindFirst = False
-		Dim lngErrNumber As Integer = CInt(Err.Number)
+		Dim lngErrNumber As Integer = Err.Number
 		Dim strErrDescription = Err.Description
 		Call MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNumber, strErrDescription)
 		If blnIgnoreErrorObj Then

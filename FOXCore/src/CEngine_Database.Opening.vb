@@ -1163,7 +1163,7 @@ Partial Public Class CEngine_Database
                 End If
 
                 ' Progress is reported per copied record against the recount above.
-                RaiseEvent WaitMsgRecProcessed(CInt(intAPIRC), CInt(intRecordCount))
+                RaiseEvent WaitMsgRecProcessed(intAPIRC, intRecordCount)
 
                 objInputRecordset.MoveNext()
 
@@ -1357,10 +1357,10 @@ Partial Public Class CEngine_Database
                 ' Integer division equals float division only for multiples of 100. For 300 both
                 ' give 3. For 250 they give 2 and 2.5.
                 If intAPIRC \ 100 = intAPIRC / 100 Then
-                  RaiseEvent WaitMsgRecProcessed(CInt(intAPIRC), CInt(intRecordCount))
+                  RaiseEvent WaitMsgRecProcessed(intAPIRC, intRecordCount)
                 End If
               Else
-                RaiseEvent WaitMsgRecProcessed(CInt(intAPIRC), CInt(intRecordCount))
+                RaiseEvent WaitMsgRecProcessed(intAPIRC, intRecordCount)
               End If
 
               With objInputRecordset

@@ -187,7 +187,7 @@ ErrorTrap:
                 .Notes = strNotes
             End With
             'Add to collection
-            Me.AddAlpha(CObj(objVariable), mobjFTWin32.GenerateKey(strVariableName))
+            Me.AddAlpha(objVariable, mobjFTWin32.GenerateKey(strVariableName))
             'Trigger any events telling anyone who cares
             RaiseEvent VariableChange()
             'Highlight this entry in the devenv grid
@@ -227,7 +227,7 @@ ErrorTrap:
             objVariable.LanguageEngine = mobjLanguage
         End If
         'Add to the collection
-        AddAlpha(CObj(objVariable), mobjFTWin32.GenerateKey(objVariable.Name))
+        AddAlpha(objVariable, mobjFTWin32.GenerateKey(objVariable.Name))
         'Inform others that something changed
         If blnRaiseEvents Then
             RaiseEvent VariableChange()
