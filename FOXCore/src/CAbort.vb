@@ -39,6 +39,6 @@ Public Class CAbort
     Public Sub ResetAbort(Optional ByVal blnClearCondition As Boolean = True, Optional ByVal blnShowMessage As Boolean = False)
         mblnIsAborted = False
         mblnShowMessage = blnShowMessage
-        If blnClearCondition Then menmAbortCondition = 0
+        If blnClearCondition Then menmAbortCondition = genmAbortCondition.Success
     End Sub
 End Class

@@ -983,7 +983,7 @@ Err_Handler:
                     If oRs.Fields(strSourceFieldName).Value IsNot Nothing AndAlso Not IsDBNull(oRs.Fields(strSourceFieldName).Value) Then
                         ' Type 10 is DAO's text type. Values are cut to 254 characters to fit the
                         ' width every text field is created with.
-                        If recTemp.Fields(i).Type = 10 Then
+                        If recTemp.Fields(i).Type = DAO.DataTypeEnum.dbText Then
                             recTemp.Fields(i).Value = Mid$(CStr(oRs.Fields(strSourceFieldName).Value), 1, 254)
                         Else
                             recTemp.Fields(i).Value = oRs.Fields(strSourceFieldName).Value
@@ -991,7 +991,7 @@ Err_Handler:
                     End If
 
                 Next i
-                recTemp.Update(1, False)
+                recTemp.Update(DAO.UpdateCriteriaEnum.dbUpdateRegular, False)
                 .MoveNext()
             End While
         End With

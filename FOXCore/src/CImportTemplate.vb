@@ -2576,7 +2576,7 @@ Err_:
             End If
 
             ' A recordset still closed after the retry means the command returned no rowset.
-            If rs.State = 0 Then 'adStateClosed Then
+            If rs.State = ADODB.ObjectStateEnum.adStateClosed Then
                 MyPrintMsg(Reflection.MethodBase.GetCurrentMethod(), "There are no records to import.")
                 rs = Nothing
                 RaiseEvent NoRecords()

@@ -283,13 +283,13 @@ Err_:
         On Error GoTo Err_
 
         mobjVariableValue = New Object()
-        mvenmVariableDataType = 0
+        mvenmVariableDataType = FOXEnum.genmVariableDataType.gintVTypeText
         mstrVariableName = ""
         mstrDescription = ""
         mstrNotes = ""
         ' -1 keeps all parsing and formatting in the thread's own culture until a culture is
         ' chosen.
-        mvenmCulture = -1
+        mvenmCulture = FOXEnum.genmLanguage.NotSet
 
         ClearVariable()
 
@@ -450,7 +450,7 @@ Err_:
             ' Only these types are converted in the variable's culture, so text like "1,5" is read
             ' by that culture's rules. Single and Byte use the thread's culture.
             Case "System.Int16", "System.Int32", "System.Double", "System.DateTime"
-                If Not mvenmCulture = -1 Then
+                If Not mvenmCulture = FOXEnum.genmLanguage.NotSet Then
                     If Not mobjLanguage Is Nothing Then
                         objCultureOld = System.Threading.Thread.CurrentThread.CurrentCulture
                         System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.GetCultureInfo(mobjLanguage.LanguageDefs(mvenmCulture).CultureCode)
@@ -559,7 +559,7 @@ Err_:
             ' The culture is switched before any conversion, so numbers and dates are parsed by
             ' the variable's culture and not the machine's.
             Case FOXEnum.genmVariableDataType.gintVTypeShort, FOXEnum.genmVariableDataType.gintVTypeNumber, FOXEnum.genmVariableDataType.gintVTypeDecimal, FOXEnum.genmVariableDataType.gintVTypeDate
-                If Not mvenmCulture = -1 Then
+                If Not mvenmCulture = FOXEnum.genmLanguage.NotSet Then
                     If Not mobjLanguage Is Nothing Then
                         objCultureOld = System.Threading.Thread.CurrentThread.CurrentCulture
                         System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.GetCultureInfo(mobjLanguage.LanguageDefs(mvenmCulture).CultureCode)
@@ -650,7 +650,7 @@ Err_:
                 End If
 
                 ' Unknown data types are stored as text, and the type is reset to 0.
-                mvenmVariableDataType = 0
+                mvenmVariableDataType = FOXEnum.genmVariableDataType.gintVTypeText
                 mobjVariableValue = CStr(varValue)
         End Select
 
@@ -754,7 +754,7 @@ Err_:
             ' The culture switch covers parsing inside ValueProperty and the ToString calls below.
             ' It is restored at the end.
             Case FOXEnum.genmVariableDataType.gintVTypeShort, FOXEnum.genmVariableDataType.gintVTypeNumber, FOXEnum.genmVariableDataType.gintVTypeDecimal, FOXEnum.genmVariableDataType.gintVTypeDate
-                If Not mvenmCulture = -1 Then
+                If Not mvenmCulture = FOXEnum.genmLanguage.NotSet Then
                     If Not mobjLanguage Is Nothing Then
                         objCultureOld = System.Threading.Thread.CurrentThread.CurrentCulture
                         System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.GetCultureInfo(mobjLanguage.LanguageDefs(mvenmCulture).CultureCode)
@@ -810,7 +810,7 @@ Err_:
 
         IsValidDate = False
 
-        If Not mvenmCulture = -1 Then
+        If Not mvenmCulture = FOXEnum.genmLanguage.NotSet Then
             If Not mobjLanguage Is Nothing Then
                 objCultureOld = System.Threading.Thread.CurrentThread.CurrentCulture
                 System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.GetCultureInfo(mobjLanguage.LanguageDefs(mvenmCulture).CultureCode)
