@@ -1055,11 +1055,9 @@ Partial Public Class CEngine_Database
               ' The source is counted again because a rebuild may read a different row set. Zero
               ' records stops the rebuild before TEMP is filled.
               On Error Resume Next
-              Dim trackTheRecords As Microsoft.Office.Interop.Access.Dao.Recordset = objInputRecordset
-              trackTheRecords.MoveLast()
-              intRecordCount = trackTheRecords.RecordCount
-              trackTheRecords.MoveFirst()
-              trackTheRecords = Nothing
+              objInputRecordset.MoveLast()
+              intRecordCount = objInputRecordset.RecordCount
+              objInputRecordset.MoveFirst()
               If intRecordCount = 0 Then
                 If blnIgnoreErrorObj = True Then
                   RaiseEvent FTError("There are no records to import.", "Warning", 0, MsgBoxStyle.Exclamation)

@@ -1547,7 +1547,6 @@ Err_:
         On Error GoTo Err_
         Dim lngEndRow As Integer = 0
         Dim lngRowCount As Integer = 0
-        Dim vntValue As Integer = 0
 
         If intRowCount <> -1 Then
             lngRowCount = intRowCount

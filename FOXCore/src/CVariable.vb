@@ -803,7 +803,6 @@ Err_:
     ''' switched here itself, so callers need not switch it.
     ''' </summary>
     Private Function IsValidDate(ByVal strDate As String) As Boolean
-        Dim lngThreadID As Long = System.Threading.Thread.CurrentThread.ManagedThreadId
         Dim datTemp As Date
         Dim objCultureOld As System.Globalization.CultureInfo = Nothing
         On Error GoTo Err_
