@@ -31,7 +31,7 @@ Public Class CControlCore
             Return mobjDiag
         End Get
         Set(value As CDiag)
-            mobjDiag = DirectCast(value, CDiag)
+            mobjDiag = value
         End Set
     End Property
 
