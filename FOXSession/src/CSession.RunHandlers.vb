@@ -473,10 +473,10 @@ ErrorHandler:
     ''' <summary>
     ''' Pass the run state on to the UI and signal a record update
     ''' </summary>
-    Private Sub mobjRun_RunStateChanged(ByVal intRunState As genmRunState) Handles mobjRun.RunStateChanged
+    Private Sub mobjRun_RunStateChanged(ByVal enmRunState As genmRunState) Handles mobjRun.RunStateChanged
         On Error GoTo ErrorHandler
 
-        RaiseEvent RunStateChanged(intRunState)
+        RaiseEvent RunStateChanged(enmRunState)
         ' Raised after RunStateChanged, so the UI already has the new state when other sessions
         ' begin their record update. If a RunStateChanged handler throws, the error handler
         ' resumes here, so the record update is still signalled.
