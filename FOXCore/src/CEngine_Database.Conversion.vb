@@ -369,11 +369,11 @@ Err_:
         Dim aryFields() As DAO.Field
         Dim OWorkspace As DAO.Workspace
         Dim DataB As DAO.Database
-        Dim minRs As DAO.Recordset
+        Dim rsSheet As DAO.Recordset
         Dim outWSpace As DAO.Workspace
         Dim outDB As DAO.Database
         Dim outrs As DAO.Recordset
-        Dim NewTable As DAO.TableDef
+        Dim objSheetTableDef As DAO.TableDef
         Dim objDBEngine As DAO.DBEngine
 
         Dim lngNumber As Integer
@@ -396,12 +396,12 @@ Err_:
         strOutputFileName = strOutputFileName.Trim()
         OWorkspace = objDBEngine.CreateWorkspace("Temp", "ADMIN", "")
         DataB = OWorkspace.OpenDatabase(SourcePath, False, False, Connect)
-        minRs = DataB.OpenRecordset(SheetName, DAO.RecordsetTypeEnum.dbOpenDynaset)
-        NewTable = DataB.TableDefs(SheetName)
+        rsSheet = DataB.OpenRecordset(SheetName, DAO.RecordsetTypeEnum.dbOpenDynaset)
+        objSheetTableDef = DataB.TableDefs(SheetName)
         outWSpace = objDBEngine.CreateWorkspace("Temp", "ADMIN", "")
         outDB = OWorkspace.OpenDatabase(strOutputPath, False, False, "dBASE III;")
         'Note: dao seems to have a problem with the "+" operator. Thus the odd use below.
-        lngNumOutputTable = NewTable.Fields.Count
+        lngNumOutputTable = objSheetTableDef.Fields.Count
 
         ' ReDim gives indexes 0 to lngNumOutputTable, one more than the column count. Each
         ' bookkeeping field below grows the array with ReDim Preserve, which keeps the fields
@@ -412,7 +412,7 @@ Err_:
             aryFields(lngCount) = New DAO.Field
         Next
 
-        Dim NewNewTable As New DAO.TableDef
+        Dim objOutTableDef As New DAO.TableDef
 
         'Processing Table Existence Question
         For lngCount = 0 To outDB.TableDefs.Count - 1
@@ -433,7 +433,7 @@ Err_:
                 Else
                     ' Declining counts as success: True is returned and nothing is written.
                     ConvertSpreadsheet = True
-                    minRs.Close()
+                    rsSheet.Close()
                     DataB.Close()
                     outDB.Close()
                     OWorkspace.Close()
@@ -444,15 +444,15 @@ Err_:
 
         Next lngCount
 
-        NewNewTable.Name = strOutputFileName
+        objOutTableDef.Name = strOutputFileName
 
 
         ' MoveLast before MoveFirst makes RecordCount cover the whole dynaset. The progress range
         ' is one step per field, one per record and one extra, so 6 fields and 200 rows give 207.
         If TrimFields Then
-            minRs.MoveLast(0)
-            minRs.MoveFirst()
-            RaiseEvent WaitMsgLoad("Defining fields.", 1, minRs.RecordCount + lngNumOutputTable + 1, True, True)
+            rsSheet.MoveLast(0)
+            rsSheet.MoveFirst()
+            RaiseEvent WaitMsgLoad("Defining fields.", 1, rsSheet.RecordCount + lngNumOutputTable + 1, True, True)
         Else
             RaiseEvent WaitMsgLoad("Defining fields.", 1, lngNumOutputTable + 1, True, True)
         End If
@@ -470,7 +470,7 @@ Err_:
             ' dBASE field names hold at most ten characters, so "CUSTOMER_NAME" becomes
             ' "CUSTOMER_N". The bookkeeping checks below compare these shortened names, and each
             ' bookkeeping name fits in ten characters.
-            aryFields(lngCount).Name = Left$(NewTable.Fields(lngCount).Name, 10)
+            aryFields(lngCount).Name = Left$(objSheetTableDef.Fields(lngCount).Name, 10)
             ' Kept for the messages in Err_, which name the field being handled when the failure
             ' happened.
             strFieldName = aryFields(lngCount).Name
@@ -484,23 +484,23 @@ Err_:
                 Case "RPA_RESULT"
                     blnModifyDB = False
             End Select
-            If NewTable.Fields(lngCount).Type = DAO.DataTypeEnum.dbText Then
+            If objSheetTableDef.Fields(lngCount).Type = DAO.DataTypeEnum.dbText Then
                 ' With trimming, text fields start at size 1 and only grow in the sizing pass.
                 ' Other types keep their source size.
                 If TrimFields <> 0 Then
                     aryFields(lngCount).Size = 1
                 Else
-                    aryFields(lngCount).Size = NewTable.Fields(lngCount).Size
+                    aryFields(lngCount).Size = objSheetTableDef.Fields(lngCount).Size
                 End If
             Else
-                aryFields(lngCount).Size = NewTable.Fields(lngCount).Size
+                aryFields(lngCount).Size = objSheetTableDef.Fields(lngCount).Size
             End If
-            aryFields(lngCount).Type = NewTable.Fields(lngCount).Type
-            NewNewTable.Fields.Append(aryFields(lngCount))
+            aryFields(lngCount).Type = objSheetTableDef.Fields(lngCount).Type
+            objOutTableDef.Fields.Append(aryFields(lngCount))
             If ABORT = True Then
-                If Not minRs Is Nothing Then
-                    minRs.Close()
-                    minRs = Nothing
+                If Not rsSheet Is Nothing Then
+                    rsSheet.Close()
+                    rsSheet = Nothing
                 End If
                 If Not outrs Is Nothing Then
                     outrs.Close()
@@ -519,32 +519,32 @@ Err_:
         Next lngCount
 
         If TrimFields Then
-            minRs.MoveFirst()
+            rsSheet.MoveFirst()
             strProcess = "Sizing Fields - "
             RcdCnt = 0
             Do
                 RcdCnt = RcdCnt + 1
                 RaiseEvent WaitMsgProgress()
                 For lngCount = 0 To lngNumOutputTable - 1
-                    strFieldName = NewNewTable.Fields(lngCount).Name
-                    ' minRs and NewNewTable share field order because both come from the same
+                    strFieldName = objOutTableDef.Fields(lngCount).Name
+                    ' rsSheet and objOutTableDef share field order because both come from the same
                     ' sheet, so one index refers to the same column in each.
-                    If minRs.Fields(lngCount).Type = DAO.DataTypeEnum.dbText Then
-                        If Not (IsDBNull(minRs.Fields(lngCount).Value)) Then
-                            lngLength = CStr(minRs.Fields(lngCount).Value()).Trim.Length
+                    If rsSheet.Fields(lngCount).Type = DAO.DataTypeEnum.dbText Then
+                        If Not (IsDBNull(rsSheet.Fields(lngCount).Value)) Then
+                            lngLength = CStr(rsSheet.Fields(lngCount).Value()).Trim.Length
                             ' Sizes only grow, to the longest trimmed value seen: values "ab " and
                             ' " xyz" give 3. Null cells are skipped, so a column that is always
                             ' null stays at size 1.
-                            If lngLength > (NewNewTable.Fields(lngCount).Size) Then
-                                NewNewTable.Fields(lngCount).Size = lngLength
+                            If lngLength > (objOutTableDef.Fields(lngCount).Size) Then
+                                objOutTableDef.Fields(lngCount).Size = lngLength
                             End If
                         End If
                     End If
                 Next lngCount
-                minRs.MoveNext()
-            Loop Until minRs.EOF
+                rsSheet.MoveNext()
+            Loop Until rsSheet.EOF
         End If
-        '***** at this point NewNewTable contains the target field definitions
+        '***** at this point objOutTableDef contains the target field definitions
 
         ' Spreadsheet imports will not have a recordnumber location, therefore adding this
         ' field is mandatory so that the deletedrecords command will work.
@@ -559,7 +559,7 @@ Err_:
             aryFields(lngCount).Name = "LOGTEXT"
             aryFields(lngCount).Size = 30
             aryFields(lngCount).Type = DAO.DataTypeEnum.dbText
-            NewNewTable.Fields.Append(aryFields(lngCount))
+            objOutTableDef.Fields.Append(aryFields(lngCount))
         End If
 
 
@@ -572,7 +572,7 @@ Err_:
                 aryFields(lngCount).Name = "RPA_RESULT"
                 aryFields(lngCount).Size = 254
                 aryFields(lngCount).Type = DAO.DataTypeEnum.dbText
-                NewNewTable.Fields.Append(aryFields(lngCount))
+                objOutTableDef.Fields.Append(aryFields(lngCount))
             End If
         End If
 
@@ -583,7 +583,7 @@ Err_:
             aryFields(lngCount).Name = "ADDED"
             aryFields(lngCount).Size = 1
             aryFields(lngCount).Type = DAO.DataTypeEnum.dbText
-            NewNewTable.Fields.Append(aryFields(lngCount))
+            objOutTableDef.Fields.Append(aryFields(lngCount))
         End If
 
         If blnAddField Then
@@ -595,25 +595,25 @@ Err_:
             ' The record number field must exist and it must be a string otherwise different DBF
             ' output may cause the application to fail.
             aryFields(lngCount).Type = DAO.DataTypeEnum.dbText
-            NewNewTable.Fields.Append(aryFields(lngCount))
+            objOutTableDef.Fields.Append(aryFields(lngCount))
         End If
 
         ' The target holds the source columns first, then LOGTEXT, RPA_RESULT, ADDED and
         ' RECORDNMBR as needed. The copy loop below depends on this order.
-        outDB.TableDefs.Append(NewNewTable)
+        outDB.TableDefs.Append(objOutTableDef)
 
-        minRs = DataB.OpenRecordset(SheetName)
+        rsSheet = DataB.OpenRecordset(SheetName)
         outrs = outDB.OpenRecordset(strOutputFileName)
         ' Errors are ignored here so that MoveLast and MoveFirst on an empty sheet do not jump to
         ' Err_. RecordCount then stays 0, and the no-records message below is reported instead.
         On Error Resume Next
-        minRs.MoveLast(0)
-        RcdCnt = minRs.RecordCount
-        minRs.MoveFirst()
+        rsSheet.MoveLast(0)
+        RcdCnt = rsSheet.RecordCount
+        rsSheet.MoveFirst()
         ' The empty output table has already been appended by now, so it stays in the output
         ' folder when this exits with False.
         If RcdCnt = 0 Then
-            minRs.Close()
+            rsSheet.Close()
             outrs.Close()
             DataB.Close()
             outDB.Close()
@@ -645,12 +645,12 @@ Err_:
             End If
             ' This is where the data is populated into the database from the spreadsheet table.
             outrs.AddNew()
-            For lngCount = 0 To minRs.Fields.Count - 1
-                strFieldName = minRs.Fields(lngCount).Name
+            For lngCount = 0 To rsSheet.Fields.Count - 1
+                strFieldName = rsSheet.Fields(lngCount).Name
                 ' Source and target columns are matched by position, not by name. This works
                 ' because the target was built from the same sheet's fields in the same order, and
                 ' every bookkeeping field was appended after them.
-                outrs.Fields(lngCount).Value = minRs.Fields(lngCount)
+                outrs.Fields(lngCount).Value = rsSheet.Fields(lngCount)
             Next lngCount
             ' Str$ puts a leading space before a non-negative number, and Mid(..., 2) strips it.
             ' After the first row tempSize is " 1", so RECORDNMBR receives 1. The counter is
@@ -662,9 +662,9 @@ Err_:
             outrs.Update(DAO.UpdateCriteriaEnum.dbUpdateRegular)
             'This allows the process to exit whilst processing data.
             If ABORT Then
-                If Not minRs Is Nothing Then
-                    minRs.Close()
-                    minRs = Nothing
+                If Not rsSheet Is Nothing Then
+                    rsSheet.Close()
+                    rsSheet = Nothing
                 End If
                 If Not outrs Is Nothing Then
                     outrs.Close()
@@ -681,12 +681,12 @@ Err_:
                 RaiseEvent WaitMsgClose()
                 Exit Function
             End If
-            minRs.MoveNext()
-        Loop Until minRs.EOF
+            rsSheet.MoveNext()
+        Loop Until rsSheet.EOF
 
-        If Not minRs Is Nothing Then
-            minRs.Close()
-            minRs = Nothing
+        If Not rsSheet Is Nothing Then
+            rsSheet.Close()
+            rsSheet = Nothing
         End If
 
         If Not outrs Is Nothing Then
@@ -796,13 +796,13 @@ Err_:
         End Select
 
         On Error Resume Next
-        If Not minRs Is Nothing Then minRs.Close()
+        If Not rsSheet Is Nothing Then rsSheet.Close()
         If Not outrs Is Nothing Then outrs.Close()
         If Not DataB Is Nothing Then DataB.Close()
         If Not outDB Is Nothing Then outDB.Close()
         If Not OWorkspace Is Nothing Then OWorkspace.Close()
         If Not outWSpace Is Nothing Then outWSpace.Close()
-        minRs = Nothing
+        rsSheet = Nothing
         DataB = Nothing
         OWorkspace = Nothing
         outrs = Nothing

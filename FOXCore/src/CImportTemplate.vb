@@ -2156,7 +2156,7 @@ Err_:
         Dim strFieldName As String = String.Empty
         Dim strTempTypes As String = String.Empty
         Dim AryTemp() As String = Nothing
-        Dim guidint As New Guid
+        Dim objGuid As New Guid
         Dim objFieldDefinition As CFieldDefinition
         Dim strtype As String = String.Empty
         Dim strTempTable As String = String.Empty
@@ -2204,9 +2204,9 @@ Err_:
 
                 ' A GUID with its dashes removed gives a temporary table name that does not clash
                 ' with other loads.
-                guidint = Guid.NewGuid
+                objGuid = Guid.NewGuid
 
-                strTempTable = "temp" & guidint.ToString.Replace("-", "")
+                strTempTable = "temp" & objGuid.ToString.Replace("-", "")
                 objCommand = New MySql.Data.MySqlClient.MySqlCommand
                 With objCommand
                     .CommandType = CommandType.Text

@@ -245,10 +245,10 @@ Err_:
             Throw New ArgumentNullException("info")
         End If
 
-        Dim ptrInfo As SerializationInfoEnumerator = info.GetEnumerator()
+        Dim objInfoEnum As SerializationInfoEnumerator = info.GetEnumerator()
 
-        Do While (ptrInfo.MoveNext())
-            Select Case ptrInfo.Name
+        Do While (objInfoEnum.MoveNext())
+            Select Case objInfoEnum.Name
                 Case mstr_mstrVariableName
                     mstrVariableName = info.GetString(mstr_mstrVariableName)
                 Case mstr_mstrDescription
