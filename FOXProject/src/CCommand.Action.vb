@@ -587,7 +587,7 @@ ERROR_HANDLER:
     Private mobjTask As CTask
     Private mlstActionIndexes As List(Of Integer)
     Private mstrNewEmailConnectionID As String = String.Empty
-    Private mdicOrignalEmailConnectionID As Dictionary(Of Integer, String)
+    Private mdicOriginalEmailConnectionID As Dictionary(Of Integer, String)
     Private mlstActionIndexesToBeSelected As List(Of Integer)
 
 
@@ -622,7 +622,7 @@ ERROR_HANDLER:
       Me.mlstActionIndexes = lstActionIndexes
       Me.mstrNewEmailConnectionID = strNewLetter
       mlstActionIndexesToBeSelected = New List(Of Integer)()
-      Me.mdicOrignalEmailConnectionID = New Dictionary(Of Integer, String)
+      Me.mdicOriginalEmailConnectionID = New Dictionary(Of Integer, String)
 
       On Error Resume Next
       Exit Sub
@@ -686,12 +686,12 @@ ERROR_HANDLER:
       Return GetTask()
     End Function
     Friend Sub Execute() Implements CCommand.ICommand.Execute
-      Dim strOrignalLetter As String = String.Empty
+      Dim strOriginalLetter As String = String.Empty
       Dim objAction As CAction = Nothing
 
       On Error GoTo ERROR_HANDLER
       mlstActionIndexesToBeSelected = New List(Of Integer)()
-      mdicOrignalEmailConnectionID = New Dictionary(Of Integer, String)
+      mdicOriginalEmailConnectionID = New Dictionary(Of Integer, String)
 
       ' Actions are identified by index, not GUID, so the task's order must not change between
       ' Execute and Undo.
@@ -700,9 +700,9 @@ ERROR_HANDLER:
         ' Actions of other technologies and those already on the new connection are skipped; only
         ' changed actions are recorded and selected.
         If objAction.TargetTechnology = genmTechnology.actEmail Then
-          strOrignalLetter = objAction.ExtProp.Value("EMAIL_LETTER")
-          If strOrignalLetter <> mstrNewEmailConnectionID Then
-            mdicOrignalEmailConnectionID.Add(lngActionIndex, objAction.ExtProp.Value("EMAIL_LETTER"))
+          strOriginalLetter = objAction.ExtProp.Value("EMAIL_LETTER")
+          If strOriginalLetter <> mstrNewEmailConnectionID Then
+            mdicOriginalEmailConnectionID.Add(lngActionIndex, objAction.ExtProp.Value("EMAIL_LETTER"))
             objAction.ExtProp.SetValue("EMAIL_LETTER", mstrNewEmailConnectionID, True)
             mlstActionIndexesToBeSelected.Add(lngActionIndex)
           End If
@@ -729,7 +729,7 @@ ERROR_HANDLER:
 
       ' Only the actions changed by Execute are restored; the rest already held the new letter or
       ' are not email actions.
-      For Each objKVP As KeyValuePair(Of Integer, String) In mdicOrignalEmailConnectionID
+      For Each objKVP As KeyValuePair(Of Integer, String) In mdicOriginalEmailConnectionID
         mobjTask.Action(objKVP.Key).ExtProp.SetValue("EMAIL_LETTER", objKVP.Value, True)
       Next
 

@@ -511,7 +511,7 @@ Partial Public Class CCommand
         Private mobjTask As CTask
         Private mlstActionInfo As List(Of structActionInfo)
         Private mlstActionIndexesToBeSelected As List(Of Integer)
-        Private mdicOrignalLoop As Dictionary(Of Tuple(Of Tuple(Of String, Integer), Tuple(Of String, Integer)), CLoopTracker)
+        Private mdicOriginalLoop As Dictionary(Of Tuple(Of Tuple(Of String, Integer), Tuple(Of String, Integer)), CLoopTracker)
 #End Region
 
 #Region "Friend Function"
@@ -607,7 +607,7 @@ Partial Public Class CCommand
             Dim strLoopEndGUID As String = String.Empty
             Dim strLoopGUID As String = ""
             Dim clsLoopTracker As CLoopTracker = Nothing
-            mdicOrignalLoop = New Dictionary(Of Tuple(Of Tuple(Of String, Integer), Tuple(Of String, Integer)), CLoopTracker)()
+            mdicOriginalLoop = New Dictionary(Of Tuple(Of Tuple(Of String, Integer), Tuple(Of String, Integer)), CLoopTracker)()
 
             ' Action lines are 1-based. Every loop action in the task is recorded, not only those
             ' inside the moved range. Each entry holds the loop line and its end-loop line as they
@@ -642,7 +642,7 @@ Partial Public Class CCommand
                         clsLoopTracker.GUID = strLoopGUID
                     End If
 
-                    mdicOrignalLoop.Add(mTupleKey, clsLoopTracker)
+                    mdicOriginalLoop.Add(mTupleKey, clsLoopTracker)
                     ' This is cleared so that the next loop action does not inherit this tracker
                     ' when no project tracker matches its GUID.
                     clsLoopTracker = Nothing
@@ -696,11 +696,11 @@ Partial Public Class CCommand
                 ' selection entry was added per recorded action.
                 mobjProject.LiveStack.AdjustActionPtrsAfterMoveDown(mobjTask.TaskName, intStartIndexForv, intEndIndexForv, mlstActionIndexesToBeSelected.Count(), intDiff)
                 mobjProject.TestStack.AdjustActionPtrsAfterMoveDown(mobjTask.TaskName, intStartIndexForv, intEndIndexForv, mlstActionIndexesToBeSelected.Count(), intDiff)
-                mobjProject.LoopTrackers.HandleResetLoop(mlstActionIndexesToBeSelected, intStartIndexForv, intEndIndexForv, intDiff, mobjTask.TaskName, mdicOrignalLoop, genmClipboardActionType.genmClipboardMoveActions)
+                mobjProject.LoopTrackers.HandleResetLoop(mlstActionIndexesToBeSelected, intStartIndexForv, intEndIndexForv, intDiff, mobjTask.TaskName, mdicOriginalLoop, genmClipboardActionType.genmClipboardMoveActions)
             ElseIf intDiff < 0 Then
                 mobjProject.LiveStack.AdjustActionPtrsAfterMoveUp(mobjTask.TaskName, intStartIndexForv, intEndIndexForv, mlstActionIndexesToBeSelected.Count(), intDiff * -1)
                 mobjProject.TestStack.AdjustActionPtrsAfterMoveUp(mobjTask.TaskName, intStartIndexForv, intEndIndexForv, mlstActionIndexesToBeSelected.Count(), intDiff * -1)
-                mobjProject.LoopTrackers.HandleResetLoop(mlstActionIndexesToBeSelected, intStartIndexForv, intEndIndexForv, intDiff, mobjTask.TaskName, mdicOrignalLoop, genmClipboardActionType.genmClipboardMoveActions)
+                mobjProject.LoopTrackers.HandleResetLoop(mlstActionIndexesToBeSelected, intStartIndexForv, intEndIndexForv, intDiff, mobjTask.TaskName, mdicOriginalLoop, genmClipboardActionType.genmClipboardMoveActions)
             End If
 
             On Error Resume Next
@@ -747,11 +747,11 @@ Partial Public Class CCommand
             If intDiff > 0 Then
                 mobjProject.LiveStack.AdjustActionPtrsAfterMoveDown(mobjTask.TaskName, intStartIndexForv, intEndIndexForv, mlstActionIndexesToBeSelected.Count(), intDiff)
                 mobjProject.TestStack.AdjustActionPtrsAfterMoveDown(mobjTask.TaskName, intStartIndexForv, intEndIndexForv, mlstActionIndexesToBeSelected.Count(), intDiff)
-                mobjProject.LoopTrackers.HandleResetLoop(mlstActionIndexesToBeSelected, intStartIndexForv, intEndIndexForv, intDiff, mobjTask.TaskName, mdicOrignalLoop, genmClipboardActionType.genmClipboardUndoMoveActions)
+                mobjProject.LoopTrackers.HandleResetLoop(mlstActionIndexesToBeSelected, intStartIndexForv, intEndIndexForv, intDiff, mobjTask.TaskName, mdicOriginalLoop, genmClipboardActionType.genmClipboardUndoMoveActions)
             ElseIf intDiff < 0 Then
                 mobjProject.LiveStack.AdjustActionPtrsAfterMoveUp(mobjTask.TaskName, intStartIndexForv, intEndIndexForv, mlstActionIndexesToBeSelected.Count(), intDiff * -1)
                 mobjProject.TestStack.AdjustActionPtrsAfterMoveUp(mobjTask.TaskName, intStartIndexForv, intEndIndexForv, mlstActionIndexesToBeSelected.Count(), intDiff * -1)
-                mobjProject.LoopTrackers.HandleResetLoop(mlstActionIndexesToBeSelected, intStartIndexForv, intEndIndexForv, intDiff, mobjTask.TaskName, mdicOrignalLoop, genmClipboardActionType.genmClipboardUndoMoveActions)
+                mobjProject.LoopTrackers.HandleResetLoop(mlstActionIndexesToBeSelected, intStartIndexForv, intEndIndexForv, intDiff, mobjTask.TaskName, mdicOriginalLoop, genmClipboardActionType.genmClipboardUndoMoveActions)
             End If
 
             On Error Resume Next

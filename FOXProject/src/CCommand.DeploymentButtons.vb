@@ -29,11 +29,11 @@ Partial Public Class CCommand
 #End Region
 
 #Region "Constructor & Destuctor Code"
-        Friend Sub New(ByVal objProject As CProject, ByVal lstDelpoymentButtons As List(Of CPackage_Button))
+        Friend Sub New(ByVal objProject As CProject, ByVal lstDeploymentButtons As List(Of CPackage_Button))
             On Error GoTo ErrorHandler
 
             mobjProject = objProject
-            mlstDeploymentButtons = lstDelpoymentButtons
+            mlstDeploymentButtons = lstDeploymentButtons
 
             Exit Sub
 ErrorHandler:

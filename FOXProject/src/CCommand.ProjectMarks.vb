@@ -39,7 +39,7 @@ Partial Public Class CCommand
 			' Keys are action positions in mobjTask, and each value is the SLACK_LETTER that
 			' action had before the edit. Only those actions are reset, and actions not in the
 			' dictionary keep their current letter.
-			For Each kvpOriginal As KeyValuePair(Of Integer, String) In mdicOrignalSlackConnectionID
+			For Each kvpOriginal As KeyValuePair(Of Integer, String) In mdicOriginalSlackConnectionID
 				mobjTask(kvpOriginal.Key).ExtProp.SetValue("SLACK_LETTER", kvpOriginal.Value, True)
 			Next
 			On Error Resume Next
@@ -68,7 +68,7 @@ Procedure_Error:
 		''' Maps action position to the previous SQL_LETTER value, and holds only actions whose
 		''' letter really changed.
 		''' </summary>
-		Private mdicOrignalSQLConnectionID As Dictionary(Of Integer, String)
+		Private mdicOriginalSQLConnectionID As Dictionary(Of Integer, String)
 		''' <summary>
 		''' Positions of the changed actions, handed back by GetSelection so the editor can reselect
 		''' them.
@@ -107,7 +107,7 @@ Procedure_Error:
 			mlstActionIndexes = lstActionIndexes
 			mstrNewSQLConnectionID = strNewLetter
 			mlstActionIndexesToBeSelected = New List(Of Integer)
-			mdicOrignalSQLConnectionID = New Dictionary(Of Integer, String)
+			mdicOriginalSQLConnectionID = New Dictionary(Of Integer, String)
 			On Error Resume Next
 			Exit Sub
 Procedure_Error:
@@ -147,7 +147,7 @@ Procedure_Error:
 			Dim strLetter As String = String.Empty
 			Dim objAction As CAction = Nothing
 			On Error GoTo Procedure_Error
-			mdicOrignalSQLConnectionID.Clear()
+			mdicOriginalSQLConnectionID.Clear()
 			mlstActionIndexesToBeSelected.Clear()
 			' Indexes are positions in mobjTask at the time of Execute. Undo reuses the same
 			' positions, so they only line up while the task's actions keep their order.
@@ -165,7 +165,7 @@ Procedure_Error:
 						' restore it. An index listed twice is recorded only once, because by its
 						' second pass the letter already equals the new one and the check above
 						' skips it.
-						mdicOrignalSQLConnectionID.Add(intIndex, CStr(objAction.ExtProp.Value("SQL_LETTER")))
+						mdicOriginalSQLConnectionID.Add(intIndex, CStr(objAction.ExtProp.Value("SQL_LETTER")))
 						objAction.ExtProp.SetValue("SQL_LETTER", mstrNewSQLConnectionID, True)
 						mlstActionIndexesToBeSelected.Add(intIndex)
 					End If
@@ -185,7 +185,7 @@ Procedure_Error:
 
 		Friend Sub Undo() Implements ICommand.Undo
 			On Error GoTo Procedure_Error
-			For Each kvpOriginal As KeyValuePair(Of Integer, String) In mdicOrignalSQLConnectionID
+			For Each kvpOriginal As KeyValuePair(Of Integer, String) In mdicOriginalSQLConnectionID
 				mobjTask(kvpOriginal.Key).ExtProp.SetValue("SQL_LETTER", kvpOriginal.Value, True)
 			Next
 			On Error Resume Next

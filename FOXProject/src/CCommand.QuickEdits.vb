@@ -26,7 +26,7 @@ Partial Public Class CCommand
         ''' and read by Undo, and Execute clears it before filling it, so it holds only the latest
         ''' call's entries.
         ''' </summary>
-        Dim mdicOrignalEmulatorConnectionID As Dictionary(Of Integer, String)
+        Dim mdicOriginalEmulatorConnectionID As Dictionary(Of Integer, String)
         ''' <summary>
         ''' Positions that Execute actually changed, in the order they appear in mlstActionIndexes.
         ''' The list is empty when nothing changed, and Execute clears it before filling it.
@@ -67,7 +67,7 @@ L1:
             ' written like any other value.
             mstrNewEmulatorConnectionID = strNewLetter
             mlstActionIndexesToBeSelected = New List(Of Integer)
-            mdicOrignalEmulatorConnectionID = New Dictionary(Of Integer, String)
+            mdicOriginalEmulatorConnectionID = New Dictionary(Of Integer, String)
 0:          On Error Resume Next
             Exit Sub
 
@@ -120,7 +120,7 @@ L1:
             Dim strExistingEmulatorConnectionID As String = String.Empty
             Dim objAction As CAction = Nothing
             On Error GoTo L0
-            mdicOrignalEmulatorConnectionID.Clear()
+            mdicOriginalEmulatorConnectionID.Clear()
             mlstActionIndexesToBeSelected.Clear()
 
             ' Indexes are positions in mobjTask. Steps of any other technology are passed over
@@ -138,7 +138,7 @@ L1:
                         ' The old letter must be stored before SetValue overwrites it. With these
                         ' two lines swapped, the new letter would be recorded and Undo would
                         ' change nothing.
-                        mdicOrignalEmulatorConnectionID.Add(ActionIndex, objAction.ExtProp.Value("HLLAPI_LETTER"))
+                        mdicOriginalEmulatorConnectionID.Add(ActionIndex, objAction.ExtProp.Value("HLLAPI_LETTER"))
                         objAction.ExtProp.SetValue("HLLAPI_LETTER", mstrNewEmulatorConnectionID, True)
                         ' Example with indexes {2, 5, 7} and new letter "B": action 5 targets a
                         ' spreadsheet, action 7 already uses "B", and action 2 uses "A". The
@@ -168,7 +168,7 @@ L0:         Dim lngErr As Integer = Err.Number
             ' another technology, and steps that already had the new letter, are left alone. The
             ' keys are positions, so the right step is restored only while the task still holds
             ' the same actions at those positions.
-            For Each objKeyValue As KeyValuePair(Of Integer, String) In mdicOrignalEmulatorConnectionID
+            For Each objKeyValue As KeyValuePair(Of Integer, String) In mdicOriginalEmulatorConnectionID
                 mobjTask(objKeyValue.Key).ExtProp.SetValue("HLLAPI_LETTER", objKeyValue.Value, True)
             Next
 0:          On Error Resume Next
@@ -194,7 +194,7 @@ L0:         Dim lngErr As Integer = Err.Number
         Private mobjTask As CTask
         Private mlstActionIndexes As List(Of Integer)
         Dim mstrNewExcelConnectionID As String = String.Empty
-        Dim mdicOrignalExcelConnectionID As Dictionary(Of Integer, String)
+        Dim mdicOriginalExcelConnectionID As Dictionary(Of Integer, String)
         Dim mlstActionIndexesToBeSelected As List(Of Integer)
         Friend Function ItemType() As genmUndoItemType
             On Error GoTo L1
@@ -223,7 +223,7 @@ L1:
             mlstActionIndexes = lstActionIndexes
             mstrNewExcelConnectionID = strNewLetter
             mlstActionIndexesToBeSelected = New List(Of Integer)
-            mdicOrignalExcelConnectionID = New Dictionary(Of Integer, String)
+            mdicOriginalExcelConnectionID = New Dictionary(Of Integer, String)
 0:          On Error Resume Next
             Exit Sub
 
@@ -273,7 +273,7 @@ L1:
             Dim strExistingExcelConnectionID As String = String.Empty
             Dim objAction As CAction = Nothing
             On Error GoTo L0
-            mdicOrignalExcelConnectionID.Clear()
+            mdicOriginalExcelConnectionID.Clear()
             mlstActionIndexesToBeSelected.Clear()
 
             For Each ActionIndex As Integer In mlstActionIndexes
@@ -283,7 +283,7 @@ L1:
                     If strExistingExcelConnectionID <> mstrNewExcelConnectionID Then
                         ' The old value is read and stored before the overwrite below. Undo
                         ' depends on this order.
-                        mdicOrignalExcelConnectionID.Add(ActionIndex, objAction.ExtProp.Value("EXCELLETTER"))
+                        mdicOriginalExcelConnectionID.Add(ActionIndex, objAction.ExtProp.Value("EXCELLETTER"))
                         objAction.ExtProp.SetValue("EXCELLETTER", mstrNewExcelConnectionID, True)
                         mlstActionIndexesToBeSelected.Add(ActionIndex)
                     End If
@@ -308,7 +308,7 @@ L0:         Dim lngErr As Integer = Err.Number
 
             ' Writes back only the recorded positions. This assumes the task's actions have not
             ' moved since Execute.
-            For Each objKeyValue As KeyValuePair(Of Integer, String) In mdicOrignalExcelConnectionID
+            For Each objKeyValue As KeyValuePair(Of Integer, String) In mdicOriginalExcelConnectionID
                 mobjTask(objKeyValue.Key).ExtProp.SetValue("EXCELLETTER", objKeyValue.Value, True)
             Next
 0:          On Error Resume Next
@@ -334,7 +334,7 @@ L0:         Dim lngErr As Integer = Err.Number
         Private mobjTask As CTask
         Private mlstActionIndexes As List(Of Integer)
         Dim mstrNewFtpConnectionID As String = String.Empty
-        Dim mdicOrignalFtpConnectionID As Dictionary(Of Integer, String)
+        Dim mdicOriginalFtpConnectionID As Dictionary(Of Integer, String)
         Dim mlstActionIndexesToBeSelected As List(Of Integer)
         Friend Function ItemType() As genmUndoItemType
             On Error GoTo L1
@@ -363,7 +363,7 @@ L1:
             mlstActionIndexes = lstActionIndexes
             mstrNewFtpConnectionID = strNewLetter
             mlstActionIndexesToBeSelected = New List(Of Integer)
-            mdicOrignalFtpConnectionID = New Dictionary(Of Integer, String)
+            mdicOriginalFtpConnectionID = New Dictionary(Of Integer, String)
 0:          On Error Resume Next
             Exit Sub
 
@@ -412,7 +412,7 @@ L1:
             Dim strExistingFtpConnectionID As String = String.Empty
             Dim objAction As CAction = Nothing
             On Error GoTo L0
-            mdicOrignalFtpConnectionID.Clear()
+            mdicOriginalFtpConnectionID.Clear()
             mlstActionIndexesToBeSelected.Clear()
 
             For Each ActionIndex As Integer In mlstActionIndexes
@@ -422,7 +422,7 @@ L1:
                     If strExistingFtpConnectionID <> mstrNewFtpConnectionID Then
                         ' The old value is stored before SetValue replaces it, so that Undo can
                         ' put it back.
-                        mdicOrignalFtpConnectionID.Add(ActionIndex, objAction.ExtProp.Value("FTP_LETTER"))
+                        mdicOriginalFtpConnectionID.Add(ActionIndex, objAction.ExtProp.Value("FTP_LETTER"))
                         objAction.ExtProp.SetValue("FTP_LETTER", mstrNewFtpConnectionID, True)
                         mlstActionIndexesToBeSelected.Add(ActionIndex)
                     End If
@@ -445,7 +445,7 @@ L0:         Dim lngErr As Integer = Err.Number
 
             ' Restores recorded positions only. Steps that were skipped or already matched are
             ' left unchanged.
-            For Each objKeyValue As KeyValuePair(Of Integer, String) In mdicOrignalFtpConnectionID
+            For Each objKeyValue As KeyValuePair(Of Integer, String) In mdicOriginalFtpConnectionID
                 mobjTask(objKeyValue.Key).ExtProp.SetValue("FTP_LETTER", objKeyValue.Value, True)
             Next
 0:          On Error Resume Next
@@ -470,7 +470,7 @@ L0:         Dim lngErr As Integer = Err.Number
         Private mobjTask As CTask
         Private mlstActionIndexes As List(Of Integer)
         Dim mstrNewNWCConnectionID As String = String.Empty
-        Dim mdicOrignalNWCConnectionID As Dictionary(Of Integer, String)
+        Dim mdicOriginalNWCConnectionID As Dictionary(Of Integer, String)
         Dim mlstActionIndexesToBeSelected As List(Of Integer)
         Friend Function ItemType() As genmUndoItemType
             On Error GoTo L1
@@ -499,7 +499,7 @@ L1:
             mlstActionIndexes = lstActionIndexes
             mstrNewNWCConnectionID = strNewLetter
             mlstActionIndexesToBeSelected = New List(Of Integer)
-            mdicOrignalNWCConnectionID = New Dictionary(Of Integer, String)
+            mdicOriginalNWCConnectionID = New Dictionary(Of Integer, String)
 0:          On Error Resume Next
             Exit Sub
 
@@ -548,7 +548,7 @@ L1:
             Dim strExistingNWCConnectionID As String = String.Empty
             Dim objAction As CAction = Nothing
             On Error GoTo L0
-            mdicOrignalNWCConnectionID.Clear()
+            mdicOriginalNWCConnectionID.Clear()
             mlstActionIndexesToBeSelected.Clear()
 
             For Each ActionIndex As Integer In mlstActionIndexes
@@ -558,7 +558,7 @@ L1:
                     If strExistingNWCConnectionID <> mstrNewNWCConnectionID Then
                         ' The old value is recorded before the overwrite. Undo restores exactly
                         ' this value.
-                        mdicOrignalNWCConnectionID.Add(ActionIndex, objAction.ExtProp.Value("NWC_LETTER"))
+                        mdicOriginalNWCConnectionID.Add(ActionIndex, objAction.ExtProp.Value("NWC_LETTER"))
                         objAction.ExtProp.SetValue("NWC_LETTER", mstrNewNWCConnectionID, True)
                         mlstActionIndexesToBeSelected.Add(ActionIndex)
                     End If
@@ -581,7 +581,7 @@ L0:         Dim lngErr As Integer = Err.Number
 
             ' Restores recorded positions only, which assumes the task still holds the same
             ' actions there.
-            For Each objKeyValue As KeyValuePair(Of Integer, String) In mdicOrignalNWCConnectionID
+            For Each objKeyValue As KeyValuePair(Of Integer, String) In mdicOriginalNWCConnectionID
                 mobjTask(objKeyValue.Key).ExtProp.SetValue("NWC_LETTER", objKeyValue.Value, True)
             Next
 0:          On Error Resume Next
@@ -606,7 +606,7 @@ L0:         Dim lngErr As Integer = Err.Number
         Private mobjTask As CTask
         Private mlstActionIndexes As List(Of Integer)
         Dim mstrNewPdfConnectionID As String = String.Empty
-        Dim mdicOrignalPdfConnectionID As Dictionary(Of Integer, String)
+        Dim mdicOriginalPdfConnectionID As Dictionary(Of Integer, String)
         Dim mlstActionIndexesToBeSelected As List(Of Integer)
         Friend Function ItemType() As genmUndoItemType
             On Error GoTo L1
@@ -635,7 +635,7 @@ L1:
             mlstActionIndexes = lstActionIndexes
             mstrNewPdfConnectionID = strNewLetter
             mlstActionIndexesToBeSelected = New List(Of Integer)
-            mdicOrignalPdfConnectionID = New Dictionary(Of Integer, String)
+            mdicOriginalPdfConnectionID = New Dictionary(Of Integer, String)
 0:          On Error Resume Next
             Exit Sub
 
@@ -684,7 +684,7 @@ L1:
             Dim strExistingPdfConnectionID As String = String.Empty
             Dim objAction As CAction = Nothing
             On Error GoTo L0
-            mdicOrignalPdfConnectionID.Clear()
+            mdicOriginalPdfConnectionID.Clear()
             mlstActionIndexesToBeSelected.Clear()
 
             For Each ActionIndex As Integer In mlstActionIndexes
@@ -694,7 +694,7 @@ L1:
                     If strExistingPdfConnectionID <> mstrNewPdfConnectionID Then
                         ' The old value is stored before SetValue replaces it, so that Undo can
                         ' put it back.
-                        mdicOrignalPdfConnectionID.Add(ActionIndex, objAction.ExtProp.Value("PDF_LETTER"))
+                        mdicOriginalPdfConnectionID.Add(ActionIndex, objAction.ExtProp.Value("PDF_LETTER"))
                         objAction.ExtProp.SetValue("PDF_LETTER", mstrNewPdfConnectionID, True)
                         mlstActionIndexesToBeSelected.Add(ActionIndex)
                     End If
@@ -716,7 +716,7 @@ L0:         Dim lngErr As Integer = Err.Number
             On Error GoTo L0
 
             ' Restores recorded positions only. Skipped steps keep their current value.
-            For Each objKeyValue As KeyValuePair(Of Integer, String) In mdicOrignalPdfConnectionID
+            For Each objKeyValue As KeyValuePair(Of Integer, String) In mdicOriginalPdfConnectionID
                 mobjTask(objKeyValue.Key).ExtProp.SetValue("PDF_LETTER", objKeyValue.Value, True)
             Next
 0:          On Error Resume Next
@@ -741,7 +741,7 @@ L0:         Dim lngErr As Integer = Err.Number
         Private mobjTask As CTask
         Private mlstActionIndexes As List(Of Integer)
         Dim mstrNewSlackConnectionID As String = String.Empty
-        Dim mdicOrignalSlackConnectionID As Dictionary(Of Integer, String)
+        Dim mdicOriginalSlackConnectionID As Dictionary(Of Integer, String)
         Dim mlstActionIndexesToBeSelected As List(Of Integer)
         Friend Function ItemType() As genmUndoItemType
             On Error GoTo L1
@@ -770,7 +770,7 @@ L1:
             mlstActionIndexes = lstActionIndexes
             mstrNewSlackConnectionID = strNewLetter
             mlstActionIndexesToBeSelected = New List(Of Integer)
-            mdicOrignalSlackConnectionID = New Dictionary(Of Integer, String)
+            mdicOriginalSlackConnectionID = New Dictionary(Of Integer, String)
 0:          On Error Resume Next
             Exit Sub
 
@@ -819,7 +819,7 @@ L1:
             Dim strExistingSlackConnectionID As String = String.Empty
             Dim objAction As CAction = Nothing
             On Error GoTo L0
-            mdicOrignalSlackConnectionID.Clear()
+            mdicOriginalSlackConnectionID.Clear()
             mlstActionIndexesToBeSelected.Clear()
 
             For Each ActionIndex As Integer In mlstActionIndexes
@@ -828,7 +828,7 @@ L1:
                     strExistingSlackConnectionID = objAction.ExtProp.Value("SLACK_LETTER")
                     If strExistingSlackConnectionID <> mstrNewSlackConnectionID Then
                         ' The old value is recorded before the overwrite, keyed by position.
-                        mdicOrignalSlackConnectionID.Add(ActionIndex, objAction.ExtProp.Value("SLACK_LETTER"))
+                        mdicOriginalSlackConnectionID.Add(ActionIndex, objAction.ExtProp.Value("SLACK_LETTER"))
                         objAction.ExtProp.SetValue("SLACK_LETTER", mstrNewSlackConnectionID, True)
                         mlstActionIndexesToBeSelected.Add(ActionIndex)
                     End If
