@@ -27,12 +27,12 @@ Partial Public Class CCommand
 
             SelectedActionsIndexes.Sort()
             For Each actionIndex As Integer In SelectedActionsIndexes
-                Dim blctAction As CAction = objTask.Item(actionIndex)
-                Dim blnlock As Boolean = blctAction.Locked
+                Dim objAction As CAction = objTask.Item(actionIndex)
+                Dim blnlock As Boolean = objAction.Locked
 
                 Dim structActionInfo As New structActionInfo
                 With structActionInfo
-                    .strActionGUID = blctAction.GUID
+                    .strActionGUID = objAction.GUID
                     .strTaskGUID = objTask.TaskGUID
                     .intIndex = actionIndex
                 End With
@@ -242,14 +242,14 @@ Partial Public Class CCommand
 
             SelectedActionsIndexes.Sort()
             For Each actionIndex As Integer In SelectedActionsIndexes
-                Dim blctAction As CAction = objTask.Item(actionIndex)
+                Dim objAction As CAction = objTask.Item(actionIndex)
                 ' The bookmark state from before the change is saved per line, so undo puts back
                 ' lines that were already bookmarked as bookmarked.
-                Dim blnBookmark As Boolean = blctAction.Bookmarked
+                Dim blnBookmark As Boolean = objAction.Bookmarked
 
                 Dim structActionInfo As New structActionInfo
                 With structActionInfo
-                    .strActionGUID = blctAction.GUID
+                    .strActionGUID = objAction.GUID
                     .strTaskGUID = objTask.TaskGUID
                     .intIndex = actionIndex
                 End With
@@ -415,12 +415,12 @@ Partial Public Class CCommand
             SelectedActionsIndexes.Sort()
 
             For Each actionIndex As Integer In SelectedActionsIndexes
-                Dim blctAction As CAction = objTask.Item(actionIndex)
-                Dim blnDisable As Boolean = blctAction.Disabled
+                Dim objAction As CAction = objTask.Item(actionIndex)
+                Dim blnDisable As Boolean = objAction.Disabled
 
                 Dim structActionInfo As New structActionInfo
                 With structActionInfo
-                    .strActionGUID = blctAction.GUID
+                    .strActionGUID = objAction.GUID
                     .strTaskGUID = objTask.TaskGUID
                     .intIndex = actionIndex
                 End With
@@ -622,12 +622,12 @@ Partial Public Class CCommand
                     ' the end of the range.
                     intEndIndex = mobjTask.GetLoopActionsMatchingEndLoopPosition(strLoopGUID)
                     strLoopEndGUID = mobjTask.Item(intEndIndex).GUID
-                    Dim mTargetTuple As New Tuple(Of String, Integer)(strTargetGUID, i)
-                    Dim mLoopEndTuple As New Tuple(Of String, Integer)(strLoopEndGUID, intEndIndex)
+                    Dim objTargetTuple As New Tuple(Of String, Integer)(strTargetGUID, i)
+                    Dim objLoopEndTuple As New Tuple(Of String, Integer)(strLoopEndGUID, intEndIndex)
                     ' The key pairs (loop action GUID, line) with (end-loop GUID, end line). Each
                     ' loop action sits on its own line, so no two keys built in this scan are
                     ' equal.
-                    Dim mTupleKey As New Tuple(Of Tuple(Of String, Integer), Tuple(Of String, Integer))(mTargetTuple, mLoopEndTuple)
+                    Dim objTupleKey As New Tuple(Of Tuple(Of String, Integer), Tuple(Of String, Integer))(objTargetTuple, objLoopEndTuple)
                     ' This reuses the project's tracker for this loop GUID if there is one.
                     ' Otherwise a new tracker is stored that carries the upper-cased GUID.
                     For Each objLoopTracker As CLoopTracker In mobjProject.LoopTrackers
@@ -642,7 +642,7 @@ Partial Public Class CCommand
                         clsLoopTracker.GUID = strLoopGUID
                     End If
 
-                    mdicOriginalLoop.Add(mTupleKey, clsLoopTracker)
+                    mdicOriginalLoop.Add(objTupleKey, clsLoopTracker)
                     ' This is cleared so that the next loop action does not inherit this tracker
                     ' when no project tracker matches its GUID.
                     clsLoopTracker = Nothing
@@ -665,7 +665,7 @@ Partial Public Class CCommand
         End Sub
 
         Friend Sub Execute() Implements ICommand.Execute
-            Dim llstClipboard As New List(Of CAction)
+            Dim lstClipboard As New List(Of CAction)
             On Error GoTo Error_Handler
             Dim intStartIndexForv As Integer, intEndIndexForv As Integer
             ' Sorting puts the lowest selected line first and the highest last, and together they
@@ -677,8 +677,8 @@ Partial Public Class CCommand
             ' A fresh list is built because the selection is recomputed below from the recorded
             ' lines rather than edited in place.
             mlstActionIndexesToBeSelected = New List(Of Integer)
-            CutActionsToMovingClipboard(llstClipboard)
-            PasteMovingClipboardAtLocation(llstClipboard, mintNewLocation)
+            CutActionsToMovingClipboard(lstClipboard)
+            PasteMovingClipboardAtLocation(lstClipboard, mintNewLocation)
             'get the difference for determining the move type (up/down)
             Dim intDiff As Integer = mintNewLocation - mintOldLocation
 
@@ -704,7 +704,7 @@ Partial Public Class CCommand
             End If
 
             On Error Resume Next
-            llstClipboard = Nothing
+            lstClipboard = Nothing
             Exit Sub
 
             Error_Handler:
@@ -720,7 +720,7 @@ Partial Public Class CCommand
         End Sub
 
         Friend Sub Undo() Implements ICommand.Undo
-            Dim llstClipboard As New List(Of CAction)
+            Dim lstClipboard As New List(Of CAction)
             On Error GoTo Error_Handler
             Dim intStartIndexForv As Integer, intEndIndexForv As Integer
             Dim intDiff As Integer
@@ -732,10 +732,10 @@ Partial Public Class CCommand
             intStartIndexForv = mlstActionIndexesToBeSelected(0)
             intEndIndexForv = mlstActionIndexesToBeSelected(mlstActionIndexesToBeSelected.Count - 1)
             mlstActionIndexesToBeSelected = New List(Of Integer)
-            CutActionsToMovingClipboard(llstClipboard)
+            CutActionsToMovingClipboard(lstClipboard)
             ' The block goes back to mintOldLocation, which is the first line of the originally
             ' moved range.
-            PasteMovingClipboardAtLocation(llstClipboard, mintOldLocation)
+            PasteMovingClipboardAtLocation(lstClipboard, mintOldLocation)
             'set the action lines of actions to be selected as they will be in new task location
             For Each structActionInfo As structActionInfo In mlstActionInfo
                 ' This restores the original line numbers captured in the constructor, so a
@@ -755,7 +755,7 @@ Partial Public Class CCommand
             End If
 
             On Error Resume Next
-            llstClipboard = Nothing
+            lstClipboard = Nothing
             Exit Sub
 
             Error_Handler:
@@ -777,23 +777,23 @@ Partial Public Class CCommand
         ''' No error handler is enabled in this method. An error therefore passes to the handler of
         ''' the calling Execute or Undo, which logs it and resumes at the statement after this call.
         ''' </summary>
-        Private Sub CutActionsToMovingClipboard(ByRef lClipboard As List(Of CAction))
-            Dim ActionActionObject As CAction
+        Private Sub CutActionsToMovingClipboard(ByRef lstClipboard As List(Of CAction))
+            Dim objAction As CAction
             Dim intDeleteLineNo As Integer
             For Each structActionInfo As structActionInfo In mlstActionInfo
-                ActionActionObject = New CAction
+                objAction = New CAction
                 'get the actionline of the deleted action
                 intDeleteLineNo = mobjTask.GetLineNoFromActionGUID(structActionInfo.strActionGUID)
                 'delete the task from the collection
-                ActionActionObject.Copy(mobjTask.Item(intDeleteLineNo), True, True, False)
+                objAction.Copy(mobjTask.Item(intDeleteLineNo), True, True, False)
                 ' The clipboard follows mlstActionInfo order, which is ascending original line
                 ' order, so the block keeps its internal order when it is pasted.
-                lClipboard.Add(ActionActionObject)
+                lstClipboard.Add(objAction)
                 mobjTask.DeleteSpecificAction(intDeleteLineNo)
             Next
 
             On Error Resume Next
-            ActionActionObject = Nothing
+            objAction = Nothing
             Exit Sub
 
             Error_Handler:
@@ -807,11 +807,11 @@ Partial Public Class CCommand
 
             Resume Next
         End Sub
-        Private Sub PasteMovingClipboardAtLocation(ByRef lClipboard As List(Of CAction), intLocation As Integer)
+        Private Sub PasteMovingClipboardAtLocation(ByRef lstClipboard As List(Of CAction), intLocation As Integer)
             Dim addCommand As CAddActionsCommand
             ' The block is inserted by an add-actions command that is built and executed once
             ' here. The position passed is one less than intLocation.
-            addCommand = New CAddActionsCommand(mobjProject, mobjTask, lClipboard, intLocation - 1, True, False, Nothing)
+            addCommand = New CAddActionsCommand(mobjProject, mobjTask, lstClipboard, intLocation - 1, True, False, Nothing)
             addCommand.Execute()
 
             On Error Resume Next

@@ -266,15 +266,15 @@ ErrorHandler:
         ''' The original values are read from the live button at construction. The step must
         ''' therefore be created before the new values reach that button.
         ''' </summary>
-        Friend Sub New(ByVal objProject As CProject, ByVal objOriginalButtonGUID As String, ByVal objNewButton As CPackage_Button)
+        Friend Sub New(ByVal objProject As CProject, ByVal strOriginalButtonGUID As String, ByVal objNewButton As CPackage_Button)
             On Error GoTo ErrorHandler
 
             mobjProject = objProject
-            mstrOriginalButtonGUID = objOriginalButtonGUID
+            mstrOriginalButtonGUID = strOriginalButtonGUID
             ' The snapshot is a fresh instance filled by Copy, so it is a separate object from the
             ' live button found by GUID.
             mobjOriginalButton = New CPackage_Button()
-            mobjOriginalButton.Copy(objProject.IntegrationPackage.PackageButtons.ItemByGUID(objOriginalButtonGUID))
+            mobjOriginalButton.Copy(objProject.IntegrationPackage.PackageButtons.ItemByGUID(strOriginalButtonGUID))
             ' Kept by reference. Its ButtonText is read when Execute runs, not here.
             mobjNewButton = objNewButton
 

@@ -260,16 +260,16 @@ ErrorHandler:
 
         ''' <summary>
         ''' Must be built before the edit is applied, because the original is read from the project
-        ''' by objOriginalListName at this point.
+        ''' by strOriginalListName at this point.
         ''' </summary>
-        Friend Sub New(ByVal objProject As CProject, ByVal objOriginalListName As String, ByVal objNewList As CLookupList)
+        Friend Sub New(ByVal objProject As CProject, ByVal strOriginalListName As String, ByVal objNewList As CLookupList)
             On Error GoTo ErrorHandler
 
             mobjProject = objProject
 
             mobjOriginalLookupList = New CLookupList
             mobjLookupLists = objProject.LookupLists
-            mobjOriginalLookupList.CopyFromLookupList(objProject.LookupLists.LookupList(objOriginalListName))
+            mobjOriginalLookupList.CopyFromLookupList(objProject.LookupLists.LookupList(strOriginalListName))
             mobjNewLookupList = objNewList
 
             On Error Resume Next

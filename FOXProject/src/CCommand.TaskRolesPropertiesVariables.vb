@@ -495,7 +495,7 @@ ProcError:
         End Function
         Friend Sub New(
                 ByVal objProject As CProject,
-                ByVal strDeploymentVersion As Integer,
+                ByVal intDeploymentVersion As Integer,
                 ByVal objProperties As Object)
 
             On Error GoTo ProcError
@@ -505,7 +505,7 @@ ProcError:
             dOldValues = New Dictionary(Of String, Object)
             dNewValues = New Dictionary(Of String, Object)
             mobjProject = objProject
-            intNewDeploymentVersion = strDeploymentVersion
+            intNewDeploymentVersion = intDeploymentVersion
             ' The current deployment version is read when the step is built and serves as the undo
             ' value.
             intOldDeploymentVersion = mobjProject.IntegrationPackage.DeploymentVersion

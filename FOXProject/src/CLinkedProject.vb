@@ -370,12 +370,12 @@ LOCAL_ERROR:
             If .ImportInfo IsNot Nothing Then
             Me.ImportInfo = New Dictionary(Of genmViewCenterView, Tuple(Of List(Of Object), List(Of Boolean)))
             For Each eVC In .ImportInfo.Keys
-                Dim objTuple2 As New Tuple(Of List(Of Object), List(Of Boolean))(New List(Of Object), New List(Of Boolean))
+                Dim objTuple As New Tuple(Of List(Of Object), List(Of Boolean))(New List(Of Object), New List(Of Boolean))
                 For intMODULE As Integer = 0 To .ImportInfo(eVC).Item1.Count - 1
-                    objTuple2.Item1.Add(.ImportInfo(eVC).Item1.Item(intMODULE))
-                    objTuple2.Item2.Add(.ImportInfo(eVC).Item2.Item(intMODULE))
+                    objTuple.Item1.Add(.ImportInfo(eVC).Item1.Item(intMODULE))
+                    objTuple.Item2.Add(.ImportInfo(eVC).Item2.Item(intMODULE))
                 Next intMODULE
-                Me.ImportInfo.Add(eVC, objTuple2)
+                Me.ImportInfo.Add(eVC, objTuple)
             Next eVC
             End If
             ' These objects and LanguageEngine are shared with the source, not duplicated.

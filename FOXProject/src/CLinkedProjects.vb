@@ -684,18 +684,18 @@ Err_Handler:
     Public Function ToList() As List(Of CLinkedProject)
         ' The list holds the same child instances, not copies. Disposing the collection disposes
         ' them too.
-        Dim my_object As New List(Of CLinkedProject)
+        Dim lstLinkedProjects As New List(Of CLinkedProject)
         On Error GoTo Err_Handler
 
         For Each objLinkedProject As CLinkedProject In Me
 
-            my_object.Add(objLinkedProject)
+            lstLinkedProjects.Add(objLinkedProject)
 
         Next
 
         'Exit_Handler:
         On Error Resume Next
-        Return my_object
+        Return lstLinkedProjects
 
 Err_Handler:
         Dim intErrNum As Integer = Err.Number
