@@ -257,7 +257,6 @@ ErrorHandler:
             RaiseEvent ActionsInTaskModified(objProjectCommand.GetProject().CurrentTask.TaskGUID, Nothing)
         End If
         If TypeOf (objCurrentCommand) Is IImportCommand Then
-            Dim objImportCommand As IImportCommand = CType(objCurrentCommand, IImportCommand)
             RaiseEvent ItemsViewModified(genmViewCenterView.genmViewCenterView_Rule_RulesNode, Nothing)
         End If
 

@@ -104,7 +104,7 @@ Public Class CLinkedProject
                     ' Counts only the flags in Item2. For example, flags {True, False, True}
                     ' in one view and {True} in another give 3.
                     For intMODULE As Integer = 0 To mobjImportInfo(eVC).Item2.Count - 1
-                        If CBool(mobjImportInfo(eVC).Item2(intMODULE)) = True Then
+                        If mobjImportInfo(eVC).Item2(intMODULE) = True Then
                             intCount += 1
                         End If
                     Next intMODULE

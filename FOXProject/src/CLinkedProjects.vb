@@ -179,7 +179,7 @@ Err_Handler:
 
             ' The key comes from the name. LinkedProjectExists, DeleteLinkedProject and the string
             ' indexer rebuild it the same way, so renaming a child does not move it to a new key.
-            AddAlpha(CObj(objLinkedProject), mobjFTWin32.GenerateKey(strName))
+            AddAlpha(objLinkedProject, mobjFTWin32.GenerateKey(strName))
             AddLinkedProjectByName = True
 
             If mobjDirty IsNot Nothing Then
@@ -241,7 +241,7 @@ Err_Handler:
             LinkedProject.SessionSettings = mobjSessionSettings
             LinkedProject.Edition = mobjEdition
 
-            AddAlpha(CObj(objLinkedProject), mobjFTWin32.GenerateKey(LinkedProject.Name))
+            AddAlpha(objLinkedProject, mobjFTWin32.GenerateKey(LinkedProject.Name))
 
         End If
 
