@@ -243,9 +243,9 @@ ErrorHandler:
             RaiseEvent ActionsInTaskModified(objCurrentActionCommand.GetTask.TaskGUID, objCurrentActionCommand.GetActionSelection)
         End If
         If TypeOf (objCurrentCommand) Is IViewsCommand Then
-            Dim cDeleteRule As IViewsCommand
-            cDeleteRule = CType(objCurrentCommand, IViewsCommand)
-            RaiseEvent ItemsViewModified(cDeleteRule.GetView, cDeleteRule.GetSelection)
+            Dim objViewsCommand As IViewsCommand
+            objViewsCommand = CType(objCurrentCommand, IViewsCommand)
+            RaiseEvent ItemsViewModified(objViewsCommand.GetView, objViewsCommand.GetSelection)
         End If
         If TypeOf (objCurrentCommand) Is IProjectPanelCommand Then
             Dim objProjectPanelCommand As IProjectPanelCommand = CType(objCurrentCommand, IProjectPanelCommand)
