@@ -234,7 +234,6 @@ namespace DraroRa
 			int intThreadID;
 			
 			// Declarations
-			CTriggerItemThread objTriggerItemThread;
 			bool blnReturnValue = false;
 			int intPositionIndex = 0;
 
@@ -259,10 +258,8 @@ namespace DraroRa
 				}
 
 
-				foreach (CTriggerItemThread tempLoopVar_objTriggerItemThread in this)
+				foreach (CTriggerItemThread objTriggerItemThread in this)
 				{
-					objTriggerItemThread = tempLoopVar_objTriggerItemThread;
-
 					if (objTriggerItemThread.TriggerItem.TriggerItemID == 
 						objTriggerItem.TriggerItemID)
 					{
@@ -464,7 +461,6 @@ namespace DraroRa
 			int intThreadID;
 
 			// Declarations
-			CTriggerItemThread objTriggerItemThread;
 			CTriggerItem objTriggerItem = null;
 
 
@@ -512,10 +508,8 @@ namespace DraroRa
 				objTriggerItem.TriggerType = genmMgrTriggerType.Stopped;
 
 
-				foreach (CTriggerItemThread tempLoopVar_objTriggerItemThread in this)
+				foreach (CTriggerItemThread objTriggerItemThread in this)
 				{
-					objTriggerItemThread = tempLoopVar_objTriggerItemThread;
-
 					if (objTriggerItemThread.TriggerItem.TriggerItemID == intTriggerItemID)
 					{
 						if (mobjDiag != null)
@@ -701,7 +695,6 @@ namespace DraroRa
 			int intThreadID;
 
 			// declarations
-			CTriggerItemThread objTriggerItemThread;
 			bool blnFound = false;
 
 
@@ -721,10 +714,8 @@ namespace DraroRa
 				}
 
 
-				foreach (CTriggerItemThread tempLoopVar_objTriggerItemThread in this)
+				foreach (CTriggerItemThread objTriggerItemThread in this)
 				{
-					objTriggerItemThread = tempLoopVar_objTriggerItemThread;
-
 					if (objTriggerItemThread.TriggerItem.TriggerItemID == intTriggerItemID)
 					{
 						blnFound = true;
@@ -936,7 +927,6 @@ namespace DraroRa
 
 			bool blnFound = false;
 			int intLoopCount = 0;
-			CTriggerItemThread objTriggerItemThread;
 
 
 			intThreadID = Thread.CurrentThread.ManagedThreadId;
@@ -958,14 +948,12 @@ namespace DraroRa
 					blnFound = false;
 					intLoopCount = 0;
 
-					foreach (CTriggerItemThread tempLoopVar_objTriggerItemThread in this)
+					foreach (CTriggerItemThread objTriggerItemThread in this)
 					{
 						// intLoopCount becomes 1 for the first element, so it is passed to
 						// RemoveByIndex as a 1-based position. This matches the removal loop in
 						// ClearCollection.
 						intLoopCount++;
-
-						objTriggerItemThread = tempLoopVar_objTriggerItemThread;
 
 						// A null TriggerItem falls through to removal. Without this test, the
 						// member access in the else-if branch would throw.
@@ -1046,7 +1034,6 @@ namespace DraroRa
 			int intThreadID;
 
 			// Declarations
-			CTriggerItemThread objTriggerItemThread;
 			CTriggerItem objTriggerItem = null;
 
 
@@ -1098,10 +1085,8 @@ namespace DraroRa
 				}
 
 
-				foreach (CTriggerItemThread tempLoopVar_objTriggerItemThread in this)
+				foreach (CTriggerItemThread objTriggerItemThread in this)
 				{
-					objTriggerItemThread = tempLoopVar_objTriggerItemThread;
-
 					if (objTriggerItemThread.TriggerItem.TriggerItemID == intTriggerItemID)
 					{
 						if (mobjDiag != null)
