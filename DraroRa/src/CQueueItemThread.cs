@@ -800,7 +800,7 @@ namespace DraroRa
                     mobjDiag.AddTraceDivider("*", 0, 100, genmTraceLineColor.TraceLine_NA);
                 }
 
-                double dbCutoff;
+                double dblCutoff;
                 CHighPerformanceTimer Timer;
                 CHighPerformanceTimer DebugTimer;
                 String strReturn = "";
@@ -808,7 +808,7 @@ namespace DraroRa
                 // The worker gets up to 60000 ms to end on its own before it is aborted.
                 // Application.DoEvents keeps the Windows Forms message loop running while this
                 // busy loop polls.
-                dbCutoff = 60000;   //'msec
+                dblCutoff = 60000;   //'msec
                 Timer = new CHighPerformanceTimer();
                 DebugTimer = new CHighPerformanceTimer();
                 Timer.StartTimer();
@@ -818,7 +818,7 @@ namespace DraroRa
                 while (mobjThread.IsAlive)
                 {
                     //'Protected loop from hanging
-                    if (Timer.GetElapsedMillisecs(false, ref strReturn) > dbCutoff)
+                    if (Timer.GetElapsedMillisecs(false, ref strReturn) > dblCutoff)
                     {
                         break;
                     }
@@ -832,7 +832,7 @@ namespace DraroRa
                     if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                     {
                         mobjDiag.AddTraceDivider("*", 0, 100, genmTraceLineColor.TraceLine_NA);
-                        mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "CQueueItem(" + mobjQueueItem.QueueItemID + ") -> Timer EXPIRED (after Waiting for " + dbCutoff + " ms) -> Thread is STILL RUNNING -> FORCE the Thread to STOP -> Call mobjThread.Abort()",
+                        mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "CQueueItem(" + mobjQueueItem.QueueItemID + ") -> Timer EXPIRED (after Waiting for " + dblCutoff + " ms) -> Thread is STILL RUNNING -> FORCE the Thread to STOP -> Call mobjThread.Abort()",
                                               0, 0, false, genmTraceLineColor.TraceLine_NA, true);
                         mobjDiag.AddTraceDivider("*", 0, 100, genmTraceLineColor.TraceLine_NA);
                     }
@@ -844,13 +844,13 @@ namespace DraroRa
 
                     // After the abort, only 50 ms are allowed for the thread to reach Stopped or
                     // Aborted. Past that, the result is only logged and not retried.
-                    dbCutoff = 50;   //'msec
+                    dblCutoff = 50;   //'msec
                     Timer.StartTimer();
 
                     while (mobjThread.IsAlive)
                     {
                         //'Protected loop from hanging
-                        if (Timer.GetElapsedMillisecs(false, ref strReturn) > dbCutoff)
+                        if (Timer.GetElapsedMillisecs(false, ref strReturn) > dblCutoff)
                         {
                             break;
                         }
@@ -875,7 +875,7 @@ namespace DraroRa
                         if (mobjDiag is object && mobjDiag.IsTraceOn == true)
                         {
                             mobjDiag.AddTraceDivider("*", 0, 100, genmTraceLineColor.TraceLine_NA);
-                            mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "CQueueItem(" + mobjQueueItem.QueueItemID + ") -> TIMEOUT has been reached (" + dbCutoff.ToString() + "ms) but it is EXPECTED to be ABORTED",
+                            mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "CQueueItem(" + mobjQueueItem.QueueItemID + ") -> TIMEOUT has been reached (" + dblCutoff.ToString() + "ms) but it is EXPECTED to be ABORTED",
                                                   0, 0, false, genmTraceLineColor.TraceLine_NA, true);
                         }
                     }

@@ -1774,25 +1774,25 @@ namespace DraroRa
                             {
                                 // create a new object to process this queueitem
 
-                                CQueueItemThread objQ = new CQueueItemThread();
+                                CQueueItemThread objNewQueueItemThread = new CQueueItemThread();
 
                                 // register the event if QueueItemThread Has finished working
-                                objQ.BotFinishedEvent += HandleBotFinished;
+                                objNewQueueItemThread.BotFinishedEvent += HandleBotFinished;
 
                                 // registers the event if a QueueItemBotThread is Stopping (so that no new Bots will be launched)
-                                objQ.StopBot += HandleStopBot;
+                                objNewQueueItemThread.StopBot += HandleStopBot;
 
                                 // registers the event if a Higher Priority Queue Item is RUNNING (so that the Lower Priority Queue Item will be Stopped and Resume working when there is no current Higher Priority Queue Item RUNNING)
-                                objQ.WakeLowerPriorityQueueItemsEvent += HandleWakeLowerPriorityQueueItems;
+                                objNewQueueItemThread.WakeLowerPriorityQueueItemsEvent += HandleWakeLowerPriorityQueueItems;
 
                                 // registers the event if a Bot has no license
-                                objQ.BotMissingLicense += HandleBotMissingLicense;
+                                objNewQueueItemThread.BotMissingLicense += HandleBotMissingLicense;
 
                                 // add synchronized CQueueItem object to Mgr CQueueItemThread Collection
-                                Add(objQ);
+                                Add(objNewQueueItemThread);
 
                                 // start the new CQueueItemThread
-                                objQ.StartThread(mobjDiag, objQueueItem, mobjQueueItems, mobjBots, mobjServiceClient, mstrMgrExeVersion);
+                                objNewQueueItemThread.StartThread(mobjDiag, objQueueItem, mobjQueueItems, mobjBots, mobjServiceClient, mstrMgrExeVersion);
                             }
                         }
                     }

@@ -370,7 +370,7 @@ namespace DraroRa
             genmTraceLineColor enmTraceLineColor = genmTraceLineColor.Blue;
 
             CHighPerformanceTimer objHiPerfTimer = null;
-            double sngTimeoutMillisecs = 0;
+            double dblTimeoutMillisecs = 0;
             string strErrmsg = "";
 
             try
@@ -477,8 +477,8 @@ namespace DraroRa
                     }
                 }
 
-                // Wait (at most sngTimeoutMillisecs time, initially set to 60 seconds) for the thread to STOP on its own
-                sngTimeoutMillisecs = 60000;
+                // Wait (at most dblTimeoutMillisecs time, initially set to 60 seconds) for the thread to STOP on its own
+                dblTimeoutMillisecs = 60000;
                 objHiPerfTimer = new CHighPerformanceTimer();
                 CHighPerformanceTimer objHiPerfTimer2 = new CHighPerformanceTimer();
 
@@ -486,7 +486,7 @@ namespace DraroRa
                 while (mobjThread.IsAlive)
                 {
                     // If Timer has expired -> Break LOOP
-                    if (objHiPerfTimer.GetElapsedMillisecs(false, ref strErrmsg) > sngTimeoutMillisecs)
+                    if (objHiPerfTimer.GetElapsedMillisecs(false, ref strErrmsg) > dblTimeoutMillisecs)
                     {
                         break;
                     }
@@ -504,23 +504,23 @@ namespace DraroRa
                         if (mobjDiag.IsTraceOn)
                         {
                             mobjDiag.AddTraceDivider("*", 0, 100, genmTraceLineColor.Blue);
-                            mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + mobjTriggerItem.TriggerItemID + ") -> Timer EXPIRED (after Waiting for " + sngTimeoutMillisecs.ToString()
+                            mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + mobjTriggerItem.TriggerItemID + ") -> Timer EXPIRED (after Waiting for " + dblTimeoutMillisecs.ToString()
                                 + " ms) -> Thread is STILL RUNNING -> FORCE the Thread to STOP -> Call mobjThread.Abort()", 0, 0, false, enmTraceLineColor);
                             mobjDiag.AddTraceDivider("*", 0, 100, genmTraceLineColor.Blue);
                         }
                     }
 
-                    // sngTimeoutMillisecs expired -> The thread is STILL RUNNING!  -> FORCE it to stop:
+                    // dblTimeoutMillisecs expired -> The thread is STILL RUNNING!  -> FORCE it to stop:
                     mobjThread.Abort();
 
                     // Only 50 ms is allowed for the abort to take effect. If the thread is still
                     // alive after that, this is traced and the method returns anyway.
-                    sngTimeoutMillisecs = 50;
+                    dblTimeoutMillisecs = 50;
                     objHiPerfTimer.StartTimer();
                     while (mobjThread.IsAlive)
                     {
                         // If Timer has expired -> Break LOOP
-                        if (objHiPerfTimer.GetElapsedMillisecs(false, ref strErrmsg) > sngTimeoutMillisecs)
+                        if (objHiPerfTimer.GetElapsedMillisecs(false, ref strErrmsg) > dblTimeoutMillisecs)
                         {
                             break;
                         }
@@ -546,7 +546,7 @@ namespace DraroRa
                             {
                                 mobjDiag.AddTraceDivider("*", 0, 100, genmTraceLineColor.Blue);
                                 mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(), "CTriggerItem(" + mobjTriggerItem.TriggerItemID
-                                    + ") -> TIMEOUT has been reached (" + sngTimeoutMillisecs + "ms) but it is EXPECTED to be ABORTED", 0, 0, false, enmTraceLineColor);
+                                    + ") -> TIMEOUT has been reached (" + dblTimeoutMillisecs + "ms) but it is EXPECTED to be ABORTED", 0, 0, false, enmTraceLineColor);
                             }
                         }
                     }

@@ -99,7 +99,7 @@ namespace DraroRa
 		/// </summary>
 		protected virtual void Dispose(bool blnDisposing)
 		{
-			genmTraceLineColor eTraceLineColor = genmTraceLineColor.Null;
+			genmTraceLineColor enmTraceLineColor = genmTraceLineColor.Null;
 
 			int intThreadID;
 
@@ -114,19 +114,19 @@ namespace DraroRa
 						if (mobjDiag.IsTraceOn)
 						{
 							mobjDiag.AddTraceEnter(
-								System.Reflection.MethodBase.GetCurrentMethod(), 0, eTraceLineColor, intThreadID);
+								System.Reflection.MethodBase.GetCurrentMethod(), 0, enmTraceLineColor, intThreadID);
 
 							if (blnDisposing)
 							{
 								mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(),
 									"blnDisposing = True -> Explicitly called programmatically",
-									0, 0, false, eTraceLineColor, true, false, intThreadID);
+									0, 0, false, enmTraceLineColor, true, false, intThreadID);
 							}
 							else
 							{
 								mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(),
 									"blnDisposing = False -> Called by Garbage Collection via Finalize() method",
-									0, 0, false, eTraceLineColor, true, false, intThreadID);
+									0, 0, false, enmTraceLineColor, true, false, intThreadID);
 							}
 						}
 					}
@@ -159,7 +159,7 @@ namespace DraroRa
 						if (mobjDiag.IsTraceOn)
 						{
 							mobjDiag.AddTraceExit(
-								System.Reflection.MethodBase.GetCurrentMethod(), 0, eTraceLineColor, intThreadID);
+								System.Reflection.MethodBase.GetCurrentMethod(), 0, enmTraceLineColor, intThreadID);
 						}
 					}
 
@@ -1140,9 +1140,9 @@ namespace DraroRa
 		/// </summary>
 		public void StopThread()
 		{
-			genmTraceLineColor traceLineColor = genmTraceLineColor.Null;
+			genmTraceLineColor enmTraceLineColor = genmTraceLineColor.Null;
 			CHighPerformanceTimer objHighPerformanceTimer = null;
-			double sngTimeOut = 0;
+			double dblTimeOut = 0;
 			string strTimeUnits = "";
 
 
@@ -1195,7 +1195,7 @@ namespace DraroRa
 							mobjDiag.AddTraceDivider(">-", 0, 50);
 							mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(),
 								"mblnWorkerEnteredWaitState = True -> PULSE the Lock Object to RELEASE the Lock and TERMINATE the STA ThreadWorker funct!",
-								0, 0, false, traceLineColor);
+								0, 0, false, enmTraceLineColor);
 							mobjDiag.AddTraceDivider(">-", 0, 50);
 						}
 					}
@@ -1237,7 +1237,7 @@ namespace DraroRa
 						{
 							mobjDiag.AddTraceDivider(">-", 0, 50);
 							mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(),
-								"mblnWorkerEnteredWaitState = False -> Thread is NOT Locked", 0, 0, false, traceLineColor);
+								"mblnWorkerEnteredWaitState = False -> Thread is NOT Locked", 0, 0, false, enmTraceLineColor);
 							mobjDiag.AddTraceDivider(">-", 0, 50);
 						}
 					}
@@ -1254,7 +1254,7 @@ namespace DraroRa
 					}
 				}
 
-				sngTimeOut = 3000;
+				dblTimeOut = 3000;
 
 				objHighPerformanceTimer = new CHighPerformanceTimer();
 				objHighPerformanceTimer.StartTimer();
@@ -1263,7 +1263,7 @@ namespace DraroRa
 				// polls. This also means other UI handlers can run in the middle of StopThread.
 				while (mobjThread.IsAlive)
 				{
-					if (objHighPerformanceTimer.GetElapsedMillisecs(false, ref strTimeUnits) > sngTimeOut)
+					if (objHighPerformanceTimer.GetElapsedMillisecs(false, ref strTimeUnits) > dblTimeOut)
 					{
 						break;
 					}
@@ -1279,7 +1279,7 @@ namespace DraroRa
 						{
 							mobjDiag.AddTraceDivider("*", 0, 100);
 							mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(),
-								"Timer EXPIRED (after Waiting for " + sngTimeOut.ToString() +
+								"Timer EXPIRED (after Waiting for " + dblTimeOut.ToString() +
 								" ms) -> Thread is STILL RUNNING -> FORCE the Thread to STOP -> Call mobjThread.Abort()");
 							mobjDiag.AddTraceDivider("*", 0, 100);
 						}
@@ -1289,13 +1289,13 @@ namespace DraroRa
 
 					// The same timer is restarted, so the second wait is measured from the moment
 					// Abort is called, not from the start of StopThread.
-					sngTimeOut = 50;
+					dblTimeOut = 50;
 
 					objHighPerformanceTimer.StartTimer();
 
 					while (mobjThread.IsAlive)
 					{
-						if (objHighPerformanceTimer.GetElapsedMillisecs(false, ref strTimeUnits) > sngTimeOut)
+						if (objHighPerformanceTimer.GetElapsedMillisecs(false, ref strTimeUnits) > dblTimeOut)
 						{
 							break;
 						}
@@ -1323,7 +1323,7 @@ namespace DraroRa
 							{
 								mobjDiag.AddTraceDivider("*", 0, 100);
 								mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod(),
-									"TIMEOUT has been reached (" + sngTimeOut.ToString() +
+									"TIMEOUT has been reached (" + dblTimeOut.ToString() +
 									"ms) but it is EXPECTED to be ABORTED");
 							}
 						}
