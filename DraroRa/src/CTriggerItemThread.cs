@@ -480,7 +480,6 @@ namespace DraroRa
                 // Wait (at most dblTimeoutMillisecs time, initially set to 60 seconds) for the thread to STOP on its own
                 dblTimeoutMillisecs = 60000;
                 objHiPerfTimer = new CHighPerformanceTimer();
-                CHighPerformanceTimer objHiPerfTimer2 = new CHighPerformanceTimer();
 
                 objHiPerfTimer.StartTimer();
                 while (mobjThread.IsAlive)
@@ -1077,13 +1076,6 @@ namespace DraroRa
             string strMyFileName = string.Empty;
             string strMyTargetFile = string.Empty;
 
-            string strMyFileNameWOExt = string.Empty;
-            string strMyExt = string.Empty;
-
-            List<string> arrTargetFileJunk = new List<string>();
-
-            List<string> arrFilesInFolder = new List<string>();
-
             try
             {
                 // Mark the current managed Thread ID
@@ -1216,7 +1208,6 @@ namespace DraroRa
         {
 
             int intManagedThreadId = 0;
-            string strDGVKey = string.Empty;
 
             int intCurIdleTimeMilliseconds = 0;
             int intCurIdleTimeSeconds = 0;
