@@ -42,24 +42,24 @@ namespace IxsaZo
 
         protected virtual void Dispose(bool blnDisposing)
         {
-            int lngThreadID = Thread.CurrentThread.ManagedThreadId;
+            int intThreadID = Thread.CurrentThread.ManagedThreadId;
             try {
                 // Guards against running teardown twice when Dispose is called explicitly and then
                 // again by the finalizer.
                 if (!mblnDisposedValue) {
                     if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                        mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
+                        mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, intThreadID);
                         if (blnDisposing) {
-                            mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "blnDisposing = True -> Explicitly called programmatically", 0, 0, false, genmTraceLineColor.Black, true, false, lngThreadID);
+                            mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "blnDisposing = True -> Explicitly called programmatically", 0, 0, false, genmTraceLineColor.Black, true, false, intThreadID);
                         } else {
-                            mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "blnDisposing = False -> Called by Garbage Collection via Finalize() method", 0, 0, false, genmTraceLineColor.Black, true, false, lngThreadID);
+                            mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "blnDisposing = False -> Called by Garbage Collection via Finalize() method", 0, 0, false, genmTraceLineColor.Black, true, false, intThreadID);
                         }
                     }
                     mobjClient = null;
                     mobjRequest = null;
                     mobjResponse = null;
                     if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                        mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
+                        mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, intThreadID);
                     }
                     // Cleared last so the exit trace above can still be written.
                     mobjDiag = null;
@@ -67,14 +67,14 @@ namespace IxsaZo
                 mblnDisposedValue = true;
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, intThreadID);
                 }
             }
         }
 
         public void Dispose()
         {
-            int lngThreadID = Thread.CurrentThread.ManagedThreadId;
+            int intThreadID = Thread.CurrentThread.ManagedThreadId;
             try {
                 // Runs the teardown first, then stops the finalizer from repeating it for this
                 // instance.
@@ -82,33 +82,33 @@ namespace IxsaZo
                 GC.SuppressFinalize(this);
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, intThreadID);
                 }
             }
         }
 
         ~CNWCAPI()
         {
-            int lngThreadID = Thread.CurrentThread.ManagedThreadId;
+            int intThreadID = Thread.CurrentThread.ManagedThreadId;
             try {
                 Dispose(false);
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, intThreadID);
                 }
             }
         }
 
         public Boolean GetPublishedWorkflows(String strAccessToken, ref String strResponse)
         {
-            int     lngThreadID = Thread.CurrentThread.ManagedThreadId;
+            int     intThreadID = Thread.CurrentThread.ManagedThreadId;
             Boolean blnReturn = false;
             // Asks for at most 1000 designs in one call, oldest modified first. Anything past that
             // limit is not returned by this request.
             String  strURL = strAPIURL + "/workflows/v1/designs/published?limit=1000&sortBy=lastModified&sortOrder=asc";
             try {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
+                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, intThreadID);
                 }
                 mobjClient = new RestClient(strURL);
                 mobjRequest = new RestRequest(Method.GET);
@@ -126,11 +126,11 @@ namespace IxsaZo
                 }
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, intThreadID);
                 }
             } finally {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
+                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, intThreadID);
                 }
             }
             return blnReturn;
@@ -138,12 +138,12 @@ namespace IxsaZo
 
         public Boolean GetWorkflowDesign(String strWorkflowID, String strAccessToken, ref String strResponse)
         {
-            int     lngThreadID = Thread.CurrentThread.ManagedThreadId;
+            int     intThreadID = Thread.CurrentThread.ManagedThreadId;
             Boolean blnReturn = false;
             String  strURL = strAPIURL + "/workflows/v1/designs/";
             try {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
+                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, intThreadID);
                 }
                 // The ID is appended as given, so an empty ID targets the designs collection
                 // itself rather than a single design.
@@ -162,11 +162,11 @@ namespace IxsaZo
                 }
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, intThreadID);
                 }
             } finally {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
+                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, intThreadID);
                 }
             }
             return blnReturn;
@@ -179,12 +179,12 @@ namespace IxsaZo
             String strStartData,
             ref String strResponse)
         {
-            int     lngThreadID = Thread.CurrentThread.ManagedThreadId;
+            int     intThreadID = Thread.CurrentThread.ManagedThreadId;
             Boolean blnReturn = false;
             String  strURL = strAPIURL + "/workflows/v1/designs/~#1/instances";
             try {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
+                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, intThreadID);
                 }
                 // The placeholder in the path is swapped for the workflow ID.
                 strURL = strURL.Replace("~#1", strWorkflowID);
@@ -211,11 +211,11 @@ namespace IxsaZo
                 }
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, intThreadID);
                 }
             } finally {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
+                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, intThreadID);
                 }
             }
             return blnReturn;
@@ -233,12 +233,12 @@ namespace IxsaZo
             String strFilePath,
             ref String strResponse)
         {
-            int lngThreadID = Thread.CurrentThread.ManagedThreadId;
+            int intThreadID = Thread.CurrentThread.ManagedThreadId;
             Boolean blnReturn = false;
             String strURL = strAPIURL + "/workflows/v1/designs/~#1/instances/files";
             try {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
+                    mobjDiag.AddTraceEnter(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, intThreadID);
                 }
                 strURL = strURL.Replace("~#1",strWorkflowID);
                 if (!String.IsNullOrWhiteSpace(strInstanceToken)) {
@@ -272,11 +272,11 @@ namespace IxsaZo
                 }
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, intThreadID);
                 }
             } finally {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, lngThreadID);
+                    mobjDiag.AddTraceExit(MethodBase.GetCurrentMethod(), 0, genmTraceLineColor.Black, intThreadID);
                 }
             }
             return blnReturn;

@@ -165,7 +165,7 @@ namespace IxsaZo
 
         ~CNWCConnection()
         {
-            int lngThreadID = Thread.CurrentThread.ManagedThreadId;
+            int intThreadID = Thread.CurrentThread.ManagedThreadId;
             try {
                 // Releases the encryptor at finalization because this class has no Dispose of its
                 // own.
@@ -176,14 +176,14 @@ namespace IxsaZo
                 mobjDiag = null;
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, intThreadID);
                 }
             }
         }
 
         public Boolean CopyFromNWCConnectionObject(CNWCConnection objSource)
         {
-            int lngThreadID = Thread.CurrentThread.ManagedThreadId;
+            int intThreadID = Thread.CurrentThread.ManagedThreadId;
             Boolean blnReturn = false;
             if (objSource == null) {
                 return blnReturn;
@@ -200,7 +200,7 @@ namespace IxsaZo
                 blnReturn = true;
             } catch (Exception ex) {
                 if (mobjDiag != null && mobjDiag.IsTraceOn) {
-                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, lngThreadID);
+                    mobjDiag.AddTraceItem(MethodBase.GetCurrentMethod(), "Error: [" + ex.ToString() + "]", 0, 0, true, genmTraceLineColor.Red, true, false, intThreadID);
                 }
             }
             return blnReturn;
