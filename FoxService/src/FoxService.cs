@@ -40,7 +40,7 @@ namespace FoxService
 		// ---------------------------------------------------------------------------------------------
 		public  CService()
 		{
-			int lintThreadID = System.Threading.Thread.CurrentThread.ManagedThreadId;
+			int intThreadID = System.Threading.Thread.CurrentThread.ManagedThreadId;
 
 			try
 			{
@@ -84,7 +84,7 @@ namespace FoxService
                 AssemblyInfo objAssemblyInfo = new AssemblyInfo(System.Reflection.Assembly.GetExecutingAssembly());
 				mstrMgrExeVersion = objAssemblyInfo.Version.Major.ToString() + "." + objAssemblyInfo.Version.Minor.ToString() + "." + objAssemblyInfo.Version.Build.ToString() + "." + objAssemblyInfo.Version.Revision.ToString();
 				if(mobjDiag!=null && mobjDiag.IsTraceOn==true)
-					mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod(), "Version: " + mstrMgrExeVersion, 0, 0, false, 0, true, false, lintThreadID);
+					mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod(), "Version: " + mstrMgrExeVersion, 0, 0, false, 0, true, false, intThreadID);
 				EventLog.WriteEntry("Instantiating " + ServiceName + " v" + mstrMgrExeVersion);
 			}
 			catch(System.Exception obex)
