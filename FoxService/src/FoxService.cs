@@ -84,7 +84,7 @@ namespace FoxService
                 AssemblyInfo objAssemblyInfo = new AssemblyInfo(System.Reflection.Assembly.GetExecutingAssembly());
 				mstrMgrExeVersion = objAssemblyInfo.Version.Major.ToString() + "." + objAssemblyInfo.Version.Minor.ToString() + "." + objAssemblyInfo.Version.Build.ToString() + "." + objAssemblyInfo.Version.Revision.ToString();
 				if(mobjDiag!=null && mobjDiag.IsTraceOn==true)
-					mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod(), "Version: " + mstrMgrExeVersion, 0, 0, false, 0, true, false, intThreadID);
+					mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod(), "Version: " + mstrMgrExeVersion, 0, 0, false, genmTraceLineColor.None, true, false, intThreadID);
 				EventLog.WriteEntry("Instantiating " + ServiceName + " v" + mstrMgrExeVersion);
 			}
 			catch(System.Exception obex)
@@ -170,10 +170,10 @@ namespace FoxService
 			try
 			{
                 if(mobjDiag != null && mobjDiag.IsTraceOn == true)
-                    mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod(), "Bef -> mobjListener = new DraroRa.CServiceListener();" ,0  , 0 , false , 0 , true , false , mintThreadID);
+                    mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod(), "Bef -> mobjListener = new DraroRa.CServiceListener();" ,0  , 0 , false , genmTraceLineColor.None , true , false , mintThreadID);
 				mobjListener = new DraroRa.CServiceListener();
                 if(mobjDiag != null && mobjDiag.IsTraceOn == true)
-                    mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod(), "Aft -> mobjListener = new DraroRa.CServiceListener();" ,0  , 0 , false , 0 , true , false , mintThreadID);
+                    mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod(), "Aft -> mobjListener = new DraroRa.CServiceListener();" ,0  , 0 , false , genmTraceLineColor.None , true , false , mintThreadID);
 
 				// The diag may be null here when its construction failed; the listener is then
 				// given a null Diag.
