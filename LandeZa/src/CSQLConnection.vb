@@ -1026,14 +1026,14 @@ ErrHnd:
         Dim strListToUse As String
         Dim objMySqlCommand As MySqlCommand
         Dim objMySqlReader As MySqlDataReader = Nothing
-        Dim intNumProcedures As Integer = 0
-        Dim lstProcNames As List(Of String) = Nothing
+        Dim intNumParameters As Integer = 0
+        Dim lstParamNames As List(Of String) = Nothing
 
         On Error GoTo ErrHnd
 
         ExecuteMySqlStoredProcedure = False
 
-        lstProcNames = New List(Of String)
+        lstParamNames = New List(Of String)
 
         ' A connection is made only when no connection object exists. An existing object is reused
         ' in whatever state it is in.
@@ -1059,13 +1059,13 @@ ErrHnd:
 
             ' Parameter names come back in row order from information_schema, without the leading
             ' @.
-            QueryMySqlStoredProcedureParameters(strProcedure, intNumProcedures, lstProcNames)
+            QueryMySqlStoredProcedureParameters(strProcedure, intNumParameters, lstParamNames)
 
-            For intIndex As Integer = 0 To lstProcNames.Count - 1
+            For intIndex As Integer = 0 To lstParamNames.Count - 1
                 ' Values are paired with names by position. lstParameters must hold at least as
                 ' many entries as the procedure has parameters, for example 2 parameters need
                 ' lstParameters(0) and lstParameters(1).
-                objMySqlCommand.Parameters.AddWithValue("@" & lstProcNames(intIndex), lstParameters(intIndex))
+                objMySqlCommand.Parameters.AddWithValue("@" & lstParamNames(intIndex), lstParameters(intIndex))
             Next
         End If
 
@@ -1498,10 +1498,10 @@ ErrHnd:
     End Function
 
     ''' <summary>
-    ''' Parameter names are appended to lstProcNames without a leading @. intNumProcedures receives
-    ''' the total count in the list, which is the parameter count, not a procedure count.
+    ''' Parameter names are appended to lstParamNames without a leading @. intNumParameters receives
+    ''' the total count in the list.
     ''' </summary>
-    Public Function QueryMySqlStoredProcedureParameters(ByVal strProcedure As String, ByRef intNumProcedures As Integer, ByRef lstProcNames As List(Of String)) As Boolean
+    Public Function QueryMySqlStoredProcedureParameters(ByVal strProcedure As String, ByRef intNumParameters As Integer, ByRef lstParamNames As List(Of String)) As Boolean
 
         'strprocedure variable is used in query
 
@@ -1532,11 +1532,11 @@ ErrHnd:
             While objMySqlReader.Read() = True
                 ' Ordinal 5 is PARAMETER_NAME in the information_schema.parameters column order;
                 ' ordinal 1, SPECIFIC_SCHEMA, keeps out a procedure of the same name in another database.
-                If String.Equals(objMySqlReader(1).ToString, Database, StringComparison.OrdinalIgnoreCase) Then lstProcNames.Add(objMySqlReader(5).ToString)
+                If String.Equals(objMySqlReader(1).ToString, Database, StringComparison.OrdinalIgnoreCase) Then lstParamNames.Add(objMySqlReader(5).ToString)
             End While
         End If
 
-        intNumProcedures = lstProcNames.Count
+        intNumParameters = lstParamNames.Count
         QueryMySqlStoredProcedureParameters = True
 
 
@@ -1562,15 +1562,15 @@ ErrHnd:
     End Function
 
     ''' <summary>
-    ''' Names are appended to lstProcNames without the leading @, the same form as the MySQL
-    ''' version. intNumProcedures receives the total count in the list.
+    ''' Names are appended to lstParamNames without the leading @, the same form as the MySQL
+    ''' version. intNumParameters receives the total count in the list.
     ''' </summary>
-    Public Function QueryStoredProcedureParameters(ByVal strProcedure As String, ByRef intNumProcedures As Integer, ByRef lstProcNames As List(Of String)) As Boolean
+    Public Function QueryStoredProcedureParameters(ByVal strProcedure As String, ByRef intNumParameters As Integer, ByRef lstParamNames As List(Of String)) As Boolean
 
         'Params:
         'strProcedure: stored procedure name
-        'intNumProcedures: number of procedures in SP
-        'lstProcNames: list of procedure parameters
+        'intNumParameters: number of parameters in SP
+        'lstParamNames: list of procedure parameters
 
         'Purpose: Queries the database and returns a list of strings containing the names of all parameters in the stored procedure.
         '   The query will search the parameters of a stored procedure using ado command parameters refresh, in a similar method to how a stored procedure is executed.
@@ -1617,7 +1617,7 @@ ErrHnd:
             ' The return value that ADO adds is skipped so only declared parameters are listed.
             ' For example, "@CustomerId" is stored as "CustomerId".
             If Not objParameter.Name.Equals("@RETURN_VALUE") Then
-                lstProcNames.Add(objParameter.Name.TrimStart("@"c))
+                lstParamNames.Add(objParameter.Name.TrimStart("@"c))
             End If
         End While
 
@@ -1628,7 +1628,7 @@ ErrHnd:
 
         ' The return value is not counted, which matches the minus 1 rule used in
         ' ExecuteStoredProcedure.
-        intNumProcedures = lstProcNames.Count
+        intNumParameters = lstParamNames.Count
         QueryStoredProcedureParameters = True
 
 Cleanup:
