@@ -1972,11 +1972,11 @@ EndSub:
 
     End Sub
 
-    Private Function PromptForSaveFileName(ByVal intOwnerHandle As Integer, ByVal strDlgBoxTitle As String, ByVal strInitialDirectory As String, ByVal strFileFilter As String, ByRef strReturnedFileName As String, Optional ByVal strGuarenteedFileExt As String = "", Optional ByVal blnCheckFileExists As Boolean = False, Optional ByVal blnCheckPathExists As Boolean = True, Optional ByVal strInitialFileName As String = "") As Boolean
+    Private Function PromptForSaveFileName(ByVal intOwnerHandle As Integer, ByVal strDlgBoxTitle As String, ByVal strInitialDirectory As String, ByVal strFileFilter As String, ByRef strReturnedFileName As String, Optional ByVal strGuaranteedFileExt As String = "", Optional ByVal blnCheckFileExists As Boolean = False, Optional ByVal blnCheckPathExists As Boolean = True, Optional ByVal strInitialFileName As String = "") As Boolean
 
         Dim objSaveFileDialog As System.Windows.Forms.SaveFileDialog = Nothing
         Dim objNativeWindow As System.Windows.Forms.NativeWindow = Nothing
-        Dim intResult As System.Windows.Forms.DialogResult = System.Windows.Forms.DialogResult.None
+        Dim enmResult As System.Windows.Forms.DialogResult = System.Windows.Forms.DialogResult.None
 
         On Error GoTo EndFunct
 
@@ -2002,20 +2002,20 @@ EndSub:
             If intOwnerHandle <> 0 Then
                 objNativeWindow = New System.Windows.Forms.NativeWindow
                 objNativeWindow.AssignHandle(New IntPtr(intOwnerHandle))
-                intResult = .ShowDialog(objNativeWindow)
+                enmResult = .ShowDialog(objNativeWindow)
             Else
-                intResult = .ShowDialog()
+                enmResult = .ShowDialog()
             End If
 
-            If intResult = System.Windows.Forms.DialogResult.OK Then
+            If enmResult = System.Windows.Forms.DialogResult.OK Then
                 If .FileName <> "" Then
                     strReturnedFileName = .FileName
 
                     ' The extension is compared case-insensitively and appended only when missing.
                     ' With ".txt", "a.TXT" is kept and "a.log" becomes "a.log.txt".
-                    If strGuarenteedFileExt <> "" Then
-                        If Right(strReturnedFileName, strGuarenteedFileExt.Length).ToLower <> strGuarenteedFileExt.ToLower Then
-                            strReturnedFileName &= strGuarenteedFileExt
+                    If strGuaranteedFileExt <> "" Then
+                        If Right(strReturnedFileName, strGuaranteedFileExt.Length).ToLower <> strGuaranteedFileExt.ToLower Then
+                            strReturnedFileName &= strGuaranteedFileExt
                         End If
                     End If
 
