@@ -1615,11 +1615,9 @@ EndFunct:
 
     Public Sub StartTrace(ByVal blnVirtual As Boolean, Optional ByRef strFullFilePath As String = "", Optional blnResetLineCount As Boolean = True)
 
-        Dim hwndOwnerHandle As IntPtr = IntPtr.Zero
-
         ' IntPtr.Zero makes the other overload use the desktop window as the dialog owner. The
         ' path is passed ByRef so a file name picked in the dialog reaches the caller.
-        StartTrace(blnVirtual, hwndOwnerHandle, strFullFilePath, blnResetLineCount)
+        StartTrace(blnVirtual, IntPtr.Zero, strFullFilePath, blnResetLineCount)
 
         On Error GoTo EndSub
 
