@@ -29,7 +29,7 @@ Public Class CSQLConnection
     Private Const mstrKEY_DATABASE As String = "Bot_Database"
     Private Const mstrKEY_CREDNAME As String = "Bot_CredName"
     Private Const mstrKEY_SERVERNAME As String = "Bot_ServerName"
-    Private Const mstrKEY_AUTHENTICATIOINTYPE As String = "Bot_AuthenticationType"
+    Private Const mstrKEY_AUTHENTICATIONTYPE As String = "Bot_AuthenticationType"
     Private Const mstrKEY_PORT As String = "Bot_PortNumber"
     Private Const mstrKEY_NOTE As String = "Bot_Note"
     Private Const mstrKEY_LASTTARGETED As String = "Bot_LastTargeted"
@@ -302,7 +302,7 @@ Public Class CSQLConnection
         info.AddValue(mstrKEY_DATABASE, mstrDatabase, GetType(String))
         info.AddValue(mstrKEY_CREDNAME, mstrCredentialGUID, GetType(String))
         info.AddValue(mstrKEY_SERVERNAME, mstrServerName, GetType(String))
-        info.AddValue(mstrKEY_AUTHENTICATIOINTYPE, mvenmAuthenticationType, GetType(genmSQLAuthenticationType))
+        info.AddValue(mstrKEY_AUTHENTICATIONTYPE, mvenmAuthenticationType, GetType(genmSQLAuthenticationType))
         info.AddValue(mstrKEY_PORT, mintPort, GetType(Integer))
         info.AddValue(mstrKEY_NOTE, mstrNote, GetType(String))
         info.AddValue(mstrKEY_LASTTARGETED, mblnLastTargeted, GetType(Boolean))
@@ -360,8 +360,8 @@ ErrHnd:
 
             Select Case infoEnumerator.Name
 
-                Case mstrKEY_AUTHENTICATIOINTYPE
-                    mvenmAuthenticationType = info.GetValue(mstrKEY_AUTHENTICATIOINTYPE, GetType(genmSQLAuthenticationType))
+                Case mstrKEY_AUTHENTICATIONTYPE
+                    mvenmAuthenticationType = info.GetValue(mstrKEY_AUTHENTICATIONTYPE, GetType(genmSQLAuthenticationType))
 
                 Case mstrKEY_DATABASE
                     mstrDatabase = info.GetString(mstrKEY_DATABASE)
