@@ -63,7 +63,7 @@ Public Class CSQLConnection
     ''' non-MySQL path in ConnectToServer.
     ''' </summary>
     Private mvenmServerType As FOXEnum.genmSQLServerType = 0
-    Private mvenmAuthenticationType As FOXEnum.genmSQLAuthenticationType = 0
+    Private mvenmAuthenticationType As FOXEnum.genmSQLAuthenticationType = FOXEnum.genmSQLAuthenticationType.Unknown
     Private mintPort As Integer
     Private mstrNote As String
     Private mblnLastTargeted As Boolean
