@@ -143,7 +143,7 @@ Partial Public Class CWin32Helper
     End Function
 
     ''' <summary>This machine's first IPv4 address (not loopback), or 127.0.0.1 when it has none.</summary>
-    Public Function GetLocalIPAddress(Optional ByVal enmType As genmIPAddressTypes = 0) As String
+    Public Function GetLocalIPAddress(Optional ByVal enmType As genmIPAddressTypes = genmIPAddressTypes.genmIPAddressType_LocalNetwork) As String
         Try
             For Each objNic As NetworkInformation.NetworkInterface In NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()
                 If objNic.OperationalStatus <> NetworkInformation.OperationalStatus.Up OrElse objNic.NetworkInterfaceType = NetworkInformation.NetworkInterfaceType.Loopback Then Continue For
