@@ -127,7 +127,7 @@ Partial Public Class ManagerTests
                          AddHandler BotListener(aryBots(0)).BotReceivedMsgEvent, Sub(s, e) If e.Type = genmBotTransactionEventType.RunSoloJob Then intRuns += 1
                          For Each strJob As String In {"Solo " & Guid.NewGuid().ToString("N").Substring(0, 6), "Solo " & Guid.NewGuid().ToString("N").Substring(0, 6)}
                              Dim objProject As FOXProject.CProject = NewProject(strJob)
-                             GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer)(lstBotIDs), genmMgrJobType.Solo, CType(0, genmDataSourceType), "", 0)
+                             GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer)(lstBotIDs), genmMgrJobType.Solo, genmDataSourceType.Unknown, "", 0)
                              RunUntilCompleted(frm, strJob)
                              Assert.True(WaitUntil(Function() StoredHistory(frm, strJob) IsNot Nothing, 5), strJob)
                              Assert.Equal(genmMgrQueueItemRunState.Completed, StoredHistory(frm, strJob).RunState)
@@ -273,7 +273,7 @@ Partial Public Class ManagerTests
                          objDelay.ExtProp.SetValue("WAITSECONDS", "3")
                          objProject.Task("Main", Nothing).AddAction(objDelay, 1, False)
                          Assert.True(objProject.SaveProject())
-                         GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer)(lstBotIDs), genmMgrJobType.Solo, CType(0, genmDataSourceType), "", 0)
+                         GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer)(lstBotIDs), genmMgrJobType.Solo, genmDataSourceType.Unknown, "", 0)
                          Dim objQueue As DraroRa.CQueueItems = GetMember(frm, "mobjQueueItems")
                          Dim objItem As DraroRa.CQueueItem = Nothing
                          SelectJob(frm, strJob)

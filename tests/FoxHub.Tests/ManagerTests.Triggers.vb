@@ -15,7 +15,7 @@ Partial Public Class ManagerTests
         Dim objProject As FOXProject.CProject = NewProject(strName)
         Dim objJobView As Object = GetMember(frm, "ucJobView_FTMgr1")
         objJobView.DoCmd_AddJob(strName, objProject.FullPath, "", Nothing, objProject, New List(Of Integer),
-                                genmMgrJobType.Solo, CType(0, genmDataSourceType), "", 0)
+                                genmMgrJobType.Solo, genmDataSourceType.Unknown, "", 0)
         Dim objJob As Object = CType(GetMember(frm, "mobjSession").Jobs.Values, IEnumerable).Cast(Of Object).Single(Function(j) CStr(j.JobName) = strName)
         Dim objView As Object = GetMember(frm, "ucTriggerView_FTMgr1")
         ' The view the nav bar would show (the licence leaves it blocked).

@@ -226,7 +226,7 @@ Public Class ManagerTests
     Public Sub JobsViewAddsAJobToTheStore()
         Using frm As frmManager = StartHubBehindLicence()
             Dim strJob As String = "Job " & Guid.NewGuid().ToString("N").Substring(0, 6)
-            GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, "/tmp/" & strJob & ".rpa", "", Nothing, Nothing, New List(Of Integer), genmMgrJobType.Solo, CType(0, genmDataSourceType), "notes", 0)
+            GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, "/tmp/" & strJob & ".rpa", "", Nothing, Nothing, New List(Of Integer), genmMgrJobType.Solo, genmDataSourceType.Unknown, "notes", 0)
             Pump()
             Dim objJobs As Object = GetMember(frm, "mobjSession").Jobs
             Assert.Contains(strJob, CType(objJobs.Values, IEnumerable).Cast(Of Object).Select(Function(j) CStr(j.JobName)))
@@ -327,7 +327,7 @@ Public Class ManagerTests
     Private Shared Function RunNewJob(ByVal frm As frmManager, ByVal strJob As String) As Object
         Dim objProject As FOXProject.CProject = NewProject(strJob)
         Dim objJobView As Object = GetMember(frm, "ucJobView_FTMgr1")
-        objJobView.DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer), genmMgrJobType.Solo, CType(0, genmDataSourceType), "", 0)
+        objJobView.DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer), genmMgrJobType.Solo, genmDataSourceType.Unknown, "", 0)
         CallMember(frm, "HandleMainNavBar_Click", genmMgrView.JobScreen)
         Pump()
         Dim objGrid As Object = objJobView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objJobView)
@@ -509,7 +509,7 @@ Public Class ManagerTests
     Private Shared Function ScheduleNewJob(ByVal frm As frmManager) As Object
         Dim strJob As String = "Sched " & Guid.NewGuid().ToString("N").Substring(0, 6)
         Dim objProject As FOXProject.CProject = NewProject(strJob)
-        GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer), genmMgrJobType.Solo, CType(0, genmDataSourceType), "", 0)
+        GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer), genmMgrJobType.Solo, genmDataSourceType.Unknown, "", 0)
         Dim objJob As Object = CType(GetMember(frm, "mobjSession").Jobs.Values, IEnumerable).Cast(Of Object).Single(Function(j) CStr(j.JobName) = strJob)
         WithModalsClosed(frm, Sub() GetMember(frm, "ucScheduleView_FTMgr1").DoCmd_AddScheduleItem(),
                          Sub(frmSeen)
