@@ -617,11 +617,11 @@ Public Class ucGrid
             End If
             Exit Sub
         End If
-        Dim intCol2 As Integer = ColumnAt(e.X)
-        If intCol2 > 0 Then
-            Dim objCell As CGridCell = Cell(intRow, intCol2)
+        Dim intCellCol As Integer = ColumnAt(e.X)
+        If intCellCol > 0 Then
+            Dim objCell As CGridCell = Cell(intRow, intCellCol)
             If objCell.InfoButtonType <> CGridCell.menmInfoButtonType.None Then
-                RaiseEvent CellInfoButtonClicked(Me, EventArgs.Empty, intRow, intCol2)
+                RaiseEvent CellInfoButtonClicked(Me, EventArgs.Empty, intRow, intCellCol)
             ElseIf objCell.HasProgressBar Then
                 RaiseEvent CellControlClicked(e.Location, Me, e)
             End If
