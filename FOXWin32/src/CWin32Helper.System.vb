@@ -189,8 +189,8 @@ Partial Public Class CWin32Helper
         If Not strHost.Contains(".") Then Return True
         Dim objIP As IPAddress = Nothing
         If IPAddress.TryParse(strHost, objIP) AndAlso objIP.AddressFamily = AddressFamily.InterNetwork Then
-            Dim aryB() As Byte = objIP.GetAddressBytes()
-            Return aryB(0) = 10 OrElse aryB(0) = 127 OrElse (aryB(0) = 172 AndAlso aryB(1) >= 16 AndAlso aryB(1) <= 31) OrElse (aryB(0) = 192 AndAlso aryB(1) = 168)
+            Dim aryAddressBytes() As Byte = objIP.GetAddressBytes()
+            Return aryAddressBytes(0) = 10 OrElse aryAddressBytes(0) = 127 OrElse (aryAddressBytes(0) = 172 AndAlso aryAddressBytes(1) >= 16 AndAlso aryAddressBytes(1) <= 31) OrElse (aryAddressBytes(0) = 192 AndAlso aryAddressBytes(1) = 168)
         End If
         Return False
     End Function
