@@ -160,7 +160,7 @@ ErrorHandler:
     ''' MainImageList, Theme and FormMode are read here, so any of them set after the form has
     ''' loaded are ignored.
     ''' </summary>
-    Private Sub frmEdition_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmBotflow_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         On Error GoTo ErrorHandler
 
         With Me.txtBotflowName
@@ -259,7 +259,7 @@ ErrorHandler:
         Resume Next
     End Sub
 
-    Private Sub frmEdition_Resize(sender As System.Object, e As System.EventArgs) Handles MyBase.Resize
+    Private Sub frmBotflow_Resize(sender As System.Object, e As System.EventArgs) Handles MyBase.Resize
         Const lngSPACE_LEFT As Integer = 20
         ' The longest label sets the left edge of the text boxes. For example, a label width of 94
         ' gives 94 + 2 * 20 = 134.
