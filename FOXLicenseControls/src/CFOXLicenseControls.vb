@@ -179,7 +179,7 @@ errHandler:
     Public Sub AddEdition(ByVal hwndOwnerWindow As IntPtr)
         Dim objForm As frmEdition = Nothing
         Dim objNativeWindow As System.Windows.Forms.NativeWindow = Nothing
-        Dim intAns As System.Windows.Forms.DialogResult
+        Dim enmAns As System.Windows.Forms.DialogResult
         Dim objEdition As FOXClientLicense.CEdition = Nothing
 
         On Error GoTo errHandler
@@ -202,9 +202,9 @@ errHandler:
                 objNativeWindow = New System.Windows.Forms.NativeWindow()
                 objNativeWindow.AssignHandle(hwndOwnerWindow)
 
-                intAns = .ShowDialog(objNativeWindow)
+                enmAns = .ShowDialog(objNativeWindow)
             Else
-                intAns = .ShowDialog()
+                enmAns = .ShowDialog()
             End If 'hwndOwnerWindow <> IntPtr.Zero
 
         End With 'objForm
@@ -234,7 +234,7 @@ errHandler:
     Public Sub ShowBotflows(ByVal venmFormMode As FOXEnum.genmFormMode, ByRef objProductKeyInfo As FOXClientLicense.CProductKeyInfo, ByVal hwndOwnerWindow As IntPtr)
         Dim objForm As frmBotflows = Nothing
         Dim objNativeWindow As System.Windows.Forms.NativeWindow = Nothing
-        Dim intAns As System.Windows.Forms.DialogResult
+        Dim enmAns As System.Windows.Forms.DialogResult
         Dim objLanguageEngine As FOXLanguage.CLanguage = Nothing
 
         On Error GoTo errHandler
@@ -263,9 +263,9 @@ errHandler:
                 objNativeWindow = New System.Windows.Forms.NativeWindow()
                 objNativeWindow.AssignHandle(hwndOwnerWindow)
 
-                intAns = .ShowDialog(objNativeWindow)
+                enmAns = .ShowDialog(objNativeWindow)
             Else
-                intAns = .ShowDialog()
+                enmAns = .ShowDialog()
             End If
 
         End With 'objForm
@@ -299,7 +299,7 @@ errHandler:
     Public Sub ShowEditions(ByVal hwndOwnerWindow As IntPtr)
         Dim objForm As frmEditions = Nothing
         Dim objNativeWindow As System.Windows.Forms.NativeWindow = Nothing
-        Dim intAns As System.Windows.Forms.DialogResult
+        Dim enmAns As System.Windows.Forms.DialogResult
 
         On Error GoTo errHandler
 
@@ -317,9 +317,9 @@ errHandler:
                 objNativeWindow = New System.Windows.Forms.NativeWindow()
                 objNativeWindow.AssignHandle(hwndOwnerWindow)
 
-                intAns = .ShowDialog(objNativeWindow)
+                enmAns = .ShowDialog(objNativeWindow)
             Else
-                intAns = .ShowDialog()
+                enmAns = .ShowDialog()
             End If 'hwndOwnerWindow <> IntPtr.Zero
 
         End With 'objForm
