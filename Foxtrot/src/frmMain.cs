@@ -525,29 +525,24 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				CDiag.DiagToolsModeChangedEventHandler local1 = mobjDiag_DiagToolsModeChanged;
-				CDiag.DisplayTraceLogEventHandler local2 = mobjDiag_DisplayTraceLog;
-				CDiag.InsertDiagHeaderInfoEventHandler local3 = mobjDiag_InsertDiagHeaderInfo;
-				CDiag.StartDiagnosticTraceEventHandler local4 = mobjDiag_StartDiagnosticTrace;
-				CDiag.StopDiagnosticTraceEventHandler local5 = mobjDiag_StopDiagnosticTrace;
 				var obj = _mobjDiag;
 				if (obj != null)
 				{
-					obj.DiagToolsModeChanged -= local1;
-					obj.DisplayTraceLog -= local2;
-					obj.InsertDiagHeaderInfo -= local3;
-					obj.StartDiagnosticTrace -= local4;
-					obj.StopDiagnosticTrace -= local5;
+					obj.DiagToolsModeChanged -= mobjDiag_DiagToolsModeChanged;
+					obj.DisplayTraceLog -= mobjDiag_DisplayTraceLog;
+					obj.InsertDiagHeaderInfo -= mobjDiag_InsertDiagHeaderInfo;
+					obj.StartDiagnosticTrace -= mobjDiag_StartDiagnosticTrace;
+					obj.StopDiagnosticTrace -= mobjDiag_StopDiagnosticTrace;
 				}
 				_mobjDiag = value;
 				obj = _mobjDiag;
 				if (obj != null)
 				{
-					obj.DiagToolsModeChanged += local1;
-					obj.DisplayTraceLog += local2;
-					obj.InsertDiagHeaderInfo += local3;
-					obj.StartDiagnosticTrace += local4;
-					obj.StopDiagnosticTrace += local5;
+					obj.DiagToolsModeChanged += mobjDiag_DiagToolsModeChanged;
+					obj.DisplayTraceLog += mobjDiag_DisplayTraceLog;
+					obj.InsertDiagHeaderInfo += mobjDiag_InsertDiagHeaderInfo;
+					obj.StartDiagnosticTrace += mobjDiag_StartDiagnosticTrace;
+					obj.StopDiagnosticTrace += mobjDiag_StopDiagnosticTrace;
 				}
 			}
 		}
@@ -560,17 +555,16 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				CTheme.ThemeChangedEventHandler local1 = mobjThemes_ThemeChanged;
 				var obj = _mobjTheme;
 				if (obj != null)
 				{
-					obj.ThemeChanged -= local1;
+					obj.ThemeChanged -= mobjThemes_ThemeChanged;
 				}
 				_mobjTheme = value;
 				obj = _mobjTheme;
 				if (obj != null)
 				{
-					obj.ThemeChanged += local1;
+					obj.ThemeChanged += mobjThemes_ThemeChanged;
 				}
 			}
 		}
@@ -583,17 +577,16 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				EventHandler<BotReceivedMsgEventArgs> local1 = mobjBotListener_BotReceivedMsgEvent;
 				var obj = _mobjBotListener;
 				if (obj != null)
 				{
-					obj.BotReceivedMsgEvent -= local1;
+					obj.BotReceivedMsgEvent -= mobjBotListener_BotReceivedMsgEvent;
 				}
 				_mobjBotListener = value;
 				obj = _mobjBotListener;
 				if (obj != null)
 				{
-					obj.BotReceivedMsgEvent += local1;
+					obj.BotReceivedMsgEvent += mobjBotListener_BotReceivedMsgEvent;
 				}
 			}
 		}
@@ -606,179 +599,124 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				CSession.AfterCloseDatabaseEventHandler local1 = mobjSession_AfterCloseDatabase;
-				CSession.ModeChangedEventHandler local2 = mobjSession_ModeChanged;
-				CSession.AfterCloseProjectEventHandler local3 = mobjSession_AfterCloseProject;
-				CSession.AfterOpenDatabaseEventHandler local4 = mobjSession_AfterOpenDatabase;
-				CSession.AfterOpenProjectEventHandler local5 = mobjSession_AfterOpenProject;
-				CSession.AfterSaveProjectEventHandler local6 = mobjSession_AfterSaveProject;
-				CSession.BeforeOpenProjectEventHandler local7 = mobjSession_BeforeOpenProject;
-				CSession.BeforeSaveProjectEventHandler local8 = mobjSession_BeforeSaveProject;
-				CSession.BotflowUnPublishedEventHandler local9 = mobjSession_BotflowUnPublished;
-				CSession.ClearCurrentTaskEventHandler local10 = mobjSession_ClearCurrentTask;
-				CSession.ClipboardAvailableEventHandler local11 = mobjSession_ClipboardAvailable;
-				CSession.ClipboardUnavailableEventHandler local12 = mobjSession_ClipboardUnavailable;
-				CSession.CloseRPABotEventHandler local13 = mobjSession_CloseRPABot;
-				CSession.DirtyChangedEventHandler local14 = mobjSession_DirtyChanged;
-				CSession.EmailAccountPromptForCommonFoldersEventHandler local15 = mobjSession_EmailAccountPromptForCommonFolders;
-				CSession.EnableRedoButtonEventHandler local16 = mobjSession_EnableRedoButton;
-				CSession.EnableUndoButtonEventHandler local17 = mobjSession_EnableUndoButton;
-				CSession.OpenProjectLocationOnMainThreadEventHandler local18 = mobjSession_OpenProjectLocationOnMainThread;
-				CSession.PrefsSavedEventHandler local19 = mobjSession_PrefsSaved;
-				CSession.ProjectPublishChangedEventHandler local20 = mobjSession_ProjectPublishChanged;
-				CSession.PromptUserToAddProjectItemEventEventHandler local21 = mobjSession_PromptUserToAddProjectItemEvent;
-				CSession.RecordingStartedEventHandler local22 = mobjSession_RecordingStarted;
-				CSession.RefreshViewEventHandler local23 = mobjSession_RefreshView;
-				CSession.ShowDeclareFormEventHandler local24 = mobjSession_ShowDeclareForm;
-				CSession.ShowDeclaredLimitReachedMsgEventHandler local25 = mobjSession_ShowDeclaredLimitReachedMsg;
-				CSession.ShowManageDeclarationFormEventEventHandler local26 = mobjSession_ShowManageWebsitesFormEvent;
-				CSession.ShowVariableContextMenuEventEventHandler local27 = mobjSession_ShowVariableContextMenuEvent;
-				CSession.RequestCloseImagePreviewFormEventHandler local28 = mobjSession_RequestCloseImagePreviewForm;
-				CSession.RequestCloseImageViewerFormEventHandler local29 = mobjSession_RequestCloseImageViewerForm;
-				CSession.RequestEditPhotoEventEventHandler local30 = mobjSession_RequestEditPhotoEvent;
-				CSession.RequestMainFormStateChangeEventEventHandler local31 = mobjSession_RequestMainFormStateChangeEvent;
-				CSession.RequestOpenImagePreviewFormEventHandler local32 = mobjSession_RequestOpenImagePreviewForm;
-				CSession.RequestOpenImageViewerFormEventHandler local33 = mobjSession_RequestOpenImageViewerForm;
-				CSession.RequestResetFoxtrotEventHandler local34 = mobjSession_RequestResetFoxtrot;
-				CSession.RequestViewChangeEventEventHandler local35 = mobjSession_RequestViewChangeEvent;
-				CSession.BasicTargetingToggledEventHandler local36 = mobjSession_BasicTargetingToggled;
-				CSession.SelectorTargetingStartedEventEventHandler local37 = mobjSession_SelectorTargetingStartedEvent;
-				CSession.SelectorTargetingStoppedEventEventHandler local38 = mobjSession_SelectorTargetingStoppedEvent;
-				CSession.SessionTerminateEventHandler local39 = mobjSession_SessionTerminate;
-				CSession.ShowConvertProjectAgainNoticeEventHandler local40 = mobjSession_ShowConvertProjectAgainNotice;
-				CSession.ShowConvertProjectNoticeEventHandler local41 = mobjSession_ShowConvertProjectNotice;
-				CSession.ShowExpressionBuilderEventEventHandler local42 = mobjSession_ShowExpressionBuilderEvent;
-				CSession.ShowFileFolderPromptDialogEventHandler local43 = mobjSession_ShowFileFolderPromptDialog;
-				CSession.ShowPromptEventHandler local44 = mobjSession_ShowPrompt;
-				CSession.ShowPromptCredentialEventHandler local45 = mobjSession_ShowPromptCredential;
-				CSession.StartRecordingEventEventHandler local46 = mobjSession_StartRecordingEvent;
-				CSession.StayOnTopChangedEventHandler local47 = mobjSession_StayOnTopChanged;
-				CSession.StopRecordingEventEventHandler local48 = mobjSession_StopRecordingEvent;
-				CSession.UpdatePublisheBotflowEventHandler local49 = mobjSession_UpdatePublisheBotflow;
-				CSession.BringTinyFormToFrontEventHandler local50 = mobjSession_BringTinyFormToFront;
-				CSession.RequestEditActionEventEventHandler local51 = mobjSession_RequestEditActionEvent;
-				CSession.SetActiveActionEventEventHandler local52 = mobjSession_SetActiveActionEvent;
-				CSession.ActionsInTaskModifiedEventHandler local53 = mobjSession_ActionsInTaskModified;
-				CSession.ItemsViewModifiedEventHandler local54 = mobjSession_ItemsViewModified;
-				CSession.UpdateViewEventEventHandler local55 = mobjSession_UpdateViewEvent;
 				var obj = _mobjSession;
 				if (obj != null)
 				{
-					obj.AfterCloseDatabase -= local1;
-					obj.ModeChanged -= local2;
-					obj.AfterCloseProject -= local3;
-					obj.AfterOpenDatabase -= local4;
-					obj.AfterOpenProject -= local5;
-					obj.AfterSaveProject -= local6;
-					obj.BeforeOpenProject -= local7;
-					obj.BeforeSaveProject -= local8;
-					obj.BotflowUnPublished -= local9;
-					obj.ClearCurrentTask -= local10;
-					obj.ClipboardAvailable -= local11;
-					obj.ClipboardUnavailable -= local12;
-					obj.CloseRPABot -= local13;
-					obj.DirtyChanged -= local14;
-					obj.EmailAccountPromptForCommonFolders -= local15;
-					obj.EnableRedoButton -= local16;
-					obj.EnableUndoButton -= local17;
-					obj.OpenProjectLocationOnMainThread -= local18;
-					obj.PrefsSaved -= local19;
-					obj.ProjectPublishChanged -= local20;
-					obj.PromptUserToAddProjectItemEvent -= local21;
-					obj.RecordingStarted -= local22;
-					obj.RefreshView -= local23;
-					obj.ShowDeclareForm -= local24;
-					obj.ShowDeclaredLimitReachedMsg -= local25;
-					obj.ShowManageDeclarationFormEvent -= local26;
-					obj.ShowVariableContextMenuEvent -= local27;
-					obj.RequestCloseImagePreviewForm -= local28;
-					obj.RequestCloseImageViewerForm -= local29;
-					obj.RequestEditPhotoEvent -= local30;
-					obj.RequestMainFormStateChangeEvent -= local31;
-					obj.RequestOpenImagePreviewForm -= local32;
-					obj.RequestOpenImageViewerForm -= local33;
-					obj.RequestResetFoxtrot -= local34;
-					obj.RequestViewChangeEvent -= local35;
-					obj.BasicTargetingToggled -= local36;
-					obj.SelectorTargetingStartedEvent -= local37;
-					obj.SelectorTargetingStoppedEvent -= local38;
-					obj.SessionTerminate -= local39;
-					obj.ShowConvertProjectAgainNotice -= local40;
-					obj.ShowConvertProjectNotice -= local41;
-					obj.ShowExpressionBuilderEvent -= local42;
-					obj.ShowFileFolderPromptDialog -= local43;
-					obj.ShowPrompt -= local44;
-					obj.ShowPromptCredential -= local45;
-					obj.StartRecordingEvent -= local46;
-					obj.StayOnTopChanged -= local47;
-					obj.StopRecordingEvent -= local48;
-					obj.UpdatePublisheBotflow -= local49;
-					obj.BringTinyFormToFront -= local50;
-					obj.RequestEditActionEvent -= local51;
-					obj.SetActiveActionEvent -= local52;
-					obj.ActionsInTaskModified -= local53;
-					obj.ItemsViewModified -= local54;
-					obj.UpdateViewEvent -= local55;
+					obj.AfterCloseDatabase -= mobjSession_AfterCloseDatabase;
+					obj.ModeChanged -= mobjSession_ModeChanged;
+					obj.AfterCloseProject -= mobjSession_AfterCloseProject;
+					obj.AfterOpenDatabase -= mobjSession_AfterOpenDatabase;
+					obj.AfterOpenProject -= mobjSession_AfterOpenProject;
+					obj.AfterSaveProject -= mobjSession_AfterSaveProject;
+					obj.BeforeOpenProject -= mobjSession_BeforeOpenProject;
+					obj.BeforeSaveProject -= mobjSession_BeforeSaveProject;
+					obj.BotflowUnPublished -= mobjSession_BotflowUnPublished;
+					obj.ClearCurrentTask -= mobjSession_ClearCurrentTask;
+					obj.ClipboardAvailable -= mobjSession_ClipboardAvailable;
+					obj.ClipboardUnavailable -= mobjSession_ClipboardUnavailable;
+					obj.CloseRPABot -= mobjSession_CloseRPABot;
+					obj.DirtyChanged -= mobjSession_DirtyChanged;
+					obj.EmailAccountPromptForCommonFolders -= mobjSession_EmailAccountPromptForCommonFolders;
+					obj.EnableRedoButton -= mobjSession_EnableRedoButton;
+					obj.EnableUndoButton -= mobjSession_EnableUndoButton;
+					obj.OpenProjectLocationOnMainThread -= mobjSession_OpenProjectLocationOnMainThread;
+					obj.PrefsSaved -= mobjSession_PrefsSaved;
+					obj.ProjectPublishChanged -= mobjSession_ProjectPublishChanged;
+					obj.PromptUserToAddProjectItemEvent -= mobjSession_PromptUserToAddProjectItemEvent;
+					obj.RecordingStarted -= mobjSession_RecordingStarted;
+					obj.RefreshView -= mobjSession_RefreshView;
+					obj.ShowDeclareForm -= mobjSession_ShowDeclareForm;
+					obj.ShowDeclaredLimitReachedMsg -= mobjSession_ShowDeclaredLimitReachedMsg;
+					obj.ShowManageDeclarationFormEvent -= mobjSession_ShowManageWebsitesFormEvent;
+					obj.ShowVariableContextMenuEvent -= mobjSession_ShowVariableContextMenuEvent;
+					obj.RequestCloseImagePreviewForm -= mobjSession_RequestCloseImagePreviewForm;
+					obj.RequestCloseImageViewerForm -= mobjSession_RequestCloseImageViewerForm;
+					obj.RequestEditPhotoEvent -= mobjSession_RequestEditPhotoEvent;
+					obj.RequestMainFormStateChangeEvent -= mobjSession_RequestMainFormStateChangeEvent;
+					obj.RequestOpenImagePreviewForm -= mobjSession_RequestOpenImagePreviewForm;
+					obj.RequestOpenImageViewerForm -= mobjSession_RequestOpenImageViewerForm;
+					obj.RequestResetFoxtrot -= mobjSession_RequestResetFoxtrot;
+					obj.RequestViewChangeEvent -= mobjSession_RequestViewChangeEvent;
+					obj.BasicTargetingToggled -= mobjSession_BasicTargetingToggled;
+					obj.SelectorTargetingStartedEvent -= mobjSession_SelectorTargetingStartedEvent;
+					obj.SelectorTargetingStoppedEvent -= mobjSession_SelectorTargetingStoppedEvent;
+					obj.SessionTerminate -= mobjSession_SessionTerminate;
+					obj.ShowConvertProjectAgainNotice -= mobjSession_ShowConvertProjectAgainNotice;
+					obj.ShowConvertProjectNotice -= mobjSession_ShowConvertProjectNotice;
+					obj.ShowExpressionBuilderEvent -= mobjSession_ShowExpressionBuilderEvent;
+					obj.ShowFileFolderPromptDialog -= mobjSession_ShowFileFolderPromptDialog;
+					obj.ShowPrompt -= mobjSession_ShowPrompt;
+					obj.ShowPromptCredential -= mobjSession_ShowPromptCredential;
+					obj.StartRecordingEvent -= mobjSession_StartRecordingEvent;
+					obj.StayOnTopChanged -= mobjSession_StayOnTopChanged;
+					obj.StopRecordingEvent -= mobjSession_StopRecordingEvent;
+					obj.UpdatePublisheBotflow -= mobjSession_UpdatePublisheBotflow;
+					obj.BringTinyFormToFront -= mobjSession_BringTinyFormToFront;
+					obj.RequestEditActionEvent -= mobjSession_RequestEditActionEvent;
+					obj.SetActiveActionEvent -= mobjSession_SetActiveActionEvent;
+					obj.ActionsInTaskModified -= mobjSession_ActionsInTaskModified;
+					obj.ItemsViewModified -= mobjSession_ItemsViewModified;
+					obj.UpdateViewEvent -= mobjSession_UpdateViewEvent;
 				}
 				_mobjSession = value;
 				obj = _mobjSession;
 				if (obj != null)
 				{
-					obj.AfterCloseDatabase += local1;
-					obj.ModeChanged += local2;
-					obj.AfterCloseProject += local3;
-					obj.AfterOpenDatabase += local4;
-					obj.AfterOpenProject += local5;
-					obj.AfterSaveProject += local6;
-					obj.BeforeOpenProject += local7;
-					obj.BeforeSaveProject += local8;
-					obj.BotflowUnPublished += local9;
-					obj.ClearCurrentTask += local10;
-					obj.ClipboardAvailable += local11;
-					obj.ClipboardUnavailable += local12;
-					obj.CloseRPABot += local13;
-					obj.DirtyChanged += local14;
-					obj.EmailAccountPromptForCommonFolders += local15;
-					obj.EnableRedoButton += local16;
-					obj.EnableUndoButton += local17;
-					obj.OpenProjectLocationOnMainThread += local18;
-					obj.PrefsSaved += local19;
-					obj.ProjectPublishChanged += local20;
-					obj.PromptUserToAddProjectItemEvent += local21;
-					obj.RecordingStarted += local22;
-					obj.RefreshView += local23;
-					obj.ShowDeclareForm += local24;
-					obj.ShowDeclaredLimitReachedMsg += local25;
-					obj.ShowManageDeclarationFormEvent += local26;
-					obj.ShowVariableContextMenuEvent += local27;
-					obj.RequestCloseImagePreviewForm += local28;
-					obj.RequestCloseImageViewerForm += local29;
-					obj.RequestEditPhotoEvent += local30;
-					obj.RequestMainFormStateChangeEvent += local31;
-					obj.RequestOpenImagePreviewForm += local32;
-					obj.RequestOpenImageViewerForm += local33;
-					obj.RequestResetFoxtrot += local34;
-					obj.RequestViewChangeEvent += local35;
-					obj.BasicTargetingToggled += local36;
-					obj.SelectorTargetingStartedEvent += local37;
-					obj.SelectorTargetingStoppedEvent += local38;
-					obj.SessionTerminate += local39;
-					obj.ShowConvertProjectAgainNotice += local40;
-					obj.ShowConvertProjectNotice += local41;
-					obj.ShowExpressionBuilderEvent += local42;
-					obj.ShowFileFolderPromptDialog += local43;
-					obj.ShowPrompt += local44;
-					obj.ShowPromptCredential += local45;
-					obj.StartRecordingEvent += local46;
-					obj.StayOnTopChanged += local47;
-					obj.StopRecordingEvent += local48;
-					obj.UpdatePublisheBotflow += local49;
-					obj.BringTinyFormToFront += local50;
-					obj.RequestEditActionEvent += local51;
-					obj.SetActiveActionEvent += local52;
-					obj.ActionsInTaskModified += local53;
-					obj.ItemsViewModified += local54;
-					obj.UpdateViewEvent += local55;
+					obj.AfterCloseDatabase += mobjSession_AfterCloseDatabase;
+					obj.ModeChanged += mobjSession_ModeChanged;
+					obj.AfterCloseProject += mobjSession_AfterCloseProject;
+					obj.AfterOpenDatabase += mobjSession_AfterOpenDatabase;
+					obj.AfterOpenProject += mobjSession_AfterOpenProject;
+					obj.AfterSaveProject += mobjSession_AfterSaveProject;
+					obj.BeforeOpenProject += mobjSession_BeforeOpenProject;
+					obj.BeforeSaveProject += mobjSession_BeforeSaveProject;
+					obj.BotflowUnPublished += mobjSession_BotflowUnPublished;
+					obj.ClearCurrentTask += mobjSession_ClearCurrentTask;
+					obj.ClipboardAvailable += mobjSession_ClipboardAvailable;
+					obj.ClipboardUnavailable += mobjSession_ClipboardUnavailable;
+					obj.CloseRPABot += mobjSession_CloseRPABot;
+					obj.DirtyChanged += mobjSession_DirtyChanged;
+					obj.EmailAccountPromptForCommonFolders += mobjSession_EmailAccountPromptForCommonFolders;
+					obj.EnableRedoButton += mobjSession_EnableRedoButton;
+					obj.EnableUndoButton += mobjSession_EnableUndoButton;
+					obj.OpenProjectLocationOnMainThread += mobjSession_OpenProjectLocationOnMainThread;
+					obj.PrefsSaved += mobjSession_PrefsSaved;
+					obj.ProjectPublishChanged += mobjSession_ProjectPublishChanged;
+					obj.PromptUserToAddProjectItemEvent += mobjSession_PromptUserToAddProjectItemEvent;
+					obj.RecordingStarted += mobjSession_RecordingStarted;
+					obj.RefreshView += mobjSession_RefreshView;
+					obj.ShowDeclareForm += mobjSession_ShowDeclareForm;
+					obj.ShowDeclaredLimitReachedMsg += mobjSession_ShowDeclaredLimitReachedMsg;
+					obj.ShowManageDeclarationFormEvent += mobjSession_ShowManageWebsitesFormEvent;
+					obj.ShowVariableContextMenuEvent += mobjSession_ShowVariableContextMenuEvent;
+					obj.RequestCloseImagePreviewForm += mobjSession_RequestCloseImagePreviewForm;
+					obj.RequestCloseImageViewerForm += mobjSession_RequestCloseImageViewerForm;
+					obj.RequestEditPhotoEvent += mobjSession_RequestEditPhotoEvent;
+					obj.RequestMainFormStateChangeEvent += mobjSession_RequestMainFormStateChangeEvent;
+					obj.RequestOpenImagePreviewForm += mobjSession_RequestOpenImagePreviewForm;
+					obj.RequestOpenImageViewerForm += mobjSession_RequestOpenImageViewerForm;
+					obj.RequestResetFoxtrot += mobjSession_RequestResetFoxtrot;
+					obj.RequestViewChangeEvent += mobjSession_RequestViewChangeEvent;
+					obj.BasicTargetingToggled += mobjSession_BasicTargetingToggled;
+					obj.SelectorTargetingStartedEvent += mobjSession_SelectorTargetingStartedEvent;
+					obj.SelectorTargetingStoppedEvent += mobjSession_SelectorTargetingStoppedEvent;
+					obj.SessionTerminate += mobjSession_SessionTerminate;
+					obj.ShowConvertProjectAgainNotice += mobjSession_ShowConvertProjectAgainNotice;
+					obj.ShowConvertProjectNotice += mobjSession_ShowConvertProjectNotice;
+					obj.ShowExpressionBuilderEvent += mobjSession_ShowExpressionBuilderEvent;
+					obj.ShowFileFolderPromptDialog += mobjSession_ShowFileFolderPromptDialog;
+					obj.ShowPrompt += mobjSession_ShowPrompt;
+					obj.ShowPromptCredential += mobjSession_ShowPromptCredential;
+					obj.StartRecordingEvent += mobjSession_StartRecordingEvent;
+					obj.StayOnTopChanged += mobjSession_StayOnTopChanged;
+					obj.StopRecordingEvent += mobjSession_StopRecordingEvent;
+					obj.UpdatePublisheBotflow += mobjSession_UpdatePublisheBotflow;
+					obj.BringTinyFormToFront += mobjSession_BringTinyFormToFront;
+					obj.RequestEditActionEvent += mobjSession_RequestEditActionEvent;
+					obj.SetActiveActionEvent += mobjSession_SetActiveActionEvent;
+					obj.ActionsInTaskModified += mobjSession_ActionsInTaskModified;
+					obj.ItemsViewModified += mobjSession_ItemsViewModified;
+					obj.UpdateViewEvent += mobjSession_UpdateViewEvent;
 				}
 			}
 		}
@@ -791,50 +729,38 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				CRun.FullSpeedLockEventHandler local1 = mobjRun_FullSpeedLock;
-				CRun.IgnoreBreakpointsToggledEventHandler local2 = mobjRun_IgnoreBreakpointsToggled;
-				CRun.ProcessSingleActionEventHandler local3 = mobjRun_ProcessSingleAction;
-				CRun.RunStateChangedEventHandler local4 = mobjRun_RunStateChanged;
-				CRun.UpdateExecutionStatusEventEventHandler local5 = mobjRun_UpdateExecutionStatusEvent;
-				CRun.UpdateStatAverageSpeedEventHandler local6 = mobjRun_UpdateStatAverageSpeed;
-				CRun.UpdateStatCompletionTimeEventHandler local7 = mobjRun_UpdateStatCompletionTime;
-				CRun.UpdateStatPerMinuteEventHandler local8 = mobjRun_UpdateStatPerMinute;
-				CRun.UpdateStatRecordsCompletedEventHandler local9 = mobjRun_UpdateStatRecordsCompleted;
-				CRun.UpdateStatRecordsRemainingEventHandler local10 = mobjRun_UpdateStatRunsRemaining;
-				CRun.UpdateStatTimeElapsedEventHandler local11 = mobjRun_UpdateStatTimeElapsed;
-				CRun.UpdateStatTimeRemainingEventHandler local12 = mobjRun_UpdateStatTimeRemaining;
 				var obj = _mobjRun;
 				if (obj != null)
 				{
-					obj.FullSpeedLock -= local1;
-					obj.IgnoreBreakpointsToggled -= local2;
-					obj.ProcessSingleAction -= local3;
-					obj.RunStateChanged -= local4;
-					obj.UpdateExecutionStatusEvent -= local5;
-					obj.UpdateStatAverageSpeed -= local6;
-					obj.UpdateStatCompletionTime -= local7;
-					obj.UpdateStatPerMinute -= local8;
-					obj.UpdateStatRecordsCompleted -= local9;
-					obj.UpdateStatRecordsRemaining -= local10;
-					obj.UpdateStatTimeElapsed -= local11;
-					obj.UpdateStatTimeRemaining -= local12;
+					obj.FullSpeedLock -= mobjRun_FullSpeedLock;
+					obj.IgnoreBreakpointsToggled -= mobjRun_IgnoreBreakpointsToggled;
+					obj.ProcessSingleAction -= mobjRun_ProcessSingleAction;
+					obj.RunStateChanged -= mobjRun_RunStateChanged;
+					obj.UpdateExecutionStatusEvent -= mobjRun_UpdateExecutionStatusEvent;
+					obj.UpdateStatAverageSpeed -= mobjRun_UpdateStatAverageSpeed;
+					obj.UpdateStatCompletionTime -= mobjRun_UpdateStatCompletionTime;
+					obj.UpdateStatPerMinute -= mobjRun_UpdateStatPerMinute;
+					obj.UpdateStatRecordsCompleted -= mobjRun_UpdateStatRecordsCompleted;
+					obj.UpdateStatRecordsRemaining -= mobjRun_UpdateStatRunsRemaining;
+					obj.UpdateStatTimeElapsed -= mobjRun_UpdateStatTimeElapsed;
+					obj.UpdateStatTimeRemaining -= mobjRun_UpdateStatTimeRemaining;
 				}
 				_mobjRun = value;
 				obj = _mobjRun;
 				if (obj != null)
 				{
-					obj.FullSpeedLock += local1;
-					obj.IgnoreBreakpointsToggled += local2;
-					obj.ProcessSingleAction += local3;
-					obj.RunStateChanged += local4;
-					obj.UpdateExecutionStatusEvent += local5;
-					obj.UpdateStatAverageSpeed += local6;
-					obj.UpdateStatCompletionTime += local7;
-					obj.UpdateStatPerMinute += local8;
-					obj.UpdateStatRecordsCompleted += local9;
-					obj.UpdateStatRecordsRemaining += local10;
-					obj.UpdateStatTimeElapsed += local11;
-					obj.UpdateStatTimeRemaining += local12;
+					obj.FullSpeedLock += mobjRun_FullSpeedLock;
+					obj.IgnoreBreakpointsToggled += mobjRun_IgnoreBreakpointsToggled;
+					obj.ProcessSingleAction += mobjRun_ProcessSingleAction;
+					obj.RunStateChanged += mobjRun_RunStateChanged;
+					obj.UpdateExecutionStatusEvent += mobjRun_UpdateExecutionStatusEvent;
+					obj.UpdateStatAverageSpeed += mobjRun_UpdateStatAverageSpeed;
+					obj.UpdateStatCompletionTime += mobjRun_UpdateStatCompletionTime;
+					obj.UpdateStatPerMinute += mobjRun_UpdateStatPerMinute;
+					obj.UpdateStatRecordsCompleted += mobjRun_UpdateStatRecordsCompleted;
+					obj.UpdateStatRecordsRemaining += mobjRun_UpdateStatRunsRemaining;
+					obj.UpdateStatTimeElapsed += mobjRun_UpdateStatTimeElapsed;
+					obj.UpdateStatTimeRemaining += mobjRun_UpdateStatTimeRemaining;
 				}
 			}
 		}
@@ -847,20 +773,18 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ucStartupMsg_Login.UserLogonEventHandler local1 = mobjStartupMsg_Login_UserLogon;
-				ucStartupMsg_Login.SwitchUserEventHandler local2 = mobjStartupMsg_Login_SwitchUser;
 				var obj = _mobjStartupMsg_Login;
 				if (obj != null)
 				{
-					obj.UserLogon -= local1;
-					obj.SwitchUser -= local2;
+					obj.UserLogon -= mobjStartupMsg_Login_UserLogon;
+					obj.SwitchUser -= mobjStartupMsg_Login_SwitchUser;
 				}
 				_mobjStartupMsg_Login = value;
 				obj = _mobjStartupMsg_Login;
 				if (obj != null)
 				{
-					obj.UserLogon += local1;
-					obj.SwitchUser += local2;
+					obj.UserLogon += mobjStartupMsg_Login_UserLogon;
+					obj.SwitchUser += mobjStartupMsg_Login_SwitchUser;
 				}
 			}
 		}
@@ -873,17 +797,16 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ucStartupMsg_MsgWithClose.CloseEventHandler local1 = mobjStartupMsg_MsgWithClose_Close;
 				var obj = _mobjStartupMsg_MsgWithClose;
 				if (obj != null)
 				{
-					obj.Close -= local1;
+					obj.Close -= mobjStartupMsg_MsgWithClose_Close;
 				}
 				_mobjStartupMsg_MsgWithClose = value;
 				obj = _mobjStartupMsg_MsgWithClose;
 				if (obj != null)
 				{
-					obj.Close += local1;
+					obj.Close += mobjStartupMsg_MsgWithClose_Close;
 				}
 			}
 		}
@@ -896,17 +819,16 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ucStartupMsg_MsgWithOk.OkEventHandler local1 = mobjStartupMsg_MsgWithOk_Ok;
 				var obj = _mobjStartupMsg_MsgWithOk;
 				if (obj != null)
 				{
-					obj.Ok -= local1;
+					obj.Ok -= mobjStartupMsg_MsgWithOk_Ok;
 				}
 				_mobjStartupMsg_MsgWithOk = value;
 				obj = _mobjStartupMsg_MsgWithOk;
 				if (obj != null)
 				{
-					obj.Ok += local1;
+					obj.Ok += mobjStartupMsg_MsgWithOk_Ok;
 				}
 			}
 		}
@@ -919,20 +841,18 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ucStartupMsg_SelectExperienceLevel.RequestHelpEventHandler local1 = mobjStartupMsg_SelectExperienceLevel_RequestHelp;
-				ucStartupMsg_SelectExperienceLevel.ExperienceLevelSelectedEventHandler local2 = mobjStartupMsg_SelectExperienceLevel_ExperienceLevelSelected;
 				var obj = _mobjStartupMsg_SelectExperienceLevel;
 				if (obj != null)
 				{
-					obj.RequestHelp -= local1;
-					obj.ExperienceLevelSelected -= local2;
+					obj.RequestHelp -= mobjStartupMsg_SelectExperienceLevel_RequestHelp;
+					obj.ExperienceLevelSelected -= mobjStartupMsg_SelectExperienceLevel_ExperienceLevelSelected;
 				}
 				_mobjStartupMsg_SelectExperienceLevel = value;
 				obj = _mobjStartupMsg_SelectExperienceLevel;
 				if (obj != null)
 				{
-					obj.RequestHelp += local1;
-					obj.ExperienceLevelSelected += local2;
+					obj.RequestHelp += mobjStartupMsg_SelectExperienceLevel_RequestHelp;
+					obj.ExperienceLevelSelected += mobjStartupMsg_SelectExperienceLevel_ExperienceLevelSelected;
 				}
 			}
 		}
@@ -945,17 +865,16 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ucPassword.ConfrimEventHandler local1 = mobjDecryptPassword_confirm;
 				var obj = _mobjDecryptPassword_Login;
 				if (obj != null)
 				{
-					obj.Confrim -= local1;
+					obj.Confrim -= mobjDecryptPassword_confirm;
 				}
 				_mobjDecryptPassword_Login = value;
 				obj = _mobjDecryptPassword_Login;
 				if (obj != null)
 				{
-					obj.Confrim += local1;
+					obj.Confrim += mobjDecryptPassword_confirm;
 				}
 			}
 		}
@@ -968,44 +887,34 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ucAccountPanel.ChangePasswordEventHandler local1 = mobjAccountPanel_ChangePassword;
-				ucAccountPanel.ExperienceLevelChangedEventHandler local2 = mobjAccountPanel_ExperienceLevelChanged;
-				EventHandler local3 = mobjAccountPanel_LostFocus;
-				ucAccountPanel.MenuHoveredEventHandler local4 = mobjAccountPanel_MenuHovered;
-				EventHandler local5 = mobjAccountPanel_MouseLeave;
-				ucAccountPanel.RequestEditPhotoEventEventHandler local6 = mobjAccountPanel_RequestEditPhotoEvent;
-				ucAccountPanel.ShowMyWebsitesFormEventHandler local7 = mobjAccountPanel_ShowMyWebsitesForm;
-				ucAccountPanel.ShowPreferencesFormEventHandler local8 = mobjAccountPanel_ShowPreferencesForm;
-				ucAccountPanel.SignOutClickedEventHandler local9 = mobjAccountPanel_SignOutClicked;
-				ucAccountPanel.SwitchUserClickedEventHandler local10 = mobjAccountPanel_SwitchUserClicked;
 				var obj = _mobjAccountPanel;
 				if (obj != null)
 				{
-					obj.ChangePassword -= local1;
-					obj.ExperienceLevelChanged -= local2;
-					obj.LostFocus -= local3;
-					obj.MenuHovered -= local4;
-					obj.MouseLeave -= local5;
-					obj.RequestEditPhotoEvent -= local6;
-					obj.ShowMyWebsitesForm -= local7;
-					obj.ShowPreferencesForm -= local8;
-					obj.SignOutClicked -= local9;
-					obj.SwitchUserClicked -= local10;
+					obj.ChangePassword -= mobjAccountPanel_ChangePassword;
+					obj.ExperienceLevelChanged -= mobjAccountPanel_ExperienceLevelChanged;
+					obj.LostFocus -= mobjAccountPanel_LostFocus;
+					obj.MenuHovered -= mobjAccountPanel_MenuHovered;
+					obj.MouseLeave -= mobjAccountPanel_MouseLeave;
+					obj.RequestEditPhotoEvent -= mobjAccountPanel_RequestEditPhotoEvent;
+					obj.ShowMyWebsitesForm -= mobjAccountPanel_ShowMyWebsitesForm;
+					obj.ShowPreferencesForm -= mobjAccountPanel_ShowPreferencesForm;
+					obj.SignOutClicked -= mobjAccountPanel_SignOutClicked;
+					obj.SwitchUserClicked -= mobjAccountPanel_SwitchUserClicked;
 				}
 				_mobjAccountPanel = value;
 				obj = _mobjAccountPanel;
 				if (obj != null)
 				{
-					obj.ChangePassword += local1;
-					obj.ExperienceLevelChanged += local2;
-					obj.LostFocus += local3;
-					obj.MenuHovered += local4;
-					obj.MouseLeave += local5;
-					obj.RequestEditPhotoEvent += local6;
-					obj.ShowMyWebsitesForm += local7;
-					obj.ShowPreferencesForm += local8;
-					obj.SignOutClicked += local9;
-					obj.SwitchUserClicked += local10;
+					obj.ChangePassword += mobjAccountPanel_ChangePassword;
+					obj.ExperienceLevelChanged += mobjAccountPanel_ExperienceLevelChanged;
+					obj.LostFocus += mobjAccountPanel_LostFocus;
+					obj.MenuHovered += mobjAccountPanel_MenuHovered;
+					obj.MouseLeave += mobjAccountPanel_MouseLeave;
+					obj.RequestEditPhotoEvent += mobjAccountPanel_RequestEditPhotoEvent;
+					obj.ShowMyWebsitesForm += mobjAccountPanel_ShowMyWebsitesForm;
+					obj.ShowPreferencesForm += mobjAccountPanel_ShowPreferencesForm;
+					obj.SignOutClicked += mobjAccountPanel_SignOutClicked;
+					obj.SwitchUserClicked += mobjAccountPanel_SwitchUserClicked;
 				}
 			}
 		}
@@ -1018,17 +927,16 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				EventHandler local1 = mobjLanguagePanel_LostFocus;
 				var obj = _mobjLanguagePanel;
 				if (obj != null)
 				{
-					obj.LostFocus -= local1;
+					obj.LostFocus -= mobjLanguagePanel_LostFocus;
 				}
 				_mobjLanguagePanel = value;
 				obj = _mobjLanguagePanel;
 				if (obj != null)
 				{
-					obj.LostFocus += local1;
+					obj.LostFocus += mobjLanguagePanel_LostFocus;
 				}
 			}
 		}
@@ -1041,20 +949,18 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ucAccountSubPanel.ExperienceLevelChangedEventHandler local1 = mobjExperienceLevelPanel_ExperienceLevelChanged;
-				EventHandler local2 = mobjExperienceLevelPanel_LostFocus;
 				var obj = _mobjExperienceLevelPanel;
 				if (obj != null)
 				{
-					obj.ExperienceLevelChanged -= local1;
-					obj.LostFocus -= local2;
+					obj.ExperienceLevelChanged -= mobjExperienceLevelPanel_ExperienceLevelChanged;
+					obj.LostFocus -= mobjExperienceLevelPanel_LostFocus;
 				}
 				_mobjExperienceLevelPanel = value;
 				obj = _mobjExperienceLevelPanel;
 				if (obj != null)
 				{
-					obj.ExperienceLevelChanged += local1;
-					obj.LostFocus += local2;
+					obj.ExperienceLevelChanged += mobjExperienceLevelPanel_ExperienceLevelChanged;
+					obj.LostFocus += mobjExperienceLevelPanel_LostFocus;
 				}
 			}
 		}
@@ -1067,17 +973,16 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				EventHandler local1 = mobjThemePanel_LostFocus;
 				var obj = _mobjThemePanel;
 				if (obj != null)
 				{
-					obj.LostFocus -= local1;
+					obj.LostFocus -= mobjThemePanel_LostFocus;
 				}
 				_mobjThemePanel = value;
 				obj = _mobjThemePanel;
 				if (obj != null)
 				{
-					obj.LostFocus += local1;
+					obj.LostFocus += mobjThemePanel_LostFocus;
 				}
 			}
 		}
@@ -1090,23 +995,20 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				EventHandler local1 = mobjRunSettingsPanel_Leave;
-				ucRunSettingsPanel.UpdateRunSettingsTextEventHandler local2 = mobjRunSettingsPanel_UpdateRunSettingsText;
-				ucRunSettingsPanel.OpenDataEventHandler local3 = mobjRunSettingsPanel_OpenData;
 				var obj = _mobjRunSettingsPanel;
 				if (obj != null)
 				{
-					obj.Leave -= local1;
-					obj.UpdateRunSettingsText -= local2;
-					obj.OpenData -= local3;
+					obj.Leave -= mobjRunSettingsPanel_Leave;
+					obj.UpdateRunSettingsText -= mobjRunSettingsPanel_UpdateRunSettingsText;
+					obj.OpenData -= mobjRunSettingsPanel_OpenData;
 				}
 				_mobjRunSettingsPanel = value;
 				obj = _mobjRunSettingsPanel;
 				if (obj != null)
 				{
-					obj.Leave += local1;
-					obj.UpdateRunSettingsText += local2;
-					obj.OpenData += local3;
+					obj.Leave += mobjRunSettingsPanel_Leave;
+					obj.UpdateRunSettingsText += mobjRunSettingsPanel_UpdateRunSettingsText;
+					obj.OpenData += mobjRunSettingsPanel_OpenData;
 				}
 			}
 		}
@@ -1119,17 +1021,16 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				PaintEventHandler local1 = mobjDragDropSignPanel_Paint;
 				var obj = _mobjDragDropSignPanel;
 				if (obj != null)
 				{
-					obj.Paint -= local1;
+					obj.Paint -= mobjDragDropSignPanel_Paint;
 				}
 				_mobjDragDropSignPanel = value;
 				obj = _mobjDragDropSignPanel;
 				if (obj != null)
 				{
-					obj.Paint += local1;
+					obj.Paint += mobjDragDropSignPanel_Paint;
 				}
 			}
 		}
@@ -1142,17 +1043,16 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				FormClosedEventHandler local1 = mobjImageEditorForm_FormClosed;
 				var obj = _mobjImageEditorForm;
 				if (obj != null)
 				{
-					obj.FormClosed -= local1;
+					obj.FormClosed -= mobjImageEditorForm_FormClosed;
 				}
 				_mobjImageEditorForm = value;
 				obj = _mobjImageEditorForm;
 				if (obj != null)
 				{
-					obj.FormClosed += local1;
+					obj.FormClosed += mobjImageEditorForm_FormClosed;
 				}
 			}
 		}
@@ -1165,17 +1065,16 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				FormClosedEventHandler local1 = mobjImagePreviewForm_FormClosed;
 				var obj = _mobjImagePreviewForm;
 				if (obj != null)
 				{
-					obj.FormClosed -= local1;
+					obj.FormClosed -= mobjImagePreviewForm_FormClosed;
 				}
 				_mobjImagePreviewForm = value;
 				obj = _mobjImagePreviewForm;
 				if (obj != null)
 				{
-					obj.FormClosed += local1;
+					obj.FormClosed += mobjImagePreviewForm_FormClosed;
 				}
 			}
 		}
@@ -1188,17 +1087,16 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				FormClosedEventHandler local1 = mobjPhotoEditorForm_FormClosed;
 				var obj = _mobjPhotoEditorForm;
 				if (obj != null)
 				{
-					obj.FormClosed -= local1;
+					obj.FormClosed -= mobjPhotoEditorForm_FormClosed;
 				}
 				_mobjPhotoEditorForm = value;
 				obj = _mobjPhotoEditorForm;
 				if (obj != null)
 				{
-					obj.FormClosed += local1;
+					obj.FormClosed += mobjPhotoEditorForm_FormClosed;
 				}
 			}
 		}
@@ -1211,17 +1109,16 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				frmBotflows.BotflowUnPublishedEventHandler local1 = mobjfrmBotflow_BotflowUnPublished;
 				var obj = _mobjDeclairedBotflows;
 				if (obj != null)
 				{
-					obj.BotflowUnPublished -= local1;
+					obj.BotflowUnPublished -= mobjfrmBotflow_BotflowUnPublished;
 				}
 				_mobjDeclairedBotflows = value;
 				obj = _mobjDeclairedBotflows;
 				if (obj != null)
 				{
-					obj.BotflowUnPublished += local1;
+					obj.BotflowUnPublished += mobjfrmBotflow_BotflowUnPublished;
 				}
 			}
 		}
@@ -2172,29 +2069,24 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ucProjectBar.ImportClickedEventHandler local1 = ucProjectBar1_ImportClicked;
-				EventHandler local2 = ucProjectBar1_MouseLeave;
-				ucProjectBar.StartBlackoutEventHandler local3 = ucProjectBar1_StartBlackout;
-				ucProjectBar.StopBlackOutEventHandler local4 = ucProjectBar1_StopBlackOut;
-				ucProjectBar.ViewChangedEventHandler local5 = ucProjectBar1_ViewChanged;
 				var obj = _ucProjectBar1;
 				if (obj != null)
 				{
-					obj.ImportClicked -= local1;
-					obj.MouseLeave -= local2;
-					obj.StartBlackout -= local3;
-					obj.StopBlackOut -= local4;
-					obj.ViewChanged -= local5;
+					obj.ImportClicked -= ucProjectBar1_ImportClicked;
+					obj.MouseLeave -= ucProjectBar1_MouseLeave;
+					obj.StartBlackout -= ucProjectBar1_StartBlackout;
+					obj.StopBlackOut -= ucProjectBar1_StopBlackOut;
+					obj.ViewChanged -= ucProjectBar1_ViewChanged;
 				}
 				_ucProjectBar1 = value;
 				obj = _ucProjectBar1;
 				if (obj != null)
 				{
-					obj.ImportClicked += local1;
-					obj.MouseLeave += local2;
-					obj.StartBlackout += local3;
-					obj.StopBlackOut += local4;
-					obj.ViewChanged += local5;
+					obj.ImportClicked += ucProjectBar1_ImportClicked;
+					obj.MouseLeave += ucProjectBar1_MouseLeave;
+					obj.StartBlackout += ucProjectBar1_StartBlackout;
+					obj.StopBlackOut += ucProjectBar1_StopBlackOut;
+					obj.ViewChanged += ucProjectBar1_ViewChanged;
 				}
 			}
 		}
@@ -2207,32 +2099,26 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ucBuilderBar.DiagOnEventHandler local1 = ucBuilderBar1_DiagOn;
-				ucBuilderBar.FTErrorEventHandler local2 = ucBuilderBar1_FTError;
-				EventHandler local3 = ucBuilderBar1_MouseLeave;
-				ucBuilderBar.RecorderStoppedEventHandler local4 = ucBuilderBar1_RecorderStopped;
-				ucBuilderBar.StartBlackoutEventHandler local5 = ucBuilderBar1_StartBlackout;
-				ucBuilderBar.StopBlackOutEventHandler local6 = ucBuilderBar1_StopBlackOut;
 				var obj = _ucBuilderBar1;
 				if (obj != null)
 				{
-					obj.DiagOn -= local1;
-					obj.FTError -= local2;
-					obj.MouseLeave -= local3;
-					obj.RecorderStopped -= local4;
-					obj.StartBlackout -= local5;
-					obj.StopBlackOut -= local6;
+					obj.DiagOn -= ucBuilderBar1_DiagOn;
+					obj.FTError -= ucBuilderBar1_FTError;
+					obj.MouseLeave -= ucBuilderBar1_MouseLeave;
+					obj.RecorderStopped -= ucBuilderBar1_RecorderStopped;
+					obj.StartBlackout -= ucBuilderBar1_StartBlackout;
+					obj.StopBlackOut -= ucBuilderBar1_StopBlackOut;
 				}
 				_ucBuilderBar1 = value;
 				obj = _ucBuilderBar1;
 				if (obj != null)
 				{
-					obj.DiagOn += local1;
-					obj.FTError += local2;
-					obj.MouseLeave += local3;
-					obj.RecorderStopped += local4;
-					obj.StartBlackout += local5;
-					obj.StopBlackOut += local6;
+					obj.DiagOn += ucBuilderBar1_DiagOn;
+					obj.FTError += ucBuilderBar1_FTError;
+					obj.MouseLeave += ucBuilderBar1_MouseLeave;
+					obj.RecorderStopped += ucBuilderBar1_RecorderStopped;
+					obj.StartBlackout += ucBuilderBar1_StartBlackout;
+					obj.StopBlackOut += ucBuilderBar1_StopBlackOut;
 				}
 			}
 		}
@@ -2245,26 +2131,22 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ucTaskEditor.MenuButtonClickedEventHandler local1 = ucTaskEditor1_MenuButtonClicked;
-				ucTaskEditor.SelectionChangedEventHandler local2 = ucTaskEditor1_SelectionChanged;
-				ucTaskEditor.ShowContextMenuEventHandler local3 = ucTaskEditor1_ShowContextMenu;
-				ucTaskEditor.StartActionSearchEventHandler local4 = ucTaskEditor1_StartActionSearch;
 				var obj = _ucTaskEditor1;
 				if (obj != null)
 				{
-					obj.MenuButtonClicked -= local1;
-					obj.SelectionChanged -= local2;
-					obj.ShowContextMenu -= local3;
-					obj.StartActionSearch -= local4;
+					obj.MenuButtonClicked -= ucTaskEditor1_MenuButtonClicked;
+					obj.SelectionChanged -= ucTaskEditor1_SelectionChanged;
+					obj.ShowContextMenu -= ucTaskEditor1_ShowContextMenu;
+					obj.StartActionSearch -= ucTaskEditor1_StartActionSearch;
 				}
 				_ucTaskEditor1 = value;
 				obj = _ucTaskEditor1;
 				if (obj != null)
 				{
-					obj.MenuButtonClicked += local1;
-					obj.SelectionChanged += local2;
-					obj.ShowContextMenu += local3;
-					obj.StartActionSearch += local4;
+					obj.MenuButtonClicked += ucTaskEditor1_MenuButtonClicked;
+					obj.SelectionChanged += ucTaskEditor1_SelectionChanged;
+					obj.ShowContextMenu += ucTaskEditor1_ShowContextMenu;
+					obj.StartActionSearch += ucTaskEditor1_StartActionSearch;
 				}
 			}
 		}
@@ -2277,53 +2159,40 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ucItemsView.ApplyCredentialSelectionToContextMenusEventHandler local1 = ucItemsView1_ApplyCredentialSelectionToContextMenus;
-				ucItemsView.ApplyTaskSelectionToContextMenusEventHandler local2 = ucItemsView1_ApplyTaskSelectionToContextMenus;
-				ucItemsView.SessionErrorEventHandler local3 = ucItemsView1_SessionError;
-				ucItemsView.MenuButtonClickedEventHandler local4 = ucItemsView1_MenuButtonClicked;
-				ucItemsView.RefreshProjectViewEventHandler local5 = ucItemsView1_RefreshProjectView;
-				ucItemsView.SetMenuItemCheckEventHandler local6 = ucItemsView1_SetMenuItemCheck;
-				ucItemsView.SetMenuItemVisibilityEventHandler local7 = ucItemsView1_SetMenuItemVisibility;
-				ucItemsView.ShowContextMenuEventHandler local8 = ucItemsView1_ShowContextMenu;
-				ucItemsView.ShowContextMenuByNameEventHandler local9 = ucItemsView1_ShowContextMenuByName;
-				ucItemsView.ShowFilterMenuEventHandler local10 = ucItemsView1_ShowFilterMenu;
-				ucItemsView.StartBlackoutEventHandler local11 = ucItemsView1_StartBlackout;
-				ucItemsView.StopBlackoutEventHandler local12 = ucItemsView1_StopBlackout;
-				ucItemsView.ViewChangedEventHandler local13 = ucItemsView1_ViewChanged;
 				var obj = _ucItemsView1;
 				if (obj != null)
 				{
-					obj.ApplyCredentialSelectionToContextMenus -= local1;
-					obj.ApplyTaskSelectionToContextMenus -= local2;
-					obj.SessionError -= local3;
-					obj.MenuButtonClicked -= local4;
-					obj.RefreshProjectView -= local5;
-					obj.SetMenuItemCheck -= local6;
-					obj.SetMenuItemVisibility -= local7;
-					obj.ShowContextMenu -= local8;
-					obj.ShowContextMenuByName -= local9;
-					obj.ShowFilterMenu -= local10;
-					obj.StartBlackout -= local11;
-					obj.StopBlackout -= local12;
-					obj.ViewChanged -= local13;
+					obj.ApplyCredentialSelectionToContextMenus -= ucItemsView1_ApplyCredentialSelectionToContextMenus;
+					obj.ApplyTaskSelectionToContextMenus -= ucItemsView1_ApplyTaskSelectionToContextMenus;
+					obj.SessionError -= ucItemsView1_SessionError;
+					obj.MenuButtonClicked -= ucItemsView1_MenuButtonClicked;
+					obj.RefreshProjectView -= ucItemsView1_RefreshProjectView;
+					obj.SetMenuItemCheck -= ucItemsView1_SetMenuItemCheck;
+					obj.SetMenuItemVisibility -= ucItemsView1_SetMenuItemVisibility;
+					obj.ShowContextMenu -= ucItemsView1_ShowContextMenu;
+					obj.ShowContextMenuByName -= ucItemsView1_ShowContextMenuByName;
+					obj.ShowFilterMenu -= ucItemsView1_ShowFilterMenu;
+					obj.StartBlackout -= ucItemsView1_StartBlackout;
+					obj.StopBlackout -= ucItemsView1_StopBlackout;
+					obj.ViewChanged -= ucItemsView1_ViewChanged;
 				}
 				_ucItemsView1 = value;
 				obj = _ucItemsView1;
 				if (obj != null)
 				{
-					obj.ApplyCredentialSelectionToContextMenus += local1;
-					obj.ApplyTaskSelectionToContextMenus += local2;
-					obj.SessionError += local3;
-					obj.MenuButtonClicked += local4;
-					obj.RefreshProjectView += local5;
-					obj.SetMenuItemCheck += local6;
-					obj.SetMenuItemVisibility += local7;
-					obj.ShowContextMenu += local8;
-					obj.ShowContextMenuByName += local9;
-					obj.ShowFilterMenu += local10;
-					obj.StartBlackout += local11;
-					obj.StopBlackout += local12;
-					obj.ViewChanged += local13;
+					obj.ApplyCredentialSelectionToContextMenus += ucItemsView1_ApplyCredentialSelectionToContextMenus;
+					obj.ApplyTaskSelectionToContextMenus += ucItemsView1_ApplyTaskSelectionToContextMenus;
+					obj.SessionError += ucItemsView1_SessionError;
+					obj.MenuButtonClicked += ucItemsView1_MenuButtonClicked;
+					obj.RefreshProjectView += ucItemsView1_RefreshProjectView;
+					obj.SetMenuItemCheck += ucItemsView1_SetMenuItemCheck;
+					obj.SetMenuItemVisibility += ucItemsView1_SetMenuItemVisibility;
+					obj.ShowContextMenu += ucItemsView1_ShowContextMenu;
+					obj.ShowContextMenuByName += ucItemsView1_ShowContextMenuByName;
+					obj.ShowFilterMenu += ucItemsView1_ShowFilterMenu;
+					obj.StartBlackout += ucItemsView1_StartBlackout;
+					obj.StopBlackout += ucItemsView1_StopBlackout;
+					obj.ViewChanged += ucItemsView1_ViewChanged;
 				}
 			}
 		}
@@ -2336,23 +2205,20 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ccToolbar.ItemClickedEventHandler local1 = tbrMain_ItemClicked;
-				ccToolbar.MenuItemClickedEventHandler local2 = tbrMain_MenuItemClicked;
-				EventHandler local3 = tbrMain_Move;
 				var obj = _tbrMain;
 				if (obj != null)
 				{
-					obj.ItemClicked -= local1;
-					obj.MenuItemClicked -= local2;
-					obj.Move -= local3;
+					obj.ItemClicked -= tbrMain_ItemClicked;
+					obj.MenuItemClicked -= tbrMain_MenuItemClicked;
+					obj.Move -= tbrMain_Move;
 				}
 				_tbrMain = value;
 				obj = _tbrMain;
 				if (obj != null)
 				{
-					obj.ItemClicked += local1;
-					obj.MenuItemClicked += local2;
-					obj.Move += local3;
+					obj.ItemClicked += tbrMain_ItemClicked;
+					obj.MenuItemClicked += tbrMain_MenuItemClicked;
+					obj.Move += tbrMain_Move;
 				}
 			}
 		}
@@ -2365,32 +2231,26 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ucRunBar.BotPausedEventHandler local1 = ucRunBar1_BotPaused;
-				ucRunBar.BotResumedEventHandler local2 = ucRunBar1_BotResumed;
-				ucRunBar.HideRunSettingsPanelEventHandler local3 = ucRunBar1_HideRunSettingsPanel;
-				ucRunBar.ResetInfoPanelStatsEventHandler local4 = ucRunBar1_ResetInfoPanelStats;
-				ucRunBar.ShowRunSettingsPanelEventHandler local5 = ucRunBar1_ShowRunSettingsPanel;
-				ucRunBar.UpdateRunSettingsPanelAfterDatabaseChangeEventHandler local6 = ucRunBar1_UpdateRunSettingsPanelAfterDatabaseChange;
 				var obj = _ucRunBar1;
 				if (obj != null)
 				{
-					obj.BotPaused -= local1;
-					obj.BotResumed -= local2;
-					obj.HideRunSettingsPanel -= local3;
-					obj.ResetInfoPanelStats -= local4;
-					obj.ShowRunSettingsPanel -= local5;
-					obj.UpdateRunSettingsPanelAfterDatabaseChange -= local6;
+					obj.BotPaused -= ucRunBar1_BotPaused;
+					obj.BotResumed -= ucRunBar1_BotResumed;
+					obj.HideRunSettingsPanel -= ucRunBar1_HideRunSettingsPanel;
+					obj.ResetInfoPanelStats -= ucRunBar1_ResetInfoPanelStats;
+					obj.ShowRunSettingsPanel -= ucRunBar1_ShowRunSettingsPanel;
+					obj.UpdateRunSettingsPanelAfterDatabaseChange -= ucRunBar1_UpdateRunSettingsPanelAfterDatabaseChange;
 				}
 				_ucRunBar1 = value;
 				obj = _ucRunBar1;
 				if (obj != null)
 				{
-					obj.BotPaused += local1;
-					obj.BotResumed += local2;
-					obj.HideRunSettingsPanel += local3;
-					obj.ResetInfoPanelStats += local4;
-					obj.ShowRunSettingsPanel += local5;
-					obj.UpdateRunSettingsPanelAfterDatabaseChange += local6;
+					obj.BotPaused += ucRunBar1_BotPaused;
+					obj.BotResumed += ucRunBar1_BotResumed;
+					obj.HideRunSettingsPanel += ucRunBar1_HideRunSettingsPanel;
+					obj.ResetInfoPanelStats += ucRunBar1_ResetInfoPanelStats;
+					obj.ShowRunSettingsPanel += ucRunBar1_ShowRunSettingsPanel;
+					obj.UpdateRunSettingsPanelAfterDatabaseChange += ucRunBar1_UpdateRunSettingsPanelAfterDatabaseChange;
 				}
 			}
 		}
@@ -2403,17 +2263,16 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ccInfoPanel.ExpandedStateChangedEventHandler local1 = ccInfoPanel1_ExpandedStateChanged;
 				var obj = _ccInfoPanel1;
 				if (obj != null)
 				{
-					obj.ExpandedStateChanged -= local1;
+					obj.ExpandedStateChanged -= ccInfoPanel1_ExpandedStateChanged;
 				}
 				_ccInfoPanel1 = value;
 				obj = _ccInfoPanel1;
 				if (obj != null)
 				{
-					obj.ExpandedStateChanged += local1;
+					obj.ExpandedStateChanged += ccInfoPanel1_ExpandedStateChanged;
 				}
 			}
 		}
@@ -2474,32 +2333,26 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ucHomeScreen.HelpButtonClickedEventHandler local1 = ucHomeScreen1_HelpButtonClicked;
-				ucHomeScreen.NewProjectButtonClickedEventHandler local2 = ucHomeScreen1_NewProjectButtonClicked;
-				ucHomeScreen.OpenProjectEventHandler local3 = ucHomeScreen1_OpenProject;
-				ucHomeScreen.OpenProjectButtonClickedEventHandler local4 = ucHomeScreen1_OpenProjectButtonClicked;
-				ucHomeScreen.ShowRecentItemMenuEventHandler local5 = ucHomeScreen1_ShowRecentItemMenu;
-				ucHomeScreen.ShowRecentListMenuEventHandler local6 = ucHomeScreen1_ShowRecentListMenu;
 				var obj = _ucHomeScreen1;
 				if (obj != null)
 				{
-					obj.HelpButtonClicked -= local1;
-					obj.NewProjectButtonClicked -= local2;
-					obj.OpenProject -= local3;
-					obj.OpenProjectButtonClicked -= local4;
-					obj.ShowRecentItemMenu -= local5;
-					obj.ShowRecentListMenu -= local6;
+					obj.HelpButtonClicked -= ucHomeScreen1_HelpButtonClicked;
+					obj.NewProjectButtonClicked -= ucHomeScreen1_NewProjectButtonClicked;
+					obj.OpenProject -= ucHomeScreen1_OpenProject;
+					obj.OpenProjectButtonClicked -= ucHomeScreen1_OpenProjectButtonClicked;
+					obj.ShowRecentItemMenu -= ucHomeScreen1_ShowRecentItemMenu;
+					obj.ShowRecentListMenu -= ucHomeScreen1_ShowRecentListMenu;
 				}
 				_ucHomeScreen1 = value;
 				obj = _ucHomeScreen1;
 				if (obj != null)
 				{
-					obj.HelpButtonClicked += local1;
-					obj.NewProjectButtonClicked += local2;
-					obj.OpenProject += local3;
-					obj.OpenProjectButtonClicked += local4;
-					obj.ShowRecentItemMenu += local5;
-					obj.ShowRecentListMenu += local6;
+					obj.HelpButtonClicked += ucHomeScreen1_HelpButtonClicked;
+					obj.NewProjectButtonClicked += ucHomeScreen1_NewProjectButtonClicked;
+					obj.OpenProject += ucHomeScreen1_OpenProject;
+					obj.OpenProjectButtonClicked += ucHomeScreen1_OpenProjectButtonClicked;
+					obj.ShowRecentItemMenu += ucHomeScreen1_ShowRecentItemMenu;
+					obj.ShowRecentListMenu += ucHomeScreen1_ShowRecentListMenu;
 				}
 			}
 		}
@@ -2536,20 +2389,18 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ucNotificationBar.ClickedMoreInfoLinkEventHandler local1 = ucNotificationBar1_ClickedMoreInfoLink;
-				ucNotificationBar.NotificationBarClosedEventHandler local2 = ucNotificationBar1_NotificationBarClosed;
 				var obj = _ucNotificationBar1;
 				if (obj != null)
 				{
-					obj.ClickedMoreInfoLink -= local1;
-					obj.NotificationBarClosed -= local2;
+					obj.ClickedMoreInfoLink -= ucNotificationBar1_ClickedMoreInfoLink;
+					obj.NotificationBarClosed -= ucNotificationBar1_NotificationBarClosed;
 				}
 				_ucNotificationBar1 = value;
 				obj = _ucNotificationBar1;
 				if (obj != null)
 				{
-					obj.ClickedMoreInfoLink += local1;
-					obj.NotificationBarClosed += local2;
+					obj.ClickedMoreInfoLink += ucNotificationBar1_ClickedMoreInfoLink;
+					obj.NotificationBarClosed += ucNotificationBar1_NotificationBarClosed;
 				}
 			}
 		}
@@ -2562,29 +2413,24 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ccToolbar.ComboBeforeExpandEventHandler local1 = tbrSearch_ComboBeforeExpand;
-				ccToolbar.ComboSelectChangedEventHandler local2 = tbrSearch_ComboSelectionChanged;
-				ccToolbar.ItemClickedEventHandler local3 = tbrSearch_ItemClicked;
-				ccToolbar.TextboxKeyDownEventHandler local4 = tbrSearch_TextboxKeyDown;
-				ccToolbar.TextBoxTextChangedEventHandler local5 = tbrSearch_TextBoxTextChanged;
 				var obj = _tbrSearch;
 				if (obj != null)
 				{
-					obj.ComboBeforeExpand -= local1;
-					obj.ComboSelectChanged -= local2;
-					obj.ItemClicked -= local3;
-					obj.TextboxKeyDown -= local4;
-					obj.TextBoxTextChanged -= local5;
+					obj.ComboBeforeExpand -= tbrSearch_ComboBeforeExpand;
+					obj.ComboSelectChanged -= tbrSearch_ComboSelectionChanged;
+					obj.ItemClicked -= tbrSearch_ItemClicked;
+					obj.TextboxKeyDown -= tbrSearch_TextboxKeyDown;
+					obj.TextBoxTextChanged -= tbrSearch_TextBoxTextChanged;
 				}
 				_tbrSearch = value;
 				obj = _tbrSearch;
 				if (obj != null)
 				{
-					obj.ComboBeforeExpand += local1;
-					obj.ComboSelectChanged += local2;
-					obj.ItemClicked += local3;
-					obj.TextboxKeyDown += local4;
-					obj.TextBoxTextChanged += local5;
+					obj.ComboBeforeExpand += tbrSearch_ComboBeforeExpand;
+					obj.ComboSelectChanged += tbrSearch_ComboSelectionChanged;
+					obj.ItemClicked += tbrSearch_ItemClicked;
+					obj.TextboxKeyDown += tbrSearch_TextboxKeyDown;
+					obj.TextBoxTextChanged += tbrSearch_TextBoxTextChanged;
 				}
 			}
 		}
@@ -2597,23 +2443,20 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				MouseEventHandler local1 = pnlDivider_MouseDown;
-				MouseEventHandler local2 = pnlDivider_MouseMove;
-				MouseEventHandler local3 = pnlDivider_MouseUp;
 				var obj = _pnlDivider;
 				if (obj != null)
 				{
-					obj.MouseDown -= local1;
-					obj.MouseMove -= local2;
-					obj.MouseUp -= local3;
+					obj.MouseDown -= pnlDivider_MouseDown;
+					obj.MouseMove -= pnlDivider_MouseMove;
+					obj.MouseUp -= pnlDivider_MouseUp;
 				}
 				_pnlDivider = value;
 				obj = _pnlDivider;
 				if (obj != null)
 				{
-					obj.MouseDown += local1;
-					obj.MouseMove += local2;
-					obj.MouseUp += local3;
+					obj.MouseDown += pnlDivider_MouseDown;
+					obj.MouseMove += pnlDivider_MouseMove;
+					obj.MouseUp += pnlDivider_MouseUp;
 				}
 			}
 		}
@@ -2638,20 +2481,18 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ccToolbar.ItemClickedEventHandler local1 = tbrDiag_ItemClicked;
-				ccToolbar.MenuItemClickedEventHandler local2 = tbrDiag_MenuItemClicked;
 				var obj = _tbrDiag;
 				if (obj != null)
 				{
-					obj.ItemClicked -= local1;
-					obj.MenuItemClicked -= local2;
+					obj.ItemClicked -= tbrDiag_ItemClicked;
+					obj.MenuItemClicked -= tbrDiag_MenuItemClicked;
 				}
 				_tbrDiag = value;
 				obj = _tbrDiag;
 				if (obj != null)
 				{
-					obj.ItemClicked += local1;
-					obj.MenuItemClicked += local2;
+					obj.ItemClicked += tbrDiag_ItemClicked;
+					obj.MenuItemClicked += tbrDiag_MenuItemClicked;
 				}
 			}
 		}
@@ -2664,17 +2505,16 @@ namespace Foxtrot
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				ucUnpublishedBar.ClickedPublishLinkEventHandler local1 = UcUnpublishedBar1_ClickedPublishLink;
 				var obj = _UcUnpublishedBar1;
 				if (obj != null)
 				{
-					obj.ClickedPublishLink -= local1;
+					obj.ClickedPublishLink -= UcUnpublishedBar1_ClickedPublishLink;
 				}
 				_UcUnpublishedBar1 = value;
 				obj = _UcUnpublishedBar1;
 				if (obj != null)
 				{
-					obj.ClickedPublishLink += local1;
+					obj.ClickedPublishLink += UcUnpublishedBar1_ClickedPublishLink;
 				}
 			}
 		}
