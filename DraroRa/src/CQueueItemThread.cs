@@ -431,7 +431,7 @@ namespace DraroRa
                     //' V15.0.3 Use the NameObjectCollectionBase enumerator pattern
                     foreach (CQueueItemBotThread objQueueItemBotThread in mobjQueueItemBotThreads)
                     {
-                        if (objQueueItemBotThread.Thread.ThreadState == System.Threading.ThreadState.Stopped)
+                        if ((objQueueItemBotThread.Thread.ThreadState & System.Threading.ThreadState.Stopped) == System.Threading.ThreadState.Stopped)
                         {
                             //'Update Diagnostics TraceWindow if enabled
                             if (mobjDiag is object && mobjDiag.IsTraceOn == true)
