@@ -556,6 +556,9 @@ ErrorTrap:
                 End With
             Else
                 'The name has changed so need to remove and then re-add
+                ' A name that another variable holds is refused, and this variable is kept as it
+                ' was.
+                If Me.Variable(strNewVariableName) IsNot Nothing AndAlso Me.Variable(strNewVariableName) IsNot objVariable Then GoTo ExitProc
                 blnChangeRequiresPublishing = True
                 ' The collection is keyed on the generated key of the name, so a rename must go
                 ' through delete and re-add. Setting .Name alone would leave the entry under its

@@ -80,5 +80,14 @@ Public Class CoreTests
         Assert.True(objVariables.SetVariableValue("Total", "7"))
         Assert.Equal(7, CInt(objVariables.RetrieveVariableValue("Total")))
         Assert.Equal(1, objVariables.Count)
+
+        ' A rename onto a name already in use keeps both variables; a rename in case only goes through.
+        Assert.True(objVariables.AddVariableByName("Name", genmVariableDataType.gintVTypeText, genmLanguage.emLNG_Default, "Ann"))
+        objVariables.UpdateVariable("Total", "name", genmVariableDataType.gintVTypeNumber, "7", "", genmLanguage.emLNG_Default)
+        Assert.Equal(7, CInt(objVariables.RetrieveVariableValue("Total")))
+        Assert.Equal("Ann", CStr(objVariables.RetrieveVariableValue("Name")))
+        objVariables.UpdateVariable("Total", "TOTAL", genmVariableDataType.gintVTypeNumber, "8", "", genmLanguage.emLNG_Default)
+        Assert.Equal("TOTAL", objVariables.Variable("total").Name)
+        Assert.Equal(2, objVariables.Count)
     End Sub
 End Class
