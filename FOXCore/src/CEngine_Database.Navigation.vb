@@ -51,7 +51,7 @@ Partial Public Class CEngine_Database
                 ' Opening each table is a probe. Error 3021 names the table at index i and resumes
                 ' at the next statement, so the loop goes on.
                 objDatabase.OpenRecordset(objDatabase.TableDefs.Item(i).Name)
-                If Left(objDatabase.TableDefs.Item(i).Name, 5).ToUpper <> "TEMP" Then
+                If Left(objDatabase.TableDefs.Item(i).Name, 4).ToUpper <> "TEMP" Then
                     ' The names are joined with commas, for example "Customers,Orders".
                     If Len(strTables) > 0 Then
                         strTables = strTables & ","

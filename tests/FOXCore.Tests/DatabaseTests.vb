@@ -99,6 +99,15 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
+    Public Sub GetSheetNamesLeavesOutTempTables()
+        Dim strFile As String = NewAccessFile("Ann", 10)
+        Dim objDB As DAO.Database = New DAO.DBEngine().OpenDatabase(strFile)
+        objDB.Execute("CREATE TABLE TEMP1 (Customer VARCHAR(20))")
+        objDB.Close()
+        Assert.Equal("Orders", mobjEngine.GetSheetNames(strFile, mobjEngine.ConTypeToConStr(genmDataSourceType.OLD_Access, False)))
+    End Sub
+
+    <Fact>
     Public Sub AnEmptyTableIsReportedAndNotOpened()
         mobjEngine.GetDatabase(NewAccessFile() & "!Orders", genmDataSourceType.ACCDB, True)
         Assert.Equal("There are no records to import.", mobjRunSettings.Error_Action.ErrorDesc)
