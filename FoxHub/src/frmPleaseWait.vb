@@ -397,10 +397,11 @@ RaiseError:
 
 		Select Case venmButton
 
-			' OK sets DialogResult.OK and closes. Other buttons apart from Cancel are only logged.
+			' OK and Cancel set their DialogResult and close. Other buttons are only logged.
 			Case FOXControls.CFormLayoutEngine.menmButtonBarButton.OK
 				Call HandleOKClick()
 			Case FOXControls.CFormLayoutEngine.menmButtonBarButton.Cancel
+				Call HandleCancelClick()
 			Case Else
 				MyPrintMsg(MethodInfo.GetCurrentMethod, "TODO: -> (venmButton=" & CStr(venmButton) & ")")
 

@@ -204,6 +204,22 @@ Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>The wait window's Cancel, the only button on its bar, closes it with Cancel.</summary>
+    <Fact>
+    Public Sub PleaseWaitCancelClosesTheWindow()
+        Using frm As frmManager = StartHub()
+            Using frmWait As New frmPleaseWait
+                frmWait.Session = CType(GetMember(frm, "mobjSession"), FOXSession.CMgrSession)
+                frmWait.Show()
+                Dim objLayout As CFormLayoutEngine = CType(GetType(frmPleaseWait).GetProperty("mobjFormLayoutEngine", menmFLAGS).GetValue(frmWait), CFormLayoutEngine)
+                objLayout.BottomButtonBar.ButtonBarItem(CStr(CInt(CFormLayoutEngine.menmButtonBarButton.Cancel))).Button.PerformClick()
+                Pump()
+                Assert.Equal(DialogResult.Cancel, frmWait.DialogResult)
+                Assert.False(frmWait.Visible)
+            End Using
+        End Using
+    End Sub
+
     ''' <summary>A bot added in the Bots view is listed and stored in FTManager.mdb.</summary>
     <Fact>
     Public Sub BotsViewAddsABotToTheStore()
