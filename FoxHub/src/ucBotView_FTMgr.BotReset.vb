@@ -280,7 +280,7 @@ ERROR_Renamed:
         Dim objErrBot As CBot = Nothing
         Dim objBotClient As CBotClient = Nothing
         Dim intBotCount As Integer = 0
-        Dim objThreadLock As New Object()
+        Dim objThreadLock As Object = mobjResetBotsLockObj
         On Error GoTo ERROR_Renamed
         If Not mobjDiag Is Nothing Then
             If mobjDiag.IsTraceOn Then

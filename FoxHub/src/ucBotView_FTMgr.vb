@@ -149,6 +149,8 @@ Partial Public Class ucBotView_FTMgr
     'Bot Reset Variables
     Private mobjResetBotThread As Threading.Thread
     Private mlstBotsToReset As List(Of DraroRa.CBot)
+    ' Shared by every reset worker, so their reset loops run one at a time.
+    Private ReadOnly mobjResetBotsLockObj As Object = New Object()
 
     'General Drawing Variables
     Private mlstbuttonHotSpots As List(Of Rectangle) = New List(Of Rectangle)
