@@ -646,10 +646,11 @@ Cleanup:
             End If
 
             If blnHighlightedCredentialByID = True Then
-                ' The loop stops at the first matching row, so only one row is selected and
-                ' scrolled to even if several match.
+                ' A credential's ID is its 1-based place in the session's credentials, and the
+                ' row holding that credential is found after the sort. The loop stops at the
+                ' first matching row, so only one row is selected and scrolled to.
                 For intRow = 1 To .RowCount
-                    If CType(.GetRowTag(intRow), CJob).JobID = intCredentialIDToHighlight Then
+                    If .GetRowTag(intRow) Is mobjSession.Credentials.Item(intCredentialIDToHighlight) Then
                         .SetSelectedRow(intRow, True, True)
                         .ScrollRowIntoView(intRow)
                         Exit For

@@ -397,4 +397,22 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>The Credentials view asked to highlight a credential by its ID (its place in the session's credentials) selects that credential's row.</summary>
+    <Fact>
+    Public Sub CredentialsViewHighlightsTheCredentialByID()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objCredentials As Object = GetMember(frm, "mobjSession").Credentials
+            For i As Integer = 1 To 2
+                objCredentials.AddCredentialByObject(objCredentials.CreateNewCredentialObject("Highlight " & Guid.NewGuid().ToString("N")))
+            Next
+            CallMember(frm, "HandleMainNavBar_Click", genmMgrView.CredentialScreen)
+            Pump()
+            Dim objView As Object = GetMember(frm, "ucCredentialView_FTMgr1")
+            objView.RefreshView(False, False, 0, True, CInt(objCredentials.Count))
+            Dim objGrid As Object = objView.GetType().GetProperty("ucGrid1", menmFLAGS).GetValue(objView)
+            Assert.Equal(1, CInt(objGrid.SelectedRows.Count))
+            Assert.Same(objCredentials.Item(CInt(objCredentials.Count)), objGrid.GetRowTag(objGrid.SelectedRows(0)))
+        End Using
+    End Sub
+
 End Class
