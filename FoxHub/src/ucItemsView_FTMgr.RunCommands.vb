@@ -375,12 +375,13 @@ LocalErr:
                 .ProjectPath = objSelJob.FullProjectPath
                 .JobType = objSelJob.JobType
                 .RunAfterTask = blnHasAfterTask
-                ' The AddQueueItem path is taken when mobjDiag is Nothing or when
-                ' UseNewQueueItemThreads is True.
+                ' Both paths queue the job through AddQueueItem. With UseNewQueueItemThreads
+                ' False only the trace lines around it differ.
                 If mobjDiag IsNot Nothing AndAlso Not mobjDiag.UseNewQueueItemThreads Then
                     If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn Then _
                     mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod(), "Bef -> " & "AddDataProject()" & " -> " & "ProjectPath(" & .ProjectPath & ")" & ", " &
                                           "DataPath(" & .FullDataPath & ")", , , , , , , intThreadID)
+                    If (Not AddQueueItem(objSelJob, objDataDatabase, objProject, 0, False, False, blnHasAfterTask)) Then GoTo CleanUp
                     If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn() Then _
                     mobjDiag.AddTraceItem(System.Reflection.MethodInfo.GetCurrentMethod(), "Queue item -> " & .Nickname & " was successfully loaded into the Run Queue.")
                 Else

@@ -415,4 +415,32 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Run in a Jobs items view whose diagnostics have the new queue item threads turned off: the selected job is queued.</summary>
+    <Fact>
+    Public Sub ItemsViewRunQueuesTheJobWithoutNewQueueItemThreads()
+        Using frm As frmManager = StartHubBehindLicence(), objView As New ucItemsView_FTMgr
+            Dim strJob As String = "Items " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim objProject As FOXProject.CProject = NewProject(strJob)
+            GetMember(frm, "ucJobView_FTMgr1").DoCmd_AddJob(strJob, objProject.FullPath, "", Nothing, objProject, New List(Of Integer), genmMgrJobType.Solo, genmDataSourceType.Unknown, "", 0)
+            Dim objDiag As FOXDiag.CDiag = CType(GetMember(frm, "mobjDiag"), FOXDiag.CDiag)
+            frm.Controls.Add(objView)
+            objView.Session = GetMember(frm, "mobjSession")
+            objView.MgrConfig = GetMember(frm, "mobjMgrConfig")
+            objView.QueueItems = GetMember(frm, "mobjQueueItems")
+            objView.Bots = GetMember(frm, "mobjSession").Bots
+            objView.Diag = objDiag
+            objView.SwitchView(genmViewCenterViewFTMgr.GRID_JOBS, True)
+            Dim objGrid As Object = objView.Grid
+            objGrid.SetSelectedRow(Enumerable.Range(1, CInt(objGrid.RowCount)).Single(Function(i) CStr(objGrid.GetRowTag(i).JobName) = strJob), False, True)
+            objDiag.UseNewQueueItemThreads = False
+            Try
+                objView.DoCmd_RunJob()
+            Finally
+                objDiag.UseNewQueueItemThreads = True
+            End Try
+            Pump()
+            Assert.Contains(strJob, CType(GetMember(frm, "mobjQueueItems").Values, IEnumerable).Cast(Of Object).Select(Function(q) CStr(q.Nickname)))
+        End Using
+    End Sub
+
 End Class
