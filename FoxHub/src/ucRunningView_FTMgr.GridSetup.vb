@@ -12,6 +12,9 @@ Partial Public Class ucRunningView_FTMgr
 #Region "Members"
 
     'QueueItems
+    ' The locks the UI thread adds to the pause and stop lists under and their workers read them under.
+    Private ReadOnly mobjPauseQueueItemsLockObj As Object = New Object()
+    Private ReadOnly mobjStopQueueItemsLockObj As Object = New Object()
 
 #End Region
 
@@ -388,7 +391,7 @@ ErrorHandler:
         Dim intQueueItemId As Integer = 0
         Dim intIndex As Integer = 0
         Dim intUpdated As Integer = 0
-        Dim objLock As New Object
+        Dim objLock As Object = mobjPauseQueueItemsLockObj
 
         On Error GoTo ErrorHandler
         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceEnter(System.Reflection.MethodBase.GetCurrentMethod)
@@ -407,31 +410,34 @@ ErrorHandler:
         'Any other threads will block, until the lock is released.
         ' The list is read by index, as DoCmd_PauseSelectedQueueItem adds the IDs of later clicks
         ' while this worker is alive; they are sent in a further pass. The worker gives up its
-        ' place only under the list's lock, with every ID sent.
+        ' place only under the lock, with every ID sent.
         Do
-            SyncLock objLock
-                Do While intIndex < mlstQueueItemToPause.Count
+            Do While intIndex < mlstQueueItemToPause.Count
+                ' Each ID is read under the lock the UI thread adds under. The request is sent with
+                ' the lock let go, as the run-state events it raises wait for the UI thread.
+                SyncLock objLock
                     intQueueItemId = mlstQueueItemToPause(intIndex)
-                    ' intIndex is 1-based and counts the requests sent. With three IDs, the lines read
-                    ' (1) to (3) and the closing trace reports 3.
-                    intIndex += 1
-                    If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "(" & intIndex.ToString() & ") Pause QueueItem -> [" & intQueueItemId.ToString & "]", , , , , , , lngThreadID)
-                    mobjSession.QueueItemsThread.PauseQueueItem(intQueueItemId)
-                Loop
+                End SyncLock
+                ' intIndex is 1-based and counts the requests sent. With three IDs, the lines read
+                ' (1) to (3) and the closing trace reports 3.
+                intIndex += 1
+                If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "(" & intIndex.ToString() & ") Pause QueueItem -> [" & intQueueItemId.ToString & "]", , , , , , , lngThreadID)
+                mobjSession.QueueItemsThread.PauseQueueItem(intQueueItemId)
+            Loop
 
-                'We need to Set the correct runstate
-                mblnStoppingQueueItem = False
-                ' Run states are updated only after every pause request of the pass has been sent,
-                ' in a second pass over the same IDs.
-                For Each intQueueItemId In mlstQueueItemToPause.GetRange(intUpdated, intIndex - intUpdated)
-                    ' The collection is keyed by the ID as a string. An ID with no matching item is
-                    ' skipped by the null-conditional call.
-                    mobjSession.QueueItems.QueueItem(intQueueItemId.ToString)?.UpDateQueueItemRunstate()
-                Next intQueueItemId
-                intUpdated = intIndex
-            End SyncLock
+            'We need to Set the correct runstate
+            mblnStoppingQueueItem = False
+            ' Run states are updated only after every pause request of the pass has been sent,
+            ' in a second pass over the same IDs, copied from places already read, which adds
+            ' leave as they are.
+            For Each intQueueItemId In mlstQueueItemToPause.GetRange(intUpdated, intIndex - intUpdated)
+                ' The collection is keyed by the ID as a string. An ID with no matching item is
+                ' skipped by the null-conditional call.
+                mobjSession.QueueItems.QueueItem(intQueueItemId.ToString)?.UpDateQueueItemRunstate()
+            Next intQueueItemId
+            intUpdated = intIndex
 
-            SyncLock mlstQueueItemToPause
+            SyncLock objLock
                 If intIndex >= mlstQueueItemToPause.Count Then
                     mlstQueueItemToPause.Clear()
                     mobjPauseQueueItemsThread = Nothing
@@ -473,7 +479,7 @@ ErrorHandler:
         Dim intQueueItemId As Integer = 0
         Dim intIndex As Integer = 0
         Dim intUpdated As Integer = 0
-        Dim objLock As New Object
+        Dim objLock As Object = mobjStopQueueItemsLockObj
 
         On Error GoTo ErrorHandler
         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceEnter(System.Reflection.MethodBase.GetCurrentMethod)
@@ -488,27 +494,29 @@ ErrorHandler:
         'Write SyncLock blocks.
         'These guarantee that only one thread can lock the object at a time.
         'Any other threads will block, until the lock is released.
-        ' Read by index and given up under the list's lock, as in the pause worker.
+        ' Read by index and given up under the lock, as in the pause worker.
         Do
-            SyncLock objLock
-                Do While intIndex < mlstQueueItemToStop.Count
+            Do While intIndex < mlstQueueItemToStop.Count
+                ' Each ID is read under the lock the UI thread adds under. The request is sent with
+                ' the lock let go, as the run-state events it raises wait for the UI thread.
+                SyncLock objLock
                     intQueueItemId = mlstQueueItemToStop(intIndex)
-                    intIndex += 1
-                    If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "(" & intIndex.ToString & ") Stop QueueItem -> [" & intQueueItemId.ToString & "]", , , , , , , lngThreadID)
-                    mobjSession.QueueItemsThread.StopQueueItem(intQueueItemId)
-                Loop
+                End SyncLock
+                intIndex += 1
+                If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceItem(System.Reflection.MethodBase.GetCurrentMethod, "(" & intIndex.ToString & ") Stop QueueItem -> [" & intQueueItemId.ToString & "]", , , , , , , lngThreadID)
+                mobjSession.QueueItemsThread.StopQueueItem(intQueueItemId)
+            Loop
 
-                'We need to Set the correct runstate
-                mblnStoppingQueueItem = False
-                ' Run states are updated only after every stop request of the pass has been sent. An
-                ' ID that is not found in QueueItems is skipped.
-                For Each intQueueItemId In mlstQueueItemToStop.GetRange(intUpdated, intIndex - intUpdated)
-                    mobjSession.QueueItems.QueueItem(intQueueItemId.ToString)?.UpDateQueueItemRunstate()
-                Next intQueueItemId
-                intUpdated = intIndex
-            End SyncLock
+            'We need to Set the correct runstate
+            mblnStoppingQueueItem = False
+            ' Run states are updated only after every stop request of the pass has been sent. An
+            ' ID that is not found in QueueItems is skipped.
+            For Each intQueueItemId In mlstQueueItemToStop.GetRange(intUpdated, intIndex - intUpdated)
+                mobjSession.QueueItems.QueueItem(intQueueItemId.ToString)?.UpDateQueueItemRunstate()
+            Next intQueueItemId
+            intUpdated = intIndex
 
-            SyncLock mlstQueueItemToStop
+            SyncLock objLock
                 If intIndex >= mlstQueueItemToStop.Count Then
                     mlstQueueItemToStop.Clear()
                     mobjStopQueueItemsThread = Nothing

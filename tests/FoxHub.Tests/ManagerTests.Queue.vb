@@ -241,6 +241,40 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Pause and Stop in the Running view: their workers read the list under the lock the UI thread adds to it under, so nothing is sent while an add holds it.</summary>
+    <Fact>
+    Public Sub RunningViewWorkersWaitForTheAddsLock()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objPause As DraroRa.CQueueItem = RunNewJobOnABot(frm, "Pause " & Guid.NewGuid().ToString("N").Substring(0, 6))
+            Dim objStop As DraroRa.CQueueItem = RunNewJob(frm, "Stop " & Guid.NewGuid().ToString("N").Substring(0, 6))
+            objStop.BotIDs.Add(objPause.BotIDs(0))
+            Dim objView As Object = ShowRunningView(frm)
+            Dim objSession As Object = GetMember(frm, "mobjSession")
+            objSession.QueueItemsThread.StartThread(objSession.Diag, objSession.QueueItems, objSession.Bots, objSession.ServiceClient)
+            Try
+                For Each objCase In {Tuple.Create(objPause, "mobjPauseQueueItemsLockObj", genmMgrQueueItemRunState.Paused), Tuple.Create(objStop, "mobjStopQueueItemsLockObj", genmMgrQueueItemRunState.Stopped)}
+                    Dim objLock As Object = objView.GetType().GetField(objCase.Item2, menmFLAGS).GetValue(objView)
+                    SelectRow(objView, objCase.Item1)
+                    Monitor.Enter(objLock)
+                    Try
+                        If objCase.Item1 Is objPause Then objView.DoCmd_PauseSelectedQueueItem(Nothing, True) Else objView.DoCmd_StopSelectedQueueItem(Nothing, True)
+                        Thread.Sleep(500)
+                        Assert.NotEqual(objCase.Item3, objCase.Item1.QueueItemRunState)
+                    Finally
+                        Monitor.Exit(objLock)
+                    End Try
+                    Dim dtmUntil As Date = Now.AddSeconds(10)
+                    Do Until objCase.Item1.QueueItemRunState = objCase.Item3 OrElse Now > dtmUntil
+                        Application.DoEvents()
+                    Loop
+                    Assert.Equal(objCase.Item3, objCase.Item1.QueueItemRunState)
+                Next
+            Finally
+                objSession.QueueItemsThread.StopThread()
+            End Try
+        End Using
+    End Sub
+
     ''' <summary>An application requeues its stopped queue item through the API: the item runs again.</summary>
     <Fact>
     Public Sub APIRequeuesAStoppedItem()
