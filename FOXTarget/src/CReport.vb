@@ -1040,10 +1040,7 @@ eh:
         Dim objBrush As FOXPDFEngine.Drawing.XBrush = New SolidBrush(Color.White)
         On Error GoTo eh
 
-        Dim strText As String
-        With objList
-            strText = .Name
-        End With
+        Dim strText As String = objRow.Value
 
         Dim format As New FOXPDFEngine.Drawing.XStringFormat()
 
