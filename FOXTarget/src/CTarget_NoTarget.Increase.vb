@@ -661,7 +661,7 @@ ErrorHandler:
             End If
         End If
 
-        dblNumber = CDbl(strNumber) + CDbl(strValue)
+        dblNumber = CDbl(strNumber) + dblNumber
 
         mobjDataEng.SetFieldVal(strVariable, dblNumber, True, False)
         Execute_IncreaseField = True
