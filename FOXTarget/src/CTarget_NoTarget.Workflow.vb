@@ -470,7 +470,7 @@ ErrorHandler:
         jsonStartObject.Add("options", objOptionsJsonObject)
 
         'at this point we have verified the inputs so we can start the workflow
-        If mobjNWCAPI.StartWorkflow(strWorkflowID, strAccessToken, strFileName, objStartDataJsonObject.ToString, sResults) Then
+        If mobjNWCAPI.StartWorkflow(strWorkflowID, strAccessToken, strFileName, jsonStartObject.ToString, sResults) Then
             If bSaveTo Then 'save response
                 ' The response is saved only to a variable that already exists. An unknown name
                 ' discards the response without an error.

@@ -23,8 +23,9 @@ Public Class WorkflowTests
                 "RUNWORKFLOWSTARTDATAFIELDLABEL1", "Amount", "RUNWORKFLOWSTARTDATAFIELDVALUE1", "[%Amount]")), objSession.Run.RunSettings.Error_Action.ErrorDesc)
 
             Dim objInstance As CWorkflowInstance = objServer.Instances.Single
-            Assert.Equal(12.5, CDbl(objInstance.StartData("se_amount")))
-            Assert.True(CBool(objInstance.StartData("se_urgent")))
+            Assert.Equal(12.5, CDbl(objInstance.StartData("startData")("se_amount")))
+            Assert.True(CBool(objInstance.StartData("startData")("se_urgent")))
+            Assert.NotNull(objInstance.StartData("options"))
             Assert.Contains(objInstance.ID, Value(objSession, "Instance"))
         End Using
     End Sub
