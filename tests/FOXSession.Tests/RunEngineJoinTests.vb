@@ -48,30 +48,6 @@ Public Class RunEngineJoinTests
         End Sub
     End Class
 
-    ''' <summary>The text a PDF's pages draw, string by string.</summary>
-    Private Shared Function PdfText(ByVal strFile As String) As String
-        Dim lstText As New List(Of String)
-        Dim objDocument = PdfSharp.Pdf.IO.PdfReader.Open(strFile, PdfSharp.Pdf.IO.PdfDocumentOpenMode.ReadOnly)
-        For Each objPage As PdfSharp.Pdf.PdfPage In objDocument.Pages
-            CollectStrings(PdfSharp.Pdf.Content.ContentReader.ReadContent(objPage), lstText)
-        Next
-        Return String.Join("|", lstText)
-    End Function
-
-    Private Shared Sub CollectStrings(ByVal objItem As PdfSharp.Pdf.Content.Objects.CObject, ByVal lstText As List(Of String))
-        If TypeOf objItem Is PdfSharp.Pdf.Content.Objects.CString Then
-            lstText.Add(CType(objItem, PdfSharp.Pdf.Content.Objects.CString).Value)
-        ElseIf TypeOf objItem Is PdfSharp.Pdf.Content.Objects.COperator Then
-            For Each objOperand In CType(objItem, PdfSharp.Pdf.Content.Objects.COperator).Operands
-                CollectStrings(objOperand, lstText)
-            Next
-        ElseIf TypeOf objItem Is PdfSharp.Pdf.Content.Objects.CSequence Then
-            For Each objChild In CType(objItem, PdfSharp.Pdf.Content.Objects.CSequence)
-                CollectStrings(objChild, lstText)
-            Next
-        End If
-    End Sub
-
     <Fact>
     Public Sub DetectingRunningAppsBindsExcelConnectionsAndListsOpenPdfDocuments()
         Dim strBook As String = WriteWorkbook(Path.Combine(mstrDir, "Orders.xlsx"), {"Order"}, {"SO-1001"})

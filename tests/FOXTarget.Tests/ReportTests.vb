@@ -17,29 +17,6 @@ Public Class ReportTests
         Return PdfSharp.Pdf.IO.PdfReader.Open(strFile, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import).PageCount
     End Function
 
-    ''' <summary>The strings a PDF's pages draw, joined by "|".</summary>
-    Friend Shared Function PdfText(strFile As String) As String
-        Dim lstText As New List(Of String)
-        For Each objPage As PdfSharp.Pdf.PdfPage In PdfSharp.Pdf.IO.PdfReader.Open(strFile, PdfSharp.Pdf.IO.PdfDocumentOpenMode.ReadOnly).Pages
-            CollectStrings(PdfSharp.Pdf.Content.ContentReader.ReadContent(objPage), lstText)
-        Next
-        Return "|" & String.Join("|", lstText) & "|"
-    End Function
-
-    Private Shared Sub CollectStrings(objItem As PdfSharp.Pdf.Content.Objects.CObject, lstText As List(Of String))
-        If TypeOf objItem Is PdfSharp.Pdf.Content.Objects.CString Then
-            lstText.Add(CType(objItem, PdfSharp.Pdf.Content.Objects.CString).Value)
-        ElseIf TypeOf objItem Is PdfSharp.Pdf.Content.Objects.COperator Then
-            For Each objOperand In CType(objItem, PdfSharp.Pdf.Content.Objects.COperator).Operands
-                CollectStrings(objOperand, lstText)
-            Next
-        ElseIf TypeOf objItem Is PdfSharp.Pdf.Content.Objects.CSequence Then
-            For Each objChild In CType(objItem, PdfSharp.Pdf.Content.Objects.CSequence)
-                CollectStrings(objChild, lstText)
-            Next
-        End If
-    End Sub
-
     <Fact>
     Public Sub VariableReport_IsWrittenAsAPdfFile()
         For intCnt As Integer = 1 To 60
@@ -99,7 +76,7 @@ Public Class OtherReportTests
 
         Call New ReportTests().NewReport(objSession.Project).CreateReport(genmReportType.gintREPORTTYPE_LIST, False, strFile)
 
-        Dim strText As String = ReportTests.PdfText(strFile)
+        Dim strText As String = "|" & PdfText(strFile) & "|"
         Assert.Contains("|Oslo|", strText)
         Assert.Contains("|Bergen|", strText)
     End Sub
