@@ -34,13 +34,16 @@ namespace DraroRa.Tests
         /// <summary>The actions each queued job's botflow runs for a record (or once, for a solo job).</summary>
         public readonly List<CAction> Actions = new List<CAction>();
 
-        public CHubRig()
+        public CHubRig(bool blnStartDispatcher = true)
         {
             Bots.AddBot(new CBot(Environment.MachineName, 1) { PortNumber = Port });
             mobjService.Initialize();
             Bot = StartBot(Port);
-            Dispatcher.StartThread(new CDiag(), QueueItems, Bots, new CServiceClient());
+            if (blnStartDispatcher) StartDispatcher();
         }
+
+        /// <summary>Starts the hub's dispatcher, which gives each waiting queue item its thread.</summary>
+        public void StartDispatcher() => Dispatcher.StartThread(new CDiag(), QueueItems, Bots, new CServiceClient());
 
         public static object Member(object objOwner, string strName, object objValue = null, params object[] aryArgs)
         {
@@ -180,12 +183,13 @@ namespace DraroRa.Tests
         [Fact]
         public void TheHigherPriorityItemGetsTheBotBeforeTheLowerOneEnds()
         {
-            using (var objRig = new CHubRig())
+            // The dispatcher starts once both are queued, so it finds them together.
+            using (var objRig = new CHubRig(false))
             {
                 List<string> lstSeen = AnswerRecordsSlowly(objRig, 200);
                 CQueueItem objLow = objRig.Queue(2, 2, "Z1", "Z2", "Z3", "Z4", "Z5", "Z6");
                 CQueueItem objHigh = objRig.Queue(1, 1, "Ann", "Bob");
-                objRig.QueueItems.RaiseEvent_AddedQueueItem();
+                objRig.StartDispatcher();
 
                 Assert.True(CHubRig.WaitFor(() => objHigh.CompletedRecords == 2));
                 lock (lstSeen) Assert.DoesNotContain("Z6", lstSeen);
