@@ -12,9 +12,6 @@ Partial Public Class ucRunningView_FTMgr
 #Region "Members"
 
     'QueueItems
-    ' The locks the UI thread adds to the pause and stop lists under and their workers read them under.
-    Private ReadOnly mobjPauseQueueItemsLockObj As Object = New Object()
-    Private ReadOnly mobjStopQueueItemsLockObj As Object = New Object()
 
 #End Region
 
@@ -391,7 +388,7 @@ ErrorHandler:
         Dim intQueueItemId As Integer = 0
         Dim intIndex As Integer = 0
         Dim intUpdated As Integer = 0
-        Dim objLock As Object = mobjPauseQueueItemsLockObj
+        Dim objLock As Object = mlstQueueItemToPause
 
         On Error GoTo ErrorHandler
         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceEnter(System.Reflection.MethodBase.GetCurrentMethod)
@@ -410,11 +407,11 @@ ErrorHandler:
         'Any other threads will block, until the lock is released.
         ' The list is read by index, as DoCmd_PauseSelectedQueueItem adds the IDs of later clicks
         ' while this worker is alive; they are sent in a further pass. The worker gives up its
-        ' place only under the lock, with every ID sent.
+        ' place only under the list's lock, with every ID sent.
         Do
             Do While intIndex < mlstQueueItemToPause.Count
-                ' Each ID is read under the lock the UI thread adds under. The request is sent with
-                ' the lock let go, as the run-state events it raises wait for the UI thread.
+                ' Each ID is read under the list's lock, which the UI thread adds under. The request
+                ' is sent with the lock let go, as the run-state events it raises wait for the UI thread.
                 SyncLock objLock
                     intQueueItemId = mlstQueueItemToPause(intIndex)
                 End SyncLock
@@ -437,7 +434,7 @@ ErrorHandler:
             Next intQueueItemId
             intUpdated = intIndex
 
-            SyncLock objLock
+            SyncLock mlstQueueItemToPause
                 If intIndex >= mlstQueueItemToPause.Count Then
                     mlstQueueItemToPause.Clear()
                     mobjPauseQueueItemsThread = Nothing
@@ -479,7 +476,7 @@ ErrorHandler:
         Dim intQueueItemId As Integer = 0
         Dim intIndex As Integer = 0
         Dim intUpdated As Integer = 0
-        Dim objLock As Object = mobjStopQueueItemsLockObj
+        Dim objLock As Object = mlstQueueItemToStop
 
         On Error GoTo ErrorHandler
         If mobjDiag IsNot Nothing AndAlso mobjDiag.IsTraceOn = True Then mobjDiag.AddTraceEnter(System.Reflection.MethodBase.GetCurrentMethod)
@@ -494,11 +491,11 @@ ErrorHandler:
         'Write SyncLock blocks.
         'These guarantee that only one thread can lock the object at a time.
         'Any other threads will block, until the lock is released.
-        ' Read by index and given up under the lock, as in the pause worker.
+        ' Read by index and given up under the list's lock, as in the pause worker.
         Do
             Do While intIndex < mlstQueueItemToStop.Count
-                ' Each ID is read under the lock the UI thread adds under. The request is sent with
-                ' the lock let go, as the run-state events it raises wait for the UI thread.
+                ' Each ID is read under the list's lock, which the UI thread adds under. The request
+                ' is sent with the lock let go, as the run-state events it raises wait for the UI thread.
                 SyncLock objLock
                     intQueueItemId = mlstQueueItemToStop(intIndex)
                 End SyncLock
@@ -516,7 +513,7 @@ ErrorHandler:
             Next intQueueItemId
             intUpdated = intIndex
 
-            SyncLock objLock
+            SyncLock mlstQueueItemToStop
                 If intIndex >= mlstQueueItemToStop.Count Then
                     mlstQueueItemToStop.Clear()
                     mobjStopQueueItemsThread = Nothing

@@ -417,7 +417,7 @@ ErrHandler:
                     If intRowNumber <= .RowCount Then
                         ' The row tag must be a CQueueItem. A row whose tag is Nothing raises an
                         ' error, and the handler skips that row.
-                        SyncLock mobjPauseQueueItemsLockObj
+                        SyncLock mlstQueueItemToPause
                             mlstQueueItemToPause.Add(CType(.GetRowTag(intRowNumber), DraroRa.CQueueItem).QueueItemID)
                         End SyncLock
                     End If
@@ -431,7 +431,7 @@ ErrHandler:
             End With
         Else
             'Add the objQueueItem.QueueItemID to the list of QueueItems to Pause.
-            SyncLock mobjPauseQueueItemsLockObj
+            SyncLock mlstQueueItemToPause
                 mlstQueueItemToPause.Add(objQueueItem.QueueItemID)
             End SyncLock
             mblnStoppingQueueItem = True
@@ -441,7 +441,7 @@ ErrHandler:
         ' not keep the process alive at exit, and it runs in a single threaded apartment.
         ' A worker that gave up its place (see ThreadWorker_PauseQueueItems) after the check above
         ' takes none of the new IDs, so a new one is started.
-        SyncLock mobjPauseQueueItemsLockObj
+        SyncLock mlstQueueItemToPause
             If mobjPauseQueueItemsThread Is Nothing OrElse Not mobjPauseQueueItemsThread.IsAlive Then blnPauseQueueItemThreadAlreadyRunning = False
         End SyncLock
         If Not blnPauseQueueItemThreadAlreadyRunning Then
@@ -725,7 +725,7 @@ ErrHandler:
                     ' Only row numbers up to RowCount are taken, and a row whose tag is Nothing
                     ' raises an error that the handler skips.
                     If intRowNumber <= .RowCount Then
-                        SyncLock mobjStopQueueItemsLockObj
+                        SyncLock mlstQueueItemToStop
                             mlstQueueItemToStop.Add(CType(.GetRowTag(intRowNumber), DraroRa.CQueueItem).QueueItemID)
                         End SyncLock
                     End If
@@ -739,7 +739,7 @@ ErrHandler:
             End With
         Else
             'Add the objQueueItem.QueueItemID to the list of QueueItems to Stop.
-            SyncLock mobjStopQueueItemsLockObj
+            SyncLock mlstQueueItemToStop
                 mlstQueueItemToStop.Add(objQueueItem.QueueItemID)
             End SyncLock
             mblnStoppingQueueItem = True
@@ -749,7 +749,7 @@ ErrHandler:
         ' single threaded apartment.
         ' A worker that gave up its place (see ThreadWorker_StopQueueItems) after the check above
         ' takes none of the new IDs, so a new one is started.
-        SyncLock mobjStopQueueItemsLockObj
+        SyncLock mlstQueueItemToStop
             If mobjStopQueueItemsThread Is Nothing OrElse Not mobjStopQueueItemsThread.IsAlive Then blnStopQueueItemThreadAlreadyRunning = False
         End SyncLock
         If Not blnStopQueueItemThreadAlreadyRunning Then

@@ -241,7 +241,7 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
-    ''' <summary>Pause and Stop in the Running view: their workers read the list under the lock the UI thread adds to it under, so nothing is sent while an add holds it.</summary>
+    ''' <summary>Pause and Stop in the Running view: their workers read the list under its lock, which the UI thread adds to it under, so nothing is sent while an add holds it.</summary>
     <Fact>
     Public Sub RunningViewWorkersWaitForTheAddsLock()
         Using frm As frmManager = StartHubBehindLicence()
@@ -252,8 +252,10 @@ Partial Public Class ManagerTests
             Dim objSession As Object = GetMember(frm, "mobjSession")
             objSession.QueueItemsThread.StartThread(objSession.Diag, objSession.QueueItems, objSession.Bots, objSession.ServiceClient)
             Try
-                For Each objCase In {Tuple.Create(objPause, "mobjPauseQueueItemsLockObj", genmMgrQueueItemRunState.Paused), Tuple.Create(objStop, "mobjStopQueueItemsLockObj", genmMgrQueueItemRunState.Stopped)}
-                    Dim objLock As Object = objView.GetType().GetField(objCase.Item2, menmFLAGS).GetValue(objView)
+                For Each objCase In {Tuple.Create(objPause, "mlstQueueItemToPause", genmMgrQueueItemRunState.Paused), Tuple.Create(objStop, "mlstQueueItemToStop", genmMgrQueueItemRunState.Stopped)}
+                    ' The list the click adds to is made ahead, so its lock can be held before the click.
+                    Dim objLock As New List(Of Integer)
+                    objView.GetType().GetField(objCase.Item2, menmFLAGS).SetValue(objView, objLock)
                     SelectRow(objView, objCase.Item1)
                     Monitor.Enter(objLock)
                     Try
