@@ -123,6 +123,7 @@ Partial Public Class CTarget_NoTarget
                 objLookupList.StoreValue(kvp.Key.Item1, kvp.Key.Item2, kvp.Value, False)    'keep order for other columns
             End If
         Next
+        Execute_ShuffleList = True
 
 ' The status text is cleared on every exit, including break, stop and error.
 Function_Exit:
@@ -142,7 +143,7 @@ ErrorHandler:
         Dim strErrDesc As String = Err.Description
         If Not mobjDiag Is Nothing AndAlso mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodBase.GetCurrentMethod, lngErrNum, strErrDesc, 0, genmTraceLineColor.genmTraceLineColorError, -1)
         MyPrintErr(MethodBase.GetCurrentMethod, lngErrNum, strErrDesc)
-        Resume Next
+        Resume Function_Exit
     End Function
 
 End Class

@@ -45,6 +45,20 @@ Public Class ListTests
     End Sub
 
     <Fact>
+    Public Sub ShuffleList_ReportsASuccessfulShuffle()
+        Dim objSession = NewSession()
+        Dim objTable As New DataTable
+        objTable.Columns.Add("A")
+        objTable.Rows.Add("1")
+        objTable.Rows.Add("2")
+        objSession.Project.LookupLists.CreateAndAddLookupList(objTable, "Numbers", True)
+        objSession.Run.RunSettings.RunState = FOXEnum.genmRunState.Running
+
+        Assert.True(objSession.Target.Target_None.Execute_ShuffleList(NewAction("SHUFFLELIST", "Numbers")))
+        Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
+    End Sub
+
+    <Fact>
     Public Sub SetListValue_WritesTheTranslatedValueIntoTheNamedColumnsRow()
         Dim objSession = NewSession()
         Dim objTable As New DataTable
