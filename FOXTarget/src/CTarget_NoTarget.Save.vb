@@ -358,7 +358,7 @@ ErrorHandler:
 
         If blnExecute Then
             mobjRunSettings.UpdateExecutionStatus("Saving botflow ... please wait.")
-            mobjProject.SaveProject(False, False, False)
+            If Not mobjProject.SaveProject(False, False, False) Then GoTo ExitHere
         End If
         blnFunction = True
 

@@ -31,4 +31,16 @@ Public Class TargetTests
         ' The speed sent is capped by the licence's speed limit.
         Assert.NotNull(strSpeed)
     End Sub
+
+    <Fact>
+    Public Sub SaveBotflow_ReportsWhetherTheBotflowWasSaved()
+        Dim objSession = NewSession()
+        Dim strFile As String = IO.Path.Combine(NewFolder(), "Flow.fox")
+
+        objSession.Project.FullPath = strFile
+        Assert.True(objSession.Target.Target_None.Execute_SaveBotflow(NewAction()))
+        Assert.True(IO.File.Exists(strFile))
+        objSession.Project.FullPath = IO.Path.Combine(strFile & ".missing", "Flow.fox")
+        Assert.False(objSession.Target.Target_None.Execute_SaveBotflow(NewAction()))
+    End Sub
 End Class
