@@ -37,4 +37,14 @@ Public Class FileTests
         Assert.Equal("True", Value(objSession, "Root"))
         Assert.Equal("False", Value(objSession, "Nowhere"))
     End Sub
+
+    <Fact>
+    Public Sub MapDriveThenUnmapDrive_BothReportSuccess()
+        Dim objSession = NewSession()
+        Dim objNone = objSession.Target.Target_None
+
+        Assert.True(objNone.Execute_MapDrive(NewAction("MAPDRIVELETTER", "Q:", "MAPDRIVEFOLDER", NewFolder())))
+        Assert.True(objNone.Execute_UnmapDrive(NewAction("UNMAPDRIVELETTER", "Q:")))
+        Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
+    End Sub
 End Class
