@@ -28,4 +28,13 @@ Public Class RecordTests
         Dim rst As DAO.Recordset = New DAO.DBEngine().OpenDatabase(strFile).OpenRecordset("SELECT Amount FROM Orders WHERE Customer = 'Bob'", DAO.RecordsetTypeEnum.dbOpenDynaset)
         Assert.Equal(25, CInt(rst.Fields("Amount").Value))
     End Sub
+
+    <Fact>
+    Public Sub OpenData_ASourceTypeThatIsNoTypeFailsTheAction()
+        Dim objSession = NewSession()
+        Dim strFile As String = Path.Combine(NewFolder(), "orders.mdb")
+        FOXCore.CCorePrep.CreateEmptyDatabase(strFile)
+
+        Assert.False(objSession.Target.Target_None.Execute_OpenData(NewAction("DIModeProp", "Orders", "SOURCEFILEPROP", strFile, "TABLENAME", "Orders")))
+    End Sub
 End Class
