@@ -43,4 +43,14 @@ Public Class TargetTests
         objSession.Project.FullPath = IO.Path.Combine(strFile & ".missing", "Flow.fox")
         Assert.False(objSession.Target.Target_None.Execute_SaveBotflow(NewAction()))
     End Sub
+
+    <Fact>
+    Public Sub SetMode_AValueThatIsNoModeFailsAndKeepsTheMode()
+        Dim objSession = NewSession()
+        Dim objNone = objSession.Target.Target_None
+
+        Assert.True(objNone.Execute_SetMode(NewAction("SETMODEVALUE", FOXEnum.genmMode.genmModeRun)))
+        Assert.False(objNone.Execute_SetMode(NewAction("SETMODEVALUE", "fast")))
+        Assert.Equal(FOXEnum.genmMode.genmModeRun, objSession.Run.RunSettings.Mode)
+    End Sub
 End Class
