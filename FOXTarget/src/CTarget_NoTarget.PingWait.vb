@@ -499,9 +499,13 @@ ExitFunctionNow:
         End If
         Exit Function
 
-' The error is logged and execution resumes at ExitFunctionNow, so the cleanup runs, the error
-' is set as the action error and the method returns False.
+' Any other error is logged and execution resumes at ExitFunctionNow, so the cleanup runs, the
+' error is set as the action error and the method returns False.
 ErrHandler:
+
+        ' A host name that does not resolve is thrown by Mono's SendAsync, where .NET reports it
+        ' through PingCompleted: either way it is a failed ping, and the wait goes on from it.
+        If TypeOf Err.GetException() Is System.Net.Sockets.SocketException Then mvenmPingResult = genmPingResult.Failure : Resume Next
 
         Dim num As Integer = Err.Number
         Dim Desc As String = Err.Description

@@ -53,4 +53,17 @@ Public Class TargetTests
         Assert.False(objNone.Execute_SetMode(NewAction("SETMODEVALUE", "fast")))
         Assert.Equal(FOXEnum.genmMode.genmModeRun, objSession.Run.RunSettings.Mode)
     End Sub
+
+    <Fact>
+    Public Sub WaitForPing_AnUnreadableSettingFailsTheWait_AHostNameThatDoesNotResolveIsDown()
+        Dim objSession = NewSession()
+        Assert.False(objSession.Target.Target_None.Execute_WaitForPing(NewAction("WAITFORPING_HOST", "127.0.0.1", "WAITFORPING_TIMEOUT", "300",
+            "WAITFORPING_TIMEOUTUNITS", "seconds", "WAITFORPING_WAITFOR", FOXEnum.genmWaitForPingWaitFor.NetworkInterfaceDownThenUp)))
+        Assert.True(objSession.Run.RunSettings.Error_Action.ErrorOccurred)
+
+        objSession = NewSession()
+        Assert.True(objSession.Target.Target_None.Execute_WaitForPing(NewAction("WAITFORPING_HOST", "no-such-host.invalid", "WAITFORPING_TIMEOUT", "300",
+            "WAITFORPING_TIMEOUTUNITS", FOXEnum.genmWaitForPingTimeoutUnits.Milliseconds, "WAITFORPING_WAITFOR", FOXEnum.genmWaitForPingWaitFor.NetworkInterfaceUpThenDown)))
+        Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
+    End Sub
 End Class
