@@ -2271,7 +2271,11 @@ eh:
                 ' if it fits with the other then add it otherwise start a new line
                 If sz.Width > intAvailableWidth Then
                     ' A word wider than the whole line is cut character by character. Each chunk
-                    ' that fits becomes a line of its own.
+                    ' that fits becomes a line of its own, after the line pending before the word.
+                    If strTemp <> String.Empty Then
+                        SplitStringByLineWidth.Add(strTemp)
+                        strTemp = String.Empty
+                    End If
                     With objGraphics
                         Dim build As Text.StringBuilder = New Text.StringBuilder(strWord.Length)
                         Dim strPreviousTemp As String = String.Empty

@@ -41,6 +41,19 @@ Public Class ReportTests
 
         Assert.Equal(1, PageCount(strSecond))
     End Sub
+
+    <Fact>
+    Public Sub VariableReport_NotesWrapTheWordsBeforeAndAfterAWordWiderThanTheLine()
+        AddVariable(mobjSession, "Wide", "1")
+        mobjSession.Project.Variables.VariableByName("Wide").Notes = "see " & New String("W"c, 200) & " end"
+        Dim strFile As String = IO.Path.Combine(mstrFolder, "wide.pdf")
+
+        NewReport().CreateReport(genmReportType.gintREPORTTYPE_VARIABLE, False, strFile)
+
+        Dim strText As String = "|" & PdfText(strFile) & "|"
+        Assert.Contains("|see|WWW", strText)
+        Assert.Contains("W|end|", strText)
+    End Sub
 End Class
 
 Public Class OtherReportTests
