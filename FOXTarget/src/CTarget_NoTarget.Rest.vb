@@ -112,6 +112,13 @@ Partial Public Class CTarget_NoTarget
                     mstrAcceptCustom = CType(.Value("RESTACCEPTCUSTOM"), String)
                     mstrAcceptCustom = mobjEngine_Tokens.TranslateEntireString(mstrAcceptCustom, False, False)
                 End If
+                If .PropertyExists("RESTENCODING") Then
+                    menmRESTEncoding = DirectCast(.Value("RESTENCODING"), genmRESTEncoding)
+                End If
+                If .PropertyExists("RESTENCODINGCUSTOM") Then
+                    mstrRESTEncodingCustom = CType(.Value("RESTENCODINGCUSTOM"), String)
+                    mstrRESTEncodingCustom = mobjEngine_Tokens.TranslateEntireString(mstrRESTEncodingCustom, False, False)
+                End If
 
             End With
             '****************************************************************************************************

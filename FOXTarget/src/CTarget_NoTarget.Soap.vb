@@ -132,8 +132,8 @@ PROC_ERR:
         Dim objResponse As HttpWebResponse = Nothing
         Dim sStatusCode As String = String.Empty
         Dim fileExtension As String = String.Empty
-        ' Not read from the action, so the body goes out through the ASCII branch below, which
-        ' sends each character above U+007F as '?'.
+        ' Without SOAPENCODING the body goes out through the ASCII branch below, which sends each
+        ' character above U+007F as '?'.
         Dim enumSOAPEncoding As genmSOAPEncoding = genmSOAPEncoding.genmSOAPEncodingASCII
         Dim strSOAPEncodeCustom As String = String.Empty
         ' ORs TLS 1.0, 1.1 and 1.2 into the process-wide setting and keeps any flags already
@@ -194,6 +194,13 @@ PROC_ERR:
                 If .PropertyExists("SOAPACCEPTCUSTOM") Then
                     strSOAPAcceptCustom = CStr(.Value("SOAPACCEPTCUSTOM"))
                     strSOAPAcceptCustom = mobjEngine_Tokens.TranslateEntireString(strSOAPAcceptCustom, False, False)
+                End If
+                If .PropertyExists("SOAPENCODING") Then
+                    enumSOAPEncoding = DirectCast(.Value("SOAPENCODING"), FOXEnum.genmSOAPEncoding)
+                End If
+                If .PropertyExists("SOAPENCODINGCUSTOM") Then
+                    strSOAPEncodeCustom = CStr(.Value("SOAPENCODINGCUSTOM"))
+                    strSOAPEncodeCustom = mobjEngine_Tokens.TranslateEntireString(strSOAPEncodeCustom, False, False)
                 End If
             End With
 

@@ -69,7 +69,34 @@ Public Class WebTests
         Assert.Equal({strBody, strBody}, lstBodies)
     End Sub
 
-    ''' <summary>Answers the two requests that objRun makes below the root URL it is given; returns their raw URLs.</summary>
+    <Fact>
+    Public Sub SOAP_AndREST_SendTheBodyInTheChosenEncoding()
+        Dim objSession = NewSession()
+        AddVariable(objSession, "Body")
+        AddVariable(objSession, "Status")
+        Dim strBody As String = "name=caf" & ChrW(233)
+        Dim objSOAP = SOAPAction("")
+        objSOAP.ExtProp.SetValue("SOAPREQUEST", strBody)
+        objSOAP.ExtProp.SetValue("SOAPENCODING", genmSOAPEncoding.genmSOAPEncodingUTF8)
+        ' FOXEnum names only GET; any other method value sends the body.
+        Dim objREST = RESTAction("")
+        objREST.ExtProp.SetValue("RESTMETHOD", CType(1, genmRESTMethod))
+        objREST.ExtProp.SetValue("RESTBODY", strBody)
+        objREST.ExtProp.SetValue("RESTENCODING", genmRESTEncoding.genmRESTEncoding_UTF8)
+
+        Serve(200, "text/plain", "ok", Sub(strRoot)
+                                           objSOAP.ExtProp.SetValue("SOAPURL", strRoot & "items")
+                                           objSession.Target.Target_None.Execute_SOAP(objSOAP)
+                                           objREST.ExtProp.SetValue("RESTURL", strRoot & "items")
+                                           objSession.Target.Target_None.Execute_REST(objREST)
+                                       End Sub)
+
+        Assert.Equal({strBody, strBody}, mlstRequestBodies)
+    End Sub
+
+    Private ReadOnly mlstRequestBodies As New List(Of String)
+
+    ''' <summary>Answers the two requests that objRun makes below the root URL it is given; returns their raw URLs and keeps their bodies, read as UTF-8, in mlstRequestBodies.</summary>
     Private Function Serve(intStatus As Integer, strContentType As String, strBody As String, objRun As Action(Of String)) As List(Of String)
         Dim lstUrls As New List(Of String)
         Dim strRoot As String = "http://127.0.0.1:" & New Random().Next(20000, 40000) & "/"
@@ -80,6 +107,7 @@ Public Class WebTests
                                                         For intCnt As Integer = 1 To 2
                                                             Dim objContext = objListener.GetContext()
                                                             lstUrls.Add(objContext.Request.RawUrl)
+                                                            mlstRequestBodies.Add(New IO.StreamReader(objContext.Request.InputStream, Text.Encoding.UTF8).ReadToEnd)
                                                             Dim abytBody = Text.Encoding.UTF8.GetBytes(strBody)
                                                             objContext.Response.StatusCode = intStatus
                                                             objContext.Response.ContentType = strContentType
