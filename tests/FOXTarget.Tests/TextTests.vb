@@ -51,4 +51,25 @@ Public Class TextTests
         Assert.Equal(#12/31/2024#, Date.Parse(Value(objSession, "CaDate"), Globalization.CultureInfo.GetCultureInfo("en-CA")))
         Assert.NotEqual("12/31/2024", Value(objSession, "CaDate"))
     End Sub
+
+    <Fact>
+    Public Sub ConvertField_ANumberTooBigToConvertSetsAnErrorAndLeavesTheVariable()
+        Dim objSession = NewSession()
+        Dim strFile As String = IO.Path.Combine(NewFolder(), "orders.mdb")
+        FOXCore.CCorePrep.CreateEmptyDatabase(strFile)
+        Dim objDB = New Microsoft.Office.Interop.Access.Dao.DBEngine().OpenDatabase(strFile)
+        objDB.Execute("CREATE TABLE Orders (Customer VARCHAR(20), Total BIGINT)")
+        objDB.Execute("INSERT INTO Orders (Customer, Total) VALUES ('Ann', 3000000000)")
+        objDB.Close()
+        AddVariable(objSession, "Total", "not yet")
+        Assert.True(objSession.Target.Target_None.Execute_OpenData(NewAction("DIModeProp", genmDataSourceType.genmDataSourceQuery, "SOURCEFILEPROP", strFile, "TABLENAME", "Orders")))
+        Dim objAction = NewAction("CONVERTFIELD_SOURCE", "[!Total]", "CONVERTFIELD_DESTINATION", "[%Total]")
+        objAction.ActionType = CType(genmActionDataType.genmActionConvertField, genmAction)
+
+        objSession.Target.Target_None.Execute_ConvertField(objAction)
+        objSession.DataEng.CloseDatabase()
+
+        Assert.True(objSession.Run.RunSettings.Error_Action.ErrorOccurred)
+        Assert.Equal("not yet", Value(objSession, "Total"))
+    End Sub
 End Class
