@@ -25,8 +25,8 @@ Public Class ScriptTests
         AddVariable(objSession, "Output")
         Dim strCode As String = "Module Script" & vbLf & "Sub Main()" & vbLf & "System.Console.WriteLine(""sum "" & (20 + 22))" & vbLf & "End Sub" & vbLf & "End Module"
 
-        objSession.Target.Target_None.Execute_VBNET(NewAction("VBNETMETHOD", 0, "VBNETTIMEOUT", "60",
-            "VBNETCODE", strCode, "VBNETSAVERESULT", True, "VBNETSAVERESULTTO", "Output"))
+        Assert.True(objSession.Target.Target_None.Execute_VBNET(NewAction("VBNETMETHOD", 0, "VBNETTIMEOUT", "60",
+            "VBNETCODE", strCode, "VBNETSAVERESULT", True, "VBNETSAVERESULTTO", "Output")))
 
         Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
         Assert.Equal("sum 42", Value(objSession, "Output"))
