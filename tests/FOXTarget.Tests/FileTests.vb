@@ -48,3 +48,16 @@ Public Class FileTests
         Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
     End Sub
 End Class
+
+Public Class ClearDataFileTests
+    <Fact>
+    Public Sub ClearDataFile_ATemplateThatCannotBeFoundAfterOneClearedReturnsFalse()
+        Dim objSession = NewSession()
+        Dim strFile As String = Path.Combine(NewFolder(), "log.txt")
+        File.WriteAllText(strFile, "old entry")
+        objSession.FileTemplates.AddFileTemplateByObject(New FOXCore.CFileTemplate With {.Name = "Log", .FilePath = strFile})
+
+        Assert.False(objSession.Target.Target_None.Execute_ClearDataFile(NewAction("FileTemplateNames", "Log;Missing")))
+        Assert.Equal("", File.ReadAllText(strFile))
+    End Sub
+End Class
