@@ -277,6 +277,42 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Pause and Stop on the Bots view's queue item panel, for an item whose start failed (so its
+    ''' state and the panel's refresh stay as they were): each worker has the panel's own thread
+    ''' give its button the paused or stopped look.
+    ''' </summary>
+    <Fact>
+    Public Sub QueueItemPanelWorkersSetTheButtonOnItsThread()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objItem As DraroRa.CQueueItem = RunNewJobOnABot(frm, "Panel " & Guid.NewGuid().ToString("N").Substring(0, 6))
+            Dim objRunningView As Object = ShowRunningView(frm)
+            objRunningView.GetType().GetMethod("HandleRowDoubleClicked", menmFLAGS).Invoke(objRunningView, {RowOf(objRunningView, objItem)})
+            objItem.QueueItemRunState = genmMgrQueueItemRunState.MgrQueueItemRunStateStartFailed
+            Pump()
+            Dim objBotView As Object = GetMember(frm, "ucBotView_FTMgr1")
+            Dim objPanel As Object = objBotView.GetType().GetProperty("ucQueueItemView1", menmFLAGS).GetValue(objBotView)
+            Dim objButton As Control = objPanel.GetType().GetProperty("ccInfoButton1", menmFLAGS).GetValue(objPanel)
+            Dim lstOffThread As New List(Of Boolean)
+            AddHandler objButton.TextChanged, Sub() lstOffThread.Add(objButton.InvokeRequired)
+            Dim objSession As Object = GetMember(frm, "mobjSession")
+            objSession.QueueItemsThread.StartThread(objSession.Diag, objSession.QueueItems, objSession.Bots, objSession.ServiceClient)
+            Try
+                For Each objCase In {Tuple.Create("DoCmd_PauseQueueItem", "mobjPauseQueueItemsThread", "GRID_INFOBUTTON_PAUSED"), Tuple.Create("DoCmd_StopQueueItem", "mobjStopQueueItemsThread", "GRID_INFOBUTTON_STOPPED")}
+                    CallByName(objPanel, objCase.Item1, CallType.Method)
+                    Dim objWorker As Thread = objPanel.GetType().GetField(objCase.Item2, menmFLAGS).GetValue(objPanel)
+                    Do While objWorker.IsAlive
+                        Application.DoEvents()
+                    Loop
+                    Assert.Equal(CStr(objSession.LanguageEngine.Lang(objCase.Item3, genmLanguage.English)), objButton.Text)
+                Next
+                Assert.DoesNotContain(True, lstOffThread)
+            Finally
+                objSession.QueueItemsThread.StopThread()
+            End Try
+        End Using
+    End Sub
+
     ''' <summary>An application requeues its stopped queue item through the API: the item runs again.</summary>
     <Fact>
     Public Sub APIRequeuesAStoppedItem()

@@ -1284,16 +1284,20 @@ L0:
     End If
 
     ' These button settings run after the pause attempt, even when mobjSession was Nothing. The
-    ' button always ends in the paused look with the play icon.
+    ' button always ends in the paused look with the play icon. The button belongs to the UI
+    ' thread, so this worker has that thread set it; Invoke waits until it is set.
     On Error Resume Next
-    With Me.ccInfoButton1
-      .Text = mobjLanguage.Lang("GRID_INFOBUTTON_PAUSED", genmLanguage.English)
-      .TextAlignment = ValleMex.ccInfoButton.genmButtonTextAlignment.General_Center
-      .ButtonType = ValleMex.ccInfoButton.genmButtonType.Button
-      .IconKey = "RUNBAR_PLAY"
-      .IconAlignment = ValleMex.ccInfoButton.genmButtonIconAlignment.LeftOfText
-      .ColorProperty = ValleMex.ccInfoButton.genmButtonColorProperty.Secondary
-    End With
+    Dim objSetButton As Action(Of ValleMex.ccInfoButton, CLanguage) = Sub(objButton, objLanguage)
+                                                                        With objButton
+                                                                          .Text = objLanguage.Lang("GRID_INFOBUTTON_PAUSED", genmLanguage.English)
+                                                                          .TextAlignment = ValleMex.ccInfoButton.genmButtonTextAlignment.General_Center
+                                                                          .ButtonType = ValleMex.ccInfoButton.genmButtonType.Button
+                                                                          .IconKey = "RUNBAR_PLAY"
+                                                                          .IconAlignment = ValleMex.ccInfoButton.genmButtonIconAlignment.LeftOfText
+                                                                          .ColorProperty = ValleMex.ccInfoButton.genmButtonColorProperty.Secondary
+                                                                        End With
+                                                                      End Sub
+    If Me.InvokeRequired Then Me.Invoke(objSetButton, Me.ccInfoButton1, mobjLanguage) Else objSetButton(Me.ccInfoButton1, mobjLanguage)
     If Not objLock Is Nothing Then
       objLock = Nothing
     End If
@@ -1345,16 +1349,19 @@ L0:
     End If
 
     ' As in the pause worker, the stopped look with the play icon is applied whether or not the
-    ' stop call ran.
+    ' stop call ran, by the UI thread.
     On Error Resume Next
-    With Me.ccInfoButton1
-      .Text = mobjLanguage.Lang("GRID_INFOBUTTON_STOPPED", genmLanguage.English)
-      .TextAlignment = ValleMex.ccInfoButton.genmButtonTextAlignment.Upper_Center
-      .ButtonType = ValleMex.ccInfoButton.genmButtonType.Button
-      .IconKey = "RUNBAR_PLAY"
-      .IconAlignment = ValleMex.ccInfoButton.genmButtonIconAlignment.LeftOfText
-      .ColorProperty = ValleMex.ccInfoButton.genmButtonColorProperty.Block
-    End With
+    Dim objSetButton As Action(Of ValleMex.ccInfoButton, CLanguage) = Sub(objButton, objLanguage)
+                                                                        With objButton
+                                                                          .Text = objLanguage.Lang("GRID_INFOBUTTON_STOPPED", genmLanguage.English)
+                                                                          .TextAlignment = ValleMex.ccInfoButton.genmButtonTextAlignment.Upper_Center
+                                                                          .ButtonType = ValleMex.ccInfoButton.genmButtonType.Button
+                                                                          .IconKey = "RUNBAR_PLAY"
+                                                                          .IconAlignment = ValleMex.ccInfoButton.genmButtonIconAlignment.LeftOfText
+                                                                          .ColorProperty = ValleMex.ccInfoButton.genmButtonColorProperty.Block
+                                                                        End With
+                                                                      End Sub
+    If Me.InvokeRequired Then Me.Invoke(objSetButton, Me.ccInfoButton1, mobjLanguage) Else objSetButton(Me.ccInfoButton1, mobjLanguage)
     If Not objLock Is Nothing Then
       objLock = Nothing
     End If
