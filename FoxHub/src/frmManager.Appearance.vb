@@ -575,8 +575,11 @@ ErrorHandler:
 
             ' Each unit puts the stored number into its field of d:h:m:s. An interval of 5 gives
             ' "5:0:0:0" for days, "0:5:0:0" for hours, "0:0:5:0" for minutes and "0:0:0:5" for
-            ' seconds. A unit not listed leaves the bare number, which TimeSpan.Parse reads as a
-            ' count of days.
+            ' seconds. Immediate is a zero span, whatever number its disabled box still holds. A
+            ' unit not listed leaves the bare number, which TimeSpan.Parse reads as a count of days.
+            Case genmMgrTimeUnit.defMgrTimeUnit_Immediate
+                strTimeSpan = "0"
+
             Case genmMgrTimeUnit.genmMgrTimeUnit_Hours
                 strTimeSpan = "0:" & strTimeSpan & ":0:0"
 
@@ -611,7 +614,9 @@ ErrorHandler:
             Call mobjDiag.AddTraceErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNumber, strErrDescription, 0, genmTraceLineColor.genmTraceLineColor_Red, -1)
         End If
         Call MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod, lngErrNumber, strErrDescription)
-        Resume Next
+        ' An interval the parse refuses (e.g. 75 minutes) returns False, as set at the start,
+        ' rather than going on to return True with a zero span.
+        Exit Function
 
     End Function
 

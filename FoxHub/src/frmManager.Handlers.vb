@@ -169,7 +169,7 @@ PROC_ERR:
                             End If
 
                         Else
-                            ' No time span is configured, so the item is kept.
+                            ' No time span is configured, or it cannot be read, so the item is kept.
                             objQueueItem.DeletQueueItemAfterTimeSpan = False
                         End If
 

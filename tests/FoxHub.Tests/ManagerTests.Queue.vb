@@ -213,6 +213,31 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A completed job under the user's auto-archive at the queue's next refresh: an interval that
+    ''' is no d:h:m:s field (75 minutes) gives no delete time, so the job stays; Immediate removes
+    ''' it, whatever number its disabled box still holds.
+    ''' </summary>
+    <Theory>
+    <InlineData("75", genmMgrTimeUnit.genmMgrTimeUnit_Minutes, True)>
+    <InlineData("3", genmMgrTimeUnit.defMgrTimeUnit_Immediate, False)>
+    <InlineData("", genmMgrTimeUnit.defMgrTimeUnit_Immediate, False)>
+    Public Sub CompletedJobIsArchivedByItsInterval(ByVal strInterval As String, ByVal venmUnit As genmMgrTimeUnit, ByVal blnKept As Boolean)
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim objUser As FOXCore.CUser = GetMember(frm, "mobjSession").CurrentUser
+            objUser.FTOPref(genmFTO.defPref_FH_RUNNING_AUTOARCH).SetValue(True)
+            objUser.FTOPref(genmFTO.defPref_FH_RUNNING_AUTOARCHTIMER).SetValue(strInterval)
+            objUser.FTOPref(genmFTO.defPref_FH_RUNNING_AUTOARCHTIMERUNIT).SetValue(CInt(venmUnit))
+            Dim objItem As DraroRa.CQueueItem = RunNewJobOnABot(frm, "Arch " & Guid.NewGuid().ToString("N").Substring(0, 6))
+            objItem.QueueItemRunState = genmMgrQueueItemRunState.Success
+            Dim objQueue As DraroRa.CQueueItems = GetMember(frm, "mobjQueueItems")
+            objQueue.RaiseEvent_QueueItemCompletedRecord(objItem)
+            Pump()
+            objQueue.RefreshQueueItems()
+            Assert.Equal(blnKept, objQueue.Contains(CStr(objItem.QueueItemID)))
+        End Using
+    End Sub
+
     ''' <summary>Pause in the Running view holds the selected item; its status button then resumes it.</summary>
     <Fact>
     Public Sub RunningViewPausesAndResumesAQueueItem()
