@@ -1034,8 +1034,9 @@ Public Class frmManagerPreferences
 	''' <summary>
 	''' First flushes the shown view into the temporary user. Then it copies the temporary prefs
 	''' onto the session user and writes them. No edit reaches the session user before this runs.
+	''' False when a step here fails (e.g. no session user, as when only ControlCore was set).
 	''' </summary>
-	Private Sub SaveAll()
+	Private Function SaveAll() As Boolean
 		On Error GoTo ErrorHandler
 
 		Me.Cursor = Cursors.WaitCursor
@@ -1048,17 +1049,20 @@ Public Class frmManagerPreferences
 			Call .WriteAllPrefs(False, False, False, False, False)
 		End With
 
+		SaveAll = True
+
+	ExitHandler:
 		On Error Resume Next
 		Me.Cursor = Cursors.Default
 
-		Exit Sub
+		Exit Function
 
 	ErrorHandler:
 
 		Call FOXDiag.modDiag.MyPrintErr(System.Reflection.MethodBase.GetCurrentMethod(), Err.Number, Err.Description)
-		Resume Next
+		Resume ExitHandler
 
-	End Sub
+	End Function
 
 	Private Sub SaveSettings()
 		On Error GoTo ErrorHandler
@@ -1234,12 +1238,13 @@ Public Class frmManagerPreferences
 	End Sub
 
 	''' <summary>
-	''' SaveAll runs before the result is set to OK and the form closes.
+	''' SaveAll runs before the result is set to OK and the form closes; when it fails the form
+	''' stays open.
 	''' </summary>
 	Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
 		On Error GoTo ErrorHandler
 
-		Call SaveAll()
+		If Not SaveAll() Then Exit Sub
 
 		Me.DialogResult = System.Windows.Forms.DialogResult.OK
 

@@ -62,6 +62,18 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>Preferences set up through ControlCore alone have no session user to write to: OK does not answer OK.</summary>
+    <Fact>
+    Public Sub PreferencesNotSavedDoNotAnswerOK()
+        Using frm As frmManager = StartHubBehindLicence()
+            Using frmPrefs As New frmManagerPreferences
+                frmPrefs.ControlCore = GetMember(frm, "mobjSession")
+                GetType(frmManagerPreferences).GetMethod("btnOK_Click", menmFLAGS).Invoke(frmPrefs, {Nothing, EventArgs.Empty})
+                Assert.NotEqual(DialogResult.OK, frmPrefs.DialogResult)
+            End Using
+        End Using
+    End Sub
+
     ''' <summary>Change password in the account panel stores the new password in FTConfiguration.mdb.</summary>
     <Fact>
     Public Sub AccountPanelChangesThePassword()
