@@ -53,6 +53,22 @@ Public Class TextTests
     End Sub
 
     <Fact>
+    Public Sub ConvertVariable_TextThatIsNoNumberSetsAnErrorAndLeavesTheDestination()
+        Dim objSession = NewSession()
+        AddVariable(objSession, "Amount", "abc")
+        ' A project file keeps the type it was saved with beside the text.
+        objSession.Project.Variables.VariableByName("Amount").DataType = genmVariableDataType.genmVariableDataTypeDouble
+        AddVariable(objSession, "Out", "not yet")
+        Dim objAction = NewAction("CONVERTVARIABLE_SOURCE", "[%Amount]", "CONVERTVARIABLE_DESTINATION", "[%Out]")
+        objAction.ActionType = CType(genmActionDataType.genmActionConvertVariable, genmAction)
+
+        objSession.Target.Target_None.Execute_ConvertVariable(objAction)
+
+        Assert.True(objSession.Run.RunSettings.Error_Action.ErrorOccurred)
+        Assert.Equal("not yet", Value(objSession, "Out"))
+    End Sub
+
+    <Fact>
     Public Sub ConvertField_ANumberTooBigToConvertSetsAnErrorAndLeavesTheVariable()
         Dim objSession = NewSession()
         Dim strFile As String = IO.Path.Combine(NewFolder(), "orders.mdb")
