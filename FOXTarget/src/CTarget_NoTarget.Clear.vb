@@ -478,10 +478,10 @@ CLEAN_UP:
 
         With lookupList
             'Check for minimum limit of columns that the list can hold
-            If .Columns.Count <= 2 Then
-                ' This limit shows a modal message box that waits for the user. It then returns
-                ' without setting an action error, unlike every other failure in this method.
-                MsgBox("The minimum limit of " & 2 & " columns has been reached.", MsgBoxStyle.Exclamation, "Warning")
+            ' Clearing removes no column, so only a list with no column besides Item No is refused,
+            ' with an action error as every other failure in this method.
+            If .Columns.Count < 2 Then
+                mobjRunSettings.Error_Action.SetError(genmActionErrorType.genmAET_InvalidParameter, MethodBase.GetCurrentMethod(), "The minimum limit of " & 2 & " columns has been reached.", False)
                 Exit Sub
             End If
 

@@ -178,4 +178,26 @@ Public Class ListTests
 
         Assert.Equal(2, objSession.Project.LookupLists.LookupList("Blank").Columns.Count)
     End Sub
+
+    <Fact>
+    Public Sub ClearListColumn_ClearsTheOnlyDataColumn()
+        Dim objSession = NewSession()
+        Dim objTable As New DataTable
+        objTable.Columns.Add("Name")
+        objTable.Rows.Add("Ann")
+        objTable.Rows.Add("Bob")
+        objSession.Project.LookupLists.CreateAndAddLookupList(objTable, "People", True)
+
+        ' A message box the action shows is closed, so the test fails instead of waiting.
+        Using tmrClose As New System.Windows.Forms.Timer With {.Interval = 200}
+            AddHandler tmrClose.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(frm) frm.Modal).ToList().ForEach(Sub(frm) frm.Close())
+            tmrClose.Start()
+            objSession.Target.Target_None.Execute_ClearListColumn(NewAction("CLEARLISTCOLUMNLIST", "People", "CLEARLISTCOLUMNCOLUMN", "Name"))
+        End Using
+
+        Dim strValue As String = "x"
+        objSession.Project.LookupLists.LookupList("People").GetLookupValueRowColumn(2, 2, strValue)
+        Assert.False(objSession.Run.RunSettings.Error_Action.ErrorOccurred, objSession.Run.RunSettings.Error_Action.ErrorDesc)
+        Assert.Equal("", strValue)
+    End Sub
 End Class
