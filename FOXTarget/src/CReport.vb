@@ -206,7 +206,13 @@ Partial Public Class CReport
         DrawFooters()
 
         'Save the document...
+        ' A save that fails (e.g. of a file a viewer keeps open) fails the report, so the previous
+        ' run's temp file is not printed or opened and an unsaved report does not pass as saved.
+        ' A failed temp save alone still lets the chosen path be saved.
+        On Error Resume Next
         objPdfDocument.Save(strTempFile)
+        If Err.Number <> 0 AndAlso (blnPrint OrElse String.IsNullOrWhiteSpace(strSavePath)) Then GoTo SaveFailed
+        On Error GoTo eh
 
         ' When printing, the document exists only in the temp file; strSavePath is not used.
         If blnPrint Then
@@ -220,7 +226,9 @@ Partial Public Class CReport
             End If
         ElseIf Not String.IsNullOrWhiteSpace(strSavePath) Then
             ' The chosen path gets a second save of the same document. The temp copy stays.
+            On Error Resume Next
             objPdfDocument.Save(strSavePath)
+            If Err.Number <> 0 Then GoTo SaveFailed
         Else
 
             ' Show with the default viewer
@@ -229,6 +237,10 @@ Partial Public Class CReport
 
         ' From here on, On Error Resume Next stops anything from raising.
         On Error Resume Next
+        Exit Sub
+
+SaveFailed:
+        mobjProject.RunSettings.Error_Action.SetError(FOXEnum.genmActionErrorType.genmErrorFailed, System.Reflection.MethodBase.GetCurrentMethod, Err.Description, False)
         Exit Sub
 
         ' Error trapping

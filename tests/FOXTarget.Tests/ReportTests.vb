@@ -43,6 +43,15 @@ Public Class ReportTests
     End Sub
 
     <Fact>
+    Public Sub AReportThatCannotBeSavedFailsTheAction()
+        AddVariable(mobjSession, "Only", "1")
+
+        NewReport().CreateReport(genmReportType.gintREPORTTYPE_VARIABLE, False, IO.Path.Combine(mstrFolder, "missing", "report.pdf"))
+
+        Assert.True(mobjSession.Project.RunSettings.Error_Action.ErrorOccurred)
+    End Sub
+
+    <Fact>
     Public Sub VariableReport_NotesWrapTheWordsBeforeAndAfterAWordWiderThanTheLine()
         AddVariable(mobjSession, "Wide", "1")
         mobjSession.Project.Variables.VariableByName("Wide").Notes = "see " & New String("W"c, 200) & " end"
