@@ -45,6 +45,16 @@ Public Class TargetTests
     End Sub
 
     <Fact>
+    Public Sub CloseApp_AnErrorWhileClosingFailsTheAction()
+        Dim objSession = NewSession()
+        Dim objAction = NewAction("SAVEOPTION", FOXEnum.genmCloseAppSaveOptions.genmCloseAppSaveOptionsDontSave)
+        objAction.ActionType = FOXEnum.genmAction.genmActionCloseApp
+        AddHandler objSession.Target.Target_None.TerminateSession, Sub(blnPrompt, blnSave) Throw New InvalidOperationException("close failed")
+
+        Assert.False(objSession.Target.Target_None.Execute_VariousShutdownRoutines(objAction))
+    End Sub
+
+    <Fact>
     Public Sub SetMode_AValueThatIsNoModeFailsAndKeepsTheMode()
         Dim objSession = NewSession()
         Dim objNone = objSession.Target.Target_None
