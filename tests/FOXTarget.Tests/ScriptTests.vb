@@ -33,6 +33,15 @@ Public Class ScriptTests
     End Sub
 
     <Fact>
+    Public Sub VBNET_ASetVarLineItCannotReadFailsTheAction()
+        Dim objSession = NewSession()
+        Dim strCode As String = "Module Script" & vbLf & "Sub Main()" & vbLf & "RPAEngine.SetVar(""x"")" & vbLf & "End Sub" & vbLf & "End Module"
+
+        Assert.False(objSession.Target.Target_None.Execute_VBNET(NewAction("VBNETMETHOD", 0, "VBNETTIMEOUT", "60", "VBNETCODE", strCode)))
+        Assert.True(objSession.Run.RunSettings.Error_Action.ErrorOccurred)
+    End Sub
+
+    <Fact>
     Public Sub CSharp_ACompilerWarningLetsTheCodeRun()
         Dim objSession = NewSession()
         AddVariable(objSession, "Output")
