@@ -42,6 +42,19 @@ Public Class ScriptTests
     End Sub
 
     <Fact>
+    Public Sub CSharp_AScriptPastItsTimeoutIsStopped()
+        Dim objSession = NewSession()
+        Dim strLate As String = IO.Path.Combine(NewFolder(), "late.txt")
+        Dim strCode As String = "class Script { static void Main() { System.Threading.Thread.Sleep(3000); System.IO.File.WriteAllText(@""" & strLate & """, ""late""); } }"
+
+        objSession.Target.Target_None.Execute_CSharp(NewAction("CSHARPMETHOD", genmCSharpMethod.Code, "CSHARPTIMEOUT", "1", "CSHARPCODE", strCode))
+        Threading.Thread.Sleep(4000)
+
+        Assert.True(objSession.Run.RunSettings.Error_Action.ErrorOccurred)
+        Assert.False(IO.File.Exists(strLate))
+    End Sub
+
+    <Fact>
     Public Sub CSharp_ACompilerWarningLetsTheCodeRun()
         Dim objSession = NewSession()
         AddVariable(objSession, "Output")
