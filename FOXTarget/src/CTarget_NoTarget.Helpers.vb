@@ -510,6 +510,7 @@ ErrorHandler:
         strResult = "Error " & Err.Number & ": " & Err.Description
         If Not mobjDiag Is Nothing Then If mobjDiag.IsTraceOn Then mobjDiag.AddTraceErr(MethodInfo.GetCurrentMethod(), intErrNumber, strErrDescription)
         modDiag.MyPrintErr(MethodInfo.GetCurrentMethod(), intErrNumber, strErrDescription)
+        mobjRunSettings.Error_Action.SetUnexpectedError(intErrNumber, strErrDescription, MethodInfo.GetCurrentMethod())
         GoTo Cleanup
     End Function
     ''' <summary>

@@ -42,6 +42,15 @@ Public Class ScriptTests
     End Sub
 
     <Fact>
+    Public Sub VBNET_ALoadDllLineItCannotReadFailsTheAction()
+        Dim objSession = NewSession()
+        Dim strCode As String = "RPAEngine.LoadDll(System.Data.dll)" & vbLf & "Module Script" & vbLf & "Sub Main()" & vbLf & "End Sub" & vbLf & "End Module"
+
+        Assert.False(objSession.Target.Target_None.Execute_VBNET(NewAction("VBNETMETHOD", 0, "VBNETTIMEOUT", "60", "VBNETCODE", strCode)))
+        Assert.True(objSession.Run.RunSettings.Error_Action.ErrorOccurred)
+    End Sub
+
+    <Fact>
     Public Sub CSharp_AScriptPastItsTimeoutIsStopped()
         Dim objSession = NewSession()
         Dim strLate As String = IO.Path.Combine(NewFolder(), "late.txt")
