@@ -55,6 +55,11 @@ namespace DraroRa
         /// so the object can be started again after a stop.
         /// </summary>
         private bool mblnStopThread = false;
+        /// <summary>
+        /// Set by WakeThreadWorker and read by the worker under the lock before it waits, so a wake
+        /// that came while the worker was busy (and pulsed nothing) is not lost.
+        /// </summary>
+        private bool mblnWakePending = false;
         private int mintQueueItemID;
         #endregion
 
@@ -907,8 +912,8 @@ namespace DraroRa
         }
 
         /// <summary>
-        /// Pulses the worker so it re-evaluates the bots. It does nothing when the worker is not
-        /// waiting; in that case the worker re-checks on its own loop.
+        /// Pulses the worker so it re-evaluates the bots. When the worker is not waiting, the wake
+        /// is remembered and the worker re-evaluates instead of its next wait.
         /// </summary>
         public void WakeThreadWorker()
         {
@@ -917,6 +922,8 @@ namespace DraroRa
 
             try
             {
+                mblnWakePending = true;
+
                 //'If the QueueItem thread is busy because it is WAITING on all Bots to be available for use by other Queue Items then
                 //'   it is in a Lock waiting to be PULSED to become unlocked
                 if (mblnWorkerEnteredWaitState == true)
@@ -1929,9 +1936,11 @@ namespace DraroRa
                             // lock is held, and Wait releases the lock in the same step it starts
                             // waiting. So a caller that sees the flag as true and then takes the
                             // lock will find this thread already waiting, and its Pulse is not
-                            // lost.
-                            if (Monitor.Wait(mobjLockObject))
+                            // lost. A wake asked while this thread was busy pulsed nothing
+                            // either: it counts as a pulse here.
+                            if (mblnWakePending || Monitor.Wait(mobjLockObject))
                             {
+                                mblnWakePending = false;
                                 mblnWorkerEnteredWaitState = false;
 
                                 if (mobjDiag is object && mobjDiag.IsTraceOn == true)
@@ -1951,9 +1960,10 @@ namespace DraroRa
                                 //'V15.0.3 If the Main Thread is asked to stop from Mgr, check at key Loop iterations
                                 if (mblnStopThread)
                                 {
-                                    // A stop request is only seen here, after a pulse has woken
-                                    // this thread. StopThread sets mblnStopThread before pulsing,
-                                    // so the woken worker finds the flag already true.
+                                    // A stop request is seen here after a pulse (or a pending
+                                    // wake) has woken this thread. StopThread sets mblnStopThread
+                                    // before pulsing, so the woken worker finds the flag already
+                                    // true.
                                     return;   //'Closes the Thread
                                 }
 

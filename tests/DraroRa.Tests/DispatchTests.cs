@@ -196,6 +196,41 @@ namespace DraroRa.Tests
             }
         }
 
+        /// <summary>
+        /// The item's bot is freed, and its thread woken, after the thread found no bot and before it waits:
+        /// the thread still takes the bot. The hook is the thread's trace line as it enters its wait.
+        /// </summary>
+        [Fact]
+        public void ABotFreedJustBeforeTheItemWaitsIsStillTaken()
+        {
+            using (var objRig = new CHubRig(false))
+            {
+                CQueueItem objItem = objRig.Queue(1, 1, "Ann");
+                CBot objBot = objRig.Bots[1];
+                objBot.BotRunState = genmBotRunState.Running;
+                var objThread = new CQueueItemThread();
+                var objDiag = new CDiag(true) { Virtual = true, ShowDetailsInLiveView = true };
+                bool blnFreed = false;
+                objDiag.ShowInLiveView += strLine =>
+                {
+                    if (blnFreed || !strLine.Contains("Enter Wait state")) return;
+                    blnFreed = true;
+                    objBot.BotRunState = genmBotRunState.Ready;
+                    objThread.WakeThreadWorker();
+                };
+                try
+                {
+                    objThread.StartThread(objDiag, objItem, objRig.QueueItems, objRig.Bots, new CServiceClient(), "");
+                    Assert.True(CHubRig.WaitFor(() => objItem.CompletedRecords == 1));
+                    Assert.True(blnFreed);
+                }
+                finally
+                {
+                    objThread.Dispose();
+                }
+            }
+        }
+
         [Fact]
         public void TheLowerPriorityItemWaitsForTheBotAndRunsAfterTheHigherOne()
         {
