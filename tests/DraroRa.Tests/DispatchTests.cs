@@ -231,6 +231,39 @@ namespace DraroRa.Tests
             }
         }
 
+        /// <summary>
+        /// A stop asked after the item's thread found no bot and before it waits (so nothing is pulsed)
+        /// still ends the thread at once, not after StopThread's 60 s.
+        /// </summary>
+        [Fact]
+        public void AStopAskedJustBeforeTheItemWaitsEndsItsThreadAtOnce()
+        {
+            using (var objRig = new CHubRig(false))
+            {
+                CQueueItem objItem = objRig.Queue(1, 1, "Ann");
+                objRig.Bots[1].BotRunState = genmBotRunState.Running;
+                var objThread = new CQueueItemThread();
+                var objDiag = new CDiag(true) { Virtual = true, ShowDetailsInLiveView = true };
+                System.Threading.Tasks.Task objStop = null;
+                objDiag.ShowInLiveView += strLine =>
+                {
+                    if (objStop != null || !strLine.Contains("Enter Wait state")) return;
+                    objStop = System.Threading.Tasks.Task.Run(() => objThread.StopThread());
+                    // The thread goes on to its wait once the stop is asked.
+                    SpinWait.SpinUntil(() => (bool)CHubRig.Member(objThread, "mblnStopThread"), 10000);
+                };
+                try
+                {
+                    objThread.StartThread(objDiag, objItem, objRig.QueueItems, objRig.Bots, new CServiceClient(), "");
+                    Assert.True(CHubRig.WaitFor(() => objStop != null && objStop.IsCompleted, 10));
+                }
+                finally
+                {
+                    objThread.Dispose();
+                }
+            }
+        }
+
         [Fact]
         public void TheLowerPriorityItemWaitsForTheBotAndRunsAfterTheHigherOne()
         {
