@@ -64,6 +64,36 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>A project file holding only its mark, none of a project's contents: OpenProject throws on it.</summary>
+    Private Shared Function NewDamagedProject(ByVal strJob As String) As String
+        Dim strPath As String = IO.Path.Combine(IO.Path.GetTempPath(), strJob & ".rpa")
+        Using objStream As New IO.FileStream(strPath, IO.FileMode.Create)
+            Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(objStream, New Dictionary(Of String, Object) From {{"FOXProject", 1}})
+        End Using
+        Return strPath
+    End Function
+
+    ''' <summary>Sends the request to the hub's API; returns the reply's queue item ID, having checked that an item of strJob is queued exactly when that ID is not 0.</summary>
+    Private Shared Function QueueThroughAPI(ByVal frm As frmManager, ByVal strJob As String, ByVal venmType As genmFoxHubAPITransactionEventType, ByVal aryParams As Object()) As Integer
+        SetMember(frm, "mobjAPIListener", New CHubAPIListener)
+        Try
+            Dim intID As Integer = CInt(SendAPIRequest(venmType, aryParams)(1))
+            Assert.Equal(intID <> 0, CType(GetMember(frm, "mobjQueueItems").Values, IEnumerable).Cast(Of Object).Any(Function(q) CStr(q.Nickname) = strJob))
+            Return intID
+        Finally
+            CType(GetMember(frm, "mobjAPIListener"), CHubAPIListener).Dispose()
+        End Try
+    End Function
+
+    ''' <summary>A job sent through the API on a project that throws as it opens is refused: the reply's ID is 0 and nothing is queued.</summary>
+    <Fact>
+    Public Sub APIRefusesAJobWhoseProjectThrowsOnOpening()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strJob As String = "API " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Assert.Equal(0, QueueThroughAPI(frm, strJob, genmFoxHubAPITransactionEventType.AddNewJobToQueue, New Object() {"1.0.0.0", strJob, NewDamagedProject(strJob), New List(Of Integer)}))
+        End Using
+    End Sub
+
     ''' <summary>The records a queue item hands to its bots are stored: the start's re-read finds those still out, not those returned.</summary>
     <Fact>
     Public Sub AssignedRecordsSurviveARead()
