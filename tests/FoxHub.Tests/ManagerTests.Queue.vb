@@ -94,6 +94,21 @@ Partial Public Class ManagerTests
         End Using
     End Sub
 
+    ''' <summary>A data job sent through the API on a project that throws as it opens is refused, though its CSV file converts: the reply's ID is 0 and nothing is queued.</summary>
+    <Fact>
+    Public Sub APIRefusesADataJobWhoseProjectThrowsOnOpening()
+        Using frm As frmManager = StartHubBehindLicence()
+            Dim strJob As String = "Data" & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim strProject As String = NewDamagedProject(strJob)
+            Dim objTemplate As New FOXCore.CImportTemplate With {.InputDatabaseType = genmDataSourceType.dstCSV, .Delimiter = ",", .FieldNamesProvided = True,
+                .InputFile = IO.Path.ChangeExtension(strProject, ".csv"), .LanguageEngine = New FOXLanguage.CLanguage, .SessionSettings = New FOXCore.CSessionSettings}
+            IO.File.WriteAllText(objTemplate.InputFile, "Customer,Amount" & vbCrLf & "Ann,10" & vbCrLf)
+            objTemplate.WriteTemplate(IO.Path.ChangeExtension(strProject, ".fdt"))
+            Assert.Equal(0, QueueThroughAPI(frm, strJob, genmFoxHubAPITransactionEventType.AddNewBotProjectAndQueueAJob,
+                New Object() {"1.0.0.0", strJob, strProject, New List(Of Integer), objTemplate.InputFile, IO.Path.ChangeExtension(strProject, ".fdt"), False}))
+        End Using
+    End Sub
+
     ''' <summary>The records a queue item hands to its bots are stored: the start's re-read finds those still out, not those returned.</summary>
     <Fact>
     Public Sub AssignedRecordsSurviveARead()
