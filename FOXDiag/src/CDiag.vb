@@ -1965,7 +1965,7 @@ EndSub:
 
         ' Insert an error message into the exported trace log
         strTraceItem = vbNewLine & objAESEncryption.Encrypt(System.Reflection.MethodBase.GetCurrentMethod.ToString() & " -> TraceItem " & lngCounter & " of " & mobjTraceItems.Count & " -> Error " & Err.Number & ": '" & Err.Description & "'")
-        IO.File.AppendAllText(strFullPath, strTraceItem)
+        Call objStreamWriter.Write(strTraceItem)
         Resume Next
 
     End Sub

@@ -51,6 +51,21 @@ Public Class CDiagTests
     End Sub
 
     <Fact>
+    Public Sub WriteDiagnosticTraceNotesABadItemAndExportsTheRest()
+        Dim strPath As String = TempPath(".txt")
+        Dim objDiag As New CDiag()
+        objDiag.StartTrace(True)
+        ' A negative indent makes the padding of that item fail.
+        objDiag.AddTraceItem(MethodBase.GetCurrentMethod, "bad line", -1)
+        objDiag.AddTraceItem(MethodBase.GetCurrentMethod, "good line", 1)
+        objDiag.WriteDiagnosticTrace(strPath, True, False, True, True)
+
+        Dim lstLines As List(Of String) = DecryptLines(strPath)
+        Assert.Contains(lstLines, Function(s) s.Contains("TraceItem 1 of 2 -> Error "))
+        Assert.EndsWith("[  good line]", lstLines.Last)
+    End Sub
+
+    <Fact>
     Public Sub TheLiveViewReceivesEachLineOfALongDetail()
         Dim lstShown As New List(Of String)
         Dim objDiag As New CDiag With {.ShowDetailsInLiveView = True}
