@@ -1783,7 +1783,7 @@ EndSub:
                 ' Raise an event to let client module show the log to user
                 RaiseEvent DisplayTraceLog(Me)
 
-            Else
+            ElseIf Not Me.mblnSilentMode Then
 
                 MsgBox("No entries were added to the log.", MsgBoxStyle.Exclamation, "Results")
             End If

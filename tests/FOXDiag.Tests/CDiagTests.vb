@@ -66,6 +66,26 @@ Public Class CDiagTests
     End Sub
 
     <Fact>
+    Public Sub StartTraceInSilentModeWithoutAPathShowsNoMessage()
+        Dim strShown As String = Nothing
+        Dim hdlIdle As EventHandler = Sub(sender, e)
+                                          Dim frmModal As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Modal)
+                                          If frmModal Is Nothing Then Exit Sub
+                                          strShown = frmModal.Text
+                                          frmModal.DialogResult = DialogResult.OK
+                                      End Sub
+        AddHandler Application.Idle, hdlIdle
+        Try
+            Dim objDiag As New CDiag With {.SilentMode = True}
+            objDiag.StartTrace(False)
+            Assert.False(objDiag.IsTraceOn)
+        Finally
+            RemoveHandler Application.Idle, hdlIdle
+        End Try
+        Assert.Null(strShown)
+    End Sub
+
+    <Fact>
     Public Sub TheLiveViewReceivesEachLineOfALongDetail()
         Dim lstShown As New List(Of String)
         Dim objDiag As New CDiag With {.ShowDetailsInLiveView = True}
